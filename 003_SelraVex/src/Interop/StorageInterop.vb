@@ -1,0 +1,11 @@
+Imports System.Runtime.InteropServices
+
+Namespace Interop
+    Class StorageInterop
+        ''' <summary>
+        ''' PreserveSig False makes a failing HRESULT throw instead of returning a code.
+        ''' </summary>
+        <DllImport("ole32.dll", EntryPoint:="StgCreateDocfile", PreserveSig:=False)> Friend Shared Function CreateDocfile(<MarshalAs(UnmanagedType.LPWStr)> ByVal p0 As String, ByVal p1 As UInt32, ByVal p2 As UInt32) As SelraVex.IStorage
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,401 @@
+Option Strict Off
+Option Explicit On
+
+
+
+Namespace SelraVex
+Partial Public Class Grid
+	Inherits System.Windows.Forms.UserControl
+
+	Private _appearance As CellAppearance
+	Private _activeRange As NativeInterop.NativeMethods.Rect
+	Private _hasInnerBorder As Boolean
+	Private _drawsOverlay As Boolean
+	Private _drawsSecondPass As Boolean
+
+	''' <summary>
+	''' Paints the cells from firstRow..lastRow and firstCol..lastCol into targetDc in up to three
+	''' passes: content, then the optional second border pass, then the final border pass. If the
+	''' range is empty in either direction, nothing is drawn.
+	''' </summary>
+	Private Sub PaintCellRange(ByVal firstRow As Integer, ByVal firstCol As Integer, ByVal lastRow As Integer, ByVal lastCol As Integer, ByVal targetDc As Integer)
+		Dim covered(,) As Boolean
+		Dim needsText As Boolean
+		Dim mergeCol As Integer
+		Dim colStart As Integer
+		Dim colEnd As Integer
+		Dim rowIndex As Integer
+		Dim mergeIndex As Integer
+		Dim colIndex As Integer
+		Dim mergeRow As Integer
+		Dim rowStart As Integer
+		Dim rowEnd As Integer
+		Dim info As CellInfo = Nothing
+
+		If firstRow <= lastRow Then
+			If firstCol > lastCol Then
+				Return
+			End If
+			' Indexes are relative to the range's first row and column. For example, rows 5..9 and
+			' columns 2..3 give a 5 x 2 array. A cell marked True belongs to a merge that is
+			' painted from another cell, so every pass skips it.
+			covered = New Boolean(lastRow - firstRow, lastCol - firstCol) {}
+
+			For rowIndex = firstRow To lastRow
+				' Hidden rows are skipped in every pass unless HasNoDataSource is set.
+				If _rowInfos(rowIndex).IsVisible OrElse HasNoDataSource Then
+					For colIndex = firstCol To lastCol
+						' An exception on one cell skips only that cell. The loops go on with the
+						' next one.
+						Try
+							If Not covered(rowIndex - firstRow, colIndex - firstCol) Then
+								' A negative handle sends the cell through FindMergeIndex, and its
+								' content is loaded from the merge's anchor cell.
+								If _cellHandles(colIndex, rowIndex).ToInt64() < 0L Then
+									mergeIndex = FindMergeIndex(rowIndex, colIndex)
+									Call LoadCellData(_mergedRanges(mergeIndex).MinCol, _mergedRanges(mergeIndex).MinRow, info, False, True)
+									' These four clamps limit the merge to the painted window, so
+									' the covered indexes below stay inside the array.
+									If _mergedRanges(mergeIndex).MinCol < firstRow Then
+										rowStart = firstRow
+									Else
+										rowStart = _mergedRanges(mergeIndex).MinCol
+									End If
+									If _mergedRanges(mergeIndex).EndColumn > lastRow Then
+										rowEnd = lastRow
+									Else
+										rowEnd = _mergedRanges(mergeIndex).EndColumn
+									End If
+									If _mergedRanges(mergeIndex).MinRow < firstCol Then
+										colStart = firstCol
+									Else
+										colStart = _mergedRanges(mergeIndex).MinRow
+									End If
+									If _mergedRanges(mergeIndex).MaxRow > lastCol Then
+										colEnd = lastCol
+									Else
+										colEnd = _mergedRanges(mergeIndex).MaxRow
+									End If
+									For mergeRow = rowStart To rowEnd
+										For mergeCol = colStart To colEnd
+											covered(mergeRow - firstRow, mergeCol - firstCol) = True
+										Next
+									Next
+									' The clamped top-left cell and the current cell stay
+									' uncovered. The current cell is painted just below with the
+									' anchor's data, so a merge that starts above or left of the
+									' range is still drawn.
+									covered(rowStart - firstRow, colStart - firstCol) = False
+									covered(rowIndex - firstRow, colIndex - firstCol) = False
+								Else
+									Call LoadCellData(rowIndex, colIndex, info, False, False)
+									' When flag bit 128 is set, the cell is looked up with
+									' BinarySearchMerge and marks the rest of its merge as
+									' covered.
+									If (info.Flags And 128) <> 0 Then
+										mergeIndex = BinarySearchMerge(rowIndex, colIndex)
+										If _mergedRanges(mergeIndex).MinCol < firstRow Then
+											rowStart = firstRow
+										Else
+											rowStart = _mergedRanges(mergeIndex).MinCol
+										End If
+										If _mergedRanges(mergeIndex).EndColumn > lastRow Then
+											rowEnd = lastRow
+										Else
+											rowEnd = _mergedRanges(mergeIndex).EndColumn
+										End If
+										If _mergedRanges(mergeIndex).MinRow < firstCol Then
+											colStart = firstCol
+										Else
+											colStart = _mergedRanges(mergeIndex).MinRow
+										End If
+										If _mergedRanges(mergeIndex).MaxRow > lastCol Then
+											colEnd = lastCol
+										Else
+											colEnd = _mergedRanges(mergeIndex).MaxRow
+										End If
+										For mergeRow = rowStart To rowEnd
+											For mergeCol = colStart To colEnd
+												covered(mergeRow - firstRow, mergeCol - firstCol) = True
+											Next
+										Next
+										covered(rowStart - firstRow, colStart - firstCol) = False
+										needsText = True
+									Else
+										' Text is fetched only for merge anchors or for cells
+										' whose row and column are both visible and have non-zero
+										' size.
+										needsText = _rowInfos(rowIndex).IsVisible AndAlso _rowInfos(rowIndex).RowHeight <> 0 AndAlso _columnInfos(colIndex).IsVisible AndAlso _columnInfos(colIndex).CellWidth <> 0
+									End If
+									If needsText Then
+										info.DisplayText = GetCellText(rowIndex, colIndex, info.Flags, info.Formula)
+									End If
+								End If
+								Call PaintCellContent(info, False, targetDc)
+							End If
+						Catch ex As Exception
+						End Try
+					Next
+				End If
+			Next
+
+			' Border passes run only after every cell's content is drawn. A later cell's fill
+			' therefore cannot paint over a neighbour's border.
+			If _drawsSecondPass Then
+				For rowIndex = firstRow To lastRow
+					If _rowInfos(rowIndex).IsVisible OrElse HasNoDataSource Then
+						For colIndex = firstCol To lastCol
+							Try
+								If Not covered(rowIndex - firstRow, colIndex - firstCol) Then
+									Call LoadCellData(rowIndex, colIndex, info, True, True)
+									Call PaintCellBorders(info, False, 0, 0, targetDc)
+								End If
+							Catch ex As Exception
+							End Try
+						Next
+					End If
+				Next
+			End If
+
+			' This pass always runs and is the last one, so its borders end up on top.
+			For rowIndex = firstRow To lastRow
+				If _rowInfos(rowIndex).IsVisible OrElse HasNoDataSource Then
+					For colIndex = firstCol To lastCol
+						Try
+							If Not covered(rowIndex - firstRow, colIndex - firstCol) Then
+								Call LoadCellData(rowIndex, colIndex, info, True, True)
+								Call PaintCellBorders(info, True, 0, 0, targetDc)
+							End If
+						Catch ex As Exception
+						End Try
+					Next
+				End If
+			Next
+			covered = Nothing
+		End If
+	End Sub
+
+	''' <summary>
+	''' Fills the square where the two scroll bars meet with the system control colour. This happens
+	''' only when both bars are shown and a host DC exists.
+	''' </summary>
+	Private Sub PaintFrame()
+		If HostHandle = 0 Then
+			Return
+		End If
+		If HasHorizontalScroll AndAlso HasVerticalScroll Then
+			Call Rendering.GridHelpers.FillBackground(HostHandle, GetVerticalScrollBar().Left, GetHorizontalScrollBar().Top, GetVerticalScrollBar().Width, GetHorizontalScrollBar().Height, System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), False, 1)
+		End If
+	End Sub
+
+	''' <summary>
+	''' Copies the back buffer (HostHandle) to hWnd. During a drag it also blends a translucent
+	''' selection fill and a border or focus frame over the active range. Every early exit still
+	''' does the plain copy, so the window is never left unpainted.
+	''' </summary>
+	Private Sub PaintSelectionOverlay(ByVal hWnd As System.IntPtr, ByVal ScreenOffsetX As Integer, ByVal ScreenOffsetY As Integer, ByVal wndWidth As Integer, ByVal wndHeight As Integer)
+		Dim hdcTempContainer As Integer
+		Dim rcltr As NativeInterop.NativeMethods.Rect
+		Dim src As NativeInterop.NativeMethods.Rect
+
+		' Left = -2 marks "no active range". A range starting past the client area, or one with
+		' zero width or height, also gets no overlay.
+		If Not _isDragging OrElse _activeRange.Left = -2 OrElse (_activeRange.Left >= Me.ClientSize.Width - _borderWidth OrElse (_activeRange.Top >= Me.ClientSize.Height - _borderWidth OrElse _activeRange.Left = _activeRange.Right OrElse _activeRange.Top = _activeRange.Bottom)) Then
+			Call NativeInterop.NativeMethods.BitBlt(hWnd.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+			Return
+		End If
+
+		Dim SourceGraphic As System.Drawing.Graphics
+		Dim SourceBitmap As System.IntPtr
+
+		Dim mask_bmp As Integer
+
+		' The bounds are inclusive. For example, Left 10 and Right 50 give 41 pixels.
+		Dim bufferWidth As Integer = _activeRange.Right - _activeRange.Left + 1
+		Dim bufferHeight As Integer = _activeRange.Bottom - _activeRange.Top + 1
+
+		Dim SourceBitmapDc As Integer = NativeInterop.NativeMethods.CreateCompatibleDC(HostHandle)
+
+		If SourceBitmapDc = 0 Then
+			Call NativeInterop.NativeMethods.BitBlt(hWnd.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+			Return
+		End If
+		mask_bmp = NativeInterop.NativeMethods.CreateCompatibleBitmap(HostHandle, bufferWidth, bufferHeight)
+		If mask_bmp = 0 Then
+			Call NativeInterop.NativeMethods.DeleteObject(SourceBitmapDc)
+			Call NativeInterop.NativeMethods.BitBlt(hWnd.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+			Return
+		End If
+		BitmapHandle = NativeInterop.NativeMethods.SelectObject(SourceBitmapDc, mask_bmp)
+		Call NativeInterop.NativeMethods.DeleteObject(mask_bmp)
+		' The current cell pixels are copied in first, so the overlay is blended over what is
+		' actually drawn. &HCC0020 is SRCCOPY.
+		Call NativeInterop.NativeMethods.BitBlt(SourceBitmapDc, 0, 0, bufferWidth, bufferHeight, HostHandle, _activeRange.Left, _activeRange.Top, &HCC0020)
+
+		SourceBitmap = New System.IntPtr(SourceBitmapDc)
+		Try
+			SourceGraphic = System.Drawing.Graphics.FromHdc(SourceBitmap)
+		Catch exc As System.ArgumentNullException
+			Call NativeInterop.NativeMethods.BitBlt(hWnd.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+			Return
+		End Try
+
+		Dim brush As System.Drawing.SolidBrush
+
+		If (_highlightRange.Left = -2) Then
+			' Alpha 100 of 255 keeps the cells readable under the fill. The fill is inset 2 pixels
+			' on sides that have a border. For example, a width of 41 with all borders gives x = 2
+			' and width 37. Without a left border it starts at 0 and is 2 wider, and without a
+			' right border it is 1 wider.
+			brush = New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(100, _appearance.SelectionBackColor))
+			Call SourceGraphic.FillRectangle(brush, New Rectangle(2 - Rendering.GridHelpers.IIfInt(_hasLeftBorder, 0, 2), 2 - Rendering.GridHelpers.IIfInt(_hasTopBorder, 0, 2), bufferWidth - 4 + Rendering.GridHelpers.IIfInt(_hasLeftBorder, 0, 2) + Rendering.GridHelpers.IIfInt(_hasRightBorder, 0, 1), bufferHeight - 4 + Rendering.GridHelpers.IIfInt(_hasTopBorder, 0, 2) + Rendering.GridHelpers.IIfInt(_hasBottomBorder, 0, 1)))
+			brush.Dispose()
+		Else
+			Dim GraphicsContainer As System.Drawing.Drawing2D.GraphicsContainer = SourceGraphic.BeginContainer()
+			' The interior of the highlight range is excluded, so the active cell is not shaded
+			' with the selection colour. Its offsets are relative to the buffer's origin.
+			Call SourceGraphic.SetClip(New Rectangle(_highlightRange.Left - _activeRange.Left + 1, _highlightRange.Top - _activeRange.Top + 1, _highlightRange.Right - _highlightRange.Left - 1, _highlightRange.Bottom - _highlightRange.Top - 1), System.Drawing.Drawing2D.CombineMode.Exclude)
+			brush = New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(100, _appearance.SelectionBackColor))
+			Call SourceGraphic.FillRectangle(brush, New Rectangle(2 - Rendering.GridHelpers.IIfInt(_hasLeftBorder, 0, 2), 2 - Rendering.GridHelpers.IIfInt(_hasTopBorder, 0, 2), bufferWidth - 4 + Rendering.GridHelpers.IIfInt(_hasLeftBorder, 0, 2) + Rendering.GridHelpers.IIfInt(_hasRightBorder, 0, 1), bufferHeight - 4 + Rendering.GridHelpers.IIfInt(_hasTopBorder, 0, 2) + Rendering.GridHelpers.IIfInt(_hasBottomBorder, 0, 1)))
+			brush.Dispose()
+			Call SourceGraphic.EndContainer(GraphicsContainer)
+			' The active cell gets its own tint only with an inner border and a non-white
+			' ActiveCellBackColor, clipped to the 2-pixel inset.
+			If _hasInnerBorder AndAlso Not _appearance.ActiveCellBackColor.Equals(System.Drawing.Color.White) Then
+				GraphicsContainer = SourceGraphic.BeginContainer()
+
+				Call SourceGraphic.SetClip(New Rectangle(2, 2, bufferWidth - 4, bufferHeight - 4), System.Drawing.Drawing2D.CombineMode.Replace)
+				brush = New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(100, _appearance.ActiveCellBackColor))
+				Call SourceGraphic.FillRectangle(brush, New Rectangle(_highlightRange.Left - _activeRange.Left + 1, _highlightRange.Top - _activeRange.Top + 1, _highlightRange.Right - _highlightRange.Left - 1, _highlightRange.Bottom - _highlightRange.Top - 1))
+				brush.Dispose()
+				Call SourceGraphic.EndContainer(GraphicsContainer)
+			End If
+
+		End If
+
+		Dim GridColor As Integer
+
+		If _drawsOverlay Then
+			GridColor = System.Drawing.ColorTranslator.ToWin32(_appearance.SelectionBorderColor)
+			' A white border colour draws a dotted focus rectangle instead of solid lines.
+			If GridColor = &HFFFFFF Then
+				Call NativeInterop.NativeMethods.SetRect(rcltr, 1, 1, _activeRange.Right - _activeRange.Left, _activeRange.Bottom - _activeRange.Top)
+				' A side without a border is pushed 2 pixels outside the buffer. The clip region
+				' then hides that edge, so the selection reads as continuing past the view.
+				If Not _hasTopBorder Then rcltr.Top += -2
+				If Not _hasBottomBorder Then rcltr.Bottom += 2
+				If Not _hasLeftBorder Then rcltr.Left += -2
+				If Not _hasRightBorder Then rcltr.Right += 2
+
+				If Not (_hasTopBorder AndAlso _hasBottomBorder AndAlso _hasLeftBorder AndAlso _hasRightBorder) Then
+
+					hdcTempContainer = NativeInterop.NativeMethods.CreateRectRgn(0, 0, _activeRange.Right - _activeRange.Left, _activeRange.Bottom - _activeRange.Top)
+
+					Call NativeInterop.NativeMethods.SelectClipRgn(SourceBitmapDc, hdcTempContainer)
+				End If
+
+				Call NativeInterop.NativeMethods.DrawFocusRect(SourceBitmapDc, rcltr)
+
+
+				If Not (_hasTopBorder AndAlso _hasBottomBorder AndAlso _hasLeftBorder AndAlso _hasRightBorder) Then
+					Call NativeInterop.NativeMethods.SelectClipRgn(SourceBitmapDc, 0)
+					Call NativeInterop.NativeMethods.DeleteObject(hdcTempContainer)
+				End If
+
+			Else
+				' The previous mix mode is kept and restored after the lines are drawn.
+				Dim hdcOldBitmap As Integer = NativeInterop.NativeMethods.SetROP2(SourceBitmapDc, GripHeight)
+
+				If (_hasLeftBorder) Then
+					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, 0, Rendering.GridHelpers.IIfInt(_hasTopBorder, 0, -1), 0, bufferHeight + Rendering.GridHelpers.IIfInt(_hasBottomBorder, 0, -1), GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, 1, Rendering.GridHelpers.IIfInt(_hasTopBorder, 1, -1), 1, bufferHeight + Rendering.GridHelpers.IIfInt(_hasBottomBorder, -1, -1), GridColor, 1, 0, True)
+				End If
+
+				If (_hasRightBorder) Then
+					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, bufferWidth - 2, Rendering.GridHelpers.IIfInt(_hasTopBorder, 1, -1), bufferWidth - 2, bufferHeight + Rendering.GridHelpers.IIfInt(_hasBottomBorder, -1, -1), GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, bufferWidth - 1, Rendering.GridHelpers.IIfInt(_hasTopBorder, 0, -1), bufferWidth - 1, bufferHeight + Rendering.GridHelpers.IIfInt(_hasBottomBorder, 0, -1), GridColor, 1, 0, True)
+				End If
+
+				If _hasTopBorder Then
+					' Top and bottom lines start and end inside the left and right lines, so
+					' corner pixels are not drawn twice.
+					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, Rendering.GridHelpers.IIfInt(_hasLeftBorder, 1, 0), 0, bufferWidth + Rendering.GridHelpers.IIfInt(_hasRightBorder, -1, -1), 0, GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, Rendering.GridHelpers.IIfInt(_hasLeftBorder, 2, 0), 1, bufferWidth + Rendering.GridHelpers.IIfInt(_hasRightBorder, -2, -1), 1, GridColor, 1, 0, True)
+				End If
+
+				If _hasBottomBorder Then
+					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, Rendering.GridHelpers.IIfInt(_hasLeftBorder, 1, 0), bufferHeight - 1, bufferWidth + Rendering.GridHelpers.IIfInt(_hasRightBorder, -1, -1), bufferHeight - 1, GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, Rendering.GridHelpers.IIfInt(_hasLeftBorder, 2, 0), bufferHeight - 2, bufferWidth + Rendering.GridHelpers.IIfInt(_hasRightBorder, -2, -1), bufferHeight - 2, GridColor, 1, 0, True)
+				End If
+
+				Call NativeInterop.NativeMethods.SetROP2(SourceBitmapDc, hdcOldBitmap)
+
+			End If
+		Else
+			Call NativeInterop.NativeMethods.SetRect(src, 0, 0, _activeRange.Right - _activeRange.Left, _activeRange.Bottom - _activeRange.Top)
+			If Not _hasTopBorder Then src.Top += -2
+			If Not _hasBottomBorder Then src.Bottom += 2
+			If Not _hasLeftBorder Then src.Left += -2
+			If Not _hasRightBorder Then src.Right += 2
+			If Not (_hasTopBorder AndAlso _hasBottomBorder AndAlso _hasLeftBorder AndAlso _hasRightBorder) Then
+				hdcTempContainer = NativeInterop.NativeMethods.CreateRectRgn(0, 0, _activeRange.Right - _activeRange.Left, _activeRange.Bottom - _activeRange.Top)
+				Call NativeInterop.NativeMethods.SelectClipRgn(SourceBitmapDc, hdcTempContainer)
+			End If
+			Call NativeInterop.NativeMethods.DrawFocusRect(SourceBitmapDc, src)
+			If Not (_hasTopBorder AndAlso _hasBottomBorder AndAlso _hasLeftBorder AndAlso _hasRightBorder) Then
+				Call NativeInterop.NativeMethods.SelectClipRgn(SourceBitmapDc, 0)
+				Call NativeInterop.NativeMethods.DeleteObject(hdcTempContainer)
+			End If
+		End If
+
+		' Trims the blit so it does not cover the border or the scroll bar. For example, with
+		' width 500, border 2, scroll bar 17, Left 450 and buffer 80, the buffer becomes 31.
+		Dim MarginWidth As Integer = Rendering.GridHelpers.IIfInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0)
+		If (_activeRange.Left + bufferWidth > Me.ClientSize.Width - _borderWidth - MarginWidth) Then
+			bufferWidth = Me.ClientSize.Width - _borderWidth - _activeRange.Left - MarginWidth
+		End If
+
+		MarginWidth = Rendering.GridHelpers.IIfInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
+		If (_activeRange.Top + bufferHeight > Me.ClientSize.Height - _borderWidth - MarginWidth) Then
+			bufferHeight = Me.ClientSize.Height - _borderWidth - _activeRange.Top - MarginWidth
+		End If
+
+		Dim MaskDc As Integer = NativeInterop.NativeMethods.CreateRectRgn(ScreenOffsetX, ScreenOffsetY, ScreenOffsetX + wndWidth, ScreenOffsetY + wndHeight)
+		' The selected area is taken out of the plain copy, leaving those pixels to come only from
+		' the overlay blit. Starting at the fixed columns and the top offset lets the frozen area
+		' be painted normally.
+		Dim hdcBitmapCombined As Integer = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(_activeRange.Left, FixedColumnsWidth + _borderWidth), Math.Max(_activeRange.Top, _scrollOffsetY + _borderWidth), _activeRange.Left + bufferWidth, _activeRange.Top + bufferHeight)
+
+		' Mode 4 is RGN_DIFF: the whole window minus the selection rectangle.
+		Call NativeInterop.NativeMethods.CombineRgn(hdcBitmapCombined, MaskDc, hdcBitmapCombined, 4)
+		Call NativeInterop.NativeMethods.SelectClipRgn(hWnd.ToInt32(), hdcBitmapCombined)
+
+		Call NativeInterop.NativeMethods.BitBlt(hWnd.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+
+		Call NativeInterop.NativeMethods.SelectClipRgn(hWnd.ToInt32(), 0)
+
+		Call NativeInterop.NativeMethods.DeleteObject(hdcBitmapCombined)
+		Call NativeInterop.NativeMethods.DeleteObject(MaskDc)
+
+
+		' Trimming can leave zero or a negative size, and then there is nothing to overlay.
+		If bufferWidth > 0 AndAlso bufferHeight > 0 Then
+			' The clip keeps the overlay off the fixed columns and the area above the scroll
+			' offset.
+			hdcBitmapCombined = NativeInterop.NativeMethods.CreateRectRgn(FixedColumnsWidth + _borderWidth, _scrollOffsetY + _borderWidth, Me.ClientSize.Width, Me.ClientSize.Height)
+			Call NativeInterop.NativeMethods.SelectClipRgn(hWnd.ToInt32(), hdcBitmapCombined)
+
+			Call NativeInterop.NativeMethods.BitBlt(hWnd.ToInt32(), _activeRange.Left, _activeRange.Top, bufferWidth, bufferHeight, SourceBitmapDc, 0, 0, &HCC0020)
+
+			Call NativeInterop.NativeMethods.SelectClipRgn(hWnd.ToInt32(), 0)
+			Call NativeInterop.NativeMethods.DeleteObject(hdcBitmapCombined)
+		End If
+
+		' The Graphics built on SourceBitmapDc is released before the DC is deleted.
+		SourceGraphic.Dispose()
+		Call NativeInterop.NativeMethods.DeleteDC(SourceBitmapDc)
+
+	End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,526 @@
+Imports System.ComponentModel
+Imports NativeInterop
+Imports ComparisonHelpers
+
+Namespace SelraVex
+Partial Public Class Grid
+	Inherits System.Windows.Forms.UserControl
+
+#Region "SelraVex"
+
+	Public Event AfterUserSort As AfterUserSortEventHandler
+	Public Event BeforeUserSort As BeforeUserSortEventHandler
+
+	Private _tooltipText As String
+	Private _tooltipsEnabled As Boolean
+	Private _tooltipVisible As Boolean
+	Private _maxTooltipWidth As Short
+
+	Private Sub ResizeRows(ByVal nr As Integer)
+		'*****************************************************************
+		'*	Purpose: Manage rows add / remove
+		'*	Parameters: new number of rows
+		'*	Returns: 
+		'*	Notes: 
+		'*****************************************************************
+		Dim i As Integer
+		Dim j As Integer
+
+		j = nr - 1
+		' nr is a row count and j is the last row index. Counts above MaxIndex + 1, and counts of
+		' zero or less, are ignored without any change.
+		If j > MaxIndex Then
+			Exit Sub
+		ElseIf j < 0 Then
+			Return
+		End If
+		'removing rows
+		If j <= _layout.MaxColumn Then
+			' Shrinking goes through DeleteRows from the first surplus row to the current last
+			' one.
+			DeleteRows(j + 1, _layout.MaxColumn, False)
+		Else
+			'adding rows
+			Dim oldColCount As Integer = _layout.MaxColumn
+			_layout.MaxColumn = j
+			Try
+				ReDim Preserve _rowInfos(j)
+			Catch ex As Exception
+				'something went wrong copying the array
+				'we reinit the number of rows then copy the array to its original size exactly.
+				_layout.MaxColumn = oldColCount
+				ReDim Preserve _rowInfos(oldColCount)
+				Return
+			End Try
+			For i = oldColCount + 1 To _layout.MaxColumn
+				_rowInfos(i).RowHeight = -1
+				_rowInfos(i).IsVisible = True
+				_rowInfos(i).IsSelected = False
+			Next
+			Dim u As Integer = UBound(_cellHandles, 1)
+			Try
+				' ReDim Preserve can only resize the last dimension, so rows must stay the second
+				' index of _cellHandles and columns the first.
+				ReDim Preserve _cellHandles(u, j)
+			Catch ex As Exception
+				'something went wrong copying the array
+				'we reinit the number of rows then copy the array to its original size exactly.
+				_layout.MaxColumn = oldColCount
+				' On failure both arrays are cut back to the old last row, so _rowInfos,
+				' _cellHandles and MaxColumn agree again; the method then returns without a layout
+				' refresh.
+				ReDim Preserve _rowInfos(oldColCount)
+				ReDim Preserve _cellHandles(u, oldColCount)
+				Return
+			End Try
+			If _scrollRowStart > _layout.MaxColumn Then
+				_scrollRowStart = _layout.MinColumn
+				GetVerticalScrollBar().Value = 0
+			End If
+		End If
+
+		' A selection that reaches past the new last row is cleared instead of clipped.
+		If _selection.MinCol > _layout.MaxColumn OrElse _selection.EndColumn > _layout.MaxColumn Then
+			SetRange(_selection, -1, -1, -1, -1)
+		End If
+		RefreshLayout()
+	End Sub
+
+	Private Sub ShowTooltip(ByVal s As String, ByVal x As Integer, ByVal y As Integer)
+		'*****************************************************************
+		'*	Purpose: Displays a string in the text box
+		'*	Parameters: cellular formatted text, X Y coordinates of text box relative to grid client area
+		'*	Returns: 
+		'*	Notes: 
+		'*****************************************************************
+		Dim w As Integer
+		Dim h As Integer
+		Dim hdc As IntPtr
+		Dim pt As Point
+		Dim spp As NativeMethods.Rect
+
+		_tooltipText = s
+		_tooltipVisible = True
+
+
+		Dim graph As Graphics = GetPaintSurface().CreateGraphics()
+		Me.SuspendLayout()
+		If Rendering.GridHelpers.UseThemes Then
+			'GCL_STYLE: adds CS_DROPSHADOW
+			If IntPtr.Size = 4 Then
+				NativeMethods.SetClassLongW(GetPaintSurface().Handle, -26, NativeMethods.GetClassLongW(GetPaintSurface().Handle, -26) Or 131072)
+			Else
+				NativeMethods.SetClassLongPtrW(GetPaintSurface().Handle, -26, NativeMethods.GetClassLongPtrW(GetPaintSurface().Handle, -26) Or 131072)
+			End If
+		End If
+		If GetPaintSurface().Visible = False Then
+			NativeMethods.SetWindowLongA(GetPaintSurface().Handle.ToInt32(), -20, 136)                  'WS_EX_TOOLWINDOW Or WS_EX_TOPMOST
+			' A null parent makes the surface a top-level window, so it can extend beyond the
+			' grid. This runs only when it is hidden.
+			NativeMethods.SetParent(GetPaintSurface().Handle.ToInt32(), 0)
+			NativeMethods.SetWindowPos(GetPaintSurface().Handle.ToInt32(), -1, 0, 0, 0, 0, 3)           'HWND_TOPMOST, SWP_NOSIZE Or SWP_NOMOVE
+		End If
+		'check screen width
+		hdc = graph.GetHdc()
+		Dim hfont As Integer = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.GetFontHeight(Rendering.GridHelpers.FontSize, Messages.MessageTable.BaseHeightTwips, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.FontName)
+		Dim oldfont As Integer = NativeMethods.SelectObject(hdc.ToInt32(), hfont)
+		Dim flg As Integer
+
+		If InStr(1, s, StringTable.GetString(51392)) > 0 Then
+			flg = 10240
+			NativeMethods.SetRect(spp, 0, 0, 0, 0)
+			Rendering.GridHelpers.DrawText(hdc.ToInt32(), s, -1, spp, flg Or 1024)                                                   'finds rectangle
+		Else
+			flg = 2080
+			NativeMethods.SetRect(spp, 0, 0, 0, 0)
+			s += StringTable.GetString(51398)
+			Rendering.GridHelpers.DrawText(hdc.ToInt32(), s, -1, spp, flg Or 1024)                                                   'finds rectangle
+		End If
+
+		w = spp.Right + 6
+		h = spp.Bottom + 6
+
+		' Past the width cap, the text is measured again at the capped width to get the wrapped
+		' height. The 6 px padding is kept on both axes.
+		If w > _maxTooltipWidth Then
+			w = _maxTooltipWidth
+			NativeMethods.SetRect(spp, 0, 0, w - 6, 0)
+			h = Rendering.GridHelpers.DrawText(hdc.ToInt32(), s, -1, spp, 76816) + 6
+		End If
+		' The previous font is selected back before the new one is deleted, because a font still
+		' selected into a DC must not be deleted.
+		NativeMethods.SelectObject(hdc.ToInt32(), oldfont)
+		NativeMethods.DeleteObject(hfont)
+		graph.ReleaseHdc(hdc)
+		graph.Dispose()
+
+		GetPaintSurface().Width = w
+		GetPaintSurface().Height = h
+
+		Dim scr As Screen = Screen.FromControl(Me)
+		pt = New Point(x, y)
+		pt = Me.PointToScreen(pt)
+		pt.X += 15
+		' The tooltip flips to the left of the cursor only when it overflows the right edge and
+		' fits on the left. For example, cursor x 1900, w 200 and screen right 1920 give 1915,
+		' which becomes 1685, ending 15 px left of the cursor.
+		If pt.X + w > scr.Bounds.Right AndAlso pt.X - 30 > w Then
+			pt.X = Math.Max(pt.X - 30 - w, scr.Bounds.Left)
+		End If
+		pt.Y -= GripHeight
+		' The tooltip moves above the point only when its bottom would leave the screen and there
+		' is room above it.
+		If pt.Y + h > scr.Bounds.Bottom AndAlso pt.Y > h Then
+			pt.Y = Math.Max(pt.Y - h, scr.Bounds.Top)
+		End If
+
+
+		GetPaintSurface().Location = pt
+		If GetPaintSurface().Visible = False Then GetPaintSurface().Visible = True
+
+		Me.ResumeLayout(False)
+		GetPaintSurface().Refresh()
+		GetBlinkTimer().Enabled = True
+	End Sub
+
+	Private Sub ShowSizeTooltip(ByVal n As Integer, ByVal isHorz As Boolean, ByVal x As Integer, ByVal y As Integer)
+		If Not _tooltipsEnabled Then
+			Exit Sub
+		End If
+		Dim toolTipStr As String
+
+		_tooltipVisible = False
+		' Display a temporary text box showing the size in pixels and cm 
+		If isHorz Then
+			' If BaseHeightTwips is 96, then n = 192 shows as 5.08.
+			toolTipStr = Messages.MessageTable.WarningMessages(17) + StringTable.GetString(51404) + CStr(n) + Messages.MessageTable.WarningMessages(18) + StringTable.GetString(51410) + Format(CDbl(n) / CDbl(Messages.MessageTable.BaseHeightTwips) * 2.54, StringTable.GetString(51418)) + Messages.MessageTable.WarningMessages(ListTabIndex) + StringTable.GetString(51430)
+		Else
+			toolTipStr = Messages.MessageTable.WarningMessages(16) + StringTable.GetString(51436) + CStr(n) + Messages.MessageTable.WarningMessages(18) + StringTable.GetString(51442) + Format(CDbl(n) / CDbl(Messages.MessageTable.BaseWidthTwips) * 2.54, StringTable.GetString(51450)) + Messages.MessageTable.WarningMessages(ListTabIndex) + StringTable.GetString(51462)
+		End If
+		Me._tooltipText = toolTipStr
+
+		Me.SuspendLayout()
+		If Rendering.GridHelpers.UseThemes Then
+			'GCL_STYLE: adds CS_DROPSHADOW
+			If IntPtr.Size = 4 Then
+				NativeMethods.SetClassLongW(GetPaintSurface().Handle, -26, NativeMethods.GetClassLongW(GetPaintSurface().Handle, -26) Or 131072)
+			Else
+				NativeMethods.SetClassLongPtrW(GetPaintSurface().Handle, -26, NativeMethods.GetClassLongPtrW(GetPaintSurface().Handle, -26) Or 131072)
+			End If
+		End If
+		If GetPaintSurface().Visible = False Then
+			NativeMethods.SetWindowLongA(GetPaintSurface().Handle.ToInt32(), -20, 136)                  'WS_EX_TOOLWINDOW Or WS_EX_TOPMOST
+			NativeMethods.SetParent(GetPaintSurface().Handle.ToInt32(), 0)
+		End If
+		Dim graph As Graphics = GetPaintSurface().CreateGraphics()
+		Dim hdc As IntPtr = graph.GetHdc
+		Dim hfont As Integer = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.GetFontHeight(Rendering.GridHelpers.FontSize, Messages.MessageTable.BaseHeightTwips, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.FontName)
+		Dim oldfont As Integer = NativeMethods.SelectObject(hdc.ToInt32(), hfont)
+		Dim flg As Integer = 3104
+		Dim spp As NativeMethods.Rect
+		NativeMethods.SetRect(spp, 0, 0, 0, 0)
+		Rendering.GridHelpers.DrawText(hdc.ToInt32(), _tooltipText, -1, spp, flg)
+		Dim w As Integer = spp.Right + 8
+		Dim h As Integer = spp.Bottom + 4
+		' The width is never below 120, so the box does not shrink to fit short values.
+		GetPaintSurface().Width = Math.Max(120, w)
+		GetPaintSurface().Height = h
+		NativeMethods.SelectObject(hdc.ToInt32(), oldfont)
+		NativeMethods.DeleteObject(hfont)
+		graph.ReleaseHdc(hdc)                        'Do just before calling Dispose!
+		graph.Dispose()
+
+		If GetPaintSurface().Visible = False Then
+			Dim scr As Screen = Screen.FromControl(Me)
+			' Location is set only on first show. Later calls while it is visible change only the
+			' text and size, and the position is clamped so the right edge stays on screen and y
+			' is at least 0.
+			GetPaintSurface().Location = New Point(Math.Min(x, scr.Bounds.Right - GetPaintSurface().Width), Math.Max(y, 0))
+			GetPaintSurface().Visible = True
+		End If
+		Me.ResumeLayout(False)
+		GetPaintSurface().Refresh()
+	End Sub
+
+	'--------------------------------------------- SORTING ----------------------------------------
+
+	Private Sub SortColumn(ByVal col As Integer)
+		'*****************************************************************
+		'*	Purpose: manages the sort process
+		'*	Parameters: Column to be sorted
+		'*	Returns: 
+		'*	Notes: 
+		'*****************************************************************
+		If _layout.AllowUserSort = False Then
+			Exit Sub
+		End If
+
+		' The sort state sits in the top two bits of SortFlags, 0 to 3. For example, SortFlags 133
+		' gives 133 And 192 = 128, and 128 \ 64 = 2.
+		Dim sortOrder As Byte = CByte((_columnInfos(col).SortFlags And 192) \ 64)
+
+		If sortOrder >= 0 AndAlso sortOrder <= 2 Then    'toggle sort order
+			Dim i As Integer
+			RaiseEvent BeforeUserSort(Me, New BeforeUserSortEventArgs(col))
+			For i = 1 To _layout.LastColumn
+				Select Case (_columnInfos(i).SortFlags And 192) \ 64
+					Case 0, 1, 2 'ok
+					Case 3 : Continue For
+					Case Else : Continue For
+				End Select
+				' And 63 keeps the low six bits, so the state goes to 0 for every column in 1 to
+				' LastColumn except those in state 3.
+				_columnInfos(i).SortFlags = CByte(_columnInfos(i).SortFlags And 63)
+			Next i
+			Select Case sortOrder
+				' After the clear, the column becomes state 1 (ascending) or 2 (descending), so
+				' repeated calls on a column in 1 to LastColumn toggle between the two.
+				Case 0, 2 'ascending
+					_columnInfos(col).SortFlags = CByte(_columnInfos(col).SortFlags Or 64)
+					If Not SortColumn(col, SortEnum.Ascending) Then
+						RefreshLayout()
+					End If
+				Case 1 'descending
+					_columnInfos(col).SortFlags = CByte(_columnInfos(col).SortFlags Or 128)
+					If Not SortColumn(col, SortEnum.Descending) Then
+						RefreshLayout()
+					End If
+			End Select
+			RaiseEvent AfterUserSort(Me, New AfterUserSortEventArgs(col))
+		End If
+	End Sub
+
+	Private Sub SortRows(ByVal curCol As Integer, ByVal sortType As Short, ByVal rowFrom As Integer, ByVal rowTo As Integer, ByVal asc As Boolean)
+		'*****************************************************************
+		'*	Purpose: Actually sorts a column  between rowFrom and rowTo
+		'*	Parameters: Column to be sorted (curCol), type of sort (sortType), first row (rowFrom) last row (rowTo), and sort order (asc)
+		'*	Returns: 
+		'*	Notes: 
+		'*****************************************************************
+		Dim k As Integer
+		Dim sData As String
+		Dim d As SortedList()
+		Dim cellIdx As Integer
+		Dim tempAr As IntPtr(,)
+		Dim tempPRows As RowInfo()
+		Dim i As Integer
+		Dim oldKey, newKey As String
+		Dim targetRow As Integer
+
+
+		' The pending edit is committed first, so the sort reads the edited value.
+		CommitEdit()
+
+		If Not HasNoDataSource Then
+			'bound grid: let the data source sort itself
+			If TypeOf _currencyManager.List Is IBindingList AndAlso CType(_currencyManager.List, IBindingList).SupportsSorting Then
+				' Direction 0 is ListSortDirection.Ascending and 1 is Descending. A bound list
+				' that does not support sorting is left unchanged.
+				CType(_currencyManager.List, IBindingList).ApplySort(_currencyManager.GetItemProperties()(_columnInfos(curCol).BoundFieldIndex), CType(Rendering.GridHelpers.IIfInteger(asc, 0, 1), ListSortDirection))
+				Return
+			End If
+		Else
+			'sort using current sort column
+			sData = ""
+
+			ReDim d(1)
+
+			' Copies are taken before any row is overwritten, so every target row reads from the
+			' original positions, not from rows already moved.
+			tempAr = CType(_cellHandles.Clone, IntPtr(,))
+			tempPRows = CType(_rowInfos.Clone, RowInfo())
+			'setup sort 
+			Select Case sortType
+				Case 0
+					d(0) = New SortedList(New VisualBasicComparer(0))
+				Case 1
+					d(0) = New SortedList(New VisualBasicComparer(1))
+					d(1) = New SortedList(New VisualBasicComparer(0))
+				Case 2
+					d(0) = New SortedList(New VisualBasicComparer(2))
+					d(1) = New SortedList(New VisualBasicComparer(0))
+			End Select
+
+			For i = rowFrom To rowTo
+				GetCellDisplayText(i, curCol, sData)
+				Select Case sortType
+					Case 0
+						d(0).Add(sData, i)
+					Case 1
+						If Not IsDate(sData) Then
+							d(1).Add(sData, i)
+						Else
+							d(0).Add(CDate(sData), i)
+						End If
+					Case 2
+						If Not IsNumeric(sData) Then
+							d(1).Add(sData, i)
+						Else
+							' IsNumeric is tested on the raw text, but the key is parsed after
+							' NonNumericChars are stripped.
+							d(0).Add(CDbl(Replace(sData, Rendering.GridHelpers.NonNumericChars, "")), i)
+						End If
+				End Select
+			Next i
+			'sort procedure will manage duplicates
+
+			For i = 0 To 1
+				If d(i) IsNot Nothing AndAlso d(i).Count > 1 Then    'skip null keys and keys with one single item 
+					Dim nDuplicates As Integer = 0
+					Dim j As Integer = 0
+					oldKey = CStr(d(i).GetKey(j))
+					For j = 1 To d(i).Count - 1       'look for identical key values 
+						newKey = CStr(d(i).GetKey(j))
+						If newKey <> oldKey Then
+							' Positions nDuplicates to j - 1 hold one run of equal keys. For
+							' example, keys a, a, b give the run 0 to 1.
+							If j > nDuplicates + 1 Then
+								'sort duplicates
+								ReverseSortedRange(d(i), nDuplicates, j - 1, asc)
+							End If
+							nDuplicates = j
+							oldKey = newKey
+						End If
+					Next j
+					'sort last duplicate sequence
+					If j > nDuplicates + 1 Then
+						ReverseSortedRange(d(i), nDuplicates, j - 1, asc)
+					End If
+				End If
+			Next i
+
+			' Ascending puts the rows whose text failed date or number conversion (d(1)) first,
+			' then the converted ones; descending walks both lists backwards, so those rows end up
+			' last.
+			If asc Then
+				targetRow = rowFrom
+				If d(1) IsNot Nothing Then
+					For i = 0 To d(1).Count - 1
+						cellIdx = CInt(d(1).GetByIndex(i))
+						For k = 0 To _layout.LastColumn
+							' All columns 0 to LastColumn move together with the RowInfo, so a
+							' row's cells, height, visibility and selection stay with it.
+							_cellHandles(k, targetRow) = tempAr(k, cellIdx)
+						Next k
+						_rowInfos(targetRow) = tempPRows(cellIdx)
+						targetRow += 1
+					Next
+					d(1).Clear()
+				End If
+				If d(0) IsNot Nothing Then
+					For i = 0 To d(0).Count - 1
+						cellIdx = CInt(d(0).GetByIndex(i))
+						For k = 0 To _layout.LastColumn
+							_cellHandles(k, targetRow) = tempAr(k, cellIdx)
+						Next k
+						_rowInfos(targetRow) = tempPRows(cellIdx)
+						targetRow += 1
+					Next
+					d(0).Clear()
+				End If
+			Else    'descending
+				targetRow = rowFrom
+				If d(0) IsNot Nothing Then
+					For i = d(0).Count - 1 To 0 Step -1
+						cellIdx = CInt(d(0).GetByIndex(i))
+						For k = 0 To _layout.LastColumn
+							_cellHandles(k, targetRow) = tempAr(k, cellIdx)
+						Next k
+						_rowInfos(targetRow) = tempPRows(cellIdx)
+						targetRow += 1
+					Next
+					d(0).Clear()
+				End If
+				If d(1) IsNot Nothing Then
+					For i = d(1).Count - 1 To 0 Step -1
+						cellIdx = CInt(d(1).GetByIndex(i))
+						For k = 0 To _layout.LastColumn
+							_cellHandles(k, targetRow) = tempAr(k, cellIdx)
+						Next k
+						_rowInfos(targetRow) = tempPRows(cellIdx)
+						targetRow += 1
+					Next
+					d(1).Clear()
+				End If
+			End If
+
+			tempAr = Nothing
+			tempPRows = Nothing
+		End If
+
+	End Sub
+
+	Private Sub SortMergedRanges()
+		'*****************************************************************
+		'*	Purpose: sort merged ranges list
+		'*	Parameters: 
+		'*	Returns: 
+		'*	Notes: 
+		'*****************************************************************
+		Dim lC As Boolean
+		Dim i As Integer
+		Dim j As Integer
+		Dim rTemp As CellRange
+		Dim vUBc As Integer = UBound(_mergedRanges, 1)
+		' UBound 0 means a single range, so there is nothing to order.
+		If vUBc = 0 Then
+			Exit Sub
+		End If
+		' This pre-check skips the quadratic pass when the list is already ordered by MinCol, then
+		' MinRow.
+		For i = 0 To vUBc - 1
+			If _mergedRanges(i).MinCol > _mergedRanges(i + 1).MinCol OrElse (_mergedRanges(i).MinCol = _mergedRanges(i + 1).MinCol AndAlso _
+				_mergedRanges(i).MinRow > _mergedRanges(i + 1).MinRow) Then
+				lC = True
+				Exit For
+			End If
+		Next
+		If lC Then
+			For i = 0 To vUBc - 1
+				For j = i + 1 To vUBc
+					If _mergedRanges(j).MinCol < _mergedRanges(i).MinCol OrElse (_mergedRanges(j).MinCol = _mergedRanges(i).MinCol AndAlso _
+						_mergedRanges(j).MinRow < _mergedRanges(i).MinRow) Then
+						rTemp = _mergedRanges(i)
+						_mergedRanges(i) = _mergedRanges(j)
+						_mergedRanges(j) = rTemp
+					End If
+				Next j
+			Next i
+		End If
+	End Sub
+
+	Private Sub ReverseSortedRange(ByVal lst As SortedList, ByVal iFrom As Integer, ByVal iTo As Integer, ByVal asc As Boolean)
+		Dim j As Integer
+		Dim curRow As Integer
+		Dim tempLst As New SortedList
+		Dim i As Integer
+		For i = iFrom To iTo
+			'Reorder for equal values
+			curRow = CInt(lst.GetByIndex(i))
+			' Keying the temporary list by row number puts the equal-key entries in row order.
+			tempLst.Add(curRow, i)
+		Next i
+		Dim newKey As String = CStr(lst.GetKey(iFrom))
+		For j = iFrom To iTo
+			' Each removal shifts later items down, so removing at iFrom iTo - iFrom + 1 times
+			' clears the whole run.
+			lst.RemoveAt(iFrom)
+		Next j
+		If asc Then
+			For j = 0 To iTo - iFrom
+				curRow = CInt(tempLst.GetKey(j))
+				lst.Add(newKey, curRow)
+			Next
+		Else
+			For j = iTo - iFrom To 0 Step -1
+				curRow = CInt(tempLst.GetKey(j))
+				lst.Add(newKey, curRow)
+			Next
+		End If
+
+	End Sub
+
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,561 @@
+Imports System.Drawing.Printing
+
+Namespace SelraVex
+Partial Public Class frmPrintPreview
+    Inherits System.Windows.Forms.Form
+
+    Private _pages() As PreviewPageInfo
+    Private _pageBounds As Rectangle
+    Private _printDeviceContext As Integer
+    Private _printHandleOut As Integer
+
+    Private _pageRowStarts() As Integer
+    Private _pageRowEnds() As Integer
+    Private _columnStarts() As Integer
+    Private _columnEnds() As Integer
+
+    Private _bodyRowLimit As Integer
+    Private _bodyColumnLimit As Integer
+    Private _bottomMarginPx As Integer
+    Private _fixedRowsOnPage As Integer
+    Private _fixedColumnsOnPage As Integer
+    Private _trailingRows As Integer
+    Private _firstPagePadding As Integer
+    Private _fixedColumnPaddingX As Integer
+    Private _outerMargin As Integer
+    Private _innerMargin As Integer
+    Private _baseOffset As Integer
+    Private _topMargin As Integer
+    Private _bottomMargin2 As Integer
+    Private _headerMargin As Integer
+    Private _headerSpacing As Integer
+    Private _footerSpacing As Integer
+    Private _fixedColumnBase As Integer
+    Private _fixedRowBase As Integer
+    Private _cellPaddingX As Integer
+    Private _evenPageOffset As Integer
+    Private _oddPageOffset As Integer
+    Private _pageIndex As Integer
+    Private _dragStartX As Integer
+    Private _dragStartY As Integer
+    Private _isDragging As Boolean
+    Private _firstPass As Boolean
+    Private _drawSimpleBorders As Boolean
+    Private _previewZoom As Single
+
+    Private _baseZoom As Single
+    Private _totalPageCells As Integer
+	Private Sub HandleKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        ' Any error inside this handler is skipped and execution continues with the next
+        ' statement.
+        On Error Resume Next
+
+        Dim slashPos, pageNumber As Integer
+        Dim currentPageNumber As Integer = _currentPage + 1
+
+        pageNumber = currentPageNumber
+
+        Select Case e.KeyCode()
+            Case Keys.Escape
+                ResetPageBox()
+            Case Keys.Return
+                ' Only the text before the separator from string entry 8048 is read as the page
+                ' number, so a box showing "page separator total" still parses.
+                slashPos = InStr(1, txtPage.Text, StringTable.GetString(8048))
+                Dim pageText As String
+                If (slashPos > 0) Then
+                    pageText = Microsoft.VisualBasic.Left(txtPage.Text, slashPos - 1)
+                Else
+                    pageText = txtPage.Text
+                End If
+
+                If (IsNumeric(pageText)) Then
+                    pageNumber = Val(pageText)
+
+                    ' The typed number is 1-based while _currentPage is 0-based. Out-of-range or
+                    ' non-numeric input keeps the current page but still re-renders and resets the
+                    ' box.
+                    If (pageNumber <= _pageCount And pageNumber > 0) Then
+                        If (pageNumber <> currentPageNumber) Then
+                            _currentPage = pageNumber - 1
+                        End If
+                    End If
+                End If
+
+                PrintPreview(_previewZoom, True)
+
+                ResetPageBox()
+            Case Keys.Down
+                e.Handled = True
+
+                If (_currentPage < _pageCount - 1) Then
+                    ShowNextPage(btnNext, New System.EventArgs())
+                End If
+            Case Keys.Up
+                e.Handled = True
+
+                If (_currentPage > 0) Then
+                    ShowPreviousPage(btnPrevious, New System.EventArgs())
+                End If
+            ' Editing and cursor keys, along with digits, reach the text box. Every other key is
+            ' swallowed by the Case Else branch.
+            Case Keys.Left
+                Return
+            Case Keys.Right
+                Return
+            Case Keys.Back, Keys.Delete, Keys.End, Keys.Home, Keys.D0, Keys.D1, Keys.D2, Keys.D3, Keys.D4, Keys.D5, Keys.D6, Keys.D7, Keys.D8, Keys.D9
+                Return
+            Case Else
+                e.Handled = True
+                Return
+        End Select
+    End Sub
+
+    Private Sub HandleMouseWheel(ByVal sender As Object, ByVal e As MouseEventArgs)
+        If (vsbPreview.Enabled = True) Then
+            If (_isDragging <> True) Then
+                Dim stepSize, oldValue As Integer
+
+                ' One wheel notch has a Delta of 120, which gives a step of (120 / 60) * 2 = 4
+                ' scrollbar units. Each unit moves the picture 5 px, so one notch scrolls 20 px.
+                ' The sign of Delta only picks the direction.
+                stepSize = Math.Abs(e.Delta / 60) * 2
+                oldValue = vsbPreview.Value
+
+                If (e.Delta < 0) Then
+                    ' A scrollbar's Value can reach at most Maximum - LargeChange + 1 through user
+                    ' input. Wheel scrolling clamps to that same limit, so it matches the drag and
+                    ' scrollbar ranges.
+                    If (vsbPreview.Value < vsbPreview.Maximum - vsbPreview.LargeChange + 1) Then
+                        If (vsbPreview.Value + stepSize < vsbPreview.Maximum - vsbPreview.LargeChange + 1) Then
+                            vsbPreview.Value = vsbPreview.Value + stepSize
+                        Else
+                            vsbPreview.Value = vsbPreview.Maximum - vsbPreview.LargeChange + 1
+                        End If
+                    End If
+                Else
+                    ' Scrolling up within one step of the top snaps to 0 instead of going
+                    ' negative.
+                    If (vsbPreview.Value > stepSize) Then
+                        vsbPreview.Value = vsbPreview.Value - stepSize
+                    Else
+                        If (vsbPreview.Value > 0) Then
+                            vsbPreview.Value = 0
+                        End If
+                    End If
+                End If
+
+                If (vsbPreview.Value <> oldValue) Then
+                    ' The picture sits 20 px below the toolbar at Value 0 and moves up 5 px per
+                    ' unit. For example, a 25 px toolbar with Value 4 gives Top = 25 + 20 - 20 =
+                    ' 25.
+                    picPreview.Top = tlbPreview.Height + 20 - vsbPreview.Value * 5
+                    picPreview.Invalidate()
+                End If
+            End If
+        End If
+    End Sub
+
+    Private Sub HandlePaintPreview(ByVal sender As Object, ByVal e As PaintEventArgs)
+        Dim g As Graphics = e.Graphics
+        Dim frame As New Rectangle()
+
+        frame.Width = picPreview.Width - 3
+        frame.Height = picPreview.Height - 3
+        Dim ratioX, ratioY As Single
+
+        If (cboRender.Text = StringTable.GetString(8054) And _printDeviceContext <> 0) Then
+            Dim hdc As IntPtr = e.Graphics.GetHdc()
+            ' &HCC0020 is SRCCOPY. The clip rectangle is copied 1:1 from the memory DC at the same
+            ' coordinates, so the picture box and the rendered page share one pixel grid in this
+            ' mode.
+            NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), e.ClipRectangle.Left, e.ClipRectangle.Top, e.ClipRectangle.Width, e.ClipRectangle.Height, _printDeviceContext, e.ClipRectangle.Left, e.ClipRectangle.Top, &HCC0020)
+            e.Graphics.ReleaseHdc(hdc)
+        Else
+            If (Not _pages(0).Image Is Nothing) Then
+                ' The ratios map control coordinates onto the page image. For example, an 1700 px
+                ' image in an 850 px frame gives ratio 2, so a clip rectangle starting at x = 100
+                ' reads from x = 200.
+                ratioX = _pages(0).Image.Width / frame.Width
+                ratioY = _pages(0).Image.Height / frame.Height
+
+                ' Drawing is skipped when either ratio is not positive, which happens when the
+                ' picture box is narrower or shorter than 3 px.
+                If (ratioX > 0 And ratioY > 0) Then
+                    g.DrawImage(_pages(0).Image, New Rectangle(e.ClipRectangle.Left, e.ClipRectangle.Top, e.ClipRectangle.Width, e.ClipRectangle.Height), New Rectangle(e.ClipRectangle.Left * ratioX, e.ClipRectangle.Top * ratioY, e.ClipRectangle.Width * ratioX, e.ClipRectangle.Height * ratioY), GraphicsUnit.Pixel)
+                End If
+            End If
+        End If
+
+        ' These steps draw a 3 px shadow along the right and bottom edges. The top-right and
+        ' bottom-left corners are then repainted in the workspace colour so the shadow looks
+        ' offset.
+        g.DrawRectangle(Pens.Black, frame)
+        frame = New Rectangle(picPreview.Width - 3, 0, 3, picPreview.Height)
+        g.FillRectangle(Brushes.Black, frame)
+        frame = New Rectangle(picPreview.Width - 2, 0, 3, 3)
+        g.FillRectangle(New SolidBrush(SystemColors.AppWorkspace), frame)
+
+        frame = New Rectangle(0, picPreview.Height - 3, picPreview.Width, 3)
+        g.FillRectangle(Brushes.Black, frame)
+        frame = New Rectangle(0, picPreview.Height - 2, 3, 3)
+        g.FillRectangle(New SolidBrush(SystemColors.AppWorkspace), frame)
+    End Sub
+
+    Private Sub HandleMouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        If (e.Button = Windows.Forms.MouseButtons.Left) Then
+            _dragStartX = e.X
+            _dragStartY = e.Y
+            System.Windows.Forms.Cursor.Current = _dragCursor
+
+            _isDragging = True
+        End If
+    End Sub
+
+    Private Sub HandleMouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Dim location As Point
+        Dim availableWidth, availableHeight As Long
+
+        If _isDragging Then
+            location = picPreview.Location
+            availableWidth = (pnlContainer.Width - pnlLeft.Width - vsbPreview.Width)
+            availableHeight = pnlContainer.Height - tlbPreview.Height - hsbPreview.Height
+
+            ' When the page fits with at least 20 px on each side, it is centred and the
+            ' horizontal drag is ignored.
+            If (picPreview.Width <= availableWidth - 40) Then
+                location.X = pnlLeft.Width + (availableWidth - picPreview.Width) / 2
+            Else
+                ' The left edge may move from 20 px right of pnlLeft down to 20 - maxValue * 5.
+                ' Inside that range the picture follows the mouse and the scrollbar value is
+                ' derived back from the position. Outside it, the picture clamps to the nearer
+                ' end.
+                If (picPreview.Left + e.X - _dragStartX - pnlLeft.Width <= 20 And picPreview.Left + e.X - _dragStartX - pnlLeft.Width >= 20 - (hsbPreview.Maximum - hsbPreview.LargeChange + 1) * 5) Then
+                    If e.X <> _dragStartX Then
+                        location.X = picPreview.Left + e.X - _dragStartX
+                        hsbPreview.Value = (pnlLeft.Width + 20 - picPreview.Left) / 5
+                    End If
+                Else
+                    If (picPreview.Left + e.X - _dragStartX - pnlLeft.Width > 20) Then
+                        hsbPreview.Value = 0
+                        location.X = pnlLeft.Width + 20
+                    Else
+                        hsbPreview.Value = hsbPreview.Maximum - hsbPreview.LargeChange + 1
+                        location.X = pnlLeft.Width + 20 - hsbPreview.Value * 5
+                    End If
+                End If
+            End If
+
+            ' The vertical axis follows the same rules as the horizontal one, measured from the
+            ' toolbar instead of pnlLeft.
+            If (picPreview.Height <= availableHeight - 40) Then
+                location.Y = tlbPreview.Height + (availableHeight - picPreview.Height) / 2
+            Else
+                If (picPreview.Top + e.Y - _dragStartY - tlbPreview.Height <= 20 And picPreview.Top + e.Y - _dragStartY - tlbPreview.Height >= 20 - (vsbPreview.Maximum - vsbPreview.LargeChange + 1) * 5) Then
+                    If e.Y <> _dragStartY Then
+                        location.Y = picPreview.Top + e.Y - _dragStartY
+                        vsbPreview.Value = (tlbPreview.Height + 20 - picPreview.Top) / 5
+                    End If
+                Else
+                    If (picPreview.Top + e.Y - _dragStartY - tlbPreview.Height > 20) Then
+                        vsbPreview.Value = 0
+                        location.Y = tlbPreview.Height + 20
+                    Else
+                        vsbPreview.Value = vsbPreview.Maximum - vsbPreview.LargeChange + 1
+                        location.Y = tlbPreview.Height + 20 - vsbPreview.Value * 5
+                    End If
+                End If
+            End If
+
+
+            If (Not picPreview.Location.Equals(location)) Then
+                picPreview.Location = location
+                picPreview.Invalidate()
+            End If
+        End If
+    End Sub
+
+    Private Sub HandleMouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+        If (e.Button = Windows.Forms.MouseButtons.Left) Then
+            _isDragging = False
+        End If
+
+        ' Focus returns to the panel so the arrow keys keep paging after a drag.
+        pnlPreview.Focus()
+    End Sub
+
+    Private Sub FocusPreviewPanel(ByVal sender As Object, ByVal e As System.EventArgs)
+        pnlPreview.Focus()
+    End Sub
+
+    Private Sub DisposePages()
+        If (_pages Is Nothing) Then
+            Return
+        End If
+
+        Dim index, first As Integer
+
+        first = LBound(_pages)
+
+        For index = first To UBound(_pages)
+            ' Every entry must hold an image. The array is cleared afterwards, so a second call
+            ' returns at the Nothing check.
+            _pages(index).Image.Dispose()
+        Next index
+        _pages = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' Splits body columns, and then rows, into pages whose running extent times _baseZoom fits the
+    ''' available size. The page count is the product of the column-page and row-page counts.
+    ''' </summary>
+    Private Sub ComputePageBreaks(ByVal availableWidth As Integer, ByVal availableHeight As Integer)
+        ReDim _pageRowStarts(0)
+        ReDim _pageRowEnds(0)
+        ReDim _columnStarts(0)
+        ReDim _columnEnds(0)
+
+        Dim index, columnPage, rowPage, extent As Integer
+
+        extent = _columnSpacingAfter
+        columnPage = 0
+        _columnStarts(0) = _grid.FixedCols + _fixedColumnsOnPage
+
+        For index = _fixedColumnsOnPage + _grid.FixedCols To _bodyColumnLimit
+            extent = extent + _grid.ColumnWidthPixels(index)
+            If (extent * _baseZoom <= availableWidth) Then
+                ' A column starts a new page when the extent overflows, when the column alone is
+                ' wider than the page, or when a manual break is set on it. Breaks at index
+                ' _fixedColumnsOnPage + 1 or below are ignored.
+                If (_grid.ColumnWidthPixels(index) * _baseZoom <= availableWidth AndAlso (index <= _fixedColumnsOnPage + 1 OrElse Not _grid.VPageBreaks.HasBreak(index))) Then
+                    Continue For
+                End If
+            End If
+
+            ' If the overflowing column is the first on its page, it stays there alone and the
+            ' next page starts after it. Otherwise it opens the next page and its width seeds the
+            ' new extent. For example, widths 300, 300, 300 with 700 available give pages {0-1}
+            ' and {2}, and the second page starts at 300.
+            If (index - 1 < _columnStarts(columnPage)) Then
+                _columnEnds(columnPage) = index
+                extent = _columnSpacingAfter
+            Else
+                _columnEnds(columnPage) = index - 1
+                extent = _grid.ColumnWidthPixels(index) + _columnSpacingAfter
+            End If
+
+            columnPage = columnPage + 1
+            ReDim Preserve _columnStarts(columnPage), _columnEnds(columnPage)
+
+            If (index - 1 < _columnStarts(columnPage - 1) And index < _bodyColumnLimit) Then
+                _columnStarts(columnPage) = index + 1
+            Else
+                _columnStarts(columnPage) = index
+            End If
+        Next index
+
+        ' The last column page always ends at _bodyColumnLimit.
+        _columnEnds(columnPage) = _bodyColumnLimit
+        extent = _fixedRowSpacing2 + _firstPagePadding
+
+        rowPage = 0
+        _pageRowStarts(0) = _grid.FixedRows + _fixedRowsOnPage
+        ' The last _trailingRows rows are never placed in a row page.
+        For index = _fixedRowsOnPage + _grid.FixedRows To _bodyRowLimit - _trailingRows
+            extent = extent + _grid.RowHeightPixels(index)
+
+            If (extent * _baseZoom <= availableHeight) Then
+                If (_grid.RowHeightPixels(index) * _baseZoom <= availableHeight AndAlso (index <= _fixedRowsOnPage + 1 OrElse Not _grid.HPageBreaks.HasBreak(index))) Then
+                    Continue For
+                End If
+            End If
+
+            If (index - 1 < _pageRowStarts(rowPage)) Then
+                _pageRowEnds(rowPage) = index
+                extent = _fixedRowSpacing2 + _fixedColumnPaddingX
+            Else
+                _pageRowEnds(rowPage) = index - 1
+                extent = _grid.RowHeightPixels(index) + _fixedRowSpacing2 + _fixedColumnPaddingX
+            End If
+
+            rowPage = rowPage + 1
+            ReDim Preserve _pageRowStarts(rowPage), _pageRowEnds(rowPage)
+
+            If (index - 1 < _pageRowStarts(rowPage - 1) And index < _bodyRowLimit - _trailingRows) Then
+                _pageRowStarts(rowPage) = index + 1
+            Else
+                _pageRowStarts(rowPage) = index
+            End If
+        Next index
+        _pageRowEnds(rowPage) = _bodyRowLimit - _trailingRows
+
+        ' For example, 3 column pages times 4 row pages gives 12 pages.
+        _pageCount = (columnPage + 1) * (rowPage + 1)
+        _totalPageCells = _pageCount
+    End Sub
+
+    Private Sub RenderPage()
+        ' The previous page DC is freed first. The object saved in _printHandleOut is selected
+        ' back before DeleteDC.
+        If _printDeviceContext <> 0 Then
+            NativeInterop.NativeMethods.SelectObject(_printDeviceContext, _printHandleOut)
+            NativeInterop.NativeMethods.DeleteDC(_printDeviceContext)
+        End If
+
+        _firstPass = True
+        _drawSimpleBorders = True
+        _scrollOffsetX = 0
+        _scrollOffsetY = 0
+        _scaleX = 1
+        _scaleY = 1
+
+        If _grid.PageSetup.MirrorMargins Then
+            ' _pageIndex is 0-based, so the margins swap on printed pages 2, 4 and so on.
+            If (_pageIndex Mod 2 = 1) Then
+                _leftMargin = _innerMargin
+                _rightMargin = _outerMargin
+            Else
+                _leftMargin = _outerMargin
+                _rightMargin = _innerMargin
+            End If
+        Else
+            _leftMargin = _outerMargin
+            _rightMargin = _innerMargin
+        End If
+
+        If (_pageIndex = 0) Then
+            _pageTopOffset = _baseOffset + _evenPageOffset * _baseZoom
+        Else
+            _pageTopOffset = _baseOffset + _oddPageOffset * _baseZoom
+        End If
+
+        _bottomMargin = _topMargin
+        _bottomMarginPx = _bottomMargin2
+        _headerMarginPx = _headerMargin
+        _fixedColumnSpacing = _headerSpacing * _baseZoom
+        _fixedRowSpacing = _footerSpacing * _baseZoom
+        _columnSpacingAfter = _fixedColumnBase * _baseZoom
+        _rowSpacingAfter = _fixedRowBase * _baseZoom
+        _fixedRowSpacing2 = _cellPaddingX * _baseZoom
+        _firstPagePadding = _evenPageOffset * _baseZoom
+        _fixedColumnPaddingX = _oddPageOffset * _baseZoom
+        _pageWidth = _pageBounds.Width * Messages.MessageTable.BaseWidthTwips / 100
+        _pageHeight = _pageBounds.Height * Messages.MessageTable.BaseHeightTwips / 100
+
+        _scaleX = _baseZoom
+        _scaleY = _baseZoom
+
+        Dim screenDc As Integer
+
+        screenDc = NativeInterop.NativeMethods.GetDC(0)
+        _printDeviceContext = Messages.MessageTable.CreateMemoryDc(screenDc, _pageWidth, _pageHeight, _printHandleOut)
+        NativeInterop.NativeMethods.ReleaseDC(0, screenDc)
+
+        ' 16777215 is white (&HFFFFFF) as a Win32 colour, so unpainted areas look like paper.
+        Messages.MessageTable.FillSolidRect(_printDeviceContext, 0, 0, _pageWidth, _pageHeight, 16777215)
+
+        _printGraphics = Graphics.FromHdc(New IntPtr(_printDeviceContext))
+        PaintPage(_printDeviceContext)
+        ' PrintPage is raised after the grid has painted, so handlers draw on top of it. The page
+        ' number passed is 1-based. The Graphics is disposed right after the event, so handlers
+        ' must not keep it.
+        _grid.RaisePrintPage(New Grid.PrintPageEventArgs(_pageIndex + 1, _printGraphics, New IntPtr(_printDeviceContext), New Rectangle(0, 0, _pageWidth, _pageHeight), _firstPass))
+        If Not _printGraphics Is Nothing Then
+            _printGraphics.Dispose()
+        End If
+
+        ' Simple borders are on only while this page is painted.
+        _drawSimpleBorders = False
+    End Sub
+
+    ''' <summary>
+    ''' Uses the same layout setup as RenderPage but with a temporary DC that is deleted before
+    ''' returning. It raises no PrintPage event and leaves _printDeviceContext untouched. It returns
+    ''' the result of ReadBitmapBytes.
+    ''' </summary>
+    Private Function TryRenderPageData(ByVal pageIndex As Integer, ByRef data() As Byte) As Boolean
+        _pageIndex = pageIndex
+        _scrollOffsetX = 0
+        _scrollOffsetY = 0
+        _scaleX = 1
+        _scaleY = 1
+
+        If _grid.PageSetup.MirrorMargins Then
+            If (_pageIndex Mod 2 = 1) Then
+                _leftMargin = _innerMargin
+                _rightMargin = _outerMargin
+            Else
+                _leftMargin = _outerMargin
+                _rightMargin = _innerMargin
+            End If
+        Else
+            _leftMargin = _outerMargin
+            _rightMargin = _innerMargin
+        End If
+
+        If (_pageIndex = 0) Then
+            _pageTopOffset = _baseOffset + _evenPageOffset * _baseZoom
+        Else
+            _pageTopOffset = _baseOffset + _oddPageOffset * _baseZoom
+        End If
+
+        _bottomMargin = _topMargin
+        _bottomMarginPx = _bottomMargin2
+        _headerMarginPx = _headerMargin
+        _fixedColumnSpacing = _headerSpacing * _baseZoom
+        _fixedRowSpacing = _footerSpacing * _baseZoom
+        _columnSpacingAfter = _fixedColumnBase * _baseZoom
+        _rowSpacingAfter = _fixedRowBase * _baseZoom
+        _fixedRowSpacing2 = _cellPaddingX * _baseZoom
+        _firstPagePadding = _evenPageOffset * _baseZoom
+        _fixedColumnPaddingX = _oddPageOffset * _baseZoom
+        _pageWidth = _pageBounds.Width * Messages.MessageTable.BaseWidthTwips / 100
+        _pageHeight = _pageBounds.Height * Messages.MessageTable.BaseHeightTwips / 100
+
+        _scaleX = _baseZoom
+        _scaleY = _baseZoom
+
+        Dim memoryDc As Integer
+        Dim screenDc As Integer
+        Dim oldObject As Integer
+        screenDc = NativeInterop.NativeMethods.GetDC(0)
+        memoryDc = Messages.MessageTable.CreateMemoryDc(screenDc, _pageWidth, _pageHeight, oldObject)
+        NativeInterop.NativeMethods.ReleaseDC(0, screenDc)
+        Messages.MessageTable.FillSolidRect(memoryDc, 0, 0, _pageWidth, _pageHeight, 16777215)
+        _printGraphics = Graphics.FromHdc(New IntPtr(memoryDc))
+        PaintPage(memoryDc)
+        If Not _printGraphics Is Nothing Then
+            _printGraphics.Dispose()
+        End If
+        Dim result As Boolean
+        result = Messages.MessageTable.ReadBitmapBytes(memoryDc, _pageWidth, _pageHeight, data)
+        NativeInterop.NativeMethods.SelectObject(memoryDc, oldObject)
+        NativeInterop.NativeMethods.DeleteDC(memoryDc)
+        Return (result)
+    End Function
+
+    Private Function ToPrintColor(ByVal color As Color, ByVal mode As ColorMode) As Integer
+        ' In black-and-white mode the foreground is black and the background is white. Any other
+        ' mode falls through and returns 0.
+        If _grid.PageSetup.BlackAndWhite Then
+            Select Case mode
+                Case ColorMode.Foreground
+                    Return 0
+                Case ColorMode.Background
+                    Return 16777215
+            End Select
+        Else
+            ' ToWin32 yields a BGR COLORREF, and alpha is dropped.
+            Return ColorTranslator.ToWin32(color)
+        End If
+    End Function
+
+    Private Function ToGrayscale(ByVal color As Color) As Color
+        ' Uses the luma weights 0.299, 0.587 and 0.114, which sum to 1, so the result stays
+        ' between 0 and 255. For example, pure red gives 76.245, which is stored as 76. The
+        ' returned colour is opaque.
+        Dim gray As Integer = 0.299 * color.R + 0.587 * color.G + 0.114 * color.B
+        Return (Color.FromArgb(gray, gray, gray))
+    End Function
+End Class
+End Namespace
