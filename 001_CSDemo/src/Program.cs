@@ -15,7 +15,9 @@ namespace CSDemo
 			// These defaults must be set before the first window is created.
 			Application.EnableVisualStyles();
 			Application.SetCompatibleTextRenderingDefault(false);
+#if NETCOREAPP
 			Application.SetHighDpiMode(HighDpiMode.PerMonitorV2);
+#endif
             Application.Run(new frmMain());
         }
     }

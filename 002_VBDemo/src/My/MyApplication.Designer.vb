@@ -9,7 +9,9 @@ Namespace My
             Me.EnableVisualStyles = True
             Me.SaveMySettingsOnExit = True
             Me.ShutdownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
+#If NETCOREAPP Then
             Me.HighDpiMode = Global.System.Windows.Forms.HighDpiMode.PerMonitorV2
+#End If
         End Sub
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
