@@ -546,19 +546,19 @@ Friend Class DatePicker
 
         ' A zero result means the themed background was drawn, and painting ends there. A failed
         ' call or an exception falls through to the GDI+ drawing below.
-        If mblnEnableVisualStyles AndAlso GridHelpers.ThemesAvailable Then
+        If mblnEnableVisualStyles AndAlso GridHelpers.IsWindowsXPOrLater Then
             Try
-                If NativeMethods.IsAppThemed() AndAlso Not GridHelpers.ThemeHandle.Equals(IntPtr.Zero) Then
+                If NativeMethods.IsAppThemed() AndAlso Not GridHelpers.CachedBitmapHandle.Equals(IntPtr.Zero) Then
                     NativeMethods.SetRect(rectButton, 0, 0, picButton.ClientSize.Width, picButton.ClientSize.Height)
                     hdc = e.Graphics.GetHdc()
                     If mblnButtonHot Then
                         If mblnButtonPressed Then
-                            intResult = NativeMethods.DrawThemeBackground(GridHelpers.ThemeHandle, hdc, 1, 3, rectButton, 0)
+                            intResult = NativeMethods.DrawThemeBackground(GridHelpers.CachedBitmapHandle, hdc, 1, 3, rectButton, 0)
                         Else
-                            intResult = NativeMethods.DrawThemeBackground(GridHelpers.ThemeHandle, hdc, 1, 2, rectButton, 0)
+                            intResult = NativeMethods.DrawThemeBackground(GridHelpers.CachedBitmapHandle, hdc, 1, 2, rectButton, 0)
                         End If
                     Else
-                        intResult = NativeMethods.DrawThemeBackground(GridHelpers.ThemeHandle, hdc, 1, 1, rectButton, 0)
+                        intResult = NativeMethods.DrawThemeBackground(GridHelpers.CachedBitmapHandle, hdc, 1, 1, rectButton, 0)
                     End If
                     ' The HDC must be released before any further drawing on e.Graphics.
                     e.Graphics.ReleaseHdc(hdc)
@@ -717,64 +717,64 @@ Friend Class DatePicker
         ' e.Graphics stays locked by GetHdc until ReleaseHdc, so no GDI+ drawing may happen on it
         ' in between.
         hdc = e.Graphics.GetHdc()
-        hdcMem = GridHelpers.CreateMemoryDc(hdc.ToInt32(), picDropDown.ClientSize.Width, picDropDown.ClientSize.Height, hOldBitmap)
+        hdcMem = GridHelpers.CaptureRegion(hdc.ToInt32(), picDropDown.ClientSize.Width, picDropDown.ClientSize.Height, hOldBitmap)
         NativeMethods.SetBkMode(hdcMem, 1)
-        GridHelpers.FillBackground(hdcMem, 0, 0, picDropDown.ClientRectangle.Width, picDropDown.ClientRectangle.Height, 16777215, 16777215, False, 1)
-        GridHelpers.FillBackground(hdcMem, 0, 0, picDropDown.ClientRectangle.Width, 28, RGB(214, 211, 206), RGB(214, 211, 206), False, 1)
-        GridHelpers.DrawLine(hdcMem, 1, 45, picDropDown.ClientRectangle.Width - 1, 45, RGB(128, 128, 128), 1, 0, True)
+        GridHelpers.FillRegion(hdcMem, 0, 0, picDropDown.ClientRectangle.Width, picDropDown.ClientRectangle.Height, 16777215, 16777215, False, 1)
+        GridHelpers.FillRegion(hdcMem, 0, 0, picDropDown.ClientRectangle.Width, 28, RGB(214, 211, 206), RGB(214, 211, 206), False, 1)
+        GridHelpers.ClipAndDraw(hdcMem, 1, 45, picDropDown.ClientRectangle.Width - 1, 45, RGB(128, 128, 128), 1, 0, True)
 
         If mblnMonthUpHot Then
             If mblnDropDownPressed Then
-                GridHelpers.DrawBitmap(hdcMem, rectMonthUp.Left, rectMonthUp.Top, mbmpUpPressed.Width, mbmpUpPressed.Height, mbmpUpPressed, 13369376L)
+                GridHelpers.DrawBitmapToDc(hdcMem, rectMonthUp.Left, rectMonthUp.Top, mbmpUpPressed.Width, mbmpUpPressed.Height, mbmpUpPressed, 13369376L)
             Else
-                GridHelpers.DrawBitmap(hdcMem, rectMonthUp.Left, rectMonthUp.Top, mbmpUpHot.Width, mbmpUpHot.Height, mbmpUpHot, 13369376L)
+                GridHelpers.DrawBitmapToDc(hdcMem, rectMonthUp.Left, rectMonthUp.Top, mbmpUpHot.Width, mbmpUpHot.Height, mbmpUpHot, 13369376L)
             End If
         Else
-            GridHelpers.DrawBitmap(hdcMem, rectMonthUp.Left, rectMonthUp.Top, mbmpUp.Width, mbmpUp.Height, mbmpUp, 13369376L)
+            GridHelpers.DrawBitmapToDc(hdcMem, rectMonthUp.Left, rectMonthUp.Top, mbmpUp.Width, mbmpUp.Height, mbmpUp, 13369376L)
         End If
 
         If mblnMonthDownHot Then
             If mblnDropDownPressed Then
-                GridHelpers.DrawBitmap(hdcMem, rectMonthDown.Left, rectMonthDown.Top, mbmpDownPressed.Width, mbmpDownPressed.Height, mbmpDownPressed, 13369376L)
+                GridHelpers.DrawBitmapToDc(hdcMem, rectMonthDown.Left, rectMonthDown.Top, mbmpDownPressed.Width, mbmpDownPressed.Height, mbmpDownPressed, 13369376L)
             Else
-                GridHelpers.DrawBitmap(hdcMem, rectMonthDown.Left, rectMonthDown.Top, mbmpDownHot.Width, mbmpDownHot.Height, mbmpDownHot, 13369376L)
+                GridHelpers.DrawBitmapToDc(hdcMem, rectMonthDown.Left, rectMonthDown.Top, mbmpDownHot.Width, mbmpDownHot.Height, mbmpDownHot, 13369376L)
             End If
         Else
-            GridHelpers.DrawBitmap(hdcMem, rectMonthDown.Left, rectMonthDown.Top, mbmpDown.Width, mbmpDown.Height, mbmpDown, 13369376L)
+            GridHelpers.DrawBitmapToDc(hdcMem, rectMonthDown.Left, rectMonthDown.Top, mbmpDown.Width, mbmpDown.Height, mbmpDown, 13369376L)
         End If
 
         If mblnYearUpHot Then
             If mblnDropDownPressed Then
-                GridHelpers.DrawBitmap(hdcMem, rectYearUp.Left, rectYearUp.Top, mbmpUpPressed.Width, mbmpUpPressed.Height, mbmpUpPressed, 13369376L)
+                GridHelpers.DrawBitmapToDc(hdcMem, rectYearUp.Left, rectYearUp.Top, mbmpUpPressed.Width, mbmpUpPressed.Height, mbmpUpPressed, 13369376L)
             Else
-                GridHelpers.DrawBitmap(hdcMem, rectYearUp.Left, rectYearUp.Top, mbmpUpHot.Width, mbmpUpHot.Height, mbmpUpHot, 13369376L)
+                GridHelpers.DrawBitmapToDc(hdcMem, rectYearUp.Left, rectYearUp.Top, mbmpUpHot.Width, mbmpUpHot.Height, mbmpUpHot, 13369376L)
             End If
         Else
-            GridHelpers.DrawBitmap(hdcMem, rectYearUp.Left, rectYearUp.Top, mbmpUp.Width, mbmpUp.Height, mbmpUp, 13369376L)
+            GridHelpers.DrawBitmapToDc(hdcMem, rectYearUp.Left, rectYearUp.Top, mbmpUp.Width, mbmpUp.Height, mbmpUp, 13369376L)
         End If
 
         If mblnYearDownHot Then
             If mblnDropDownPressed Then
-                GridHelpers.DrawBitmap(hdcMem, rectYearDown.Left, rectYearDown.Top, mbmpDownPressed.Width, mbmpDownPressed.Height, mbmpDownPressed, 13369376L)
+                GridHelpers.DrawBitmapToDc(hdcMem, rectYearDown.Left, rectYearDown.Top, mbmpDownPressed.Width, mbmpDownPressed.Height, mbmpDownPressed, 13369376L)
             Else
-                GridHelpers.DrawBitmap(hdcMem, rectYearDown.Left, rectYearDown.Top, mbmpDownHot.Width, mbmpDownHot.Height, mbmpDownHot, 13369376L)
+                GridHelpers.DrawBitmapToDc(hdcMem, rectYearDown.Left, rectYearDown.Top, mbmpDownHot.Width, mbmpDownHot.Height, mbmpDownHot, 13369376L)
             End If
         Else
-            GridHelpers.DrawBitmap(hdcMem, rectYearDown.Left, rectYearDown.Top, mbmpDown.Width, mbmpDown.Height, mbmpDown, 13369376L)
+            GridHelpers.DrawBitmapToDc(hdcMem, rectYearDown.Left, rectYearDown.Top, mbmpDown.Width, mbmpDown.Height, mbmpDown, 13369376L)
         End If
 
         ' Title.
-        hFont = GridHelpers.CreateFont(CInt(-GridHelpers.FontSize * 96.0F / 72.0F), 0, 0, 0, 700, 0, 0, 0, 1, 0, 0, 0, 48, GridHelpers.FontName)
+        hFont = GridHelpers.DrawFormattedText(CInt(-GridHelpers.DefaultFontSize * 96.0F / 72.0F), 0, 0, 0, 700, 0, 0, 0, 1, 0, 0, 0, 48, GridHelpers.DefaultFontName)
         hOldFont = NativeMethods.SelectObject(hdcMem, hFont)
         intOldColor = NativeMethods.SetTextColor(hdcMem, 0)
         NativeMethods.SetRect(rectText, 0, 2, picDropDown.ClientRectangle.Width, 26)
         strTitle = Format(DateSerial(mintYear, mintMonth, mintDay), StringTable.GetString(19090))
-        GridHelpers.DrawText(hdcMem, strTitle, -1, rectText, 2085)
+        GridHelpers.DrawTextNative(hdcMem, strTitle, -1, rectText, 2085)
         NativeMethods.SelectObject(hdcMem, hOldFont)
         NativeMethods.DeleteObject(hFont)
 
         ' Days of the week.
-        hFont = GridHelpers.CreateFont(CInt(-GridHelpers.FontSize * 96.0F / 72.0F), 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0, 48, GridHelpers.FontName)
+        hFont = GridHelpers.DrawFormattedText(CInt(-GridHelpers.DefaultFontSize * 96.0F / 72.0F), 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0, 48, GridHelpers.DefaultFontName)
         hOldFont = NativeMethods.SelectObject(hdcMem, hFont)
         For intIndex = 0 To 6
             ' The index always falls in 9..15. It steps through the week from the culture's first
@@ -784,16 +784,16 @@ Friend Class DatePicker
             If intDayIndex < 9 Then
                 intDayIndex = intDayIndex + 7
             End If
-            strDayName = GridHelpers.DayNames(intDayIndex)
+            strDayName = GridHelpers.PrintStrings(intDayIndex)
             NativeMethods.SetRect(rectText, intIndex * 24 + 7, 28, (intIndex + 1) * 24 + 6, 45)
-            GridHelpers.DrawText(hdcMem, strDayName, -1, rectText, 37)
+            GridHelpers.DrawTextNative(hdcMem, strDayName, -1, rectText, 37)
         Next
         NativeMethods.SetTextColor(hdcMem, intOldColor)
         NativeMethods.SelectObject(hdcMem, hOldFont)
         NativeMethods.DeleteObject(hFont)
 
         ' Days.
-        hFont = GridHelpers.CreateFont(-11, 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0, 48, StringTable.GetString(19112))
+        hFont = GridHelpers.DrawFormattedText(-11, 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0, 48, StringTable.GetString(19112))
         hOldFont = NativeMethods.SelectObject(hdcMem, hFont)
         intDays = GetDaysInMonth(mintYear, mintMonth)
         Dim dtFirst As Date = DateSerial(mintYear, mintMonth, 1)
@@ -1574,7 +1574,7 @@ Friend Class DatePicker
             mintDay = intDay
         End If
 
-        If GridHelpers.UseThemes Then
+        If GridHelpers.IsWindowsXPOrLater Then
             If IntPtr.Size = 4 Then
                 ' Class styles are shared by every window of picDropDown's window class, so this
                 ' bit applies to all of them. SetClassLongPtrW is only exported by 64-bit user32,
@@ -1802,10 +1802,10 @@ Friend Class DatePicker
 
         NativeMethods.SetRect(rectDay, intCol * 24, intRow * 14 + 49, (intCol + 1) * 24, (intRow + 1) * 14 + 47)
         If blnSelected Then
-            GridHelpers.DrawBitmap(hdc, rectDay.Left + 5, rectDay.Top, mbmpCheck.Width, mbmpCheck.Height, mbmpCheck, 13369376L)
+            GridHelpers.DrawBitmapToDc(hdc, rectDay.Left + 5, rectDay.Top, mbmpCheck.Width, mbmpCheck.Height, mbmpCheck, 13369376L)
         End If
         intOldColor = NativeMethods.SetTextColor(hdc, intColor)
-        GridHelpers.DrawText(hdc, CStr(intDay), -1, rectDay, 2086)
+        GridHelpers.DrawTextNative(hdc, CStr(intDay), -1, rectDay, 2086)
         NativeMethods.SetTextColor(hdc, intOldColor)
     End Sub
 

@@ -1,7 +1,7 @@
 Imports System.Runtime.InteropServices
 Imports NativeInterop
 
-Namespace GridRuntimeSupport
+Namespace Rendering
 ''' <summary>
 ''' Shared state and drawing helpers for the grid. InitializeResources fills the text, separator and
 ''' platform fields and must run before code that reads them.
@@ -295,10 +295,10 @@ Friend Module GridHelpers
     ''' Until this runs, PixelsPerInchX and PixelsPerInchY are 0.
     ''' </summary>
     Public Sub QueryDeviceResolution()
-        Dim screenDc As Integer = NativeGdi.J1uJicXRv3(0)
-        PixelsPerInchX = NativeGdi.mQ1JL1RgmG(screenDc, 88)
-        PixelsPerInchY = NativeGdi.mQ1JL1RgmG(screenDc, 90)
-        NativeGdi.UiFy87P6lF(0, screenDc)
+        Dim screenDc As Integer = NativeMethods.GetDC(0)
+        PixelsPerInchX = NativeMethods.GetDeviceCaps(screenDc, 88)
+        PixelsPerInchY = NativeMethods.GetDeviceCaps(screenDc, 90)
+        NativeMethods.ReleaseDC(0, screenDc)
     End Sub
 
     ''' <summary>
@@ -308,17 +308,17 @@ Friend Module GridHelpers
     Public Function CaptureRegion(ByVal hdc As Integer, ByVal width As Integer, ByVal height As Integer, ByRef oldBitmap As Integer) As Integer
         Dim memDc As Integer
         Dim bitmap As Integer
-        memDc = NativeGdi.XkmJatZsS8(hdc)
+        memDc = NativeMethods.CreateCompatibleDC(hdc)
         If memDc = 0 Then Return 0
-        bitmap = NativeGdi.tFNJoSwoa0(hdc, width, height)
+        bitmap = NativeMethods.CreateCompatibleBitmap(hdc, width, height)
         If bitmap = 0 Then
-            NativeGdi.BcjJYJIluM(memDc)
+            NativeMethods.DeleteObject(memDc)
             Return 0
         End If
-        oldBitmap = NativeGdi.Y4Oy2HRDZV(memDc, bitmap)
-        NativeGdi.BcjJYJIluM(bitmap)
+        oldBitmap = NativeMethods.SelectObject(memDc, bitmap)
+        NativeMethods.DeleteObject(bitmap)
         FillRegion(memDc, 0, 0, width, height, ColorTranslator.ToWin32(SystemColors.Control), ColorTranslator.ToWin32(SystemColors.Control), False, 1)
-        NativeGdi.tY8yGjhlAK(memDc, 1)
+        NativeMethods.SetBkMode(memDc, 1)
         Return memDc
     End Function
 
@@ -330,37 +330,37 @@ Friend Module GridHelpers
         ' Keep the order below: each saved object goes back into hdc before the object created
         ' here is released.
         Dim pen, oldPen, brush, oldBrush As Integer
-        pen = NativeGdi.xD0J6sRvn4(0, penWidth, penColor)
-        oldPen = NativeGdi.Y4Oy2HRDZV(hdc, pen)
+        pen = NativeMethods.CreatePen(0, penWidth, penColor)
+        oldPen = NativeMethods.SelectObject(hdc, pen)
         If Not hollow Then
-            brush = NativeGdi.wtnJFWc7B7(brushColor)
+            brush = NativeMethods.CreateSolidBrush(brushColor)
         Else
-            brush = NativeGdi.wy8JMofwqW(5)
+            brush = NativeMethods.GetStockObject(5)
         End If
-        oldBrush = NativeGdi.Y4Oy2HRDZV(hdc, brush)
-        NativeGdi.ABXyqxAliv(hdc, x, y, x + width, y + height)
-        NativeGdi.Y4Oy2HRDZV(hdc, oldPen)
-        NativeGdi.BcjJYJIluM(pen)
-        NativeGdi.Y4Oy2HRDZV(hdc, oldBrush)
-        NativeGdi.BcjJYJIluM(brush)
+        oldBrush = NativeMethods.SelectObject(hdc, brush)
+        NativeMethods.Rectangle(hdc, x, y, x + width, y + height)
+        NativeMethods.SelectObject(hdc, oldPen)
+        NativeMethods.DeleteObject(pen)
+        NativeMethods.SelectObject(hdc, oldBrush)
+        NativeMethods.DeleteObject(brush)
     End Sub
 
-    Public Sub FillRectangleArea(ByVal hdc As Integer, ByVal bounds As NativeGdi.GridRect, ByVal color As Integer)
+    Public Sub FillRectangleArea(ByVal hdc As Integer, ByVal bounds As NativeMethods.Rect, ByVal color As Integer)
         With bounds
             ' Width and height are differences of opposite edges. If a far edge lies before its
             ' near edge, FillRegion draws nothing.
-            FillRegion(hdc, .yAqoAQJyyS, .BZRoPK0jfj, .Obdoz0qoMZ - .yAqoAQJyyS, .AtPaq1N7ZI - .BZRoPK0jfj, color, color, False, 1)
+            FillRegion(hdc, .Left, .Top, .Right - .Left, .Bottom - .Top, color, color, False, 1)
         End With
     End Sub
 
     Public Sub FillRectangleByRect(ByVal hdc As Integer, ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer, ByVal color As Integer)
         If width < 0 Or height < 0 Then Return
-        Dim bounds As NativeGdi.GridRect
+        Dim bounds As NativeMethods.Rect
         Dim brush As Integer
-        NativeGdi.ntdyyfcLvF(bounds, x, y, x + width, y + height)
-        brush = NativeGdi.wtnJFWc7B7(color)
-        NativeGdi.VBfJWflYa2(hdc, bounds, brush)
-        NativeGdi.BcjJYJIluM(brush)
+        NativeMethods.SetRect(bounds, x, y, x + width, y + height)
+        brush = NativeMethods.CreateSolidBrush(color)
+        NativeMethods.FillRect(hdc, bounds, brush)
+        NativeMethods.DeleteObject(brush)
     End Sub
 
     Public Sub ClipAndDraw(ByVal hdc As Integer, ByVal startX As Integer, ByVal startY As Integer, ByVal endX As Integer, ByVal endY As Integer,
@@ -370,107 +370,107 @@ Friend Module GridHelpers
         ' With usePen False, whatever pen hdc already holds draws the line, and penColor, penWidth
         ' and penStyle are ignored.
         If usePen Then
-            pen = NativeGdi.xD0J6sRvn4(penStyle, penWidth, penColor)
-            oldPen = NativeGdi.Y4Oy2HRDZV(hdc, pen)
+            pen = NativeMethods.CreatePen(penStyle, penWidth, penColor)
+            oldPen = NativeMethods.SelectObject(hdc, pen)
         End If
-        Dim lastPoint As NativeGdi.DrawState
-        NativeGdi.tGyJAg8yTt(hdc, startX, startY, lastPoint)
-        NativeGdi.CbVJQYbhpJ(hdc, endX, endY)
+        Dim lastPoint As NativeMethods.Point2
+        NativeMethods.MoveToEx(hdc, startX, startY, lastPoint)
+        NativeMethods.LineTo(hdc, endX, endY)
         If usePen Then
-            NativeGdi.Y4Oy2HRDZV(hdc, oldPen)
-            NativeGdi.BcjJYJIluM(pen)
+            NativeMethods.SelectObject(hdc, oldPen)
+            NativeMethods.DeleteObject(pen)
         End If
     End Sub
 
     Public Sub DrawBitmapToDc(ByVal hdc As Integer, ByVal x As Long, ByVal y As Long, ByVal width As Long, ByVal height As Long, ByVal source As Bitmap, ByVal rasterOp As Long)
         Dim bitmapHandle As IntPtr
-        Dim memDc As Integer = NativeGdi.XkmJatZsS8(hdc)
+        Dim memDc As Integer = NativeMethods.CreateCompatibleDC(hdc)
         ' GetHbitmap creates a new GDI bitmap on every call that the garbage collector does not
         ' free, so the handle is released at the end with the other objects.
         bitmapHandle = source.GetHbitmap()
-        Dim oldBitmap As Integer = NativeGdi.Y4Oy2HRDZV(memDc, bitmapHandle.ToInt32)
-        NativeGdi.HtJJBvkKB5(hdc, x, y, width, height, memDc, 0, 0, rasterOp)
+        Dim oldBitmap As Integer = NativeMethods.SelectObject(memDc, bitmapHandle.ToInt32)
+        NativeMethods.BitBlt(hdc, x, y, width, height, memDc, 0, 0, rasterOp)
         ' The saved object goes back into memDc before memDc and the bitmap handle are released.
-        NativeGdi.Y4Oy2HRDZV(memDc, oldBitmap)
-        NativeGdi.TJTJZEVrNt(memDc)
-        NativeGdi.BcjJYJIluM(bitmapHandle.ToInt32)
+        NativeMethods.SelectObject(memDc, oldBitmap)
+        NativeMethods.DeleteDC(memDc)
+        NativeMethods.DeleteObject(bitmapHandle.ToInt32)
     End Sub
 
-    Public Sub DrawBitmapInRect(ByVal hdc As Integer, ByVal image As Bitmap, ByVal bounds As NativeGdi.GridRect)
-        Dim savedRegion As Integer = NativeGdi.MKQJ3NyTwb(bounds.yAqoAQJyyS, bounds.BZRoPK0jfj, bounds.Obdoz0qoMZ, bounds.AtPaq1N7ZI)
+    Public Sub DrawBitmapInRect(ByVal hdc As Integer, ByVal image As Bitmap, ByVal bounds As NativeMethods.Rect)
+        Dim savedRegion As Integer = NativeMethods.CreateRectRgn(bounds.Left, bounds.Top, bounds.Right, bounds.Bottom)
         Dim clipRegion As Integer
         Dim clipResult As Integer
-        clipResult = NativeGdi.EmxJOrUw7B(hdc, savedRegion)
+        clipResult = NativeMethods.GetClipRgn(hdc, savedRegion)
         ' On result 1, savedRegion is combined with the new clip, kept, and put back after
         ' drawing. Otherwise it is released now and 0 is selected afterwards. The second Select
         ' must cover the same cases.
         Select Case clipResult
             Case -1, 0
-                clipRegion = NativeGdi.MKQJ3NyTwb(bounds.yAqoAQJyyS, bounds.BZRoPK0jfj, bounds.Obdoz0qoMZ, bounds.AtPaq1N7ZI)
-                NativeGdi.d5Py7knfbF(hdc, clipRegion)
-                NativeGdi.BcjJYJIluM(clipRegion)
-                NativeGdi.BcjJYJIluM(savedRegion)
+                clipRegion = NativeMethods.CreateRectRgn(bounds.Left, bounds.Top, bounds.Right, bounds.Bottom)
+                NativeMethods.SelectClipRgn(hdc, clipRegion)
+                NativeMethods.DeleteObject(clipRegion)
+                NativeMethods.DeleteObject(savedRegion)
             Case 1
-                clipRegion = NativeGdi.MKQJ3NyTwb(bounds.yAqoAQJyyS, bounds.BZRoPK0jfj, bounds.Obdoz0qoMZ, bounds.AtPaq1N7ZI)
-                NativeGdi.mBbJy2grL8(clipRegion, clipRegion, savedRegion, 1)
-                NativeGdi.d5Py7knfbF(hdc, clipRegion)
-                NativeGdi.BcjJYJIluM(clipRegion)
+                clipRegion = NativeMethods.CreateRectRgn(bounds.Left, bounds.Top, bounds.Right, bounds.Bottom)
+                NativeMethods.CombineRgn(clipRegion, clipRegion, savedRegion, 1)
+                NativeMethods.SelectClipRgn(hdc, clipRegion)
+                NativeMethods.DeleteObject(clipRegion)
         End Select
         ' Centers the image in bounds. With edges 0 and 100 and an image 41 wide, x = Int(0 + 59 /
         ' 2) = 29. An image larger than bounds gets a negative offset and is cut by the clip set
         ' above.
-        DrawBitmapToDc(hdc, Int(bounds.yAqoAQJyyS + (bounds.Obdoz0qoMZ - bounds.yAqoAQJyyS - image.Width) / 2), Int(bounds.BZRoPK0jfj + (bounds.AtPaq1N7ZI - bounds.BZRoPK0jfj - image.Height) / 2), image.Width, image.Height, image, &H8800C6L)
+        DrawBitmapToDc(hdc, Int(bounds.Left + (bounds.Right - bounds.Left - image.Width) / 2), Int(bounds.Top + (bounds.Bottom - bounds.Top - image.Height) / 2), image.Width, image.Height, image, &H8800C6L)
         Select Case clipResult
             Case -1, 0
-                NativeGdi.d5Py7knfbF(hdc, 0)
+                NativeMethods.SelectClipRgn(hdc, 0)
             Case 1
-                NativeGdi.d5Py7knfbF(hdc, savedRegion)
-                NativeGdi.BcjJYJIluM(savedRegion)
+                NativeMethods.SelectClipRgn(hdc, savedRegion)
+                NativeMethods.DeleteObject(savedRegion)
         End Select
     End Sub
 
     Public Sub DrawBitmapStretched(ByVal hdc As Integer, ByVal destX As Long, ByVal destY As Long, ByVal destWidth As Long, ByVal destHeight As Long, ByVal source As Bitmap, ByVal srcX As Long, ByVal srcY As Long, ByVal srcWidth As Long, ByVal srcHeight As Long, _
     ByVal rasterOp As Long)
         Dim bitmapHandle As IntPtr
-        Dim memDc As Integer = NativeGdi.XkmJatZsS8(hdc)
+        Dim memDc As Integer = NativeMethods.CreateCompatibleDC(hdc)
         bitmapHandle = source.GetHbitmap()
-        Dim oldBitmap As Integer = NativeGdi.Y4Oy2HRDZV(memDc, bitmapHandle.ToInt32)
+        Dim oldBitmap As Integer = NativeMethods.SelectObject(memDc, bitmapHandle.ToInt32)
         Dim oldMode As Integer
         ' The mode is changed only around the stretch, and the previous value is restored right
         ' after, so hdc leaves with its original mode.
-        oldMode = NativeGdi.QpGya8AXsM(hdc, &H4)
-        NativeGdi.S7ByYrepNC(hdc, destX, destY, destWidth, destHeight, memDc, srcX, srcY, srcWidth, srcHeight, rasterOp)
-        NativeGdi.QpGya8AXsM(hdc, oldMode)
-        NativeGdi.Y4Oy2HRDZV(memDc, oldBitmap)
-        NativeGdi.TJTJZEVrNt(memDc)
-        NativeGdi.BcjJYJIluM(bitmapHandle.ToInt32)
+        oldMode = NativeMethods.SetStretchBltMode(hdc, &H4)
+        NativeMethods.StretchBlt(hdc, destX, destY, destWidth, destHeight, memDc, srcX, srcY, srcWidth, srcHeight, rasterOp)
+        NativeMethods.SetStretchBltMode(hdc, oldMode)
+        NativeMethods.SelectObject(memDc, oldBitmap)
+        NativeMethods.DeleteDC(memDc)
+        NativeMethods.DeleteObject(bitmapHandle.ToInt32)
     End Sub
 
     Public Sub ConvertBitmapToGrayscale(ByVal hdc As Integer, ByVal destX As Long, ByVal destY As Long, ByVal destWidth As Long, ByVal destHeight As Long, ByVal source As Bitmap, ByVal srcX As Long, ByVal srcY As Long, ByVal srcWidth As Long, ByVal srcHeight As Long, _
     ByVal rasterOp As Long)
         Dim pixels(,,) As Byte
-        Dim info As NativeGdi.BitmapData
+        Dim info As NativeMethods.BitmapInfo
         Dim pinned As GCHandle
         Dim bitmapHeight As Integer
         Dim bitmapHandle As IntPtr
-        Dim memDc As Integer = NativeGdi.XkmJatZsS8(hdc)
+        Dim memDc As Integer = NativeMethods.CreateCompatibleDC(hdc)
         bitmapHandle = source.GetHbitmap()
-        Dim oldBitmap As Integer = NativeGdi.Y4Oy2HRDZV(memDc, bitmapHandle.ToInt32)
+        Dim oldBitmap As Integer = NativeMethods.SelectObject(memDc, bitmapHandle.ToInt32)
         Dim column, lineCount, row, gray, oldMode As Integer
         Dim bitmapWidth As Integer = source.Width
         bitmapHeight = source.Height
         ' ReDim takes upper bounds, so the array is height + 1 by width + 1 by 4. The loops below
         ' run to bitmapWidth and bitmapHeight inclusive to match.
         ReDim pixels(bitmapHeight, bitmapWidth, 3)
-        info.NiBa3Ad3ce.XOLaswjxhr = 32
-        info.NiBa3Ad3ce.sU7avUNi7H = 0
-        info.NiBa3Ad3ce.emPaGcs8Ym = 1
-        info.NiBa3Ad3ce.uUgaHFZI17 = Len(info.NiBa3Ad3ce)
-        info.NiBa3Ad3ce.w3Pa7cRgdI = bitmapWidth
-        info.NiBa3Ad3ce.kKea2fJgay = bitmapHeight
+        info.Header.BitCount = 32
+        info.Header.Compression = 0
+        info.Header.Planes = 1
+        info.Header.Size = Len(info.Header)
+        info.Header.Width = bitmapWidth
+        info.Header.Height = bitmapHeight
         ' pixels stays pinned until both native calls that take its address have returned.
         pinned = GCHandle.Alloc(pixels, GCHandleType.Pinned)
-        lineCount = NativeGdi.Hn4y55ubfd(memDc, bitmapHandle, 0, bitmapHeight, pinned.AddrOfPinnedObject(), info, 0)
+        lineCount = NativeMethods.GetDIBits(memDc, bitmapHandle, 0, bitmapHeight, pinned.AddrOfPinnedObject(), info, 0)
         If lineCount > 0 Then
             For column = 0 To bitmapWidth
                 For row = 0 To bitmapHeight
@@ -483,77 +483,77 @@ Friend Module GridHelpers
                     pixels(row, column, 0) = gray
                 Next
             Next
-            NativeGdi.zveyTQeDBE(memDc, 0, 0, bitmapWidth, bitmapHeight, 0, 0, 0, bitmapHeight, pinned.AddrOfPinnedObject(), info, 0)
+            NativeMethods.SetDIBitsToDevice(memDc, 0, 0, bitmapWidth, bitmapHeight, 0, 0, 0, bitmapHeight, pinned.AddrOfPinnedObject(), info, 0)
         End If
         pinned.Free()
-        oldMode = NativeGdi.QpGya8AXsM(hdc, &H4)
-        NativeGdi.S7ByYrepNC(hdc, destX, destY, destWidth, destHeight, memDc, srcX, srcY, srcWidth, srcHeight, rasterOp)
-        NativeGdi.QpGya8AXsM(hdc, oldMode)
-        NativeGdi.Y4Oy2HRDZV(memDc, oldBitmap)
-        NativeGdi.TJTJZEVrNt(memDc)
-        NativeGdi.BcjJYJIluM(bitmapHandle.ToInt32)
+        oldMode = NativeMethods.SetStretchBltMode(hdc, &H4)
+        NativeMethods.StretchBlt(hdc, destX, destY, destWidth, destHeight, memDc, srcX, srcY, srcWidth, srcHeight, rasterOp)
+        NativeMethods.SetStretchBltMode(hdc, oldMode)
+        NativeMethods.SelectObject(memDc, oldBitmap)
+        NativeMethods.DeleteDC(memDc)
+        NativeMethods.DeleteObject(bitmapHandle.ToInt32)
     End Sub
 
     Public Function DrawFormattedText(ByVal height As Integer, ByVal width As Integer, ByVal escapement As Integer, ByVal orientation As Integer, ByVal weight As Integer, ByVal italic As Integer, ByVal underline As Integer, ByVal strikeOut As Integer, ByVal charSet As Integer, ByVal outPrecision As Integer, ByVal clipPrecision As Integer, ByVal quality As Integer, ByVal pitchAndFamily As Integer, ByVal faceName As String) As Integer
         ' IsWindows, set by InitializeResources, picks between two native entry points. Before
         ' initialization it is False and the second one is used.
         If IsWindows Then
-            Return NativeGdi.DLmJ2K0I88(height, width, escapement, orientation, weight, italic, underline, strikeOut, charSet, outPrecision, clipPrecision, quality, pitchAndFamily, faceName)
+            Return NativeMethods.CreateFontW(height, width, escapement, orientation, weight, italic, underline, strikeOut, charSet, outPrecision, clipPrecision, quality, pitchAndFamily, faceName)
         Else
-            Return NativeGdi.NotJ7edFgw(height, width, escapement, orientation, weight, italic, underline, strikeOut, charSet, outPrecision, clipPrecision, quality, pitchAndFamily, faceName)
+            Return NativeMethods.CreateFontA(height, width, escapement, orientation, weight, italic, underline, strikeOut, charSet, outPrecision, clipPrecision, quality, pitchAndFamily, faceName)
         End If
     End Function
 
-    Public Function DrawTextNative(ByVal hdc As Integer, ByVal text As String, ByVal count As Integer, ByRef bounds As NativeGdi.GridRect, ByVal flags As Integer) As Integer
+    Public Function DrawTextNative(ByVal hdc As Integer, ByVal text As String, ByVal count As Integer, ByRef bounds As NativeMethods.Rect, ByVal flags As Integer) As Integer
         ' A Nothing text draws nothing and returns 0. count is not used; -1 is always passed on.
         If text Is Nothing Then Return 0
-        If NativeGdi.WHMJhtLrRT(hdc) Then
-            NativeGdi.hqRy6nlCPu(hdc, 0)
+        If NativeMethods.GetTextAlign(hdc) Then
+            NativeMethods.SetTextAlign(hdc, 0)
         End If
         If IsWindows Then
-            Return NativeGdi.u6SJs1LGcp(hdc, text, -1, bounds, flags)
+            Return NativeMethods.DrawTextW(hdc, text, -1, bounds, flags)
         Else
-            Return NativeGdi.Q2VJGTo4VX(hdc, text, -1, bounds, flags)
+            Return NativeMethods.DrawTextA(hdc, text, -1, bounds, flags)
         End If
     End Function
 
-    Public Sub DrawAlignedText(ByVal hdc As Integer, ByVal text As String, ByRef bounds As NativeGdi.GridRect, ByVal flags As Integer)
+    Public Sub DrawAlignedText(ByVal hdc As Integer, ByVal text As String, ByRef bounds As NativeMethods.Rect, ByVal flags As Integer)
         Dim savedRegion, clipResult As Integer
-        Dim measureRect As NativeGdi.GridRect
-        Dim textRect As NativeGdi.GridRect
+        Dim measureRect As NativeMethods.Rect
+        Dim textRect As NativeMethods.Rect
         ' Nothing and "" both have Len 0, so neither draws.
         If Len(text) = 0 Then Return
-        NativeGdi.ntdyyfcLvF(textRect, bounds.yAqoAQJyyS, bounds.BZRoPK0jfj, bounds.Obdoz0qoMZ, bounds.AtPaq1N7ZI)
+        NativeMethods.SetRect(textRect, bounds.Left, bounds.Top, bounds.Right, bounds.Bottom)
         If (flags And 16) <> 0 Then
             Dim clipRegion, textHeight As Integer
-            NativeGdi.ntdyyfcLvF(measureRect, bounds.yAqoAQJyyS, bounds.BZRoPK0jfj, bounds.Obdoz0qoMZ, bounds.AtPaq1N7ZI)
+            NativeMethods.SetRect(measureRect, bounds.Left, bounds.Top, bounds.Right, bounds.Bottom)
             ' Measuring uses a copy of bounds with 1024 added to flags, so the caller's bounds
             ' stay unchanged.
             textHeight = DrawTextNative(hdc, text, -1, measureRect, flags Or 1024)
             If (flags And 0) Then
-                textRect.AtPaq1N7ZI = textRect.BZRoPK0jfj + textHeight
+                textRect.Bottom = textRect.Top + textHeight
             ElseIf (flags And 4) Then
                 ' With top 10, bottom 50 and textHeight 20, the top moves to 10 + (40 - 20) / 2 =
                 ' 20.
-                textRect.BZRoPK0jfj = textRect.BZRoPK0jfj + (textRect.AtPaq1N7ZI - textRect.BZRoPK0jfj - textHeight) / 2
-                textRect.AtPaq1N7ZI = textRect.BZRoPK0jfj + textHeight
+                textRect.Top = textRect.Top + (textRect.Bottom - textRect.Top - textHeight) / 2
+                textRect.Bottom = textRect.Top + textHeight
             ElseIf (flags And 8) Then
-                textRect.BZRoPK0jfj = textRect.AtPaq1N7ZI - textHeight
+                textRect.Top = textRect.Bottom - textHeight
             End If
-            textRect.AtPaq1N7ZI = textRect.AtPaq1N7ZI + textHeight
-            savedRegion = NativeGdi.MKQJ3NyTwb(bounds.yAqoAQJyyS, bounds.BZRoPK0jfj, bounds.Obdoz0qoMZ, bounds.AtPaq1N7ZI)
-            clipResult = NativeGdi.EmxJOrUw7B(hdc, savedRegion)
+            textRect.Bottom = textRect.Bottom + textHeight
+            savedRegion = NativeMethods.CreateRectRgn(bounds.Left, bounds.Top, bounds.Right, bounds.Bottom)
+            clipResult = NativeMethods.GetClipRgn(hdc, savedRegion)
             Select Case clipResult
                 Case -1, 0
-                    clipRegion = NativeGdi.MKQJ3NyTwb(bounds.yAqoAQJyyS, bounds.BZRoPK0jfj, bounds.Obdoz0qoMZ, bounds.AtPaq1N7ZI)
-                    NativeGdi.d5Py7knfbF(hdc, clipRegion)
-                    NativeGdi.BcjJYJIluM(clipRegion)
-                    NativeGdi.BcjJYJIluM(savedRegion)
+                    clipRegion = NativeMethods.CreateRectRgn(bounds.Left, bounds.Top, bounds.Right, bounds.Bottom)
+                    NativeMethods.SelectClipRgn(hdc, clipRegion)
+                    NativeMethods.DeleteObject(clipRegion)
+                    NativeMethods.DeleteObject(savedRegion)
                 Case 1
-                    clipRegion = NativeGdi.MKQJ3NyTwb(bounds.yAqoAQJyyS, bounds.BZRoPK0jfj, bounds.Obdoz0qoMZ, bounds.AtPaq1N7ZI)
-                    NativeGdi.mBbJy2grL8(clipRegion, clipRegion, savedRegion, 1)
-                    NativeGdi.d5Py7knfbF(hdc, clipRegion)
-                    NativeGdi.BcjJYJIluM(clipRegion)
+                    clipRegion = NativeMethods.CreateRectRgn(bounds.Left, bounds.Top, bounds.Right, bounds.Bottom)
+                    NativeMethods.CombineRgn(clipRegion, clipRegion, savedRegion, 1)
+                    NativeMethods.SelectClipRgn(hdc, clipRegion)
+                    NativeMethods.DeleteObject(clipRegion)
             End Select
         End If
         DrawTextNative(hdc, text, -1, textRect, flags)
@@ -562,20 +562,20 @@ Friend Module GridHelpers
         If (flags And 16) <> 0 Then
             Select Case clipResult
                 Case -1, 0
-                    NativeGdi.d5Py7knfbF(hdc, 0)
+                    NativeMethods.SelectClipRgn(hdc, 0)
                 Case 1
-                    NativeGdi.d5Py7knfbF(hdc, savedRegion)
-                    NativeGdi.BcjJYJIluM(savedRegion)
+                    NativeMethods.SelectClipRgn(hdc, savedRegion)
+                    NativeMethods.DeleteObject(savedRegion)
             End Select
         End If
     End Sub
 
-    Public Sub DrawRotatedText(ByVal graphics As Graphics, ByVal textFont As Font, ByVal textColor As Color, ByVal text As String, ByVal bounds As NativeGdi.GridRect, ByVal flags As Integer)
+    Public Sub DrawRotatedText(ByVal graphics As Graphics, ByVal textFont As Font, ByVal textColor As Color, ByVal text As String, ByVal bounds As NativeMethods.Rect, ByVal flags As Integer)
         Dim textBrush As Brush
         Dim offset As Integer
         Dim layout As New System.Drawing.StringFormat
         ' Empty or inverted bounds return before a brush is created.
-        If (bounds.Obdoz0qoMZ <= bounds.yAqoAQJyyS) Or (bounds.AtPaq1N7ZI <= bounds.BZRoPK0jfj) Then
+        If (bounds.Right <= bounds.Left) Or (bounds.Bottom <= bounds.Top) Then
             Exit Sub
         End If
         ' A color whose ARGB value is 0, such as Color.Empty, is drawn in black.
@@ -592,25 +592,25 @@ Friend Module GridHelpers
         Else
             layout.Alignment = StringAlignment.Far
         End If
-        graphics.SetClip(New Rectangle(bounds.yAqoAQJyyS, bounds.BZRoPK0jfj, bounds.Obdoz0qoMZ - bounds.yAqoAQJyyS, bounds.AtPaq1N7ZI - bounds.BZRoPK0jfj))
+        graphics.SetClip(New Rectangle(bounds.Left, bounds.Top, bounds.Right - bounds.Left, bounds.Bottom - bounds.Top))
         ' The origin moves to the left-bottom corner of bounds and the axes turn 270 degrees, so
         ' text runs upward. The layout rectangle's width is then the height of bounds, and its
         ' height is the width of bounds.
-        graphics.TranslateTransform(bounds.yAqoAQJyyS, bounds.AtPaq1N7ZI)
+        graphics.TranslateTransform(bounds.Left, bounds.Bottom)
         graphics.RotateTransform(270)
         Dim textSize As SizeF
-        textSize = graphics.MeasureString(text, textFont, bounds.AtPaq1N7ZI - bounds.BZRoPK0jfj, layout)
+        textSize = graphics.MeasureString(text, textFont, bounds.Bottom - bounds.Top, layout)
 
         If flags And 1 Then
             ' offset moves the text across the cell. Example: a cell 30 wide with text 12 high and
             ' flag 1 gives offset 9.
-            offset = (bounds.Obdoz0qoMZ - bounds.yAqoAQJyyS - textSize.Height) / 2
+            offset = (bounds.Right - bounds.Left - textSize.Height) / 2
         ElseIf flags And 2 Then
-            offset = bounds.Obdoz0qoMZ - bounds.yAqoAQJyyS - textSize.Height
+            offset = bounds.Right - bounds.Left - textSize.Height
         Else
             offset = 0
         End If
-        graphics.DrawString(text, textFont, textBrush, New Rectangle(0, offset, bounds.AtPaq1N7ZI - bounds.BZRoPK0jfj, bounds.Obdoz0qoMZ - bounds.yAqoAQJyyS), layout)
+        graphics.DrawString(text, textFont, textBrush, New Rectangle(0, offset, bounds.Bottom - bounds.Top, bounds.Right - bounds.Left), layout)
         ' These resets clear every transform and clip on graphics, including any the caller set
         ' before this call.
         graphics.ResetTransform()
@@ -639,11 +639,11 @@ Friend Module GridHelpers
     End Function
 
     Public Function ToDevicePixels(ByVal value As Integer, ByVal pixelsPerInch As Integer) As Integer
-        Return NativeGdi.GsdJtxyfNh(value, 12, pixelsPerInch)
+        Return NativeMethods.MulDiv(value, 12, pixelsPerInch)
     End Function
 
     Public Function ClearFontCache(ByVal handle As Integer, ByVal value As Integer) As Integer
-        NativeGdi.v1aJVAOY3Y(handle, 0, value)
+        NativeMethods.SetTextJustification(handle, 0, value)
         Return 0
     End Function
 
@@ -653,12 +653,12 @@ Friend Module GridHelpers
         Dim tempPath As String
         tempPath = Space(260)
         ' Both buffers hold 260 characters; the path is cut to the returned length.
-        length = NativeGdi.SxZJwxjnam(260, tempPath)
+        length = NativeMethods.GetTempPath(260, tempPath)
         tempPath = Left(tempPath, length)
         fileName = Space(260)
         ' An empty or Nothing prefix falls back to "CEL".
         If Len(prefix) = 0 Then prefix = "CEL"
-        length = NativeGdi.kjHJ9MZM2H(tempPath, prefix, 0, fileName)
+        length = NativeMethods.GetTempFileName(tempPath, prefix, 0, fileName)
         If length <> 0 Then
             ' The name ends at the first null character; a native result of 0 gives "".
             fileName = Left(fileName, InStr(fileName, vbNullChar) - 1)
@@ -726,31 +726,31 @@ Friend Module GridHelpers
     End Function
 
     Public Function CompressBitmapData(ByVal hdc As Integer, ByVal width As Integer, ByVal height As Integer, ByRef output As Byte()) As Boolean
-        Dim header As NativeGdi.BitmapInfo
+        Dim header As NativeMethods.BitmapInfoHeader
         Dim bitmap As Integer
-        bitmap = NativeGdi.MT8yIgjuDD(hdc, 7)
+        bitmap = NativeMethods.GetCurrentObject(hdc, 7)
         ' On every failure this returns False and leaves output as it was.
         If bitmap = 0 Then Return False
-        header.uUgaHFZI17 = Len(header)
-        header.w3Pa7cRgdI = width
-        header.kKea2fJgay = height
-        header.XOLaswjxhr = 32
-        header.emPaGcs8Ym = 1
+        header.Size = Len(header)
+        header.Width = width
+        header.Height = height
+        header.BitCount = 32
+        header.Planes = 1
         ' At 4 bytes per pixel, 100 by 50 pixels need 20000 bytes.
-        header.zSEajfdLir = header.w3Pa7cRgdI * header.kKea2fJgay * 4
+        header.SizeImage = header.Width * header.Height * 4
         Dim sourceBytes() As Byte
         Dim pinned As GCHandle
         Dim offset, column, channel, row, target As Integer
-        ReDim sourceBytes(header.zSEajfdLir - 1)
+        ReDim sourceBytes(header.SizeImage - 1)
         pinned = GCHandle.Alloc(sourceBytes, GCHandleType.Pinned)
-        If NativeGdi.h6Zyn9IkBo(hdc, bitmap, 0, header.kKea2fJgay, pinned.AddrOfPinnedObject(), header, 0) = 0 Then
+        If NativeMethods.GetDIBits(hdc, bitmap, 0, header.Height, pinned.AddrOfPinnedObject(), header, 0) = 0 Then
             pinned.Free()
             Erase sourceBytes
             Return False
         End If
         pinned.Free()
         Dim rgbBytes() As Byte
-        ReDim rgbBytes(header.w3Pa7cRgdI * header.kKea2fJgay * 3 - 1)
+        ReDim rgbBytes(header.Width * header.Height * 3 - 1)
         Dim buffer As IO.MemoryStream
         ' Source rows are copied from last to first. Within each pixel the bytes at offsets 2, 1
         ' and 0 are taken in that order, and the fourth byte is dropped. Output is 3 bytes per

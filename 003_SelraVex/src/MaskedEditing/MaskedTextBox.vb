@@ -125,10 +125,10 @@ Partial Class MaskedTextBox
 
         ' Themed drawing is tried only when EnableVisualStyles is on and visual styles are active.
         ' Otherwise the plain drawing below is used.
-        If myStyleFlag AndAlso Rendering.GridHelpers.VisualStylesEnabled Then
+        If myStyleFlag AndAlso Rendering.GridHelpers.IsWindowsXPOrLater Then
 
             Try
-                If NativeInterop.NativeMethods.IsAppThemed() AndAlso Not Rendering.GridHelpers.ThemeHandle.Equals(System.IntPtr.Zero) Then
+                If NativeInterop.NativeMethods.IsAppThemed() AndAlso Not Rendering.GridHelpers.CachedBitmapHandle.Equals(System.IntPtr.Zero) Then
 
                     NativeInterop.NativeMethods.SetRect(rc, 0, 0, picButton.ClientSize.Width, picButton.ClientSize.Height)
 
@@ -138,12 +138,12 @@ Partial Class MaskedTextBox
                     ' Hovering uses 2 and the resting look uses 1.
                     If bMouseFlag Then
                         If bMouseDownFlag Then
-                            iStyle = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, hdc, 1, 3, rc, 0)
+                            iStyle = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, hdc, 1, 3, rc, 0)
                         Else
-                            iStyle = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, hdc, 1, 2, rc, 0)
+                            iStyle = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, hdc, 1, 2, rc, 0)
                         End If
                     Else
-                        iStyle = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, hdc, 1, 1, rc, 0)
+                        iStyle = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, hdc, 1, 1, rc, 0)
                     End If
 
                     ' Zero means the themed draw succeeded. Any other result, or any exception
@@ -288,9 +288,9 @@ Partial Class MaskedTextBox
                 ' A MaxLength of 0 is checked as 16 characters. Any positive result rejects the
                 ' key, but only result 1 raises InvalidCharacter, so other rejections are silent.
                 If txtEditor.MaxLength = 0 Then
-                    result = Rendering.GridHelpers.CheckInput(CType(Sender, TextBox), e.KeyChar, 16, myDecimalLength)
+                    result = Rendering.GridHelpers.ValidateNumericKeyPress(CType(Sender, TextBox), e.KeyChar, 16, myDecimalLength)
                 Else
-                    result = Rendering.GridHelpers.CheckInput(CType(Sender, TextBox), e.KeyChar, txtEditor.MaxLength, myDecimalLength)
+                    result = Rendering.GridHelpers.ValidateNumericKeyPress(CType(Sender, TextBox), e.KeyChar, txtEditor.MaxLength, myDecimalLength)
                 End If
                 e.Handled = (result > 0)
 

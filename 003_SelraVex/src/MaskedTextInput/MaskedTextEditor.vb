@@ -118,10 +118,10 @@ Friend Class MaskedTextEditor
             End If
         End If
 
-        ' Only with mask 6 and a GridHelpers.Pattern of "$": the numeric-keypad decimal key is
+        ' Only with mask 6 and a GridHelpers.DecimalSeparator of "$": the numeric-keypad decimal key is
         ' swallowed and "$" is sent instead. The sent character then arrives through KeyPress and
         ' passes the same decimal check as typed input.
-        If e.KeyCode = Keys.Decimal AndAlso (m_Mask = 6) AndAlso GridHelpers.Pattern = "$" Then
+        If e.KeyCode = Keys.Decimal AndAlso (m_Mask = 6) AndAlso GridHelpers.DecimalSeparator = "$" Then
             e.SuppressKeyPress = True
             SendKeys.Send("$")
         End If
@@ -140,7 +140,7 @@ Friend Class MaskedTextEditor
         RaiseEvent EditorKeyPress(Me, e)
         ' The host sees every key press, control characters included, before any mask check.
         ' Control characters such as Backspace never reach the mask. In mask 6, e.Handled is
-        ' reassigned below, so whatever the host set is replaced by the CheckInput result.
+        ' reassigned below, so whatever the host set is replaced by the ValidateNumericKeyPress result.
         If Char.IsControl(e.KeyChar) Then Exit Sub
 
         'Based on what our Case is set at, we will perform different checks
@@ -220,12 +220,12 @@ Friend Class MaskedTextEditor
                 'Check the MaxLength of our input to see if we exceed
                 If txtEditor.MaxLength = 0 Then
                     'There is no limit, check only 16 then
-                    intCheck = GridHelpers.CheckInput(CType(Sender, System.Windows.Forms.TextBox), e.KeyChar, 16, m_DecimalLength)
+                    intCheck = GridHelpers.ValidateNumericKeyPress(CType(Sender, System.Windows.Forms.TextBox), e.KeyChar, 16, m_DecimalLength)
                 Else
-                    ' CheckInput gets the limit and the decimal count. A result of 0 lets the
+                    ' ValidateNumericKeyPress gets the limit and the decimal count. A result of 0 lets the
                     ' character through. Any other result suppresses it, but only 1 raises
                     ' InvalidInput, so other nonzero results are dropped silently.
-                    intCheck = GridHelpers.CheckInput(CType(Sender, System.Windows.Forms.TextBox), e.KeyChar, txtEditor.MaxLength, m_DecimalLength)
+                    intCheck = GridHelpers.ValidateNumericKeyPress(CType(Sender, System.Windows.Forms.TextBox), e.KeyChar, txtEditor.MaxLength, m_DecimalLength)
                 End If
 
                 'Now if this did not return 0, then we need to suppress it

@@ -392,5 +392,9 @@ Friend Module NativeMethods
     Declare Function GetClassLongPtrW Lib "user32" Alias "GetClassLongPtrW" (ByVal p0 As IntPtr, ByVal p1 As Integer) As Integer
     Declare Function SetClassLongW Lib "user32" Alias "SetClassLongW" (ByVal p0 As IntPtr, ByVal p1 As Integer, ByVal p2 As Integer) As Integer
     Declare Function SetClassLongPtrW Lib "user32" Alias "SetClassLongPtrW" (ByVal p0 As IntPtr, ByVal p1 As Integer, ByVal p2 As Integer) As Integer
+    Declare Function MulDiv Lib "kernel32" Alias "MulDiv" (ByVal p0 As Integer, ByVal p1 As Integer, ByVal p2 As Integer) As Integer
+    Declare Function SetTextJustification Lib "gdi32" Alias "SetTextJustification" (ByVal p0 As Integer, ByVal p1 As Integer, ByVal p2 As Integer) As Integer
+    Declare Function GetTempPath Lib "kernel32" Alias "GetTempPathA" (ByVal p0 As Integer, ByVal p1 As String) As Integer
+    Declare Function GetTempFileName Lib "kernel32" Alias "GetTempFileNameA" (ByVal p0 As String, ByVal p1 As String, ByVal p2 As Integer, ByVal p3 As String) As Integer
 End Module
 End Namespace

@@ -32,7 +32,7 @@ Partial Friend Class PictureButton
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.SuspendLayout()
-        Me.Name = BsgPX2Achy0l4tmQRjp.StringTable.GetString(52494)
+        Me.Name = StringTable.GetString(52494)
         Me.ResumeLayout(False)
     End Sub
 

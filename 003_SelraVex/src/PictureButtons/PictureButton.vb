@@ -93,9 +93,9 @@ Friend Class PictureButton
         ' draw background to a memory hdc
         ' -------------------------------------------------------------
 
-        memDc = Rendering.GridHelpers.CreateMemoryDc(hdc.ToInt32, Me.ClientSize.Width, Me.ClientSize.Height, oldBitmap)
+        memDc = Rendering.GridHelpers.CaptureRegion(hdc.ToInt32, Me.ClientSize.Width, Me.ClientSize.Height, oldBitmap)
 
-        Rendering.GridHelpers.FillBackground(
+        Rendering.GridHelpers.FillRegion(
                                     memDc, 0, 0, Me.ClientSize.Width, Me.ClientSize.Height,
                                     Drawing.ColorTranslator.ToWin32(SystemColors.Control), Drawing.ColorTranslator.ToWin32(SystemColors.Control),
                                     False, 1)
@@ -116,12 +116,12 @@ Friend Class PictureButton
 
                     NativeInterop.NativeMethods.SetRect(buttonRect, 0, 0, Me.ClientSize.Width, Me.ClientSize.Height)
 
-                    If (Rendering.GridHelpers.UseThemes) Then
+                    If (Rendering.GridHelpers.IsWindowsXPOrLater) Then
                         Try
                             ' Any theme failure, thrown or returned, leaves themed False so
                             ' DrawEdge draws the frame instead.
-                            If NativeInterop.NativeMethods.IsAppThemed() AndAlso Not Rendering.GridHelpers.ZeroHandle.Equals(IntPtr.Zero) Then
-                                result = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ZeroHandle, New IntPtr(memDc), 1, 2, buttonRect, 0)
+                            If NativeInterop.NativeMethods.IsAppThemed() AndAlso Not Rendering.GridHelpers.CachedDeviceHandle.Equals(IntPtr.Zero) Then
+                                result = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedDeviceHandle, New IntPtr(memDc), 1, 2, buttonRect, 0)
                                 ' DrawThemeBackground returns 0 (S_OK) on success.
                                 If (result = 0) Then
                                     themed = True
@@ -140,10 +140,10 @@ Friend Class PictureButton
 
                     NativeInterop.NativeMethods.SetRect(buttonRect, 0, 0, Me.ClientSize.Width, Me.ClientSize.Height)
 
-                    If (Rendering.GridHelpers.UseThemes) Then
+                    If (Rendering.GridHelpers.IsWindowsXPOrLater) Then
                         Try
-                            If NativeInterop.NativeMethods.IsAppThemed() AndAlso Not Rendering.GridHelpers.ZeroHandle.Equals(IntPtr.Zero) Then
-                                result = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ZeroHandle, New IntPtr(memDc), 1, 3, buttonRect, 0)
+                            If NativeInterop.NativeMethods.IsAppThemed() AndAlso Not Rendering.GridHelpers.CachedDeviceHandle.Equals(IntPtr.Zero) Then
+                                result = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedDeviceHandle, New IntPtr(memDc), 1, 3, buttonRect, 0)
                                 If (result = 0) Then
                                     themed = True
                                 End If
@@ -185,11 +185,11 @@ Friend Class PictureButton
         ' draw the text
         ' -------------------------------------------------------------
 
-        If Not (Rendering.GridHelpers.FontName Is Nothing) Then
+        If Not (Rendering.GridHelpers.DefaultFontName Is Nothing) Then
             ' The negative height asks GDI for character height rather than cell height. It is
             ' scaled by the vertical DPI (LOGPIXELSY) against 72 points per inch. Weight 400 is
             ' normal.
-            fontHandle = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.GetFontHeight(Rendering.GridHelpers.FontSize, NativeInterop.NativeMethods.GetDeviceCaps(memDc, 90), 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.FontName)
+            fontHandle = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, NativeInterop.NativeMethods.GetDeviceCaps(memDc, 90), 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
             oldFont = NativeInterop.NativeMethods.SelectObject(memDc, fontHandle)
         End If
 
@@ -200,17 +200,17 @@ Friend Class PictureButton
             NativeInterop.NativeMethods.SetRect(buttonRect, 20, 0, Me.ClientSize.Width, Me.ClientSize.Height)
 
             ' Flags 37 mean single line, centred horizontally and vertically.
-            Rendering.GridHelpers.DrawText(memDc, buttonText, buttonRect, 37)
+            Rendering.GridHelpers.DrawAlignedText(memDc, buttonText, buttonRect, 37)
         Else
 
             NativeInterop.NativeMethods.SetRect(buttonRect, 0, 0, Me.ClientSize.Width, Me.ClientSize.Height)
 
-            Rendering.GridHelpers.DrawText(memDc, buttonText, buttonRect, 37)
+            Rendering.GridHelpers.DrawAlignedText(memDc, buttonText, buttonRect, 37)
         End If
 
         ' The old font must be selected back before the new one is deleted, since GDI objects
         ' should not be deleted while selected.
-        If Not (Rendering.GridHelpers.FontName Is Nothing) Then
+        If Not (Rendering.GridHelpers.DefaultFontName Is Nothing) Then
             NativeInterop.NativeMethods.SelectObject(memDc, oldFont)
             NativeInterop.NativeMethods.DeleteObject(fontHandle)
         End If
@@ -295,7 +295,7 @@ Friend Class PictureButton
 
         If Len(buttonText) > 0 Then
 
-            textFont = New Drawing.Font(Rendering.GridHelpers.FontName, Rendering.GridHelpers.FontSize)
+            textFont = New Drawing.Font(Rendering.GridHelpers.DefaultFontName, Rendering.GridHelpers.DefaultFontSize)
 
             newWidth = CInt(Me.CreateGraphics().MeasureString(
                         buttonText, textFont).Width)

@@ -46,20 +46,20 @@ Partial Public Class Grid
 
 		' Puts the two ends of the selection in order so the frame is the same whichever way the
 		' drag went.
-		If _layout.Selection.MinCol < _layout.Selection.EndColumn Then
-			topRow = _layout.Selection.MinCol
-			bottomRow = _layout.Selection.EndColumn
+		If _layout.SelectionRange.MinCol < _layout.SelectionRange.EndColumn Then
+			topRow = _layout.SelectionRange.MinCol
+			bottomRow = _layout.SelectionRange.EndColumn
 		Else
-			topRow = _layout.Selection.EndColumn
-			bottomRow = _layout.Selection.MinCol
+			topRow = _layout.SelectionRange.EndColumn
+			bottomRow = _layout.SelectionRange.MinCol
 		End If
 
-		If _layout.Selection.MinRow < _layout.Selection.EndRow Then
-			leftCol = _layout.Selection.MinRow
-			rightCol = _layout.Selection.EndRow
+		If _layout.SelectionRange.MinRow < _layout.SelectionRange.EndRow Then
+			leftCol = _layout.SelectionRange.MinRow
+			rightCol = _layout.SelectionRange.EndRow
 		Else
-			leftCol = _layout.Selection.EndRow
-			rightCol = _layout.Selection.MinRow
+			leftCol = _layout.SelectionRange.EndRow
+			rightCol = _layout.SelectionRange.MinRow
 		End If
 
 		' The selection ends before the first cell, so there is nothing to frame.
@@ -156,14 +156,14 @@ Partial Public Class Grid
 			rectBottom = ScrollableRowOffsets(bottomRow - _scrollRowStart + 1) + GetRowHeight(bottomRow) - 1
 			' A visible bottom row can reach past the client area. It is clamped there, and the
 			' cut edge is not drawn.
-			If rectBottom > Me.ClientSize.Height - _borderWidth - Rendering.GridHelpers.PickValue(FrozenTailCount = 0, -1, _bottomMargin) - 1 Then
-				rectBottom = Me.ClientSize.Height - _borderWidth - Rendering.GridHelpers.PickValue(FrozenTailCount = 0, -1, _bottomMargin) - 1
+			If rectBottom > Me.ClientSize.Height - _borderWidth - Rendering.GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1 Then
+				rectBottom = Me.ClientSize.Height - _borderWidth - Rendering.GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1
 				_hasBottomBorder = False
 			End If
 		ElseIf bottomRow > _layout.MaxColumn - FrozenTailCount Then
 			rectBottom = TrailingRowPositions(bottomRow - (_layout.MaxColumn - FrozenTailCount + 1)) + GetRowHeight(bottomRow) - 1
 		Else
-			rectBottom = Me.ClientSize.Height - _borderWidth - Rendering.GridHelpers.PickValue(FrozenTailCount = 0, -1, _bottomMargin) - 1
+			rectBottom = Me.ClientSize.Height - _borderWidth - Rendering.GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1
 			_hasBottomBorder = False
 		End If
 
@@ -173,22 +173,22 @@ Partial Public Class Grid
 
 		' The first load skips the data-source lookup. The low four bits of Flags give the cell
 		' kind, and 6 means the column's Kind2 applies.
-		LoadCellData(_layout.ActiveCell.MinCol, _layout.ActiveCell.MinRow, xCellData, True, True)
+		LoadCellData(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow, xCellData, True, True)
 		cellKind = CByte(xCellData.Flags And 15)
 		If cellKind = 6 Then
 			cellKind = _columnInfos(xCellData.Column).Kind2
 		End If
 		' The formula test below needs Formula, so kind 5 is loaded again with the lookup.
 		If cellKind = 5 Then
-			LoadCellData(_layout.ActiveCell.MinCol, _layout.ActiveCell.MinRow, xCellData, False, True)
+			LoadCellData(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow, xCellData, False, True)
 		End If
 
 		' A cell that cannot be edited gets a frame one pixel inside on the left and top, with no
 		' overlay.
 		If Not _hasInnerBorder AndAlso _layout.SelectionMode = 1 Then
 			If (ColumnHeaders(xCellData.StyleIndex).BoxLeft And 16) <> 0 _
-				OrElse (_columnInfos(xCellData.Column).StyleFlags And 16) <> 0 _
-				OrElse _rowInfos(xCellData.Row).IsReadOnly _
+				OrElse (_columnInfos(xCellData.Column).Alignment And 16) <> 0 _
+				OrElse _rowInfos(xCellData.Row).Locked _
 				OrElse _layout.IsReadOnly _
 				OrElse (Not HasNoDataSource AndAlso Not CanEdit) _
 				OrElse (cellKind = 5 AndAlso Len(Trim(xCellData.Formula)) <> 0 AndAlso Not _layout.DirectEdit) _
@@ -201,7 +201,7 @@ Partial Public Class Grid
 
 		If (IsLocked AndAlso _layout.DirectEdit) _
 			OrElse _hasInnerBorder _
-			OrElse (_layout.DirectEdit AndAlso (ColumnHeaders(xCellData.StyleIndex).BoxLeft And 16) = 0 AndAlso (_columnInfos(xCellData.Column).StyleFlags And 16) = 0 AndAlso Not _rowInfos(xCellData.Row).IsReadOnly AndAlso Not _layout.IsReadOnly) _
+			OrElse (_layout.DirectEdit AndAlso (ColumnHeaders(xCellData.StyleIndex).BoxLeft And 16) = 0 AndAlso (_columnInfos(xCellData.Column).Alignment And 16) = 0 AndAlso Not _rowInfos(xCellData.Row).Locked AndAlso Not _layout.IsReadOnly) _
 			OrElse (_layout.DirectEdit AndAlso _layout.SelectionMode = 0) Then
 			NativeMethods.SetRect(_activeRange, rectLeft, rectTop, rectRight, rectBottom)
 			_drawsOverlay = True
@@ -278,12 +278,12 @@ Partial Public Class Grid
 		' column.
 		If _cellHandles(lRow, lCol).ToInt64() <= 0 Then
 			xCellData.Formula = ""
-			xCellData.Description = ""
-			xCellData.Expression = ""
-			xCellData.MenuIndex = 0
+			xCellData.Comment = ""
+			xCellData.Tag = ""
+			xCellData.FontIndex = 0
 			xCellData.StyleIndex = 0
 			xCellData.Flags = 6
-			xCellData.DataKind = 0
+			xCellData.BarcodeType = 0
 			xCellData.HasFormula = False
 			xCellData.HasValue = False
 
@@ -308,7 +308,7 @@ Partial Public Class Grid
 					End If
 				Else
 					'retrive value from the collection
-					If xCellData.Row > _dataManager.Count + _layout.MinColumn - 1 Then
+					If xCellData.Row > _currencyManager.Count + _layout.MinColumn - 1 Then
 						xCellData.Formula = ""
 						xCellData.HasValue = False
 					ElseIf (_currentCell.Row = lCol AndAlso _currentCell.Column = lRow) AndAlso _isEditing2 Then
@@ -317,7 +317,7 @@ Partial Public Class Grid
 					Else
 						Dim o As Object = Nothing
 						' The list index is counted from the first data row.
-						o = _dataManager.GetItemProperties()(CInt(_columnInfos(xCellData.Column).PropertyIndex)).GetValue(_dataManager.List(xCellData.Row - _layout.MinColumn))
+						o = _currencyManager.GetItemProperties()(CInt(_columnInfos(xCellData.Column).FieldIndex)).GetValue(_currencyManager.List(xCellData.Row - _layout.MinColumn))
 
 						If o Is Nothing Then
 							xCellData.Formula = ""
@@ -332,7 +332,7 @@ Partial Public Class Grid
 								Try
 									'get a type of the property
 									Dim Objtype As Type
-									Objtype = _dataManager.GetItemProperties()(CInt(_columnInfos(xCellData.Column).PropertyIndex)).PropertyType
+									Objtype = _currencyManager.GetItemProperties()(CInt(_columnInfos(xCellData.Column).FieldIndex)).PropertyType
 
 									If Objtype Is GetType(DateTime) Then
 										If _columnInfos(xCellData.Column).Kind2 = 3 Then
@@ -355,20 +355,20 @@ Partial Public Class Grid
 				End If
 			End If
 		Else
-			' Block layout: StyleIndex (2 bytes), MenuIndex (2), three text lengths in bytes (6),
-			' DataKind (1), Flags (1). Then, from offset 12, the formula, description and
-			' expression as UTF-16. For example, "AB" takes 4 bytes.
+			' Block layout: StyleIndex (2 bytes), FontIndex (2), three text lengths in bytes (6),
+			' BarcodeType (1), Flags (1). Then, from offset 12, the formula, comment and
+			' tag as UTF-16. For example, "AB" takes 4 bytes.
 			DataPtr = _cellHandles(lRow, lCol)
 			MoveMemoryShort(xCellData.StyleIndex, DataPtr, 2)
 
 			DataPtr = OffsetPointer(DataPtr, 2)
-			MoveMemoryShort(xCellData.MenuIndex, DataPtr, 2)
+			MoveMemoryShort(xCellData.FontIndex, DataPtr, 2)
 
 			DataPtr = OffsetPointer(DataPtr, 2)
 			Call RtlMoveMemory(cellLengths, DataPtr, 6)
 
 			DataPtr = OffsetPointer(DataPtr, 6)
-			MoveMemoryByte(xCellData.DataKind, DataPtr, 1)
+			MoveMemoryByte(xCellData.BarcodeType, DataPtr, 1)
 
 			DataPtr = OffsetPointer(DataPtr, 1)
 			Call MoveMemoryByte(xCellData.Flags, DataPtr, 1)
@@ -400,13 +400,13 @@ Partial Public Class Grid
 					End If
 				Else
 					'retrive value from the collection
-					If xCellData.Row > _dataManager.Count + _layout.MinColumn - 1 Then
+					If xCellData.Row > _currencyManager.Count + _layout.MinColumn - 1 Then
 						xCellData.Formula = ""
 					ElseIf (_currentCell.Row = lCol AndAlso _currentCell.Column = lRow) AndAlso _isEditing2 Then
 						xCellData.Formula = _currentCell.Formula
 					Else
 						Dim o As Object = Nothing
-						o = _dataManager.GetItemProperties()(CInt(_columnInfos(xCellData.Column).PropertyIndex)).GetValue(_dataManager.List(xCellData.Row - _layout.MinColumn))
+						o = _currencyManager.GetItemProperties()(CInt(_columnInfos(xCellData.Column).FieldIndex)).GetValue(_currencyManager.List(xCellData.Row - _layout.MinColumn))
 
 						If o Is Nothing Then
 							xCellData.Formula = ""
@@ -417,7 +417,7 @@ Partial Public Class Grid
 							Try
 								'get a type of the property
 								Dim Objtype As Type
-								Objtype = _dataManager.GetItemProperties()(CInt(_columnInfos(xCellData.Column).PropertyIndex)).PropertyType
+								Objtype = _currencyManager.GetItemProperties()(CInt(_columnInfos(xCellData.Column).FieldIndex)).PropertyType
 
 								If Objtype Is GetType(DateTime) Then
 									If _columnInfos(xCellData.Column).Kind2 = 3 Then
@@ -438,16 +438,16 @@ Partial Public Class Grid
 				End If
 
 				' The pointer moves past the stored formula bytes even when Formula came from
-				' elsewhere. Without this, the description and expression offsets would be wrong.
+				' elsewhere. Without this, the comment and tag offsets would be wrong.
 				DataPtr = OffsetPointer(DataPtr, cellLengths(0))
 
 				If cellLengths(1) > 0 Then
 					ReDim ByteArrayDescr(cellLengths(1) - 1)
 
 					MoveMemoryBytes(ByteArrayDescr, DataPtr, cellLengths(1))
-					xCellData.Description = myUniCodeEncoding.GetString(ByteArrayDescr)
+					xCellData.Comment = myUniCodeEncoding.GetString(ByteArrayDescr)
 				Else
-					xCellData.Description = ""
+					xCellData.Comment = ""
 				End If
 
 				DataPtr = OffsetPointer(DataPtr, cellLengths(1))
@@ -456,9 +456,9 @@ Partial Public Class Grid
 					ReDim ByteArrayFormat(cellLengths(2) - 1)
 
 					MoveMemoryBytes(ByteArrayFormat, DataPtr, cellLengths(2))
-					xCellData.Expression = myUniCodeEncoding.GetString(ByteArrayFormat)
+					xCellData.Tag = myUniCodeEncoding.GetString(ByteArrayFormat)
 				Else
-					xCellData.Expression = ""
+					xCellData.Tag = ""
 				End If
 
 				If HasNoDataSource Then
@@ -602,13 +602,13 @@ Partial Public Class Grid
 				If lRow = 0 Then
 					sText = ""
 				Else
-					sText = _dataManager.GetItemProperties()(CInt(_columnInfos(lRow).PropertyIndex)).Name
+					sText = _currencyManager.GetItemProperties()(CInt(_columnInfos(lRow).FieldIndex)).Name
 				End If
 			ElseIf _currentCell.Row = lCol AndAlso _currentCell.Column = lRow AndAlso _isEditing2 Then
 				sText = _currentCell.Formula
 			Else
 				'retrive value from the collection
-				Dim o As Object = _dataManager.GetItemProperties()(CInt(_columnInfos(lRow).PropertyIndex)).GetValue(_dataManager.List(lCol - _layout.MinColumn))
+				Dim o As Object = _currencyManager.GetItemProperties()(CInt(_columnInfos(lRow).FieldIndex)).GetValue(_currencyManager.List(lCol - _layout.MinColumn))
 
 				If o Is Nothing Then
 					sText = ""
@@ -618,7 +618,7 @@ Partial Public Class Grid
 					Try
 						'get a type of the property
 						Dim Objtype As Type
-						Objtype = _dataManager.GetItemProperties()(CInt(_columnInfos(lRow).PropertyIndex)).PropertyType
+						Objtype = _currencyManager.GetItemProperties()(CInt(_columnInfos(lRow).FieldIndex)).PropertyType
 
 						If Objtype Is GetType(DateTime) Then
 							If _columnInfos(lRow).Kind2 = 3 Then

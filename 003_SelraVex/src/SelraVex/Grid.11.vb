@@ -10,7 +10,6 @@ Namespace SelraVex
 Partial Public Class Grid
   Inherits UserControl
 
-  Private mCurrencyManager As CurrencyManager
   Private CanEdit As Boolean
   Private _isEditing2 As Boolean
   Private _imageList As Images
@@ -70,10 +69,10 @@ Partial Public Class Grid
     Dim Gamma As ColorRecord
     Dim sTypeGamma As Integer
 
-    ' IsKnown tells the reader whether ColorValue holds a KnownColor value or a packed ARGB value.
+    ' IsKnownColor tells the reader whether ColorValue holds a KnownColor value or a packed ARGB value.
     If C.IsKnownColor OrElse C.IsNamedColor OrElse C.IsSystemColor Then sTypeGamma = 1 Else sTypeGamma = 0
-    Gamma.IsKnown = (sTypeGamma <> 0)
-    If Gamma.IsKnown Then
+    Gamma.IsKnownColor = (sTypeGamma <> 0)
+    If Gamma.IsKnownColor Then
       Gamma.ColorValue = CInt(C.ToKnownColor)
     Else
       Gamma.ColorValue = C.ToArgb
@@ -164,14 +163,14 @@ Partial Public Class Grid
       Try
         ' The list index is Row minus MinColumn. Any exception here is swallowed, so a failed
         ' write leaves the source unchanged without notice.
-        Dim typ As Type = mCurrencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).PropertyType
+        Dim typ As Type = _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).PropertyType
         If typ Is GetType(Boolean) Then
           ' Only exactly "TRUE" or "1" counts as True. Any other text, including "true", writes
           ' False.
           If pGrid.Formula = "TRUE" OrElse LCase(pGrid.Formula) = "1" Then
-            mCurrencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(mCurrencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), True)
+            _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), True)
           Else
-            mCurrencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(mCurrencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), False)
+            _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), False)
           End If
         Else
 
@@ -183,37 +182,37 @@ Partial Public Class Grid
           End If
 
           If blank Then
-            mCurrencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(mCurrencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), DBNull.Value)
+            _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), DBNull.Value)
           Else
 
             ' A value that does not parse as the field type is dropped, and the source keeps its
             ' old value.
             If typ Is GetType(Int16) Then
               Dim i As Int16
-              If Int16.TryParse(pGrid.Formula, i) Then mCurrencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(mCurrencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Int16.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(Integer) Then
               Dim i As Integer
-              If Integer.TryParse(pGrid.Formula, i) Then mCurrencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(mCurrencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Integer.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(Int64) Then
               Dim i As Int64
-              If Int64.TryParse(pGrid.Formula, i) Then mCurrencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(mCurrencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Int64.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(Single) Then
               Dim i As Single
-              If Single.TryParse(pGrid.Formula, i) Then mCurrencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(mCurrencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Single.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(Double) Then
               Dim i As Double
-              If Double.TryParse(pGrid.Formula, i) Then mCurrencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(mCurrencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Double.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(Decimal) Then
               Dim i As Decimal
-              If Decimal.TryParse(pGrid.Formula, i) Then mCurrencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(mCurrencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Decimal.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(Byte) Then
               Dim i As Byte
-              If Byte.TryParse(pGrid.Formula, i) Then mCurrencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(mCurrencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Byte.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(System.DateTime) Then
               Dim i As System.DateTime
-              If System.DateTime.TryParse(pGrid.Formula, i) Then mCurrencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(mCurrencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If System.DateTime.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
             Else
-              mCurrencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(mCurrencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), pGrid.Formula)
+              _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), pGrid.Formula)
             End If
           End If
 
@@ -224,8 +223,8 @@ Partial Public Class Grid
 
     End If
 
-    l(0) = pGrid.Width
-    l(1) = pGrid.Height
+    l(0) = pGrid.StyleIndex
+    l(1) = pGrid.FontIndex
 
     If pGrid.Comment Is Nothing Then
       l(3) = 0
@@ -247,10 +246,10 @@ Partial Public Class Grid
       l(4) = CShort(1 + UBound(TagBytes))
     End If
 
-    ' A cell with no size, text, comment, tag or style, with flag &H80 clear and low nibble 6,
-    ' needs no block. The block is freed and the method returns before DisplayText or Stored are
+    ' A cell with no style, font, text, comment, tag or barcode type, with flag &H80 clear and low nibble 6,
+    ' needs no block. The block is freed and the method returns before DisplayText or HasValue are
     ' set.
-    If (l(0) = 0 AndAlso l(1) = 0 AndAlso l(2) = 0 AndAlso l(3) = 0 AndAlso l(4) = 0 AndAlso pGrid.StyleIndex = 0 AndAlso (pGrid.Flags And &H80) = 0 AndAlso (pGrid.Flags And &HF) = 6) Then
+    If (l(0) = 0 AndAlso l(1) = 0 AndAlso l(2) = 0 AndAlso l(3) = 0 AndAlso l(4) = 0 AndAlso pGrid.BarcodeType = 0 AndAlso (pGrid.Flags And &H80) = 0 AndAlso (pGrid.Flags And &HF) = 6) Then
       If _cellHandles(pGrid.Column, pGrid.Row).ToInt64() > 0 Then
         _cellHandles(pGrid.Column, pGrid.Row) = MessageTable.FreeBlock(_cellHandle, _cellHandles(pGrid.Column, pGrid.Row))
         Exit Sub
@@ -267,12 +266,12 @@ Partial Public Class Grid
       If _cellHandles(pGrid.Column, pGrid.Row).ToInt64() > 0 Then
 
         TempCell = _cellHandles(pGrid.Column, pGrid.Row)
-        ' The five Short lengths (width, height, text, comment, tag) fill the first 10 bytes,
-        ' which equals GripHeight. StyleIndex and Flags follow as one byte each, so the fixed
+        ' The five Shorts (style index, font index, text, comment and tag lengths) fill the first 10 bytes,
+        ' which equals GripHeight. BarcodeType and Flags follow as one byte each, so the fixed
         ' header is 12 bytes.
         RtlMoveMemory(TempCell, l, GripHeight)
         TempCell = OffsetPointer(TempCell, GripHeight)
-        RtlMoveMemory(TempCell, pGrid.StyleIndex, 1)
+        RtlMoveMemory(TempCell, pGrid.BarcodeType, 1)
         TempCell = OffsetPointer(TempCell, 1)
         RtlMoveMemory(TempCell, pGrid.Flags, 1)
         TempCell = OffsetPointer(TempCell, 1)
@@ -302,19 +301,19 @@ Partial Public Class Grid
         _currentCell.DisplayText = pGrid.DisplayText
         _currentCell.Tag = pGrid.Tag
         _currentCell.Flags = pGrid.Flags
+        _currentCell.BarcodeType = pGrid.BarcodeType
+        _currentCell.FontIndex = pGrid.FontIndex
         _currentCell.StyleIndex = pGrid.StyleIndex
-        _currentCell.Height = pGrid.Height
-        _currentCell.Width = pGrid.Width
 
       End If
 
-      pGrid.Stored = True
+      pGrid.HasValue = True
 
     End If
 
   End Sub
 
-  ' Changes the stored width and height of a single cell.
+  ' Changes the stored style and font indexes of a single cell.
   '
   Private Sub SetCellDimensions(ByVal nRow As Integer, ByVal nCol As Integer, ByVal cx As Short, ByVal cy As Short)
 
@@ -339,7 +338,7 @@ Partial Public Class Grid
 
           l(0) = cx
           l(1) = cy
-          ' 1536 is &H0600. Read little-endian as the last two header bytes, it gives StyleIndex 0
+          ' 1536 is &H0600. Read little-endian as the last two header bytes, it gives BarcodeType 0
           ' and Flags 6, the same default state that StoreCell treats as empty.
           l(5) = 1536S
 
@@ -353,12 +352,12 @@ Partial Public Class Grid
 
     ElseIf cx = 0 AndAlso cy = 0 Then
 
-      ' Clearing both sizes goes through StoreCell so that an otherwise empty block is freed.
+      ' Clearing both goes through StoreCell so that an otherwise empty block is freed.
       ' raiseTextEvent is False, so no SetCellText event fires.
       Dim CellData As New CellInfo
       LoadCellData(nRow, nCol, CellData, False, True)
-      CellData.Width = 0S
-      CellData.Height = 0S
+      CellData.StyleIndex = 0S
+      CellData.FontIndex = 0S
 
       StoreCell(CellData, False)
 
@@ -366,7 +365,7 @@ Partial Public Class Grid
 
       TempCell = _cellHandles(nCol, nRow)
 
-      ' An existing block is updated in place, because width and height are the first two Shorts
+      ' An existing block is updated in place, because the style and font indexes are the first two Shorts
       ' of the header.
       RtlMoveMemory(TempCell, cx, 2)
       TempCell = OffsetPointer(TempCell, 2)
@@ -375,12 +374,12 @@ Partial Public Class Grid
     End If
 
     ' This runs even when no block was allocated, so the current cell is marked stored with the
-    ' new size.
+    ' new indexes.
     If nRow = _currentCell.Row AndAlso nCol = _currentCell.Column Then
 
-      _currentCell.Width = cx
-      _currentCell.Height = cy
-      _currentCell.Stored = True
+      _currentCell.StyleIndex = cx
+      _currentCell.FontIndex = cy
+      _currentCell.HasValue = True
 
     End If
 
@@ -439,7 +438,7 @@ Partial Public Class Grid
         Case 3, 7, 8
           ' The caret goes to the end of the editor's own text, which can differ in length from
           ' cString.
-          GetCalendarEditor().Text = cString : GetCalendarEditor().SetSelectionStart(Len(GetCalendarEditor().GetEditText()))
+          GetCalendarEditor().Text = cString : GetCalendarEditor().SetEditorSelectionStart(Len(GetCalendarEditor().GetEditorText()))
 
         Case 4
           GetRowModel().Text = cString
@@ -461,7 +460,7 @@ Partial Public Class Grid
   ''' </summary>
   Private Sub SetCellFormat(ByVal hdc As Integer, ByVal rc As NativeMethods.Rect, Optional ByVal fillColor As Integer = 16777215)
 
-    MessageTable.FillRectangle(hdc, rc, fillColor)
+    Rendering.GridHelpers.FillRectangleArea(hdc, rc, fillColor)
 
   End Sub
 
@@ -477,7 +476,7 @@ Partial Public Class Grid
     Dim offsetPos, startRow, endRow, cellSize As Integer
 
     Try
-      Dim img As Image = _imageList.Item(key)
+      Dim img As ImageItem = _imageList.Item(key)
       ' Only image formats 5 and 6 are placed. A missing key or any lookup error skips the picture
       ' silently.
       If img.GetFormat() <> 5 AndAlso img.GetFormat() <> 6 Then Exit Sub

@@ -50,8 +50,8 @@ Partial Public Class Grid
 
 		lTotalNum = lTotalNum + reportTitles.Count * 5 'title rows
 
-		lTotalNum = lTotalNum + (_layout.ColumnCount + 1) * 5 'columns
-		lTotalNum = lTotalNum + (_layout.RowCount + 1)
+		lTotalNum = lTotalNum + (_layout.MaxRow + 1) * 5 'columns
+		lTotalNum = lTotalNum + (_layout.MaxColumn + 1)
 		lTotalNum = lTotalNum + (UBound(_fontTable) + 1) * 1 'fonts
 		lTotalNum = lTotalNum + (UBound(ColumnHeaders) + 1) * GripHeight
 		lTotalNum = lTotalNum + _charts.Count * 16 'charts
@@ -66,12 +66,12 @@ Partial Public Class Grid
 		' The cell loops are 0-based and inclusive, so row 0 and column 0 are visited as well.
 		' Only cells whose handle is positive are loaded in this pass, and each one holding a
 		' formula adds 8 units.
-		For i = 0 To _layout.RowCount
-			For j = 0 To _layout.ColumnCount
+		For i = 0 To _layout.MaxColumn
+			For j = 0 To _layout.MaxRow
 				If _cellHandles(j, i).ToInt64 > 0 Then
 					LoadCellData(i, j, vRange, False, True)
 
-					If vRange.HasFormula Then
+					If vRange.HasValue Then
 						lTotalNum = lTotalNum + 8
 					End If
 				End If
@@ -80,7 +80,7 @@ Partial Public Class Grid
 
 		' Only columns of Kind2 = 1 that have a ComboEditor count here. The weight is 1 for the
 		' list plus 1 per item, the same amount added when the list is written.
-		For i = 1 To _layout.ColumnCount
+		For i = 1 To _layout.MaxRow
 			If _columnInfos(i).Kind2 = 1 Then
 				Dim lbp As Global.SelraVex.Controls.ComboEditor = FindColumnHeader(i)
 				If Not lbp Is Nothing Then
@@ -197,7 +197,7 @@ Partial Public Class Grid
 		' Mode 2 writes nothing and so is the implied default. Any value outside 0 to 3 also
 		' writes nothing and will read back as that default. The same applies to BorderMode 0,
 		' ColumnResizeMode 3 and FilterMode 0 below.
-		Select Case _layout.AppearanceMode
+		Select Case _layout.ScrollBarMode
 			Case 0
 				AddXmlNode(XmlDoc, oSheets, StringTable.GetString(29074), StringTable.GetString(29100))
 			Case 1
@@ -392,11 +392,11 @@ Partial Public Class Grid
 			AddXmlNode(XmlDoc, oSheets, StringTable.GetString(31390), CType(_maxTooltipWidth, String))
 		End If
 
-		AddXmlNode(XmlDoc, oSheets, StringTable.GetString(31430), CType(Messages.MessageTable.BaseWidthTwips, String))
-		AddXmlNode(XmlDoc, oSheets, StringTable.GetString(31468), CType(Messages.MessageTable.BaseHeightTwips, String))
+		AddXmlNode(XmlDoc, oSheets, StringTable.GetString(31430), CType(Rendering.GridHelpers.PixelsPerInchX, String))
+		AddXmlNode(XmlDoc, oSheets, StringTable.GetString(31468), CType(Rendering.GridHelpers.PixelsPerInchY, String))
 
-		AddXmlNode(XmlDoc, oSheets, StringTable.GetString(31506), CType(_layout.RowCount, String))
-		AddXmlNode(XmlDoc, oSheets, StringTable.GetString(31518), CType(_layout.ColumnCount, String))
+		AddXmlNode(XmlDoc, oSheets, StringTable.GetString(31506), CType(_layout.MaxColumn, String))
+		AddXmlNode(XmlDoc, oSheets, StringTable.GetString(31518), CType(_layout.MaxRow, String))
 		If _layout.MinColumn <> 1 Then
 			AddXmlNode(XmlDoc, oSheets, StringTable.GetString(31530), CType(_layout.MinColumn, String))
 		End If
@@ -426,18 +426,18 @@ Partial Public Class Grid
 
 		' These attributes hold the selected range as its four corner indexes. The print range
 		' below uses the same layout.
-		oSheet.SetAttribute(StringTable.GetString(31714), CType(_layout.SelectedRange.MinCol, String))
-		oSheet.SetAttribute(StringTable.GetString(31726), CType(_layout.SelectedRange.MinRow, String))
-		oSheet.SetAttribute(StringTable.GetString(31738), CType(_layout.SelectedRange.EndColumn, String))
-		oSheet.SetAttribute(StringTable.GetString(31750), CType(_layout.SelectedRange.EndRow, String))
+		oSheet.SetAttribute(StringTable.GetString(31714), CType(_layout.SelectionRange.MinCol, String))
+		oSheet.SetAttribute(StringTable.GetString(31726), CType(_layout.SelectionRange.MinRow, String))
+		oSheet.SetAttribute(StringTable.GetString(31738), CType(_layout.SelectionRange.EndColumn, String))
+		oSheet.SetAttribute(StringTable.GetString(31750), CType(_layout.SelectionRange.EndRow, String))
 
 		AddXmlNode(XmlDoc, oSheets, StringTable.GetString(31762), "")
 		oSheet = CType(oSheets.ChildNodes(oSheets.ChildNodes.Count - 1), XmlElement)
 
-		oSheet.SetAttribute(StringTable.GetString(31784), CType(_layout.PrintRange.MinCol, String))
-		oSheet.SetAttribute(StringTable.GetString(31796), CType(_layout.PrintRange.MinRow, String))
-		oSheet.SetAttribute(StringTable.GetString(31808), CType(_layout.PrintRange.EndColumn, String))
-		oSheet.SetAttribute(StringTable.GetString(31820), CType(_layout.PrintRange.EndRow, String))
+		oSheet.SetAttribute(StringTable.GetString(31784), CType(_layout.ActiveRange.MinCol, String))
+		oSheet.SetAttribute(StringTable.GetString(31796), CType(_layout.ActiveRange.MinRow, String))
+		oSheet.SetAttribute(StringTable.GetString(31808), CType(_layout.ActiveRange.EndColumn, String))
+		oSheet.SetAttribute(StringTable.GetString(31820), CType(_layout.ActiveRange.EndRow, String))
 
 		lNumObjects = lNumObjects + GripHeight
 		lXMLProgress = CInt(5 + 93 * lNumObjects / lTotalNum)
@@ -471,7 +471,7 @@ Partial Public Class Grid
 
 		' Print orientation is always written, unlike the sheet landscape flag above which appears
 		' only when off.
-		AddXmlNode(XmlDoc, oSheets, StringTable.GetString(32020), Messages.MessageTable.ChooseText(printSettings.Landscape, StringTable.GetString(32042), StringTable.GetString(32054)))
+		AddXmlNode(XmlDoc, oSheets, StringTable.GetString(32020), Rendering.GridHelpers.ChooseString(printSettings.Landscape, StringTable.GetString(32042), StringTable.GetString(32054)))
 
 		If Len(printSettings.LeftHeader) <> 0 Then
 			AddXmlNode(XmlDoc, oSheets, StringTable.GetString(32068), printSettings.LeftHeader)
@@ -653,7 +653,7 @@ Partial Public Class Grid
 		' Columns run from 0 through ColumnCount inclusive, giving ColumnCount + 1 entries to
 		' match the estimate. Kind2 values outside the listed cases, including 6, write no kind
 		' element.
-		For lIndex = 0 To _layout.ColumnCount
+		For lIndex = 0 To _layout.MaxRow
 			AddXmlNode(XmlDoc, oSheets, StringTable.GetString(33916), "")
 			oSheet = CType(oSheets.ChildNodes(oSheets.ChildNodes.Count - 1), XmlElement)
 			oSheet.SetAttribute(StringTable.GetString(33932), CType(lIndex, String))
@@ -679,7 +679,7 @@ Partial Public Class Grid
 			End Select
 
 			' DataType 0 writes nothing and is the implied default.
-			Select Case _columnInfos(lIndex).DataType
+			Select Case _columnInfos(lIndex).FormatKind
 				Case 0
 				Case 1
 					AddXmlNode(XmlDoc, oSheet, StringTable.GetString(34216), StringTable.GetString(34228))
@@ -695,7 +695,7 @@ Partial Public Class Grid
 					AddXmlNode(XmlDoc, oSheet, StringTable.GetString(34354), StringTable.GetString(34366))
 			End Select
 
-			Select Case _columnInfos(lIndex).Alignment
+			Select Case _columnInfos(lIndex).BarcodeType
 				Case 0
 					AddXmlNode(XmlDoc, oSheet, StringTable.GetString(34384), StringTable.GetString(34410))
 				Case 1
@@ -734,7 +734,7 @@ Partial Public Class Grid
 			' Bits 4 and 5 are separate flags, and bits 6-7 select an optional setting. For
 			' example, StyleBits = 75 gives 75 And 3 = 3, (75 And 12) \ 4 = 2, bit 16 clear, bit
 			' 32 clear, and (75 And 192) \ 64 = 1.
-			Select Case (_columnInfos(lIndex).StyleBits And 3)
+			Select Case (_columnInfos(lIndex).Alignment And 3)
 				Case 0
 					' Both masked selects produce only 0 to 3 and every case assigns rangeName. It
 					' is therefore always fully rebuilt for each column and never carries text
@@ -748,7 +748,7 @@ Partial Public Class Grid
 					rangeName = StringTable.GetString(34884)
 			End Select
 
-			Select Case (_columnInfos(lIndex).StyleBits And 12) \ 4
+			Select Case (_columnInfos(lIndex).Alignment And 12) \ 4
 				Case 0
 					rangeName = rangeName & StringTable.GetString(34898)
 				Case 1
@@ -761,15 +761,15 @@ Partial Public Class Grid
 
 			AddXmlNode(XmlDoc, oSheet, StringTable.GetString(34958), rangeName)
 
-			If (_columnInfos(lIndex).StyleBits And 16) <> 0 Then
+			If (_columnInfos(lIndex).Alignment And 16) <> 0 Then
 				AddXmlNode(XmlDoc, oSheet, StringTable.GetString(34980), StringTable.GetString(34996))
 			End If
 
-			If (_columnInfos(lIndex).StyleBits And 32) <> 0 Then
+			If (_columnInfos(lIndex).Alignment And 32) <> 0 Then
 				AddXmlNode(XmlDoc, oSheet, StringTable.GetString(35008), StringTable.GetString(35026))
 			End If
 
-			Select Case (_columnInfos(lIndex).StyleBits And 192) \ 64
+			Select Case (_columnInfos(lIndex).Alignment And 192) \ 64
 				Case 0
 				Case 1
 					AddXmlNode(XmlDoc, oSheet, StringTable.GetString(35040), StringTable.GetString(35078))
@@ -794,9 +794,9 @@ Partial Public Class Grid
 		' A row is skipped only when it is visible, not collapsed and has the default height of
 		' -1. Any row that differs in one of these ways gets an element. It still counts one
 		' progress unit either way, matching the RowCount + 1 estimate.
-		For lIndex = 0 To _layout.RowCount
+		For lIndex = 0 To _layout.MaxColumn
 			If _rowInfos(lIndex).Visible Then
-				If _rowInfos(lIndex).Collapsed = False Then
+				If _rowInfos(lIndex).Locked = False Then
 					If _rowInfos(lIndex).RowHeight = -1 Then
 						' This jumps past the element creation but not past the progress update
 						' below the label. Removing the label or moving the update above it would
@@ -820,7 +820,7 @@ Partial Public Class Grid
 				oSheet.SetAttribute(StringTable.GetString(35316), StringTable.GetString(35334))
 			End If
 
-			If _rowInfos(lIndex).Collapsed Then
+			If _rowInfos(lIndex).Locked Then
 				oSheet.SetAttribute(StringTable.GetString(35348), StringTable.GetString(35364))
 			End If
 
@@ -980,7 +980,7 @@ SKIP_SERIALIZATION:
 			End If
 
 			' Only the low three bits of ScaleKind are read. Value 0 and value 7 write nothing.
-			Select Case (ColumnHeaders(lIndex).ScaleKind And 7)
+			Select Case (ColumnHeaders(lIndex).BoxBottom And 7)
 				Case 0
 				Case 1
 					AddXmlNode(XmlDoc, oSheet, StringTable.GetString(36478), StringTable.GetString(36490))
@@ -1020,13 +1020,13 @@ SKIP_SERIALIZATION:
 		AddXmlNode(XmlDoc, xmlRoot, StringTable.GetString(36762), "")
 		oSheets = CType(xmlRoot.ChildNodes(xmlRoot.ChildNodes.Count - 1), XmlElement)
 
-		For i = 0 To _layout.RowCount
-			For j = 0 To _layout.ColumnCount
+		For i = 0 To _layout.MaxColumn
+			For j = 0 To _layout.MaxRow
 				' Only cells with a formula are written. The element text is the formula, and row
 				' and column go in attributes.
 				If _cellHandles(j, i).ToInt64 >= 0 Then
 					LoadCellData(i, j, vRange, False, True)
-					If vRange.HasFormula Then
+					If vRange.HasValue Then
 						AddXmlNode(XmlDoc, oSheets, StringTable.GetString(36776), vRange.Formula)
 						oSheet = CType(oSheets.ChildNodes(oSheets.ChildNodes.Count - 1), XmlElement)
 						oSheet.SetAttribute(StringTable.GetString(36788), CType(i, String))
@@ -1038,8 +1038,8 @@ SKIP_SERIALIZATION:
 							oSheet.SetAttribute(StringTable.GetString(36808), CType(vRange.FontIndex, String))
 						End If
 
-						If vRange.BorderIndex > 0 Then
-							oSheet.SetAttribute(StringTable.GetString(36820), CType(vRange.BorderIndex, String))
+						If vRange.StyleIndex > 0 Then
+							oSheet.SetAttribute(StringTable.GetString(36820), CType(vRange.StyleIndex, String))
 						End If
 
 						' The low four bits of Flags are omitted when they equal 6, so a missing
@@ -1048,16 +1048,16 @@ SKIP_SERIALIZATION:
 							oSheet.SetAttribute(StringTable.GetString(36834), CType(CType(vRange.Flags And 15, Byte), String))
 						End If
 
-						If Len(vRange.Mask) > 0 Then
-							oSheet.SetAttribute(StringTable.GetString(36846), vRange.Mask)
+						If Len(vRange.Comment) > 0 Then
+							oSheet.SetAttribute(StringTable.GetString(36846), vRange.Comment)
 						End If
 
 						If Len(vRange.Tag) > 0 Then
 							oSheet.SetAttribute(StringTable.GetString(36856), vRange.Tag)
 						End If
 
-						If vRange.Indent > 0 Then
-							oSheet.SetAttribute(StringTable.GetString(36874), CType(vRange.Indent, String))
+						If vRange.BarcodeType > 0 Then
+							oSheet.SetAttribute(StringTable.GetString(36874), CType(vRange.BarcodeType, String))
 						End If
 
 						If (vRange.Flags And 64) <> 0 Then
@@ -1155,7 +1155,7 @@ SKIP_SERIALIZATION:
 					AddXmlNode(XmlDoc, oSheet, StringTable.GetString(37908), StringTable.GetString(37930))
 			End Select
 
-			AddXmlNode(XmlDoc, oSheet, StringTable.GetString(37944), Messages.MessageTable.ChooseText(ch.PlotBy = SelraVex.Chart.PlotTypeEnum.Columns, StringTable.GetString(37960), StringTable.GetString(37978)))
+			AddXmlNode(XmlDoc, oSheet, StringTable.GetString(37944), Rendering.GridHelpers.ChooseString(ch.PlotBy = SelraVex.Chart.PlotTypeEnum.Columns, StringTable.GetString(37960), StringTable.GetString(37978)))
 			AddXmlNode(XmlDoc, oSheet, StringTable.GetString(37990), CType(ch.LineWidth, String))
 
 			If ch.XAxisLabelAngle <> 0 Then
@@ -1178,8 +1178,8 @@ SKIP_SERIALIZATION:
 
 			' Series colours are written in index order from 0, so a reader can restore them by
 			' position.
-			For j = 0 To ch.SeriesColorCount() - 1
-				AddXmlColorNode(XmlDoc, oobj, StringTable.GetString(38128), ch.GetSeriesColor(j))
+			For j = 0 To ch.GetSeriesCount() - 1
+				AddXmlColorNode(XmlDoc, oobj, StringTable.GetString(38128), ch.GetSeriesColorAt(j))
 			Next
 
 			lNumObjects = lNumObjects + 16
@@ -1223,7 +1223,7 @@ SKIP_SERIALIZATION:
 
 		' List columns start at 1, unlike the column loop above which includes column 0. Only
 		' Kind2 = 1 columns that have a ComboEditor are written.
-		For lIndex = 1 To _layout.ColumnCount
+		For lIndex = 1 To _layout.MaxRow
 			If _columnInfos(lIndex).Kind2 = 1 Then
 				Dim proplistBox As Global.SelraVex.Controls.ComboEditor
 

@@ -56,15 +56,15 @@ Namespace SelraVex
                     ' pane edge.
                     clipRegion = NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(_scrollOffsetY + _borderWidth, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth, bounds.Right + 1), Math.Min(TrailingWidth + _borderWidth, bounds.Bottom + 1))
                 Case 2
-                    clipRegion = NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.IfValue((FrozenColumnCount > 0), 1, 0), bounds.Left - 1), Math.Max(_scrollOffsetY + _borderWidth, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(TrailingWidth + _borderWidth, bounds.Bottom + 1))
+                    clipRegion = NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt((FrozenColumnCount > 0), 1, 0), bounds.Left - 1), Math.Max(_scrollOffsetY + _borderWidth, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(TrailingWidth + _borderWidth, bounds.Bottom + 1))
                 Case 3
-                    clipRegion = NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(TrailingWidth + _borderWidth - Rendering.GridHelpers.IfValue((FrozenRowCount > 0), 1, 0), bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth, bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.IfValue(FrozenTailCount = 0, 0, 1), bounds.Bottom + 1)))
+                    clipRegion = NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(TrailingWidth + _borderWidth - Rendering.GridHelpers.ChooseInt((FrozenRowCount > 0), 1, 0), bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth, bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.ChooseInt(FrozenTailCount = 0, 0, 1), bounds.Bottom + 1)))
                 Case 4
-                    clipRegion = NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.IfValue((FrozenColumnCount > 0), 1, 0), bounds.Left - 1), Math.Max(TrailingWidth + _borderWidth - Rendering.GridHelpers.IfValue((FrozenRowCount > 0), 1, 0), bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.IfValue(FrozenTailCount = 0, 0, 1), bounds.Bottom + 1)))
+                    clipRegion = NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt((FrozenColumnCount > 0), 1, 0), bounds.Left - 1), Math.Max(TrailingWidth + _borderWidth - Rendering.GridHelpers.ChooseInt((FrozenRowCount > 0), 1, 0), bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.ChooseInt(FrozenTailCount = 0, 0, 1), bounds.Bottom + 1)))
                 Case 5
                     clipRegion = NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth, bounds.Right + 1), Math.Min(_footerBottom, bounds.Bottom + 1))
                 Case 6
-                    clipRegion = NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.IfValue((FrozenColumnCount > 0), 1, 0), bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(_footerBottom, bounds.Bottom + 1))
+                    clipRegion = NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt((FrozenColumnCount > 0), 1, 0), bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(_footerBottom, bounds.Bottom + 1))
             End Select
             If excludeRegion <> 0 Then
                 ' Mode 1 is RGN_AND, so the clip keeps only the part that also lies inside
@@ -260,25 +260,25 @@ Namespace SelraVex
                 lineStyle = CByte(ColumnHeaders(CInt(cellData.StyleIndex)).BoxTop And 3)
                 If lineStyle = 0 AndAlso (skipSides And 1) = 0 Then
                     If (ColumnHeaders(CInt(cellData.StyleIndex)).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.DrawLine(HostHandle, bounds.Left, bounds.Top, bounds.Left, bounds.Bottom, ColorTranslator.ToWin32(ColumnHeaders(CInt(cellData.StyleIndex)).BoxForeColor), 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left, bounds.Top, bounds.Left, bounds.Bottom, ColorTranslator.ToWin32(ColumnHeaders(CInt(cellData.StyleIndex)).BoxForeColor), 1, 0, True)
                     End If
                 End If
                 lineStyle = CByte((ColumnHeaders(CInt(cellData.StyleIndex)).BoxTop And 12) \ 4)
                 If lineStyle = 0 AndAlso (skipSides And 2) = 0 Then
                     If (ColumnHeaders(CInt(cellData.StyleIndex)).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.DrawLine(HostHandle, bounds.Right, bounds.Top, bounds.Right, bounds.Bottom + 1, ColorTranslator.ToWin32(ColumnHeaders(CInt(cellData.StyleIndex)).BoxForeColor), 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Right, bounds.Top, bounds.Right, bounds.Bottom + 1, ColorTranslator.ToWin32(ColumnHeaders(CInt(cellData.StyleIndex)).BoxForeColor), 1, 0, True)
                     End If
                 End If
                 lineStyle = CByte((ColumnHeaders(CInt(cellData.StyleIndex)).BoxTop And 48) \ 16)
                 If lineStyle = 0 AndAlso (skipSides And 4) = 0 Then
                     If (ColumnHeaders(CInt(cellData.StyleIndex)).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.DrawLine(HostHandle, bounds.Left + 1, bounds.Top, bounds.Right, bounds.Top, ColorTranslator.ToWin32(ColumnHeaders(CInt(cellData.StyleIndex)).BoxForeColor), 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left + 1, bounds.Top, bounds.Right, bounds.Top, ColorTranslator.ToWin32(ColumnHeaders(CInt(cellData.StyleIndex)).BoxForeColor), 1, 0, True)
                     End If
                 End If
                 lineStyle = CByte((ColumnHeaders(CInt(cellData.StyleIndex)).BoxTop And 192) \ 64)
                 If lineStyle = 0 AndAlso (skipSides And 8) = 0 Then
                     If (ColumnHeaders(CInt(cellData.StyleIndex)).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.DrawLine(HostHandle, bounds.Left, bounds.Bottom, bounds.Right + 1, bounds.Bottom, ColorTranslator.ToWin32(ColumnHeaders(CInt(cellData.StyleIndex)).BoxForeColor), 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left, bounds.Bottom, bounds.Right + 1, bounds.Bottom, ColorTranslator.ToWin32(ColumnHeaders(CInt(cellData.StyleIndex)).BoxForeColor), 1, 0, True)
                     End If
                 End If
             End If

@@ -30,15 +30,15 @@ Partial Public Class Grid
             Case 1
                 ' The region reaches one pixel beyond the cell on each side, which matches the
                 ' enlarged selection fill below. It is then clamped to the pane edges.
-                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(_scrollOffsetY + _borderWidth, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.SelectValue(FirstScrollableColumn <= _layout.MinRow + FrozenColumnCount, 0, 1), bounds.Right + 1), Math.Min(TrailingWidth + _borderWidth - Rendering.GridHelpers.SelectValue(_scrollRowStart <= _layout.MinColumn + FrozenRowCount, 0, 1), bounds.Bottom + 1))
+                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(_scrollOffsetY + _borderWidth, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt(FirstScrollableColumn <= _layout.MinRow + FrozenColumnCount, 0, 1), bounds.Right + 1), Math.Min(TrailingWidth + _borderWidth - Rendering.GridHelpers.ChooseInt(_scrollRowStart <= _layout.MinColumn + FrozenRowCount, 0, 1), bounds.Bottom + 1))
             Case 2
-                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth, bounds.Left - 1), Math.Max(_scrollOffsetY + _borderWidth, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(TrailingWidth + _borderWidth - Rendering.GridHelpers.SelectValue(_scrollRowStart <= _layout.MinColumn + FrozenRowCount, 0, 1), bounds.Bottom + 1))
+                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth, bounds.Left - 1), Math.Max(_scrollOffsetY + _borderWidth, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(TrailingWidth + _borderWidth - Rendering.GridHelpers.ChooseInt(_scrollRowStart <= _layout.MinColumn + FrozenRowCount, 0, 1), bounds.Bottom + 1))
             Case 3
-                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(TrailingWidth + _borderWidth, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.SelectValue(FirstScrollableColumn <= _layout.MinRow + FrozenColumnCount, 0, 1), bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(bounds.Bottom + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.SelectValue(FrozenTailCount = 0, 0, 1))))
+                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(TrailingWidth + _borderWidth, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt(FirstScrollableColumn <= _layout.MinRow + FrozenColumnCount, 0, 1), bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(bounds.Bottom + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.ChooseInt(FrozenTailCount = 0, 0, 1))))
             Case 4
-                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth, bounds.Left - 1), Math.Max(TrailingWidth + _borderWidth, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(bounds.Bottom + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.SelectValue(FrozenTailCount = 0, 0, 1))))
+                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth, bounds.Left - 1), Math.Max(TrailingWidth + _borderWidth, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(bounds.Bottom + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.ChooseInt(FrozenTailCount = 0, 0, 1))))
             Case 5
-                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.SelectValue(FirstScrollableColumn <= _layout.MinRow + FrozenColumnCount, 0, 1), bounds.Right + 1), Math.Min(_footerBottom, bounds.Bottom + 1))
+                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt(FirstScrollableColumn <= _layout.MinRow + FrozenColumnCount, 0, 1), bounds.Right + 1), Math.Min(_footerBottom, bounds.Bottom + 1))
             Case 6
                 hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth, bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(_footerBottom, bounds.Bottom + 1))
         End Select
@@ -51,7 +51,7 @@ Partial Public Class Grid
 
         If selected Then
             ' The fill is one pixel larger than the cell on every side.
-            Rendering.GridHelpers.FillBackground(HostHandle, cellRect.Left - 1, cellRect.Top - 1, cellRect.Right - cellRect.Left + 2, cellRect.Bottom - cellRect.Top + 2, ColorTranslator.ToWin32(_appearance.SelectionBackColor), 0, True, 1)
+            Rendering.GridHelpers.FillRegion(HostHandle, cellRect.Left - 1, cellRect.Top - 1, cellRect.Right - cellRect.Left + 2, cellRect.Bottom - cellRect.Top + 2, ColorTranslator.ToWin32(_appearance.SelectionBackColor), 0, True, 1)
         End If
 
         ' Style bit 32 takes precedence over row colouring. Otherwise, selected cells and cells
@@ -88,7 +88,7 @@ Partial Public Class Grid
         ' delegate is copied to a local first, so it cannot become Nothing between the check and
         ' the call.
         If _isDragging AndAlso _ownerDrawMode = 1 Then
-            handler = _ownerDrawCellHandler
+            handler = OwnerDrawCellEvent
             If handler IsNot Nothing Then
                 args = New OwnerDrawCellEventArgs(cell.Row, cell.Column, _bufferGraphics, _nullHandle, New Rectangle(bounds.Left, bounds.Top, bounds.Right - bounds.Left, bounds.Bottom - bounds.Top), False)
                 handler.Invoke(Me, args)
@@ -107,11 +107,11 @@ Partial Public Class Grid
                 PrepareChart(cellChart)
                 ' The font table's style bits map one-to-one onto FontStyle Bold, Italic,
                 ' Underline and Strikeout.
-                chartStyle = CType(Rendering.GridHelpers.SelectFlag((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 1, 0) Or Rendering.GridHelpers.SelectFlag((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0, 2, 0) Or Rendering.GridHelpers.SelectFlag((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0, 4, 0) Or Rendering.GridHelpers.SelectFlag((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0, 8, 0), FontStyle)
+                chartStyle = CType(Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 1, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0, 2, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0, 4, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0, 8, 0), FontStyle)
                 With cellChart
                     .Font = New Font(_fontTable(cell.FontIndex).ComboItemsText, _fontTable(cell.FontIndex).ComboRow, chartStyle)
-                    .SetArea(cellRect.Left, cellRect.Top, cellRect.Right - cellRect.Left, cellRect.Bottom - cellRect.Top)
-                    .Render(HostHandle)
+                    .SetChartRect(cellRect.Left, cellRect.Top, cellRect.Right - cellRect.Left, cellRect.Bottom - cellRect.Top)
+                    .DrawChart(HostHandle)
                 End With
 
             ElseIf (cell.Flags And 64) <> 0 Then
@@ -246,7 +246,7 @@ Partial Public Class Grid
                         End Select
                     End If
 
-                    Rendering.GridHelpers.DrawPicture(HostHandle, destX, destY, destWidth, destHeight, picture, srcX, srcY, srcWidth, srcHeight, 13369376L)
+                    Rendering.GridHelpers.DrawBitmapStretched(HostHandle, destX, destY, destWidth, destHeight, picture, srcX, srcY, srcWidth, srcHeight, 13369376L)
                 End If
 
             Else
@@ -283,14 +283,14 @@ Partial Public Class Grid
                     ' is set, the glyph is taken from a picture box image.
                     If cellText = StringTable.GetString(38800) OrElse LCase(cellText) = StringTable.GetString(38806) Then
                         If _calendarBitmap Is Nothing Then
-                            Rendering.GridHelpers.DrawIcon(HostHandle, CType(GetLeftPictureBox().Image, Bitmap), cellRect)
+                            Rendering.GridHelpers.DrawBitmapInRect(HostHandle, CType(GetLeftPictureBox().Image, Bitmap), cellRect)
                         Else
-                            Rendering.GridHelpers.DrawIcon(HostHandle, _calendarBitmap, cellRect)
+                            Rendering.GridHelpers.DrawBitmapInRect(HostHandle, _calendarBitmap, cellRect)
                         End If
                     ElseIf _arrowBitmap Is Nothing Then
-                        Rendering.GridHelpers.DrawIcon(HostHandle, CType(GetFooterPictureBox().Image, Bitmap), cellRect)
+                        Rendering.GridHelpers.DrawBitmapInRect(HostHandle, CType(GetFooterPictureBox().Image, Bitmap), cellRect)
                     Else
-                        Rendering.GridHelpers.DrawIcon(HostHandle, _arrowBitmap, cellRect)
+                        Rendering.GridHelpers.DrawBitmapInRect(HostHandle, _arrowBitmap, cellRect)
                     End If
                     drawn = True
 
@@ -374,7 +374,7 @@ Partial Public Class Grid
                     ' A font is created only for a nonzero font index. Index 0 leaves the font
                     ' already selected into the device context.
                     If cell.FontIndex > 0 Then
-                        hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.GetFontHeight(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.BaseHeightTwips, 72.0F), 0, 0, 0, Rendering.GridHelpers.SelectValue((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
+                        hFont = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                         hOldFont = NativeInterop.NativeMethods.SelectObject(HostHandle, hFont)
                     End If
 
@@ -418,7 +418,7 @@ Partial Public Class Grid
                     formatString = GetFormatString(_columnInfos(cell.Column).FormatIndex)
                     ' The low three format bits on the style win. A value of 0 falls back to the
                     ' column's format kind.
-                    formatKind = CByte(ColumnHeaders(cell.StyleIndex).FormatFlags And 7)
+                    formatKind = CByte(ColumnHeaders(cell.StyleIndex).BoxBottom And 7)
                     If formatKind = 0 Then
                         formatKind = _columnInfos(cell.Column).FormatKind
                     End If
@@ -433,13 +433,13 @@ Partial Public Class Grid
                                         ' The pattern is a fixed prefix followed by one "0" per
                                         ' decimal place. For example, 2 decimal places appends
                                         ' "00".
-                                        cellText = Format(CDbl(cellText.Replace(Rendering.GridHelpers.GroupSeparator, "")), StringTable.GetString(38818) & New String("0"c, CInt(_columnInfos(cell.Column).DecimalPlaces)))
+                                        cellText = Format(CDbl(cellText.Replace(Rendering.GridHelpers.ThousandsSeparator, "")), StringTable.GetString(38818) & New String("0"c, CInt(_columnInfos(cell.Column).DecimalPlaces)))
                                     End If
                                 ElseIf cellText <> StringTable.GetString(38836) AndAlso IsNumeric(cellText) Then
-                                    cellText = Format(CDbl(cellText.Replace(Rendering.GridHelpers.GroupSeparator, "")), StringTable.GetString(38842))
+                                    cellText = Format(CDbl(cellText.Replace(Rendering.GridHelpers.ThousandsSeparator, "")), StringTable.GetString(38842))
                                 End If
                             ElseIf IsNumeric(cellText) Then
-                                cellText = Format(CDbl(cellText.Replace(Rendering.GridHelpers.GroupSeparator, "")), formatString)
+                                cellText = Format(CDbl(cellText.Replace(Rendering.GridHelpers.ThousandsSeparator, "")), formatString)
                             End If
                         ElseIf cellKind = 3 OrElse cellKind = 8 Then
                             ' Date cells are reformatted only when a format string exists and the
@@ -451,7 +451,7 @@ Partial Public Class Grid
                             End If
                         ElseIf Len(formatString) <> 0 Then
                             If IsNumeric(cellText) Then
-                                cellText = Format(CDbl(cellText.Replace(Rendering.GridHelpers.GroupSeparator, "")), formatString)
+                                cellText = Format(CDbl(cellText.Replace(Rendering.GridHelpers.ThousandsSeparator, "")), formatString)
                             ElseIf IsDate(cellText) Then
                                 cellText = Format(CDate(cellText), formatString)
                             End If
@@ -511,24 +511,24 @@ Partial Public Class Grid
                     If (ColumnHeaders(cell.StyleIndex).BoxRight And 16) <> 0 Then
                         ' The FontStyle values 1, 2, 4 and 8 are Bold, Italic, Underline and
                         ' Strikeout. Kind 5 forces Underline.
-                        textStyle = CType(Rendering.GridHelpers.SelectFlag((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 1, 0) Or Rendering.GridHelpers.SelectFlag((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0, 2, 0) Or Rendering.GridHelpers.SelectFlag((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0 Or cellKind = 5, 4, 0) Or Rendering.GridHelpers.SelectFlag((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0, 8, 0), FontStyle)
+                        textStyle = CType(Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 1, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0, 2, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0 Or cellKind = 5, 4, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0, 8, 0), FontStyle)
                         textFont = New Font(_fontTable(cell.FontIndex).ComboItemsText, _fontTable(cell.FontIndex).ComboRow, textStyle)
-                        Rendering.GridHelpers.DrawTextPlus(_bufferGraphics, textFont, ColumnHeaders(cell.StyleIndex).BoxBackColor, cellText, cellRect, drawFlags)
+                        Rendering.GridHelpers.DrawRotatedText(_bufferGraphics, textFont, ColumnHeaders(cell.StyleIndex).BoxBackColor, cellText, cellRect, drawFlags)
                         textFont.Dispose()
                     Else
                         ' Kind 5 always gets an underlined font, even when the font index is 0.
                         If cellKind = 5 Then
-                            hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.GetFontHeight(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.BaseHeightTwips, 72.0F), 0, 0, 0, Rendering.GridHelpers.SelectValue((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), -1, CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
+                            hFont = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), -1, CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(HostHandle, hFont)
                         ElseIf cell.FontIndex > 0 Then
-                            hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.GetFontHeight(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.BaseHeightTwips, 72.0F), 0, 0, 0, Rendering.GridHelpers.SelectValue((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
+                            hFont = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(HostHandle, hFont)
                         End If
 
                         ' The previous text colour is saved here and restored after DrawText, so
                         ' the device context is left as it was found.
                         oldTextColor = NativeInterop.NativeMethods.SetTextColor(HostHandle, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor))
-                        Rendering.GridHelpers.DrawText(HostHandle, cellText, textRect, drawFlags)
+                        Rendering.GridHelpers.DrawAlignedText(HostHandle, cellText, textRect, drawFlags)
                         NativeInterop.NativeMethods.SetTextColor(HostHandle, oldTextColor)
 
                         If hFont <> 0 Then

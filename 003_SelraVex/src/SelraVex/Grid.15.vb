@@ -17,8 +17,8 @@ Partial Public Class Grid
     Private Sub InitializeStyles()
         ' Entry 0 holds the default style. ReDim without Preserve discards any earlier entries.
         ReDim _fontTable(0)
-        _fontTable(0).ComboItemsText = Rendering.GridHelpers.DefaultComboItems
-        _fontTable(0).ComboRow = Rendering.GridHelpers.DefaultComboRow
+        _fontTable(0).ComboItemsText = Rendering.GridHelpers.DefaultFontName
+        _fontTable(0).ComboRow = Rendering.GridHelpers.DefaultFontSize
     End Sub
 
 #End Region ' Styles
@@ -160,7 +160,7 @@ Partial Public Class Grid
         'Each scroll bar takes room from the other one, so check twice.
         For pass = 1 To 2
             If Not HasHorizontalScroll Then
-                total = ScrollAreaStart + _borderWidth * 2 + Rendering.GridHelpers.ValueIf(HasVerticalScroll, vScrollWidth, 0)
+                total = ScrollAreaStart + _borderWidth * 2 + Rendering.GridHelpers.ChooseInt(HasVerticalScroll, vScrollWidth, 0)
                 For i = FirstScrollableColumn To _layout.MaxRow
                     total = total + GetColumnWidth(i)
                     If total > ClientSize.Width Then
@@ -171,7 +171,7 @@ Partial Public Class Grid
             End If
 
             If Not HasVerticalScroll Then
-                total = TrailingWidth + _borderWidth * 2 + Rendering.GridHelpers.ValueIf(HasHorizontalScroll, hScrollHeight, 0)
+                total = TrailingWidth + _borderWidth * 2 + Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, hScrollHeight, 0)
                 For i = _scrollRowStart To _layout.MaxColumn
                     total = total + GetRowHeight(i)
                     If total > ClientSize.Height Then
@@ -244,7 +244,7 @@ Partial Public Class Grid
         End If
 
         'Compute the range of horizontal scroll bar.
-        total = ScrollAreaStart + _borderWidth * 2 + Rendering.GridHelpers.ValueIf(HasVerticalScroll, vScrollWidth, 0)
+        total = ScrollAreaStart + _borderWidth * 2 + Rendering.GridHelpers.ChooseInt(HasVerticalScroll, vScrollWidth, 0)
         ' This scans back from the last column until the widths overflow. Columns after lastColumn
         ' all fit on one screen.
         For i = _layout.MaxRow To FirstScrollableColumn Step -1
@@ -273,7 +273,7 @@ Partial Public Class Grid
                 _defaultColumnTag = 80
             End If
 
-            availWidth = ClientSize.Width - ScrollAreaStart - Rendering.GridHelpers.ValueIf(HasVerticalScroll, vScrollWidth, 0) - 2 * _borderWidth
+            availWidth = ClientSize.Width - ScrollAreaStart - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, vScrollWidth, 0) - 2 * _borderWidth
             If availWidth > 0 Then
                 If Int(availWidth / _defaultColumnTag) > 0 Then
                     pageSize = CInt(Int(availWidth / _defaultColumnTag))
@@ -308,7 +308,7 @@ Partial Public Class Grid
         End If
 
         'Compute the range of vertical scroll bar.
-        total = TrailingWidth + _borderWidth * 2 + Rendering.GridHelpers.ValueIf(HasHorizontalScroll, hScrollHeight, 0)
+        total = TrailingWidth + _borderWidth * 2 + Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, hScrollHeight, 0)
         ' The bottom frozen rows are always on screen, so their height is counted before the scan.
         For i = _layout.MaxColumn - FrozenTailCount + 1 To _layout.MaxColumn
             total = total + GetRowHeight(i)
@@ -337,7 +337,7 @@ Partial Public Class Grid
                 rowHeight = _layout.RowHeightFactor
             End If
 
-            availHeight = ClientSize.Height - TrailingWidth - Rendering.GridHelpers.ValueIf(HasHorizontalScroll, hScrollHeight, 0) - 2 * _borderWidth
+            availHeight = ClientSize.Height - TrailingWidth - Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, hScrollHeight, 0) - 2 * _borderWidth
             ' The rows frozen at the bottom take height away from the page.
             For i = _layout.MaxColumn - FrozenTailCount + 1 To _layout.MaxColumn
                 availHeight = availHeight - GetRowHeight(i)
@@ -388,7 +388,7 @@ Partial Public Class Grid
         SuspendLayout()
 
         If HasHorizontalScroll Then
-            availWidth = Math.Max(0, ClientSize.Width - Rendering.GridHelpers.ValueIf(HasVerticalScroll, vScrollWidth, 0) - 2 * _borderWidth)
+            availWidth = Math.Max(0, ClientSize.Width - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, vScrollWidth, 0) - 2 * _borderWidth)
             ' The horizontal bar sits at the bottom inside the border. It stops short of the
             ' vertical bar when both are shown.
             GetHorizontalScrollBar().SetBounds(_borderWidth, ClientSize.Height - hScrollHeight - _borderWidth, availWidth, hScrollHeight)
@@ -398,7 +398,7 @@ Partial Public Class Grid
         End If
 
         If HasVerticalScroll Then
-            availHeight = Math.Max(0, ClientSize.Height - Rendering.GridHelpers.ValueIf(HasHorizontalScroll, hScrollHeight, 0) - 2 * _borderWidth)
+            availHeight = Math.Max(0, ClientSize.Height - Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, hScrollHeight, 0) - 2 * _borderWidth)
             GetVerticalScrollBar().SetBounds(ClientSize.Width - vScrollWidth - _borderWidth, _borderWidth, vScrollWidth, availHeight)
             GetVerticalScrollBar().Visible = True
         Else

@@ -63,10 +63,10 @@ Partial Public Class Grid
             FileClose(FileDescriptor)
 
             If UseMsgBox Then
-                MsgBox(Messages.MessageTable.ErrorMessages(9), MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, Messages.MessageTable.WarningMessages(2))
+                MsgBox(Rendering.GridHelpers.ErrorMessages(9), MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, Rendering.GridHelpers.PrintStrings(2))
             End If
 
-            lastMessage = Messages.MessageTable.ErrorMessages(9)
+            lastMessage = Rendering.GridHelpers.ErrorMessages(9)
             Return False
         End If
 
@@ -186,8 +186,8 @@ Partial Public Class Grid
         If VersionNum >= 110 Then
             FileGet(FileDescriptor, Col)
             FileGet(FileDescriptor, ChNum)
-            zoomx = Messages.MessageTable.BaseWidthTwips / Col
-            zoomy = Messages.MessageTable.BaseHeightTwips / ChNum
+            zoomx = Rendering.GridHelpers.PixelsPerInchX / Col
+            zoomy = Rendering.GridHelpers.PixelsPerInchY / ChNum
         Else
             zoomx = 1
             zoomy = 1
@@ -219,27 +219,27 @@ Partial Public Class Grid
             .FooterLineStyle = Footer
         End With
 
-        _appearance.Color1 = ReadColorFromFile(FileDescriptor)
-        _appearance.Color2 = ReadColorFromFile(FileDescriptor)
-        _appearance.Color3 = ReadColorFromFile(FileDescriptor)
-        _appearance.Color4 = ReadColorFromFile(FileDescriptor)
-        _appearance.Color5 = ReadColorFromFile(FileDescriptor)
-        _appearance.Color6 = ReadColorFromFile(FileDescriptor)
-        _appearance.Color7 = ReadColorFromFile(FileDescriptor)
-        _appearance.Color8 = ReadColorFromFile(FileDescriptor)
-        _appearance.Color9 = ReadColorFromFile(FileDescriptor)
-        _appearance.Color10 = ReadColorFromFile(FileDescriptor)
-        _appearance.Color11 = ReadColorFromFile(FileDescriptor)
+        _appearance.BackColor = ReadColorFromFile(FileDescriptor)
+        _appearance.BackColorAlternate = ReadColorFromFile(FileDescriptor)
+        _appearance.EditorBackColor = ReadColorFromFile(FileDescriptor)
+        _appearance.BackColorBkg = ReadColorFromFile(FileDescriptor)
+        _appearance.CommentColor = ReadColorFromFile(FileDescriptor)
+        _appearance.FixedBackColor = ReadColorFromFile(FileDescriptor)
+        _appearance.ScrollBarColor = ReadColorFromFile(FileDescriptor)
+        _appearance.SelectionBorderColor = ReadColorFromFile(FileDescriptor)
+        _appearance.ForeColor = ReadColorFromFile(FileDescriptor)
+        _appearance.FixedForeColor = ReadColorFromFile(FileDescriptor)
+        _appearance.GridColor = ReadColorFromFile(FileDescriptor)
 
         If VersionNum >= 140 Then
-            _appearance.Color12 = ReadColorFromFile(FileDescriptor)
-            _appearance.Color13 = ReadColorFromFile(FileDescriptor)
+            _appearance.CommentIndicatorColor = ReadColorFromFile(FileDescriptor)
+            _appearance.BorderColor = ReadColorFromFile(FileDescriptor)
         End If
 
         If (VersionNum >= 2681 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3241 AndAlso VersionNum < 4000) OrElse VersionNum >= 4151 Then
-            _appearance.Color14 = ReadColorFromFile(FileDescriptor)
-            _appearance.Color15 = ReadColorFromFile(FileDescriptor)
-            _appearance.Color16 = ReadColorFromFile(FileDescriptor)
+            _appearance.CellBorderColor = ReadColorFromFile(FileDescriptor)
+            _appearance.EditorForeColor = ReadColorFromFile(FileDescriptor)
+            _appearance.DisabledForeColor = ReadColorFromFile(FileDescriptor)
         End If
 
         If (VersionNum >= 2710 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3270 AndAlso VersionNum < 4000) OrElse VersionNum >= 4180 Then
@@ -277,17 +277,17 @@ Partial Public Class Grid
             If _rowInfos(j).RowHeight > 0 Then _rowInfos(j).RowHeight *= zoomy
         Next
 
-        ReDim _columnInfos(_layout.ColCount)
+        ReDim _columnInfos(_layout.MaxRow)
 
         If (VersionNum >= 2640 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3200 AndAlso VersionNum < 4000) OrElse VersionNum >= 4110 Then
             FileGet(FileDescriptor, _columnInfos)
-            For j = 0 To _layout.ColCount
+            For j = 0 To _layout.MaxRow
                 If _columnInfos(j).CellWidth > 0 Then _columnInfos(j).CellWidth *= zoomx
             Next
         Else
-            ReDim ci(_layout.ColCount)
+            ReDim ci(_layout.MaxRow)
             FileGet(FileDescriptor, ci)
-            For j = 0 To _layout.ColCount
+            For j = 0 To _layout.MaxRow
                 _columnInfos(j).Option0 = 0
                 _columnInfos(j).Option1 = ci(j).Option1
                 _columnInfos(j).Option2 = ci(j).Option2
@@ -307,7 +307,7 @@ Partial Public Class Grid
         FileGet(FileDescriptor, ranges)
         tmpInt24 = 0
         For j = 0 To _layout.MergedRangeCount
-            If ranges(j).MinCol <> ranges(j).EndColumn OrElse ranges(j).MinRow <> ranges(j).MaxRow Then
+            If ranges(j).MinCol <> ranges(j).EndColumn OrElse ranges(j).MinRow <> ranges(j).EndRow Then
                 ReDim Preserve _mergedRanges(tmpInt24)
                 _mergedRanges(tmpInt24) = ranges(j)
                 tmpInt24 = tmpInt24 + 1
@@ -316,18 +316,18 @@ Partial Public Class Grid
 
         DoInitSinglCellMerge()
 
-        ReDim _cellHandles(_layout.ColCount, _layout.MaxColumn)
+        ReDim _cellHandles(_layout.MaxRow, _layout.MaxColumn)
         For j = 0 To UBound(_mergedRanges)
             For k = _mergedRanges(j).MinCol + 1 To _mergedRanges(j).EndColumn
                 _cellHandles(_mergedRanges(j).MinRow, k) = -2
             Next
 
-            For k = _mergedRanges(j).MinRow + 1 To _mergedRanges(j).MaxRow
+            For k = _mergedRanges(j).MinRow + 1 To _mergedRanges(j).EndRow
                 _cellHandles(k, _mergedRanges(j).MinCol) = -3
             Next
 
             For h = _mergedRanges(j).MinCol + 1 To _mergedRanges(j).EndColumn
-                For k = _mergedRanges(j).MinRow + 1 To _mergedRanges(j).MaxRow
+                For k = _mergedRanges(j).MinRow + 1 To _mergedRanges(j).EndRow
                     _cellHandles(k, h) = -1
                 Next k
             Next h
@@ -476,7 +476,7 @@ Partial Public Class Grid
         printSettings.CenterFooterFont = ReadFontFromFile(FileDescriptor)
         printSettings.RightFooterFont = ReadFontFromFile(FileDescriptor)
         If VersionNum >= 112 AndAlso VersionNum < GW202 Then
-            printSettings.SetLegacyHeaderFont(ReadFontFromFile(FileDescriptor))
+            printSettings.SetFont(ReadFontFromFile(FileDescriptor))
         End If
 
         If VersionNum >= GW202 Then
@@ -504,7 +504,7 @@ Partial Public Class Grid
             Next
         End If
 
-        For i = 1 To _layout.ColCount
+        For i = 1 To _layout.MaxRow
             If _columnInfos(i).Kind2 = 1 Then
                 CreateComboEditor(i)
                 ListBoxControl = FindColumnHeader(i)
@@ -566,14 +566,14 @@ Partial Public Class Grid
                     FileClose(FileDescriptor)
 
                     If UseMsgBox Then
-                        MsgBox(Messages.MessageTable.ErrorMessages(9), MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, Messages.MessageTable.WarningMessages(2))
+                        MsgBox(Rendering.GridHelpers.ErrorMessages(9), MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, Rendering.GridHelpers.PrintStrings(2))
                     End If
 
-                    lastMessage = Messages.MessageTable.ErrorMessages(9)
+                    lastMessage = Rendering.GridHelpers.ErrorMessages(9)
                     Return False
                 End If
 
-                _cellHandles(Row, Col) = Messages.MessageTable.AllocateBlock(_cellHandle, 12 + tmpByte7 + tmpByte6 + tmpByte8)
+                _cellHandles(Row, Col) = Messages.MessageTable.AllocBlock(_cellHandle, 12 + tmpByte7 + tmpByte6 + tmpByte8)
 
                 tmpInt32 = _cellHandles(Row, Col)
                 RtlMoveMemory(tmpInt32, tmpByte5, 2)

@@ -41,8 +41,8 @@ Namespace SelraVex
             If isFile AndAlso Len(Dir(source)) = 0 Then
                 Return False
             End If
-            sourceTwipsX = Messages.MessageTable.BaseWidthTwips
-            sourceTwipsY = Messages.MessageTable.BaseHeightTwips
+            sourceTwipsX = Rendering.GridHelpers.PixelsPerInchX
+            sourceTwipsY = Rendering.GridHelpers.PixelsPerInchY
             If isFile Then
                 doc.Load(source)
             Else
@@ -56,7 +56,7 @@ Namespace SelraVex
             Select Case LCase$(root.Name)
                 Case StringTable.GetString(39544)
                     isPackage = True
-                    _layout.FormatVersion = 1
+                    _layout.BorderMode = 1
                 Case StringTable.GetString(39564)
                     isPackage = False
                 Case Else
@@ -72,43 +72,43 @@ Namespace SelraVex
                         For Each item As XmlNode In section.ChildNodes
                             Select Case LCase$(item.Name)
                                 Case StringTable.GetString(39650)
-                                    _appearance.Color1 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.BackColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(39674)
-                                    _appearance.Color2 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.BackColorAlternate = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(39698)
-                                    _appearance.Color3 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.EditorBackColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(39746)
-                                    _appearance.Color4 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.BackColorBkg = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(39774)
-                                    _appearance.Color5 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.CommentColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(39810)
-                                    _appearance.Color6 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.FixedBackColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(39842)
-                                    _appearance.Color7 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.ScrollBarColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(39880)
-                                    _appearance.Color8 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.SelectionBorderColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(39908)
-                                    _appearance.Color9 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.ForeColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(39934)
-                                    _appearance.Color10 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.FixedForeColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(39968)
-                                    _appearance.Color11 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.GridColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(40012)
-                                    _appearance.Color12 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.CommentIndicatorColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(40058)
-                                    _appearance.Color13 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.BorderColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(40094)
-                                    _appearance.Color14 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.CellBorderColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(40116)
-                                    _appearance.Color15 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.EditorForeColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(40160)
-                                    _appearance.Color16 = ReadColorFromXml(CType(item, XmlElement))
+                                    _appearance.DisabledForeColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(40200)
                                     _landscapeMode = (LCase$(item.InnerText) = StringTable.GetString(40230))
                                 Case StringTable.GetString(40242), StringTable.GetString(40266)
                                     _optionFlag1 = (LCase$(item.InnerText) = StringTable.GetString(40294))
                                 Case StringTable.GetString(40306)
-                                    _layout.ScrollBarMode = CByte(Messages.MessageTable.IfThen(LCase$(item.InnerText) = StringTable.GetString(40330), 1, 2))
+                                    _layout.ScrollBarMode = CByte(Rendering.GridHelpers.ChooseInt(LCase$(item.InnerText) = StringTable.GetString(40330), 1, 2))
                                 Case StringTable.GetString(40342)
                                     Select Case LCase$(item.InnerText)
                                         Case StringTable.GetString(40368)
@@ -136,7 +136,7 @@ Namespace SelraVex
                                         _optionMode = 0
                                     End If
                                 Case StringTable.GetString(40572)
-                                    _layout.SelectionOption = CByte(Messages.MessageTable.IfThen(LCase$(item.InnerText) = StringTable.GetString(40604), 1, 0))
+                                    _layout.HeaderMode = CByte(Rendering.GridHelpers.ChooseInt(LCase$(item.InnerText) = StringTable.GetString(40604), 1, 0))
                                 Case StringTable.GetString(40622), StringTable.GetString(40652)
                                     _drawsSecondPass = (LCase$(item.InnerText) = StringTable.GetString(40676))
                                 Case StringTable.GetString(40688)
@@ -150,13 +150,13 @@ Namespace SelraVex
                                 Case StringTable.GetString(40860)
                                     Select Case LCase$(item.InnerText)
                                         Case StringTable.GetString(40884)
-                                            _layout.BorderStyleCode = 0
+                                            _layout.MoveDirection = 0
                                         Case StringTable.GetString(40894)
-                                            _layout.BorderStyleCode = 1
+                                            _layout.MoveDirection = 1
                                         Case StringTable.GetString(40904)
-                                            _layout.BorderStyleCode = 2
+                                            _layout.MoveDirection = 2
                                         Case StringTable.GetString(40914)
-                                            _layout.BorderStyleCode = 3
+                                            _layout.MoveDirection = 3
                                     End Select
                                 Case StringTable.GetString(40930)
                                     Select Case LCase$(item.InnerText)
@@ -172,11 +172,11 @@ Namespace SelraVex
                                 Case StringTable.GetString(41006)
                                     Select Case LCase$(item.InnerText)
                                         Case StringTable.GetString(41042)
-                                            _layout.FormatVersion = 0
+                                            _layout.BorderMode = 0
                                         Case StringTable.GetString(41054)
-                                            _layout.FormatVersion = 1
+                                            _layout.BorderMode = 1
                                         Case StringTable.GetString(41072)
-                                            _layout.FormatVersion = 2
+                                            _layout.BorderMode = 2
                                     End Select
                                 Case StringTable.GetString(41100)
                                     Select Case LCase$(item.InnerText)
@@ -188,7 +188,7 @@ Namespace SelraVex
                                             _optionStyle = 3
                                     End Select
                                 Case StringTable.GetString(41246)
-                                    _layout.DisplayFlag1 = (LCase$(item.InnerText) = StringTable.GetString(41294))
+                                    _layout.AutoFilter = (LCase$(item.InnerText) = StringTable.GetString(41294))
                                 Case StringTable.GetString(41306)
                                     Select Case LCase$(item.InnerText)
                                         Case StringTable.GetString(41344), StringTable.GetString(41358)
@@ -201,19 +201,19 @@ Namespace SelraVex
                                             _optionKind = 3
                                     End Select
                                 Case StringTable.GetString(41412)
-                                    _layout.DisplayFlag2 = (LCase$(item.InnerText) = StringTable.GetString(41442))
+                                    _layout.CellDragFill = (LCase$(item.InnerText) = StringTable.GetString(41442))
                                 Case StringTable.GetString(41454), StringTable.GetString(41470)
-                                    _layout.DisplayFlag3 = (LCase$(item.InnerText) = StringTable.GetString(41490))
+                                    _layout.Locked = (LCase$(item.InnerText) = StringTable.GetString(41490))
                                 Case StringTable.GetString(41502)
                                     _optionFlag5 = (LCase$(item.InnerText) = StringTable.GetString(41534))
                                 Case StringTable.GetString(41546)
-                                    _layout.DisplayFlag4 = (LCase$(item.InnerText) = StringTable.GetString(41588))
+                                    _layout.ShowHScroll = (LCase$(item.InnerText) = StringTable.GetString(41588))
                                 Case StringTable.GetString(41600)
-                                    _layout.DisplayFlag5 = (LCase$(item.InnerText) = StringTable.GetString(41636))
+                                    _layout.ShowVScroll = (LCase$(item.InnerText) = StringTable.GetString(41636))
                                 Case StringTable.GetString(41648)
                                     _optionFlag6 = (LCase$(item.InnerText) = StringTable.GetString(41682))
                                 Case StringTable.GetString(41694), StringTable.GetString(41730)
-                                    _layout.DisplayFlag6 = (LCase$(item.InnerText) = StringTable.GetString(41764))
+                                    _layout.WrapText = (LCase$(item.InnerText) = StringTable.GetString(41764))
                                 Case StringTable.GetString(41776)
                                     _displayDateMask = (LCase$(item.InnerText) = StringTable.GetString(41818))
                                 Case StringTable.GetString(41830)
@@ -225,49 +225,49 @@ Namespace SelraVex
                                 Case StringTable.GetString(41918)
                                     _optionFlag8 = (LCase$(item.InnerText) = StringTable.GetString(41950))
                                 Case StringTable.GetString(41962)
-                                    _layout.ByteOption = CByte(Messages.MessageTable.IfThen(LCase$(item.InnerText) = StringTable.GetString(42000), 0, 1))
+                                    _layout.SelectionStyle = CByte(Rendering.GridHelpers.ChooseInt(LCase$(item.InnerText) = StringTable.GetString(42000), 0, 1))
                                 Case StringTable.GetString(42014)
                                     _layout.RowHeightFactor = CShort(Val(item.InnerText))
                                     rowHeightFactorRead = True
                                 Case StringTable.GetString(42050)
                                     Select Case LCase$(item.InnerText)
                                         Case StringTable.GetString(42074)
-                                            _layout.StyleCode1 = 0
+                                            _layout.ColumnResizeMode = 0
                                         Case StringTable.GetString(42086)
-                                            _layout.StyleCode1 = 1
+                                            _layout.ColumnResizeMode = 1
                                         Case StringTable.GetString(42110)
-                                            _layout.StyleCode1 = 2
+                                            _layout.ColumnResizeMode = 2
                                         Case StringTable.GetString(42130)
-                                            _layout.StyleCode1 = 3
+                                            _layout.ColumnResizeMode = 3
                                     End Select
                                 Case StringTable.GetString(42142)
                                     Select Case LCase$(item.InnerText)
                                         Case StringTable.GetString(42172)
-                                            _layout.StyleCode2 = 0
+                                            _layout.FilterMode = 0
                                         Case StringTable.GetString(42184)
-                                            _layout.StyleCode2 = 1
+                                            _layout.FilterMode = 1
                                         Case StringTable.GetString(42198)
-                                            _layout.StyleCode2 = 2
+                                            _layout.FilterMode = 2
                                         Case StringTable.GetString(42218), StringTable.GetString(42230)
-                                            _layout.StyleCode2 = 3
+                                            _layout.FilterMode = 3
                                     End Select
                                 Case StringTable.GetString(42246), StringTable.GetString(42276)
                                     _tooltipsEnabled = (LCase$(item.InnerText) = StringTable.GetString(42308))
                                 Case StringTable.GetString(42320)
-                                    _layout.RowCount = CInt(Val(item.InnerText))
-                                    If _layout.RowCount < 0 Then
-                                        _layout.RowCount = 0
+                                    _layout.MaxColumn = CInt(Val(item.InnerText))
+                                    If _layout.MaxColumn < 0 Then
+                                        _layout.MaxColumn = 0
                                     End If
-                                    If _layout.RowCount > MaxIndex Then
-                                        _layout.RowCount = MaxIndex
+                                    If _layout.MaxColumn > MaxIndex Then
+                                        _layout.MaxColumn = MaxIndex
                                     End If
                                 Case StringTable.GetString(42332)
-                                    _layout.ColumnCount = CInt(Val(item.InnerText))
-                                    If _layout.ColumnCount < 0 Then
-                                        _layout.ColumnCount = 0
+                                    _layout.MaxRow = CInt(Val(item.InnerText))
+                                    If _layout.MaxRow < 0 Then
+                                        _layout.MaxRow = 0
                                     End If
-                                    If _layout.ColumnCount > MaxIndex Then
-                                        _layout.ColumnCount = MaxIndex
+                                    If _layout.MaxRow > MaxIndex Then
+                                        _layout.MaxRow = MaxIndex
                                     End If
                                 Case StringTable.GetString(42344)
                                     _layout.MinColumn = CInt(Val(item.InnerText))
@@ -282,7 +282,7 @@ Namespace SelraVex
                                 Case StringTable.GetString(42472)
                                     _rowNumberOffset = CInt(Val(item.InnerText))
                                 Case StringTable.GetString(42504)
-                                    _optionByte = CByte(Messages.MessageTable.IfThen(LCase$(item.InnerText) = StringTable.GetString(42532), 0, 1))
+                                    _optionByte = CByte(Rendering.GridHelpers.ChooseInt(LCase$(item.InnerText) = StringTable.GetString(42532), 0, 1))
                                 Case StringTable.GetString(42556)
                                     _maxTooltipWidth = CShort(Val(item.InnerText))
                                 Case StringTable.GetString(42596)
@@ -305,26 +305,26 @@ Namespace SelraVex
                                     For Each attr As XmlNode In item.Attributes
                                         Select Case LCase$(attr.Name)
                                             Case StringTable.GetString(42784)
-                                                _layout.FirstRange.MinCol = CInt(Val(attr.InnerText))
+                                                _layout.SelectionRange.MinCol = CInt(Val(attr.InnerText))
                                             Case StringTable.GetString(42796)
-                                                _layout.FirstRange.MinRow = CInt(Val(attr.InnerText))
+                                                _layout.SelectionRange.MinRow = CInt(Val(attr.InnerText))
                                             Case StringTable.GetString(42808)
-                                                _layout.FirstRange.EndColumn = CInt(Val(attr.InnerText))
+                                                _layout.SelectionRange.EndColumn = CInt(Val(attr.InnerText))
                                             Case StringTable.GetString(42820)
-                                                _layout.FirstRange.EndRow = CInt(Val(attr.InnerText))
+                                                _layout.SelectionRange.EndRow = CInt(Val(attr.InnerText))
                                         End Select
                                     Next
                                 Case StringTable.GetString(42832)
                                     For Each attr As XmlNode In item.Attributes
                                         Select Case LCase$(attr.Name)
                                             Case StringTable.GetString(42854)
-                                                _layout.SecondRange.MinCol = CInt(Val(attr.InnerText))
+                                                _layout.ActiveRange.MinCol = CInt(Val(attr.InnerText))
                                             Case StringTable.GetString(42866)
-                                                _layout.SecondRange.MinRow = CInt(Val(attr.InnerText))
+                                                _layout.ActiveRange.MinRow = CInt(Val(attr.InnerText))
                                             Case StringTable.GetString(42878)
-                                                _layout.SecondRange.EndColumn = CInt(Val(attr.InnerText))
+                                                _layout.ActiveRange.EndColumn = CInt(Val(attr.InnerText))
                                             Case StringTable.GetString(42890)
-                                                _layout.SecondRange.EndRow = CInt(Val(attr.InnerText))
+                                                _layout.ActiveRange.EndRow = CInt(Val(attr.InnerText))
                                         End Select
                                     Next
                             End Select
@@ -332,25 +332,25 @@ Namespace SelraVex
                             RaisePercentComplete(StringTable.GetString(42902), CInt(100 * progressCount / totalNodes))
                         Next
                         Try
-                            ReDim _cellHandles(_layout.ColumnCount, _layout.RowCount)
-                            ReDim _rowInfos(_layout.RowCount)
-                            ReDim _columnInfos(_layout.ColumnCount)
+                            ReDim _cellHandles(_layout.MaxRow, _layout.MaxColumn)
+                            ReDim _rowInfos(_layout.MaxColumn)
+                            ReDim _columnInfos(_layout.MaxRow)
                         Catch ex As Exception
                             Return False
                         End Try
-                        widthScale = CSng(Messages.MessageTable.BaseWidthTwips / sourceTwipsX)
-                        heightScale = CSng(Messages.MessageTable.BaseHeightTwips / sourceTwipsY)
+                        widthScale = CSng(Rendering.GridHelpers.PixelsPerInchX / sourceTwipsX)
+                        heightScale = CSng(Rendering.GridHelpers.PixelsPerInchY / sourceTwipsY)
                         If rowHeightFactorRead Then
                             _layout.RowHeightFactor = CShort(_layout.RowHeightFactor * heightScale)
                         End If
-                        For index = 0 To _layout.RowCount
+                        For index = 0 To _layout.MaxColumn
                             _rowInfos(index).RowHeight = -1
                             _rowInfos(index).Visible = True
                             _rowInfos(index).Locked = False
                         Next
                         _columnInfos(0).CellWidth = CInt(_fixedColumnWidth)
                         _columnInfos(0).Visible = True
-                        For index = 1 To _layout.ColumnCount
+                        For index = 1 To _layout.MaxRow
                             _columnInfos(index).CellWidth = CInt(_defaultColumnTag)
                             _columnInfos(index).Visible = True
                         Next
@@ -573,7 +573,7 @@ Namespace SelraVex
                                     colIndex = CInt(Val(attr.InnerText))
                                 End If
                             Next
-                            If colIndex >= 0 AndAlso colIndex <= _layout.ColumnCount Then
+                            If colIndex >= 0 AndAlso colIndex <= _layout.MaxRow Then
                                 For Each child As XmlNode In item.ChildNodes
                                     Select Case LCase$(child.Name)
                                         Case StringTable.GetString(45122)
@@ -600,44 +600,44 @@ Namespace SelraVex
                                         Case StringTable.GetString(45312)
                                             Select Case LCase$(child.InnerText)
                                                 Case StringTable.GetString(45324)
-                                                    _columnInfos(colIndex).ColorKind = 0
+                                                    _columnInfos(colIndex).FormatKind = 0
                                                 Case StringTable.GetString(45342), StringTable.GetString(45358)
-                                                    _columnInfos(colIndex).ColorKind = 1
+                                                    _columnInfos(colIndex).FormatKind = 1
                                                 Case StringTable.GetString(45370)
-                                                    _columnInfos(colIndex).ColorKind = 2
+                                                    _columnInfos(colIndex).FormatKind = 2
                                                 Case StringTable.GetString(45388)
-                                                    _columnInfos(colIndex).ColorKind = 3
+                                                    _columnInfos(colIndex).FormatKind = 3
                                                 Case StringTable.GetString(45404)
-                                                    _columnInfos(colIndex).ColorKind = 4
+                                                    _columnInfos(colIndex).FormatKind = 4
                                                 Case StringTable.GetString(45418)
-                                                    _columnInfos(colIndex).ColorKind = 5
+                                                    _columnInfos(colIndex).FormatKind = 5
                                                 Case StringTable.GetString(45432)
                                                     If isPackage Then
-                                                        _columnInfos(colIndex).ColorKind = 2
+                                                        _columnInfos(colIndex).FormatKind = 2
                                                     Else
-                                                        _columnInfos(colIndex).ColorKind = 6
+                                                        _columnInfos(colIndex).FormatKind = 6
                                                     End If
                                                 Case StringTable.GetString(45450)
-                                                    _columnInfos(colIndex).ColorKind = 6
+                                                    _columnInfos(colIndex).FormatKind = 6
                                             End Select
                                         Case StringTable.GetString(45464)
                                             Select Case LCase$(child.InnerText)
                                                 Case StringTable.GetString(45490)
-                                                    _columnInfos(colIndex).FillKind = 0
+                                                    _columnInfos(colIndex).BarcodeType = 0
                                                 Case StringTable.GetString(45508)
-                                                    _columnInfos(colIndex).FillKind = 1
+                                                    _columnInfos(colIndex).BarcodeType = 1
                                                 Case StringTable.GetString(45524)
-                                                    _columnInfos(colIndex).FillKind = 2
+                                                    _columnInfos(colIndex).BarcodeType = 2
                                                 Case StringTable.GetString(45544)
-                                                    _columnInfos(colIndex).FillKind = 3
+                                                    _columnInfos(colIndex).BarcodeType = 3
                                                 Case StringTable.GetString(45564)
-                                                    _columnInfos(colIndex).FillKind = 4
+                                                    _columnInfos(colIndex).BarcodeType = 4
                                                 Case StringTable.GetString(45584)
-                                                    _columnInfos(colIndex).FillKind = 5
+                                                    _columnInfos(colIndex).BarcodeType = 5
                                                 Case StringTable.GetString(45600)
-                                                    _columnInfos(colIndex).FillKind = 6
+                                                    _columnInfos(colIndex).BarcodeType = 6
                                                 Case StringTable.GetString(45614)
-                                                    _columnInfos(colIndex).FillKind = 7
+                                                    _columnInfos(colIndex).BarcodeType = 7
                                             End Select
                                         Case StringTable.GetString(45648)
                                             If Val(child.InnerText) >= 0 Then
@@ -645,48 +645,48 @@ Namespace SelraVex
                                             End If
                                         Case StringTable.GetString(45662)
                                             If Val(child.InnerText) >= 0 Then
-                                                _columnInfos(colIndex).CharWidth = CShort(Val(child.InnerText))
+                                                _columnInfos(colIndex).DecimalPlaces = CShort(Val(child.InnerText))
                                             End If
                                         Case StringTable.GetString(45678)
                                             If Val(child.InnerText) >= 0 Then
-                                                _columnInfos(colIndex).FormatIndex = CByte(Val(child.InnerText))
+                                                _columnInfos(colIndex).MaxLength = CByte(Val(child.InnerText))
                                             End If
                                         Case StringTable.GetString(45708)
-                                            _columnInfos(colIndex).FormatName = ParseColumnFormat(child.InnerText)
+                                            _columnInfos(colIndex).FormatIndex = ParseColumnFormat(child.InnerText)
                                         Case StringTable.GetString(45736)
                                             Select Case True
                                                 Case LCase$(Strings.Left(child.InnerText, 4)) = StringTable.GetString(45758)
-                                                    _columnInfos(colIndex).AlignFlags = CByte(_columnInfos(colIndex).AlignFlags Or 1)
+                                                    _columnInfos(colIndex).Alignment = CByte(_columnInfos(colIndex).Alignment Or 1)
                                                 Case LCase$(Strings.Left(child.InnerText, 6)) = StringTable.GetString(45770)
-                                                    _columnInfos(colIndex).AlignFlags = CByte(_columnInfos(colIndex).AlignFlags Or 2)
+                                                    _columnInfos(colIndex).Alignment = CByte(_columnInfos(colIndex).Alignment Or 2)
                                                 Case LCase$(Strings.Left(child.InnerText, 5)) = StringTable.GetString(45786)
-                                                    _columnInfos(colIndex).AlignFlags = CByte(_columnInfos(colIndex).AlignFlags Or 3)
+                                                    _columnInfos(colIndex).Alignment = CByte(_columnInfos(colIndex).Alignment Or 3)
                                             End Select
                                             Select Case True
                                                 Case LCase$(Strings.Right(child.InnerText, 3)) = StringTable.GetString(45800)
-                                                    _columnInfos(colIndex).AlignFlags = CByte(_columnInfos(colIndex).AlignFlags Or 4)
+                                                    _columnInfos(colIndex).Alignment = CByte(_columnInfos(colIndex).Alignment Or 4)
                                                 Case LCase$(Strings.Right(child.InnerText, 6)) = StringTable.GetString(45810)
-                                                    _columnInfos(colIndex).AlignFlags = CByte(_columnInfos(colIndex).AlignFlags Or 8)
+                                                    _columnInfos(colIndex).Alignment = CByte(_columnInfos(colIndex).Alignment Or 8)
                                                 Case LCase$(Strings.Right(child.InnerText, 6)) = StringTable.GetString(45826)
-                                                    _columnInfos(colIndex).AlignFlags = CByte(_columnInfos(colIndex).AlignFlags Or 12)
+                                                    _columnInfos(colIndex).Alignment = CByte(_columnInfos(colIndex).Alignment Or 12)
                                             End Select
                                         Case StringTable.GetString(45842)
                                             If LCase$(child.InnerText) = StringTable.GetString(45858) Then
-                                                _columnInfos(colIndex).AlignFlags = CByte(_columnInfos(colIndex).AlignFlags Or 16)
+                                                _columnInfos(colIndex).Alignment = CByte(_columnInfos(colIndex).Alignment Or 16)
                                             End If
                                         Case StringTable.GetString(45870)
                                             If LCase$(child.InnerText) = StringTable.GetString(45888) Then
-                                                _columnInfos(colIndex).AlignFlags = CByte(_columnInfos(colIndex).AlignFlags Or 32)
+                                                _columnInfos(colIndex).Alignment = CByte(_columnInfos(colIndex).Alignment Or 32)
                                             End If
                                         Case StringTable.GetString(45902)
                                             Select Case LCase$(child.InnerText)
                                                 Case StringTable.GetString(45940)
                                                 Case StringTable.GetString(45952)
-                                                    _columnInfos(colIndex).AlignFlags = CByte(_columnInfos(colIndex).AlignFlags Or 64)
+                                                    _columnInfos(colIndex).Alignment = CByte(_columnInfos(colIndex).Alignment Or 64)
                                                 Case StringTable.GetString(45974)
-                                                    _columnInfos(colIndex).AlignFlags = CByte(_columnInfos(colIndex).AlignFlags Or 128)
+                                                    _columnInfos(colIndex).Alignment = CByte(_columnInfos(colIndex).Alignment Or 128)
                                                 Case StringTable.GetString(45998)
-                                                    _columnInfos(colIndex).AlignFlags = CByte(_columnInfos(colIndex).AlignFlags Or 192)
+                                                    _columnInfos(colIndex).Alignment = CByte(_columnInfos(colIndex).Alignment Or 192)
                                             End Select
                                         Case StringTable.GetString(46018)
                                             Select Case LCase$(child.InnerText)
@@ -707,7 +707,7 @@ Namespace SelraVex
                         End If
                         For Each item As XmlNode In section.ChildNodes
                             rowIndex = CInt(item.InnerText)
-                            If rowIndex >= 0 AndAlso rowIndex <= _layout.RowCount Then
+                            If rowIndex >= 0 AndAlso rowIndex <= _layout.MaxColumn Then
                                 For Each attr As XmlNode In item.Attributes
                                     Select Case LCase$(attr.Name)
                                         Case StringTable.GetString(46114)
@@ -903,11 +903,11 @@ Namespace SelraVex
                             cell.Row = -1
                             cell.Column = -1
                             cell.Formula = item.InnerText
-                            cell.Note = ""
+                            cell.Comment = ""
                             cell.Tag = ""
                             cell.FontIndex = 0
                             cell.StyleIndex = 0
-                            cell.Alignment = 0
+                            cell.BarcodeType = 0
                             cell.Flags = 6
                             For Each attr As XmlNode In item.Attributes
                                 Select Case LCase$(attr.Name)
@@ -922,9 +922,9 @@ Namespace SelraVex
                                     Case StringTable.GetString(47346)
                                         cell.Flags = CByte(CByte(Val(attr.InnerText)) And 15)
                                     Case StringTable.GetString(47358)
-                                        cell.Alignment = CByte(Val(attr.InnerText))
+                                        cell.BarcodeType = CByte(Val(attr.InnerText))
                                     Case StringTable.GetString(47384)
-                                        cell.Note = attr.InnerText
+                                        cell.Comment = attr.InnerText
                                     Case StringTable.GetString(47394)
                                         cell.Tag = attr.InnerText
                                     Case StringTable.GetString(47412)
@@ -933,7 +933,7 @@ Namespace SelraVex
                                         End If
                                 End Select
                             Next
-                            If cell.Row >= 0 AndAlso cell.Row <= _layout.RowCount AndAlso cell.Column >= 0 AndAlso cell.Column <= _layout.ColumnCount Then
+                            If cell.Row >= 0 AndAlso cell.Row <= _layout.MaxColumn AndAlso cell.Column >= 0 AndAlso cell.Column <= _layout.MaxRow Then
                                 StoreCell(cell, False)
                             End If
                             progressCount = progressCount + 1
@@ -955,7 +955,7 @@ Namespace SelraVex
                                         colIndex = CInt(Val(attr.InnerText))
                                 End Select
                             Next
-                            If rowIndex > 0 AndAlso rowIndex <= _layout.RowCount AndAlso colIndex > 0 AndAlso colIndex <= _layout.ColumnCount Then
+                            If rowIndex > 0 AndAlso rowIndex <= _layout.MaxColumn AndAlso colIndex > 0 AndAlso colIndex <= _layout.MaxRow Then
                                 chartRange.MinCol = 0
                                 chartRange.MinRow = 0
                                 chartRange.EndColumn = 0
@@ -979,10 +979,10 @@ Namespace SelraVex
                                     progressCount = progressCount + 1
                                     RaisePercentComplete(StringTable.GetString(47578), CInt(100 * progressCount / totalNodes))
                                 Next
-                                If chartRange.MinCol >= 0 AndAlso chartRange.MinCol <= _layout.RowCount _
-                                AndAlso chartRange.EndColumn >= 0 AndAlso chartRange.EndColumn <= _layout.RowCount _
-                                AndAlso chartRange.MinRow >= 0 AndAlso chartRange.MinRow <= _layout.ColumnCount _
-                                AndAlso chartRange.EndRow >= 0 AndAlso chartRange.EndRow <= _layout.ColumnCount Then
+                                If chartRange.MinCol >= 0 AndAlso chartRange.MinCol <= _layout.MaxColumn _
+                                AndAlso chartRange.EndColumn >= 0 AndAlso chartRange.EndColumn <= _layout.MaxColumn _
+                                AndAlso chartRange.MinRow >= 0 AndAlso chartRange.MinRow <= _layout.MaxRow _
+                                AndAlso chartRange.EndRow >= 0 AndAlso chartRange.EndRow <= _layout.MaxRow Then
                                     AddChart(rowIndex, colIndex)
                                     GetChart(rowIndex, colIndex).SetDataSource(chartRange.MinCol, chartRange.MinRow, chartRange.EndColumn, chartRange.EndRow)
                                     For Each child As XmlNode In item.ChildNodes
@@ -1034,7 +1034,7 @@ Namespace SelraVex
                                                         GetChart(rowIndex, colIndex).ChartType = SelraVex.Chart.ChartTypeEnum.Pie3D
                                                 End Select
                                             Case StringTable.GetString(48306)
-                                                GetChart(rowIndex, colIndex).PlotBy = CType(CByte(Messages.MessageTable.IfThen(LCase$(child.InnerText) = StringTable.GetString(48322), 0, 1)), Chart.PlotTypeEnum)
+                                                GetChart(rowIndex, colIndex).PlotBy = CType(CByte(Rendering.GridHelpers.ChooseInt(LCase$(child.InnerText) = StringTable.GetString(48322), 0, 1)), Chart.PlotTypeEnum)
                                             Case StringTable.GetString(48340)
                                                 GetChart(rowIndex, colIndex).LineWidth = CInt(Val(child.InnerText))
                                             Case StringTable.GetString(48362)
@@ -1134,16 +1134,16 @@ Namespace SelraVex
                                 Select Case LCase$(attr.Name)
                                     Case StringTable.GetString(48686)
                                         colIndex = CInt(Val(attr.InnerText))
-                                        If colIndex > 0 AndAlso colIndex <= _layout.ColumnCount Then
+                                        If colIndex > 0 AndAlso colIndex <= _layout.MaxRow Then
                                             EnsureComboEditor(colIndex)
                                         End If
                                     Case StringTable.GetString(48696), StringTable.GetString(48734)
-                                        If colIndex > 0 AndAlso colIndex <= _layout.ColumnCount Then
+                                        If colIndex > 0 AndAlso colIndex <= _layout.MaxRow Then
                                             editor = FindColumnHeader(colIndex)
                                             editor.DropdownListWidth = CInt(Val(attr.InnerText))
                                         End If
                                     Case StringTable.GetString(48756)
-                                        If colIndex > 0 AndAlso colIndex <= _layout.ColumnCount Then
+                                        If colIndex > 0 AndAlso colIndex <= _layout.MaxRow Then
                                             editor = FindColumnHeader(colIndex)
                                             editor.ListRows = CInt(Val(attr.InnerText))
                                         End If
@@ -1157,7 +1157,7 @@ Namespace SelraVex
                                         editor = FindColumnHeader(colIndex)
                                         editor.Sorted = (LCase$(attr.InnerText) = StringTable.GetString(48860))
                                     Case StringTable.GetString(48872)
-                                        If colIndex > 0 AndAlso colIndex <= _layout.ColumnCount Then
+                                        If colIndex > 0 AndAlso colIndex <= _layout.MaxRow Then
                                             editor = FindColumnHeader(colIndex)
                                             If LCase$(attr.InnerText) = StringTable.GetString(48896) Then
                                                 editor.SearchMode = SearchModeEnum.BinarySearch
@@ -1167,7 +1167,7 @@ Namespace SelraVex
                                         End If
                                 End Select
                             Next
-                            If colIndex > 0 AndAlso colIndex <= _layout.ColumnCount Then
+                            If colIndex > 0 AndAlso colIndex <= _layout.MaxRow Then
                                 For Each child As XmlNode In item.ChildNodes
                                     editor = FindColumnHeader(colIndex)
                                     editor.GetItems().Add(child.InnerText)
@@ -1216,20 +1216,20 @@ Namespace SelraVex
                             StoreCell(cell, False)
                             For mergeColIndex = _mergedRanges(index).MinCol + 1 To _mergedRanges(index).EndColumn
                                 If _cellHandles(_mergedRanges(index).MinRow, mergeColIndex).ToInt64() > 0 Then
-                                    _cellHandles(_mergedRanges(index).MinRow, mergeColIndex) = Messages.MessageTable.FreeHandle(_cellHandle, _cellHandles(_mergedRanges(index).MinRow, mergeColIndex))
+                                    _cellHandles(_mergedRanges(index).MinRow, mergeColIndex) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(_mergedRanges(index).MinRow, mergeColIndex))
                                 End If
                                 _cellHandles(_mergedRanges(index).MinRow, mergeColIndex) = New IntPtr(-2)
                             Next
                             For mergeRowIndex = _mergedRanges(index).MinRow + 1 To _mergedRanges(index).EndRow
                                 If _cellHandles(mergeRowIndex, _mergedRanges(index).MinCol).ToInt64() > 0 Then
-                                    _cellHandles(mergeRowIndex, _mergedRanges(index).MinCol) = Messages.MessageTable.FreeHandle(_cellHandle, _cellHandles(mergeRowIndex, _mergedRanges(index).MinCol))
+                                    _cellHandles(mergeRowIndex, _mergedRanges(index).MinCol) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(mergeRowIndex, _mergedRanges(index).MinCol))
                                 End If
                                 _cellHandles(mergeRowIndex, _mergedRanges(index).MinCol) = New IntPtr(-3)
                             Next
                             For mergeColIndex = _mergedRanges(index).MinCol + 1 To _mergedRanges(index).EndColumn
                                 For mergeRowIndex = _mergedRanges(index).MinRow + 1 To _mergedRanges(index).EndRow
                                     If _cellHandles(mergeRowIndex, mergeColIndex).ToInt64() > 0 Then
-                                        _cellHandles(mergeRowIndex, mergeColIndex) = Messages.MessageTable.FreeHandle(_cellHandle, _cellHandles(mergeRowIndex, mergeColIndex))
+                                        _cellHandles(mergeRowIndex, mergeColIndex) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(mergeRowIndex, mergeColIndex))
                                     End If
                                     _cellHandles(mergeRowIndex, mergeColIndex) = New IntPtr(-1)
                                 Next
@@ -1241,7 +1241,7 @@ Namespace SelraVex
                         End If
                         For Each item As XmlNode In section.ChildNodes
                             rowIndex = CInt(Val(item.InnerText))
-                            If rowIndex >= 0 AndAlso rowIndex <= _layout.RowCount Then
+                            If rowIndex >= 0 AndAlso rowIndex <= _layout.MaxColumn Then
                                 Me.HPageBreaks.Add(rowIndex)
                             End If
                             progressCount = progressCount + 1
@@ -1253,7 +1253,7 @@ Namespace SelraVex
                         End If
                         For Each item As XmlNode In section.ChildNodes
                             colIndex = CInt(Val(item.InnerText))
-                            If colIndex >= 0 AndAlso colIndex <= _layout.ColumnCount Then
+                            If colIndex >= 0 AndAlso colIndex <= _layout.MaxRow Then
                                 Me.VPageBreaks.Add(colIndex)
                             End If
                             progressCount = progressCount + 1

@@ -102,10 +102,10 @@ Namespace SelraVex
                         If (atmCellStyle.Flags And 128) <> 0 Then
                             nCell = BinarySearchMerge(c, r)
                             NativeInterop.NativeMethods.SetRect(crRect, OffsetX, OffsetY, OffsetX, OffsetY)
-                            ' MinRow..MaxRow are summed with GetColumnWidth and MinCol..EndColumn
+                            ' MinRow..EndRow are summed with GetColumnWidth and MinCol..EndColumn
                             ' with GetRowHeight. The rectangle therefore covers the whole merged
                             ' range from this anchor cell.
-                            For i = _mergedRanges(nCell).MinRow To _mergedRanges(nCell).MaxRow
+                            For i = _mergedRanges(nCell).MinRow To _mergedRanges(nCell).EndRow
                                 crRect.Right = crRect.Right + GetColumnWidth(i)
                             Next
                             For i = _mergedRanges(nCell).MinCol To _mergedRanges(nCell).EndColumn
@@ -114,7 +114,7 @@ Namespace SelraVex
                             nFromRow = _mergedRanges(nCell).MinCol
                             nToRow = _mergedRanges(nCell).EndColumn
                             nFromCol = _mergedRanges(nCell).MinRow
-                            nToCol = _mergedRanges(nCell).MaxRow
+                            nToCol = _mergedRanges(nCell).EndRow
                         Else
                             NativeInterop.NativeMethods.SetRect(crRect, OffsetX, OffsetY, OffsetX + GetColumnWidth(r), OffsetY + GetRowHeight(c))
                             nFromRow = c
@@ -142,7 +142,7 @@ Namespace SelraVex
                         For i = _mergedRanges(nCell).MinCol To c - 1
                             crRect.Top = crRect.Top - GetRowHeight(i)
                         Next
-                        For i = r To _mergedRanges(nCell).MaxRow
+                        For i = r To _mergedRanges(nCell).EndRow
                             crRect.Right = crRect.Right + GetColumnWidth(i)
                         Next
                         For i = c To _mergedRanges(nCell).EndColumn
@@ -151,7 +151,7 @@ Namespace SelraVex
                         nFromRow = _mergedRanges(nCell).MinCol
                         nToRow = _mergedRanges(nCell).EndColumn
                         nFromCol = _mergedRanges(nCell).MinRow
-                        nToCol = _mergedRanges(nCell).MaxRow
+                        nToCol = _mergedRanges(nCell).EndRow
                     End If
 
                     ' Alignment is built only for non-empty text. Otherwise uFormat stays 0, which
@@ -211,7 +211,7 @@ Namespace SelraVex
                 ' The current-row marker goes only in column 0 of a data row whose anchor row is
                 ' the active cell's row.
                 If _showRowIndicator Then
-                    If nFromRow = _layout.ActiveCell.MinCol AndAlso nFromRow >= _layout.MinColumn AndAlso nFromCol = 0 Then
+                    If nFromRow = _layout.ActiveRange.MinCol AndAlso nFromRow >= _layout.MinColumn AndAlso nFromCol = 0 Then
                         bCurrentRow = True
                     End If
                 End If
@@ -264,11 +264,11 @@ Namespace SelraVex
                     nSelRowFrom = _layout.SelectionRange.EndColumn
                     nSelRowTo = _layout.SelectionRange.MinCol
                 End If
-                If _layout.SelectionRange.MinRow < _layout.SelectionRange.MaxRow Then
+                If _layout.SelectionRange.MinRow < _layout.SelectionRange.EndRow Then
                     nSelColFrom = _layout.SelectionRange.MinRow
-                    nSelColTo = _layout.SelectionRange.MaxRow
+                    nSelColTo = _layout.SelectionRange.EndRow
                 Else
-                    nSelColFrom = _layout.SelectionRange.MaxRow
+                    nSelColFrom = _layout.SelectionRange.EndRow
                     nSelColTo = _layout.SelectionRange.MinRow
                 End If
                 If _selection.MinCol < _selection.EndColumn Then
@@ -278,11 +278,11 @@ Namespace SelraVex
                     nCurRowFrom = _selection.EndColumn
                     nCurRowTo = _selection.MinCol
                 End If
-                If _selection.MinRow < _selection.MaxRow Then
+                If _selection.MinRow < _selection.EndRow Then
                     nCurColFrom = _selection.MinRow
-                    nCurColTo = _selection.MaxRow
+                    nCurColTo = _selection.EndRow
                 Else
-                    nCurColFrom = _selection.MaxRow
+                    nCurColFrom = _selection.EndRow
                     nCurColTo = _selection.MinRow
                 End If
 
@@ -335,7 +335,7 @@ Namespace SelraVex
             bThemed = False
             ' If the theme query throws, bThemed stays False and painting falls back to flat
             ' fills.
-            If Rendering.GridHelpers.VisualStylesEnabled Then
+            If Rendering.GridHelpers.IsWindowsXPOrLater Then
                 Try
                     bThemed = NativeInterop.NativeMethods.IsAppThemed()
                 Catch ex As Exception
@@ -343,7 +343,7 @@ Namespace SelraVex
             End If
 
             If crRect.Left <> crRect.Right AndAlso crRect.Top <> crRect.Bottom AndAlso _layout.AppearanceStyle = 2 Then
-                If bThemed AndAlso Not Rendering.GridHelpers.ThemeHandle.Equals(IntPtr.Zero) Then
+                If bThemed AndAlso Not Rendering.GridHelpers.CachedBitmapHandle.Equals(IntPtr.Zero) Then
                     ' -1 marks "not drawn". Only a DrawThemeBackground result of 0 sets
                     ' bCustomDraw.
                     i = -1
@@ -359,14 +359,14 @@ Namespace SelraVex
                             DrawObj = g.GetHdc()
                             If bCellBackground Then
                                 If bCellForeground Then
-                                    i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, DrawObj, 1, 3, Region, 0)
-                                ElseIf Rendering.GridHelpers.UseThemes Then
-                                    i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, DrawObj, 1, 4, Region, 0)
+                                    i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, DrawObj, 1, 3, Region, 0)
+                                ElseIf Rendering.GridHelpers.IsWindowsXPOrLater Then
+                                    i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, DrawObj, 1, 4, Region, 0)
                                 Else
-                                    i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, DrawObj, 1, 1, Region, 0)
+                                    i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, DrawObj, 1, 1, Region, 0)
                                 End If
                             Else
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, DrawObj, 1, 1, Region, 0)
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, DrawObj, 1, 1, Region, 0)
                             End If
                             ' The HDC has to be released before the Graphics is disposed and
                             ' before the bitmap is flipped or drawn, because GDI+ keeps the bitmap
@@ -384,14 +384,14 @@ Namespace SelraVex
                         NativeInterop.NativeMethods.SetRect(rcTheme, crRect.Left, crRect.Top, crRect.Right, crRect.Bottom - 1)
                         If bCellBackground Then
                             If bCellForeground Then
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, CType(HostHandle, IntPtr), 1, 3, rcTheme, 0)
-                            ElseIf Rendering.GridHelpers.UseThemes Then
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, CType(HostHandle, IntPtr), 1, 4, rcTheme, 0)
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 3, rcTheme, 0)
+                            ElseIf Rendering.GridHelpers.IsWindowsXPOrLater Then
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 4, rcTheme, 0)
                             Else
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, CType(HostHandle, IntPtr), 1, 1, rcTheme, 0)
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 1, rcTheme, 0)
                             End If
                         Else
-                            i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, CType(HostHandle, IntPtr), 1, 1, rcTheme, 0)
+                            i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 1, rcTheme, 0)
                         End If
                     Else
                         hRgn = NativeInterop.NativeMethods.CreateRectRgn(crRect.Left, crRect.Top, crRect.Right, crRect.Bottom)
@@ -405,14 +405,14 @@ Namespace SelraVex
                         NativeInterop.NativeMethods.SetRect(crClipRect, crRect.Left - 15, crRect.Top - 15, crRect.Right + GripHeight, crRect.Bottom + GripHeight)
                         If bCellBackground Then
                             If bCellForeground Then
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, CType(HostHandle, IntPtr), 1, 3, crClipRect, 0)
-                            ElseIf Rendering.GridHelpers.UseThemes Then
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, CType(HostHandle, IntPtr), 1, 4, crClipRect, 0)
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 3, crClipRect, 0)
+                            ElseIf Rendering.GridHelpers.IsWindowsXPOrLater Then
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 4, crClipRect, 0)
                             Else
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, CType(HostHandle, IntPtr), 1, 1, crClipRect, 0)
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 1, crClipRect, 0)
                             End If
                         Else
-                            i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.ThemeHandle, CType(HostHandle, IntPtr), 1, 1, crClipRect, 0)
+                            i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 1, crClipRect, 0)
                         End If
                         NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hClipRgn)
                         NativeInterop.NativeMethods.DeleteObject(hRgn)
@@ -427,13 +427,13 @@ Namespace SelraVex
                 ' The fill is skipped when the selection colour equals the back colour. Unselected
                 ' empty cells (handle 0) get no fill at all.
                 If bCellBackground AndAlso Not _appearance.BackColor.Equals(_appearance.SelectionBackColor) Then
-                    Rendering.GridHelpers.FillSolidRect(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.SelectionBackColor))
+                    Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.SelectionBackColor))
                 ElseIf _isDragging AndAlso _cellHandles(r, c) <> CType(0, IntPtr) Then
                     ' When bit 32 of BoxLeft is set, BoxForeColor is used as the cell fill.
                     If (ColumnHeaders(atmCellStyle.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.FillSolidRect(HostHandle, crRect, ColorTranslator.ToWin32(ColumnHeaders(atmCellStyle.StyleIndex).BoxForeColor))
+                        Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(ColumnHeaders(atmCellStyle.StyleIndex).BoxForeColor))
                     Else
-                        Rendering.GridHelpers.FillSolidRect(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.BackColor))
+                        Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.BackColor))
                     End If
                 End If
             End If
@@ -441,7 +441,7 @@ Namespace SelraVex
             If _isDragging AndAlso _ownerDrawMode = 1 Then
                 ' The delegate is copied first so that an unsubscribe between the check and Invoke
                 ' cannot leave it Nothing.
-                handler = _ownerDrawCellHandler
+                handler = OwnerDrawCellEvent
                 If handler IsNot Nothing Then
                     ' The host gets the anchor row and column and the already-clipped rectangle.
                     ' Setting Handled skips text, the current-row marker and the check bitmap. The
@@ -457,31 +457,31 @@ Namespace SelraVex
                     ' Bit 16 of BoxRight draws through GDI+ with a managed Font. Otherwise text
                     ' goes through GDI on HostHandle.
                     If (ColumnHeaders(atmCellStyle.StyleIndex).BoxRight And 16) <> 0 Then
-                        fontSt = CType(Rendering.GridHelpers.SelectInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_BOLD) <> 0, FontStyle.Bold, FontStyle.Regular) Or _
-                                        Rendering.GridHelpers.SelectInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_ITALIC) <> 0, FontStyle.Italic, FontStyle.Regular) Or _
-                                        Rendering.GridHelpers.SelectInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0, FontStyle.Underline, FontStyle.Regular) Or _
-                                        Rendering.GridHelpers.SelectInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0, FontStyle.Strikeout, FontStyle.Regular), FontStyle)
+                        fontSt = CType(Rendering.GridHelpers.ChooseInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_BOLD) <> 0, FontStyle.Bold, FontStyle.Regular) Or _
+                                        Rendering.GridHelpers.ChooseInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_ITALIC) <> 0, FontStyle.Italic, FontStyle.Regular) Or _
+                                        Rendering.GridHelpers.ChooseInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0, FontStyle.Underline, FontStyle.Regular) Or _
+                                        Rendering.GridHelpers.ChooseInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0, FontStyle.Strikeout, FontStyle.Regular), FontStyle)
                         cf = New Font(_fontTable(atmCellStyle.FontIndex).ComboItemsText, _fontTable(atmCellStyle.FontIndex).ComboRow, fontSt)
-                        Rendering.GridHelpers.DrawStringFormatted(_bufferGraphics, cf, ColumnHeaders(atmCellStyle.StyleIndex).BoxBackColor, sDispText, crRect, uFormat)
+                        Rendering.GridHelpers.DrawRotatedText(_bufferGraphics, cf, ColumnHeaders(atmCellStyle.StyleIndex).BoxBackColor, sDispText, crRect, uFormat)
                         cf.Dispose()
                     Else
                         If _landscapeMode AndAlso bCellBackground AndAlso (atmCellStyle.Row = 0 OrElse atmCellStyle.Column = 0) Then
                             ' A negative height asks for the character height rather than the cell
                             ' height. Weight 700 forces bold for selected header cells in
                             ' landscape mode.
-                            hFont = Rendering.GridHelpers.CreateFont(0 - Rendering.GridHelpers.GetFontHeight(_fontTable(atmCellStyle.FontIndex).ComboRow, Rendering.GridHelpers.BaseHeightTwips, 72.0F), _
+                            hFont = Rendering.GridHelpers.DrawFormattedText(0 - Rendering.GridHelpers.ScaleValue(_fontTable(atmCellStyle.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
                                                                      0, 0, 0, 700, CInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
                                                                      CInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0), CInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(atmCellStyle.FontIndex).ComboItemsText)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(HostHandle, hFont)
                         ElseIf atmCellStyle.FontIndex > 0 Then
-                            hFont = Rendering.GridHelpers.CreateFont(0 - Rendering.GridHelpers.GetFontHeight(_fontTable(atmCellStyle.FontIndex).ComboRow, Rendering.GridHelpers.BaseHeightTwips, 72.0F), _
-                                                                     0, 0, 0, Rendering.GridHelpers.SelectValue((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_BOLD) <> 0, 700, 400), CInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
+                            hFont = Rendering.GridHelpers.DrawFormattedText(0 - Rendering.GridHelpers.ScaleValue(_fontTable(atmCellStyle.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
+                                                                     0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_BOLD) <> 0, 700, 400), CInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
                                                                      CInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0), CInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(atmCellStyle.FontIndex).ComboItemsText)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(HostHandle, hFont)
                         End If
 
                         crOldColor = NativeInterop.NativeMethods.SetTextColor(HostHandle, ColorTranslator.ToWin32(ColumnHeaders(atmCellStyle.StyleIndex).BoxBackColor))
-                        Rendering.GridHelpers.DrawText(HostHandle, sDispText, crTextRect, uFormat)
+                        Rendering.GridHelpers.DrawAlignedText(HostHandle, sDispText, crTextRect, uFormat)
                         NativeInterop.NativeMethods.SetTextColor(HostHandle, crOldColor)
                         If hFont <> 0 Then
                             ' The old font must be selected back before DeleteObject, because a
@@ -498,7 +498,7 @@ Namespace SelraVex
                     NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hRgnIndicator)
                     ' A 9-pixel-high bitmap is centred vertically: in a 20-pixel row it starts at
                     ' Top + Int(11 / 2) = Top + 5.
-                    Rendering.GridHelpers.DrawTransparentBitmap(HostHandle, 6, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 5, 9, _dropdownBitmap, &H8800C6)
+                    Rendering.GridHelpers.DrawBitmapToDc(HostHandle, 6, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 5, 9, _dropdownBitmap, &H8800C6)
                     NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hClipRgn)
                     NativeInterop.NativeMethods.DeleteObject(hRgnIndicator)
                 ElseIf bClipped Then
@@ -506,19 +506,19 @@ Namespace SelraVex
                     NativeInterop.NativeMethods.CombineRgn(hRgnCheck, hRgnCheck, hClipRgn, 1)
                     NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hRgnCheck)
                     If _showRowIndicator AndAlso Not _layout.DisplayRowNumber Then
-                        Rendering.GridHelpers.DrawTransparentBitmap(HostHandle, 5, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
+                        Rendering.GridHelpers.DrawBitmapToDc(HostHandle, 5, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
                     Else
                         Select Case _columnInfos(0).Alignment And 3
                             Case 1
-                                Rendering.GridHelpers.DrawTransparentBitmap(HostHandle, crTextRect.Left, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
+                                Rendering.GridHelpers.DrawBitmapToDc(HostHandle, crTextRect.Left, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
                             Case 0, 2
                                 ' Centred horizontally with truncation: a 30-pixel cell gives Left
                                 ' + Int(21 / 2) = Left + 10.
-                                Rendering.GridHelpers.DrawTransparentBitmap(HostHandle, CLng(crRect.Left + Int((crRect.Right - crRect.Left - 9) / 2)), CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
+                                Rendering.GridHelpers.DrawBitmapToDc(HostHandle, CLng(crRect.Left + Int((crRect.Right - crRect.Left - 9) / 2)), CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
                             Case 3
                                 ' 12 pixels back from the right edge is the 9-pixel bitmap plus a
                                 ' 3-pixel margin.
-                                Rendering.GridHelpers.DrawTransparentBitmap(HostHandle, crRect.Right - 12, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
+                                Rendering.GridHelpers.DrawBitmapToDc(HostHandle, crRect.Right - 12, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
                         End Select
                     End If
                     NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hClipRgn)
@@ -544,12 +544,12 @@ Namespace SelraVex
                 ' Themed parts draw their own edges, so only the grid line toward the data area is
                 ' added. The corner gets both lines.
                 If c >= _layout.MinColumn Then
-                    Rendering.GridHelpers.DrawLine(HostHandle, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
+                    Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
                 ElseIf r >= _layout.MinRow Then
-                    Rendering.GridHelpers.DrawLine(HostHandle, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
+                    Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
                 Else
-                    Rendering.GridHelpers.DrawLine(HostHandle, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
-                    Rendering.GridHelpers.DrawLine(HostHandle, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
+                    Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
+                    Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
                 End If
             ElseIf crRect.Bottom > crRect.Top AndAlso crRect.Right > crRect.Left Then
                 If _isDragging AndAlso _cellHandles(r, c).ToInt64() > 0 Then
@@ -558,25 +558,25 @@ Namespace SelraVex
                         ' and crRect.Bottom - 1. The diagonals run corner to corner of the cell.
                         ' BoxRight bits 1-2 draw bottom-left to top-right and bits 4-8 draw
                         ' top-left to bottom-right.
-                        Rendering.GridHelpers.DrawLine(HostHandle, crTextRect.Left - 2, crTextRect.Bottom + 1, crTextRect.Right + 1, crTextRect.Top - 2, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, crTextRect.Left - 2, crTextRect.Bottom + 1, crTextRect.Right + 1, crTextRect.Top - 2, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
                     End If
                     If (ColumnHeaders(atmCellStyle.StyleIndex).BoxRight And 12) \ 4 > 0 Then
-                        Rendering.GridHelpers.DrawLine(HostHandle, crTextRect.Left - 2, crTextRect.Top - 2, crTextRect.Right + 1, crTextRect.Bottom + 1, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, crTextRect.Left - 2, crTextRect.Top - 2, crTextRect.Right + 1, crTextRect.Bottom + 1, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
                     End If
                 End If
                 If _layout.AppearanceStyle = 0 OrElse _layout.AppearanceStyle = 2 Then
-                    Rendering.GridHelpers.FillBackground(HostHandle, crRect.Left - 1, crRect.Top - 1, crRect.Right - crRect.Left + 1, crRect.Bottom - crRect.Top + 1, ColorTranslator.ToWin32(_appearance.GridColor), 0, True, 1)
+                    Rendering.GridHelpers.FillRegion(HostHandle, crRect.Left - 1, crRect.Top - 1, crRect.Right - crRect.Left + 1, crRect.Bottom - crRect.Top + 1, ColorTranslator.ToWin32(_appearance.GridColor), 0, True, 1)
                 ElseIf bCellForeground Then
                     NativeInterop.NativeMethods.DrawEdge(HostHandle, crRect, 2, 15)
                 Else
                     ' The first row of the frozen tail also gets a line just above the bottom
                     ' margin to separate it from the scrolled rows.
                     If c = _layout.MaxColumn - FrozenTailCount + 1 Then
-                        Rendering.GridHelpers.DrawLine(HostHandle, crRect.Left + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, crRect.Right, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, 0, 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Left + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, crRect.Right, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, 0, 1, 0, True)
                     End If
                     NativeInterop.NativeMethods.DrawEdge(HostHandle, crRect, 4, 3)
-                    Rendering.GridHelpers.DrawLine(HostHandle, crRect.Left + 1, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, 0, 1, 0, True)
-                    Rendering.GridHelpers.DrawLine(HostHandle, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, 0, 1, 0, True)
+                    Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Left + 1, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, 0, 1, 0, True)
+                    Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, 0, 1, 0, True)
                 End If
             End If
 
@@ -603,7 +603,7 @@ Namespace SelraVex
                             Exit Sub
                         End If
                         nCell = BinarySearchMerge(i, atmCellStyle.Column)
-                        If _mergedRanges(nCell).MinRow = _mergedRanges(nCell).MaxRow Then
+                        If _mergedRanges(nCell).MinRow = _mergedRanges(nCell).EndRow Then
                             Exit Sub
                         End If
                     Else
@@ -616,7 +616,7 @@ Namespace SelraVex
                 If _cellHandles(atmCellStyle.Column, atmCellStyle.Row).ToInt64() > 0 Then
                     If (atmCellStyle.Flags And 128) <> 0 Then
                         nCell = BinarySearchMerge(atmCellStyle.Row, atmCellStyle.Column)
-                        If _mergedRanges(nCell).MinRow <> _mergedRanges(nCell).MaxRow Then
+                        If _mergedRanges(nCell).MinRow <> _mergedRanges(nCell).EndRow Then
                             Exit Sub
                         End If
                     End If
@@ -642,7 +642,7 @@ Namespace SelraVex
                         i = CInt(Int((crRect.Top + crRect.Bottom) / 2) - 1)
                         If _arrowStyle = 0 Then
                             For j = 0 To 3
-                                Rendering.GridHelpers.DrawLine(HostHandle, crRect.Right - GripHeight - j, i + j - 2, crRect.Right - 9 + j, i + j - 2, crArrow, 1, 0, True)
+                                Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - GripHeight - j, i + j - 2, crRect.Right - 9 + j, i + j - 2, crArrow, 1, 0, True)
                             Next
                             ' A white arrow gets translucent dark shading so it stays visible on
                             ' light backgrounds. Other colours get a faint white highlight,
@@ -665,7 +665,7 @@ Namespace SelraVex
                                 _bufferGraphics.DrawLine(penUpShade, crRect.Right - 12, i + 3, crRect.Right - 8, i + 3)
                                 penUpShade.Dispose()
                             Else
-                                penUpLight = New Pen(Color.FromArgb(Rendering.GridHelpers.SelectValue(bThemed, 50, 20), Color.White))
+                                penUpLight = New Pen(Color.FromArgb(Rendering.GridHelpers.ChooseInt(bThemed, 50, 20), Color.White))
                                 _bufferGraphics.DrawLine(penUpLight, crRect.Right - 14, i + 2, crRect.Right - 6, i + 2)
                                 _bufferGraphics.DrawLine(penUpLight, crRect.Right - GripHeight, i - 3, crRect.Right - 14, i + 1)
                                 _bufferGraphics.DrawLine(penUpLight, crRect.Right - 9, i - 2, crRect.Right - 6, i + 1)
@@ -674,9 +674,9 @@ Namespace SelraVex
                         Else
                             ' A non-zero _arrowStyle draws an outlined triangle with one dark edge
                             ' and white edges instead of a filled one.
-                            Rendering.GridHelpers.DrawLine(HostHandle, crRect.Right - 9, i - 3, crRect.Right - 13, i + 4, &H828282, 1, 0, True)
-                            Rendering.GridHelpers.DrawLine(HostHandle, crRect.Right - 8, i - 3, crRect.Right - 4, i + 4, &HFFFFFF, 1, 0, True)
-                            Rendering.GridHelpers.DrawLine(HostHandle, crRect.Right - 12, i + 3, crRect.Right - 5, i + 3, &HFFFFFF, 1, 0, True)
+                            Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 9, i - 3, crRect.Right - 13, i + 4, &H828282, 1, 0, True)
+                            Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 8, i - 3, crRect.Right - 4, i + 4, &HFFFFFF, 1, 0, True)
+                            Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 12, i + 3, crRect.Right - 5, i + 3, &HFFFFFF, 1, 0, True)
                         End If
                         NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hClipRgn)
                         NativeInterop.NativeMethods.DeleteObject(hRgnArrowUp)
@@ -689,7 +689,7 @@ Namespace SelraVex
                             For j = 0 To 3
                                 ' Each step is 2 pixels narrower and 1 pixel lower: 7, 5, 3, 1
                                 ' pixels wide, giving a downward-pointing triangle.
-                                Rendering.GridHelpers.DrawLine(HostHandle, crRect.Right - 13 + j, i + j - 2, crRect.Right - 6 - j, i + j - 2, crArrow, 1, 0, True)
+                                Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 13 + j, i + j - 2, crRect.Right - 6 - j, i + j - 2, crArrow, 1, 0, True)
                             Next
                             If crArrow = &HFFFFFF Then
                                 penDownShade = New Pen(Color.FromArgb(60, Color.Black))
@@ -708,16 +708,16 @@ Namespace SelraVex
                                 _bufferGraphics.DrawLine(penDownShade, crRect.Right - 12, i - 3, crRect.Right - 8, i - 3)
                                 penDownShade.Dispose()
                             Else
-                                penDownLight = New Pen(Color.FromArgb(Rendering.GridHelpers.SelectValue(bThemed, 50, 20), Color.White))
+                                penDownLight = New Pen(Color.FromArgb(Rendering.GridHelpers.ChooseInt(bThemed, 50, 20), Color.White))
                                 _bufferGraphics.DrawLine(penDownLight, crRect.Right - 14, i - 3, crRect.Right - 6, i - 3)
                                 _bufferGraphics.DrawLine(penDownLight, crRect.Right - 14, i - 2, crRect.Right - GripHeight, i + 2)
                                 _bufferGraphics.DrawLine(penDownLight, crRect.Right - 6, i - 2, crRect.Right - 9, i + 1)
                                 penDownLight.Dispose()
                             End If
                         Else
-                            Rendering.GridHelpers.DrawLine(HostHandle, crRect.Right - 12, i - 3, crRect.Right - 5, i - 3, &H828282, 1, 0, True)
-                            Rendering.GridHelpers.DrawLine(HostHandle, crRect.Right - 12, i - 3, crRect.Right - 9, i + 4, &H828282, 1, 0, True)
-                            Rendering.GridHelpers.DrawLine(HostHandle, crRect.Right - 5, i - 3, crRect.Right - 8, i + 4, &HFFFFFF, 1, 0, True)
+                            Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 12, i - 3, crRect.Right - 5, i - 3, &H828282, 1, 0, True)
+                            Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 12, i - 3, crRect.Right - 9, i + 4, &H828282, 1, 0, True)
+                            Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 5, i - 3, crRect.Right - 8, i + 4, &HFFFFFF, 1, 0, True)
                         End If
                         NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hClipRgn)
                         NativeInterop.NativeMethods.DeleteObject(hRgnArrowDown)

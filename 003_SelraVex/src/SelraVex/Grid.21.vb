@@ -43,7 +43,7 @@ Partial Public Class Grid
 
 			For rowIndex = firstRow To lastRow
 				' Hidden rows are skipped in every pass unless HasNoDataSource is set.
-				If _rowInfos(rowIndex).IsVisible OrElse HasNoDataSource Then
+				If _rowInfos(rowIndex).Visible OrElse HasNoDataSource Then
 					For colIndex = firstCol To lastCol
 						' An exception on one cell skips only that cell. The loops go on with the
 						' next one.
@@ -71,10 +71,10 @@ Partial Public Class Grid
 									Else
 										colStart = _mergedRanges(mergeIndex).MinRow
 									End If
-									If _mergedRanges(mergeIndex).MaxRow > lastCol Then
+									If _mergedRanges(mergeIndex).EndRow > lastCol Then
 										colEnd = lastCol
 									Else
-										colEnd = _mergedRanges(mergeIndex).MaxRow
+										colEnd = _mergedRanges(mergeIndex).EndRow
 									End If
 									For mergeRow = rowStart To rowEnd
 										For mergeCol = colStart To colEnd
@@ -109,10 +109,10 @@ Partial Public Class Grid
 										Else
 											colStart = _mergedRanges(mergeIndex).MinRow
 										End If
-										If _mergedRanges(mergeIndex).MaxRow > lastCol Then
+										If _mergedRanges(mergeIndex).EndRow > lastCol Then
 											colEnd = lastCol
 										Else
-											colEnd = _mergedRanges(mergeIndex).MaxRow
+											colEnd = _mergedRanges(mergeIndex).EndRow
 										End If
 										For mergeRow = rowStart To rowEnd
 											For mergeCol = colStart To colEnd
@@ -125,10 +125,10 @@ Partial Public Class Grid
 										' Text is fetched only for merge anchors or for cells
 										' whose row and column are both visible and have non-zero
 										' size.
-										needsText = _rowInfos(rowIndex).IsVisible AndAlso _rowInfos(rowIndex).RowHeight <> 0 AndAlso _columnInfos(colIndex).IsVisible AndAlso _columnInfos(colIndex).CellWidth <> 0
+										needsText = _rowInfos(rowIndex).Visible AndAlso _rowInfos(rowIndex).RowHeight <> 0 AndAlso _columnInfos(colIndex).Visible AndAlso _columnInfos(colIndex).CellWidth <> 0
 									End If
 									If needsText Then
-										info.DisplayText = GetCellText(rowIndex, colIndex, info.Flags, info.Formula)
+										info.DisplayText = FormatCellText(rowIndex, colIndex, info.Flags, info.Formula)
 									End If
 								End If
 								Call PaintCellContent(info, False, targetDc)
@@ -143,7 +143,7 @@ Partial Public Class Grid
 			' therefore cannot paint over a neighbour's border.
 			If _drawsSecondPass Then
 				For rowIndex = firstRow To lastRow
-					If _rowInfos(rowIndex).IsVisible OrElse HasNoDataSource Then
+					If _rowInfos(rowIndex).Visible OrElse HasNoDataSource Then
 						For colIndex = firstCol To lastCol
 							Try
 								If Not covered(rowIndex - firstRow, colIndex - firstCol) Then
@@ -159,7 +159,7 @@ Partial Public Class Grid
 
 			' This pass always runs and is the last one, so its borders end up on top.
 			For rowIndex = firstRow To lastRow
-				If _rowInfos(rowIndex).IsVisible OrElse HasNoDataSource Then
+				If _rowInfos(rowIndex).Visible OrElse HasNoDataSource Then
 					For colIndex = firstCol To lastCol
 						Try
 							If Not covered(rowIndex - firstRow, colIndex - firstCol) Then
@@ -184,7 +184,7 @@ Partial Public Class Grid
 			Return
 		End If
 		If HasHorizontalScroll AndAlso HasVerticalScroll Then
-			Call Rendering.GridHelpers.FillBackground(HostHandle, GetVerticalScrollBar().Left, GetHorizontalScrollBar().Top, GetVerticalScrollBar().Width, GetHorizontalScrollBar().Height, System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), False, 1)
+			Call Rendering.GridHelpers.FillRegion(HostHandle, GetVerticalScrollBar().Left, GetHorizontalScrollBar().Top, GetVerticalScrollBar().Width, GetHorizontalScrollBar().Height, System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), False, 1)
 		End If
 	End Sub
 
@@ -248,7 +248,7 @@ Partial Public Class Grid
 			' and width 37. Without a left border it starts at 0 and is 2 wider, and without a
 			' right border it is 1 wider.
 			brush = New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(100, _appearance.SelectionBackColor))
-			Call SourceGraphic.FillRectangle(brush, New Rectangle(2 - Rendering.GridHelpers.IIfInt(_hasLeftBorder, 0, 2), 2 - Rendering.GridHelpers.IIfInt(_hasTopBorder, 0, 2), bufferWidth - 4 + Rendering.GridHelpers.IIfInt(_hasLeftBorder, 0, 2) + Rendering.GridHelpers.IIfInt(_hasRightBorder, 0, 1), bufferHeight - 4 + Rendering.GridHelpers.IIfInt(_hasTopBorder, 0, 2) + Rendering.GridHelpers.IIfInt(_hasBottomBorder, 0, 1)))
+			Call SourceGraphic.FillRectangle(brush, New Rectangle(2 - Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 0, 2), 2 - Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, 2), bufferWidth - 4 + Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 0, 2) + Rendering.GridHelpers.ChooseInt(_hasRightBorder, 0, 1), bufferHeight - 4 + Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, 2) + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, 1)))
 			brush.Dispose()
 		Else
 			Dim GraphicsContainer As System.Drawing.Drawing2D.GraphicsContainer = SourceGraphic.BeginContainer()
@@ -256,7 +256,7 @@ Partial Public Class Grid
 			' with the selection colour. Its offsets are relative to the buffer's origin.
 			Call SourceGraphic.SetClip(New Rectangle(_highlightRange.Left - _activeRange.Left + 1, _highlightRange.Top - _activeRange.Top + 1, _highlightRange.Right - _highlightRange.Left - 1, _highlightRange.Bottom - _highlightRange.Top - 1), System.Drawing.Drawing2D.CombineMode.Exclude)
 			brush = New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(100, _appearance.SelectionBackColor))
-			Call SourceGraphic.FillRectangle(brush, New Rectangle(2 - Rendering.GridHelpers.IIfInt(_hasLeftBorder, 0, 2), 2 - Rendering.GridHelpers.IIfInt(_hasTopBorder, 0, 2), bufferWidth - 4 + Rendering.GridHelpers.IIfInt(_hasLeftBorder, 0, 2) + Rendering.GridHelpers.IIfInt(_hasRightBorder, 0, 1), bufferHeight - 4 + Rendering.GridHelpers.IIfInt(_hasTopBorder, 0, 2) + Rendering.GridHelpers.IIfInt(_hasBottomBorder, 0, 1)))
+			Call SourceGraphic.FillRectangle(brush, New Rectangle(2 - Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 0, 2), 2 - Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, 2), bufferWidth - 4 + Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 0, 2) + Rendering.GridHelpers.ChooseInt(_hasRightBorder, 0, 1), bufferHeight - 4 + Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, 2) + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, 1)))
 			brush.Dispose()
 			Call SourceGraphic.EndContainer(GraphicsContainer)
 			' The active cell gets its own tint only with an inner border and a non-white
@@ -307,25 +307,25 @@ Partial Public Class Grid
 				Dim hdcOldBitmap As Integer = NativeInterop.NativeMethods.SetROP2(SourceBitmapDc, GripHeight)
 
 				If (_hasLeftBorder) Then
-					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, 0, Rendering.GridHelpers.IIfInt(_hasTopBorder, 0, -1), 0, bufferHeight + Rendering.GridHelpers.IIfInt(_hasBottomBorder, 0, -1), GridColor, 1, 0, True)
-					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, 1, Rendering.GridHelpers.IIfInt(_hasTopBorder, 1, -1), 1, bufferHeight + Rendering.GridHelpers.IIfInt(_hasBottomBorder, -1, -1), GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, 0, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, -1), 0, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, -1), GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, 1, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 1, -1), 1, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, -1, -1), GridColor, 1, 0, True)
 				End If
 
 				If (_hasRightBorder) Then
-					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, bufferWidth - 2, Rendering.GridHelpers.IIfInt(_hasTopBorder, 1, -1), bufferWidth - 2, bufferHeight + Rendering.GridHelpers.IIfInt(_hasBottomBorder, -1, -1), GridColor, 1, 0, True)
-					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, bufferWidth - 1, Rendering.GridHelpers.IIfInt(_hasTopBorder, 0, -1), bufferWidth - 1, bufferHeight + Rendering.GridHelpers.IIfInt(_hasBottomBorder, 0, -1), GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, bufferWidth - 2, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 1, -1), bufferWidth - 2, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, -1, -1), GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, bufferWidth - 1, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, -1), bufferWidth - 1, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, -1), GridColor, 1, 0, True)
 				End If
 
 				If _hasTopBorder Then
 					' Top and bottom lines start and end inside the left and right lines, so
 					' corner pixels are not drawn twice.
-					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, Rendering.GridHelpers.IIfInt(_hasLeftBorder, 1, 0), 0, bufferWidth + Rendering.GridHelpers.IIfInt(_hasRightBorder, -1, -1), 0, GridColor, 1, 0, True)
-					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, Rendering.GridHelpers.IIfInt(_hasLeftBorder, 2, 0), 1, bufferWidth + Rendering.GridHelpers.IIfInt(_hasRightBorder, -2, -1), 1, GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 1, 0), 0, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -1, -1), 0, GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 2, 0), 1, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -2, -1), 1, GridColor, 1, 0, True)
 				End If
 
 				If _hasBottomBorder Then
-					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, Rendering.GridHelpers.IIfInt(_hasLeftBorder, 1, 0), bufferHeight - 1, bufferWidth + Rendering.GridHelpers.IIfInt(_hasRightBorder, -1, -1), bufferHeight - 1, GridColor, 1, 0, True)
-					Call Rendering.GridHelpers.DrawLine(SourceBitmapDc, Rendering.GridHelpers.IIfInt(_hasLeftBorder, 2, 0), bufferHeight - 2, bufferWidth + Rendering.GridHelpers.IIfInt(_hasRightBorder, -2, -1), bufferHeight - 2, GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 1, 0), bufferHeight - 1, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -1, -1), bufferHeight - 1, GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 2, 0), bufferHeight - 2, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -2, -1), bufferHeight - 2, GridColor, 1, 0, True)
 				End If
 
 				Call NativeInterop.NativeMethods.SetROP2(SourceBitmapDc, hdcOldBitmap)
@@ -350,12 +350,12 @@ Partial Public Class Grid
 
 		' Trims the blit so it does not cover the border or the scroll bar. For example, with
 		' width 500, border 2, scroll bar 17, Left 450 and buffer 80, the buffer becomes 31.
-		Dim MarginWidth As Integer = Rendering.GridHelpers.IIfInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0)
+		Dim MarginWidth As Integer = Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0)
 		If (_activeRange.Left + bufferWidth > Me.ClientSize.Width - _borderWidth - MarginWidth) Then
 			bufferWidth = Me.ClientSize.Width - _borderWidth - _activeRange.Left - MarginWidth
 		End If
 
-		MarginWidth = Rendering.GridHelpers.IIfInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
+		MarginWidth = Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
 		If (_activeRange.Top + bufferHeight > Me.ClientSize.Height - _borderWidth - MarginWidth) Then
 			bufferHeight = Me.ClientSize.Height - _borderWidth - _activeRange.Top - MarginWidth
 		End If

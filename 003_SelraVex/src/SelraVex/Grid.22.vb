@@ -71,8 +71,8 @@ Namespace SelraVex
             _columnInfos(column).Kind2 = 0
             ' 240 clears the low four bits. For example, 0x3F becomes 0x30, and Or 3 later gives
             ' 0x33.
-            _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags And 240)  'Clear the format flags
-            _columnInfos(column).Alignment = 0
+            _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment And 240)  'Clear the format flags
+            _columnInfos(column).FormatKind = 0
             _columnInfos(column).DecimalPlaces = 0
 
             ' Fill ColumnInfo default cell format
@@ -87,39 +87,39 @@ Namespace SelraVex
                     If _useTypedAlignment = True Then
                         If propertyType Is GetType(System.Byte) Then
                             ' Byte
-                            _columnInfos(column).Alignment = 6
+                            _columnInfos(column).FormatKind = 6
                             _columnInfos(column).DecimalPlaces = 0
-                            _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                            _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                         ElseIf propertyType Is GetType(System.Int16) Then
                             ' Short
-                            _columnInfos(column).Alignment = 6
+                            _columnInfos(column).FormatKind = 6
                             _columnInfos(column).DecimalPlaces = 0
-                            _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                            _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                         ElseIf propertyType Is GetType(System.Int32) Then
                             ' Integer
-                            _columnInfos(column).Alignment = 6
+                            _columnInfos(column).FormatKind = 6
                             _columnInfos(column).DecimalPlaces = 0
-                            _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                            _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                         ElseIf propertyType Is GetType(System.Int64) Then
                             ' Long
-                            _columnInfos(column).Alignment = 6
+                            _columnInfos(column).FormatKind = 6
                             _columnInfos(column).DecimalPlaces = 0
-                            _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                            _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                         ElseIf propertyType Is GetType(System.Decimal) Then
                             ' Decimal
-                            _columnInfos(column).Alignment = 6
+                            _columnInfos(column).FormatKind = 6
                             _columnInfos(column).DecimalPlaces = 2
-                            _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                            _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                         ElseIf propertyType Is GetType(System.Single) Then
                             ' Single
-                            _columnInfos(column).Alignment = 6
+                            _columnInfos(column).FormatKind = 6
                             _columnInfos(column).DecimalPlaces = 2
-                            _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                            _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                         ElseIf propertyType Is GetType(System.Double) Then
                             ' Double
-                            _columnInfos(column).Alignment = 6
+                            _columnInfos(column).FormatKind = 6
                             _columnInfos(column).DecimalPlaces = 2
-                            _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                            _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                         ElseIf propertyType Is GetType(System.DateTime) Then
                             ' Date and boolean columns get only a Kind2 value and no format bits.
                             _columnInfos(column).Kind2 = 3
@@ -127,19 +127,19 @@ Namespace SelraVex
                             _columnInfos(column).Kind2 = 2
                         End If
                     ElseIf propertyType Is GetType(System.Byte) Then
-                        _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                        _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                     ElseIf propertyType Is GetType(System.Int16) Then
-                        _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                        _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                     ElseIf propertyType Is GetType(System.Int32) Then
-                        _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                        _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                     ElseIf propertyType Is GetType(System.Int64) Then
-                        _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                        _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                     ElseIf propertyType Is GetType(System.Decimal) Then
-                        _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                        _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                     ElseIf propertyType Is GetType(System.Single) Then
-                        _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                        _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                     ElseIf propertyType Is GetType(System.Double) Then
-                        _columnInfos(column).FormatFlags = CByte(_columnInfos(column).FormatFlags Or 3)
+                        _columnInfos(column).Alignment = CByte(_columnInfos(column).Alignment Or 3)
                     ElseIf propertyType Is GetType(System.DateTime) Then
                         _columnInfos(column).Kind2 = 3
                     ElseIf propertyType Is GetType(System.Boolean) Then
@@ -181,20 +181,20 @@ Namespace SelraVex
             If lastColumn <= MaxIndex Then
                 If lastColumn >= 0 Then
                     ' If it is a decrement inside the present range
-                    If lastColumn < _layout.LastColumn Then
+                    If lastColumn < _layout.MaxRow Then
                         ' Shrinking is handed off whole, with no reallocation here.
-                        DeleteColumnsCore(lastColumn + 1, _layout.LastColumn)
+                        DeleteColumnsCore(lastColumn + 1, _layout.MaxRow)
                     Else
-                        oldLastColumn = _layout.LastColumn
+                        oldLastColumn = _layout.MaxRow
                         ' LastColumn is raised before any allocation, so every failure path below
                         ' must restore oldLastColumn and shrink _columnInfos back to match it.
-                        _layout.LastColumn = lastColumn
+                        _layout.MaxRow = lastColumn
 
                         ' Redimension Column properties
                         Try
                             ReDim Preserve _columnInfos(lastColumn)
                         Catch resizeError
-                            _layout.LastColumn = oldLastColumn
+                            _layout.MaxRow = oldLastColumn
 
                             ' Resize original array
                             ReDim Preserve _columnInfos(oldLastColumn)
@@ -204,7 +204,7 @@ Namespace SelraVex
                         ' Fill the column properties of the new added columns
                         Dim rowIndex As Integer
 
-                        For columnIndex = (oldLastColumn + 1) To _layout.LastColumn
+                        For columnIndex = (oldLastColumn + 1) To _layout.MaxRow
                             ' CInt raises an OverflowException if the Long value is outside the
                             ' Integer range.
                             _columnInfos(columnIndex).CellWidth = CInt(_defaultColumnTag)
@@ -219,7 +219,7 @@ Namespace SelraVex
                             ' that ReDim drops the old contents.
                             oldHandles = CType(_cellHandles.Clone, IntPtr(,))
                         Catch resizeError
-                            _layout.LastColumn = oldLastColumn
+                            _layout.MaxRow = oldLastColumn
                             ReDim Preserve _columnInfos(oldLastColumn)
                             Exit Sub
                         End Try
@@ -229,10 +229,10 @@ Namespace SelraVex
                             ' the first dimension here, so a fresh array is allocated and the old
                             ' handles are copied back by hand. New columns keep IntPtr.Zero, which
                             ' passes the non-negative handle check in SetCellValue and
-                            ' SetCellText.
+                            ' SetCellImage.
                             ReDim _cellHandles(lastColumn, secondUpper)
                         Catch allocError
-                            _layout.LastColumn = oldLastColumn
+                            _layout.MaxRow = oldLastColumn
 
                             ReDim Preserve _columnInfos(oldLastColumn)
                             _cellHandles = CType(oldHandles.Clone, IntPtr(,))
@@ -252,15 +252,15 @@ Namespace SelraVex
 
                     ' After a shrink, the scroll position is reset if it starts beyond the new
                     ' last column.
-                    If FirstScrollableColumn > _layout.LastColumn Then
+                    If FirstScrollableColumn > _layout.MaxRow Then
                         FirstScrollableColumn = _layout.MinRow
                         GetHScrollBar().Value = 0
                     End If
 
                     ' The selection is cleared with -1 bounds when it reaches past the new last
                     ' column.
-                    If _selection.MinRow > _layout.LastColumn OrElse _
-                            _selection.MaxRow > _layout.LastColumn Then
+                    If _selection.MinRow > _layout.MaxRow OrElse _
+                            _selection.EndRow > _layout.MaxRow Then
                         SetRange(_selection, -1, -1, -1, -1)
                     End If
 
@@ -269,7 +269,7 @@ Namespace SelraVex
             End If
         End Sub
 
-        Friend Sub SetCellText(ByVal row As Integer, _
+        Friend Sub SetCellImage(ByVal row As Integer, _
            ByVal col As Integer, ByVal text As String)
             Dim cell As New CellInfo
 

@@ -30,10 +30,10 @@ Namespace SelraVex
 
             ' A negative handle for the top-left selected cell ends the method before any cell
             ' data is loaded.
-            If _cellHandles(_layout.Selection.MinRow, _layout.Selection.MinCol).ToInt64 < 0 Then Exit Sub
+            If _cellHandles(_layout.ActiveRange.MinRow, _layout.ActiveRange.MinCol).ToInt64 < 0 Then Exit Sub
 
             ' _currentCell must be loaded before the checks below, which all read it.
-            LoadCellData(_layout.Selection.MinCol, _layout.Selection.MinRow, _currentCell, False, True)
+            LoadCellData(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow, _currentCell, False, True)
 
             If _isLocked OrElse Not _isDragging Then Exit Sub
 
@@ -55,7 +55,7 @@ Namespace SelraVex
             ' Rows are accepted in the frozen top band, the visible scrolling rows, or the
             ' trailing rows above MaxColumn minus FrozenTailCount.
             If _currentCell.Row >= _layout.MinColumn Then
-                If _currentCell.Row > _scrollRowStart + _scrollRowCount - Messages.MessageTable.Pick(_scrollRowStart >= _layout.MaxColumn + FrozenRowCount, 1, 0) AndAlso _currentCell.Row <= _layout.MaxColumn - FrozenTailCount Then
+                If _currentCell.Row > _scrollRowStart + _scrollRowCount - Rendering.GridHelpers.ChooseInt(_scrollRowStart >= _layout.MaxColumn + FrozenRowCount, 1, 0) AndAlso _currentCell.Row <= _layout.MaxColumn - FrozenTailCount Then
                     Exit Sub
                 End If
                 If _currentCell.Row >= _layout.MinColumn + FrozenRowCount AndAlso _currentCell.Row < _scrollRowStart Then
@@ -84,7 +84,7 @@ Namespace SelraVex
                 If (ColumnHeaders(_currentCell.StyleIndex).BoxLeft And 16) <> 0 Then
                     Exit Sub
                 End If
-                If (_columnInfos(_currentCell.Column).StyleFlags And 16) <> 0 Then
+                If (_columnInfos(_currentCell.Column).Alignment And 16) <> 0 Then
                     Exit Sub
                 End If
                 If (_currentCell.Flags And 32) <> 0 Then
@@ -98,7 +98,7 @@ Namespace SelraVex
             End If
             ' newline is True when the bottom margin equals the horizontal scroll bar height, or 0
             ' when there is no bar. It adds one pixel to the client-area bottom limit below.
-            If _bottomMargin = Messages.MessageTable.Pick(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0) Then
+            If _bottomMargin = Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0) Then
                 newline = True
             End If
             If (_currentCell.Flags And 128) <> 0 Then
@@ -141,17 +141,17 @@ Namespace SelraVex
                     If _mergedRanges(c1).EndColumn > _layout.MaxColumn - FrozenTailCount Then
                         bottom = TrailingRowPositions(_mergedRanges(c1).EndColumn - (_layout.MaxColumn - FrozenTailCount + 1)) + GetRowHeight(_mergedRanges(c1).EndColumn)
                     ElseIf _mergedRanges(c1).EndColumn > _scrollRowStart + _scrollRowCount - 1 Then
-                        bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Messages.MessageTable.Pick(newline, 1, 0)
+                        bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(newline, 1, 0)
                     ElseIf _mergedRanges(c1).EndColumn >= _scrollRowStart Then
                         bottom = ScrollableRowOffsets(_mergedRanges(c1).EndColumn - _scrollRowStart + 1) + GetRowHeight(_mergedRanges(c1).EndColumn)
-                        If bottom > Me.ClientSize.Height - _borderWidth - _bottomMargin + Messages.MessageTable.Pick(newline, 1, 0) Then
-                            bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Messages.MessageTable.Pick(newline, 1, 0)
+                        If bottom > Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(newline, 1, 0) Then
+                            bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(newline, 1, 0)
                         End If
                     Else
                         bottom = TrailingWidth + _borderWidth
                     End If
                 Else
-                    bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Messages.MessageTable.Pick(newline, 1, 0)
+                    bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(newline, 1, 0)
                     If bottom > TrailingWidth + _borderWidth Then
                         bottom = TrailingWidth + _borderWidth
                     End If
@@ -161,10 +161,10 @@ Namespace SelraVex
                     If _mergedRanges(c1).EndColumn > _layout.MaxColumn - FrozenTailCount Then
                         bottom = TrailingRowPositions(_mergedRanges(c1).EndColumn - (_layout.MaxColumn - FrozenTailCount + 1)) + GetRowHeight(_mergedRanges(c1).EndColumn)
                     Else
-                        bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Messages.MessageTable.Pick(newline, 1, 0)
+                        bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(newline, 1, 0)
                     End If
                 Else
-                    bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Messages.MessageTable.Pick(newline, 1, 0)
+                    bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(newline, 1, 0)
                 End If
                 ' Scrolling-row cells never extend below _lastVisibleRowPos.
                 If bottom > _lastVisibleRowPos Then
@@ -173,34 +173,34 @@ Namespace SelraVex
             ElseIf _currentCell.Row > _layout.MaxColumn - FrozenTailCount Then
                 ' Trailing rows are clipped to the client height, less the border and any
                 ' horizontal scroll bar, plus one pixel.
-                bottom = Me.ClientSize.Height - _borderWidth - Messages.MessageTable.Pick(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0) + 1
+                bottom = Me.ClientSize.Height - _borderWidth - Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0) + 1
             End If
             If hit.Bottom > bottom Then
                 hit.Bottom = bottom
             End If
             ' The variable bottom is reused here as the right-hand clip limit. A frozen-column
             ' cell stops at the end of the frozen band unless it is a flag-128 cell whose
-            ' RightColumn reaches into the visible scrollable columns.
+            ' EndRow reaches into the visible scrollable columns.
             If _currentCell.Column >= _layout.MinRow AndAlso _currentCell.Column < _layout.MinRow + FrozenColumnCount Then
                 If (_currentCell.Flags And 128) <> 0 Then
-                    If _mergedRanges(c1).RightColumn > FirstScrollableColumn + ScrollableColumnCount - 1 Then
-                        bottom = Me.ClientSize.Width - _borderWidth - Messages.MessageTable.Pick(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1
-                    ElseIf _mergedRanges(c1).RightColumn >= FirstScrollableColumn Then
-                        bottom = ScrollableColumnOffsets(_mergedRanges(c1).RightColumn - FirstScrollableColumn + 1) + GetColumnWidth(_mergedRanges(c1).RightColumn)
-                        If bottom > Me.ClientSize.Width - _borderWidth - Messages.MessageTable.Pick(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1 Then
-                            bottom = Me.ClientSize.Width - _borderWidth - Messages.MessageTable.Pick(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1
+                    If _mergedRanges(c1).EndRow > FirstScrollableColumn + ScrollableColumnCount - 1 Then
+                        bottom = Me.ClientSize.Width - _borderWidth - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1
+                    ElseIf _mergedRanges(c1).EndRow >= FirstScrollableColumn Then
+                        bottom = ScrollableColumnOffsets(_mergedRanges(c1).EndRow - FirstScrollableColumn + 1) + GetColumnWidth(_mergedRanges(c1).EndRow)
+                        If bottom > Me.ClientSize.Width - _borderWidth - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1 Then
+                            bottom = Me.ClientSize.Width - _borderWidth - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1
                         End If
                     Else
                         bottom = ScrollAreaStart + _borderWidth
                     End If
                 Else
-                    bottom = Me.ClientSize.Width - _borderWidth - Messages.MessageTable.Pick(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1
+                    bottom = Me.ClientSize.Width - _borderWidth - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1
                     If bottom > ScrollAreaStart + _borderWidth Then
                         bottom = ScrollAreaStart + _borderWidth
                     End If
                 End If
             ElseIf _currentCell.Column >= FirstScrollableColumn AndAlso _currentCell.Column < FirstScrollableColumn + ScrollableColumnCount Then
-                bottom = Me.ClientSize.Width - _borderWidth - Messages.MessageTable.Pick(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1
+                bottom = Me.ClientSize.Width - _borderWidth - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1
             End If
             If hit.Right > bottom Then
                 hit.Right = bottom
@@ -223,9 +223,9 @@ Namespace SelraVex
 
             ' A BoxBorder value of 0 in the low three bits falls back to the column's
             ' DefaultBorder. The result is passed to the editors as Mask.
-            BorderStyle = CByte(ColumnHeaders(_currentCell.StyleIndex).BoxBorder And 7)
+            BorderStyle = CByte(ColumnHeaders(_currentCell.StyleIndex).BoxBottom And 7)
             If BorderStyle = 0 Then
-                BorderStyle = _columnInfos(_currentCell.Column).DefaultBorder
+                BorderStyle = _columnInfos(_currentCell.Column).FormatKind
             End If
 
             ' From here on, every exit path must call ResumeLayout(False) to balance this call.
@@ -250,7 +250,7 @@ Namespace SelraVex
                     ' mean left.
                     Select Case ColumnHeaders(_currentCell.StyleIndex).BoxLeft And 3
                         Case 0
-                            Select Case _columnInfos(_currentCell.Column).StyleFlags And 3
+                            Select Case _columnInfos(_currentCell.Column).Alignment And 3
                                 Case 0, 1
                                     oEditBox.Alignment = HorizontalAlignment.Left
                                 Case 2
@@ -267,7 +267,7 @@ Namespace SelraVex
                     End Select
 
                     oEditBox.SetMaxLength(_columnInfos(_currentCell.Column).MaxLength)
-                    oEditBox.DecimalLength = _columnInfos(_currentCell.Column).DecimalLength
+                    oEditBox.DecimalLength = _columnInfos(_currentCell.Column).DecimalPlaces
 
                     oEditBox.WrapText = (ColumnHeaders(_currentCell.StyleIndex).BoxLeft And 64) <> 0
                     oEditBox.ForeColor = ColumnHeaders(_currentCell.StyleIndex).BoxBackColor
@@ -325,16 +325,16 @@ Namespace SelraVex
                         .SetEditorFont(GetCellFont(_currentCell.Row, _currentCell.Column))
                         .Mask = BorderStyle
                         .SetMaxLength(_columnInfos(_currentCell.Column).MaxLength)
-                        .DecimalLength = _columnInfos(_currentCell.Column).DecimalLength
+                        .DecimalLength = _columnInfos(_currentCell.Column).DecimalPlaces
                         .Text = ""
                         If _layout.HasCellBorder OrElse _hasInnerBorder Then
                             .SetBounds(hit.Left + 1, hit.Top + 1, hit.Right - hit.Left - 3, hit.Bottom - hit.Top - 3)
                         Else
                             .SetBounds(hit.Left, hit.Top, hit.Right - hit.Left - 1, hit.Bottom - hit.Top - 1)
                         End If
-                        ' A drop-down with Col above 0 shows ItemText instead of Formula.
+                        ' A drop-down with Col above 0 shows DisplayText instead of Formula.
                         If oCellDef.Col > 0 Then
-                            .Text = _currentCell.ItemText
+                            .Text = _currentCell.DisplayText
                         Else
                             .Text = _currentCell.Formula
                         End If
@@ -417,7 +417,7 @@ Namespace SelraVex
 
                         .Mask = BorderStyle
                         .SetMaxLength(_columnInfos(_currentCell.Column).MaxLength)
-                        .DecimalLength = _columnInfos(_currentCell.Column).DecimalLength
+                        .DecimalLength = _columnInfos(_currentCell.Column).DecimalPlaces
 
                         .Text = ""
 

@@ -54,7 +54,7 @@ Partial Public Class Grid
 			End Try
 			For i = oldColCount + 1 To _layout.MaxColumn
 				_rowInfos(i).RowHeight = -1
-				_rowInfos(i).IsVisible = True
+				_rowInfos(i).Visible = True
 				_rowInfos(i).IsSelected = False
 			Next
 			Dim u As Integer = UBound(_cellHandles, 1)
@@ -105,7 +105,7 @@ Partial Public Class Grid
 
 		Dim graph As Graphics = GetPaintSurface().CreateGraphics()
 		Me.SuspendLayout()
-		If Rendering.GridHelpers.UseThemes Then
+		If Rendering.GridHelpers.IsWindowsXPOrLater Then
 			'GCL_STYLE: adds CS_DROPSHADOW
 			If IntPtr.Size = 4 Then
 				NativeMethods.SetClassLongW(GetPaintSurface().Handle, -26, NativeMethods.GetClassLongW(GetPaintSurface().Handle, -26) Or 131072)
@@ -122,19 +122,19 @@ Partial Public Class Grid
 		End If
 		'check screen width
 		hdc = graph.GetHdc()
-		Dim hfont As Integer = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.GetFontHeight(Rendering.GridHelpers.FontSize, Messages.MessageTable.BaseHeightTwips, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.FontName)
+		Dim hfont As Integer = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
 		Dim oldfont As Integer = NativeMethods.SelectObject(hdc.ToInt32(), hfont)
 		Dim flg As Integer
 
 		If InStr(1, s, StringTable.GetString(51392)) > 0 Then
 			flg = 10240
 			NativeMethods.SetRect(spp, 0, 0, 0, 0)
-			Rendering.GridHelpers.DrawText(hdc.ToInt32(), s, -1, spp, flg Or 1024)                                                   'finds rectangle
+			Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), s, -1, spp, flg Or 1024)                                                   'finds rectangle
 		Else
 			flg = 2080
 			NativeMethods.SetRect(spp, 0, 0, 0, 0)
 			s += StringTable.GetString(51398)
-			Rendering.GridHelpers.DrawText(hdc.ToInt32(), s, -1, spp, flg Or 1024)                                                   'finds rectangle
+			Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), s, -1, spp, flg Or 1024)                                                   'finds rectangle
 		End If
 
 		w = spp.Right + 6
@@ -145,7 +145,7 @@ Partial Public Class Grid
 		If w > _maxTooltipWidth Then
 			w = _maxTooltipWidth
 			NativeMethods.SetRect(spp, 0, 0, w - 6, 0)
-			h = Rendering.GridHelpers.DrawText(hdc.ToInt32(), s, -1, spp, 76816) + 6
+			h = Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), s, -1, spp, 76816) + 6
 		End If
 		' The previous font is selected back before the new one is deleted, because a font still
 		' selected into a DC must not be deleted.
@@ -192,15 +192,15 @@ Partial Public Class Grid
 		_tooltipVisible = False
 		' Display a temporary text box showing the size in pixels and cm 
 		If isHorz Then
-			' If BaseHeightTwips is 96, then n = 192 shows as 5.08.
-			toolTipStr = Messages.MessageTable.WarningMessages(17) + StringTable.GetString(51404) + CStr(n) + Messages.MessageTable.WarningMessages(18) + StringTable.GetString(51410) + Format(CDbl(n) / CDbl(Messages.MessageTable.BaseHeightTwips) * 2.54, StringTable.GetString(51418)) + Messages.MessageTable.WarningMessages(ListTabIndex) + StringTable.GetString(51430)
+			' If PixelsPerInchY is 96, then n = 192 shows as 5.08.
+			toolTipStr = Rendering.GridHelpers.PrintStrings(17) + StringTable.GetString(51404) + CStr(n) + Rendering.GridHelpers.PrintStrings(18) + StringTable.GetString(51410) + Format(CDbl(n) / CDbl(Rendering.GridHelpers.PixelsPerInchY) * 2.54, StringTable.GetString(51418)) + Rendering.GridHelpers.PrintStrings(ListTabIndex) + StringTable.GetString(51430)
 		Else
-			toolTipStr = Messages.MessageTable.WarningMessages(16) + StringTable.GetString(51436) + CStr(n) + Messages.MessageTable.WarningMessages(18) + StringTable.GetString(51442) + Format(CDbl(n) / CDbl(Messages.MessageTable.BaseWidthTwips) * 2.54, StringTable.GetString(51450)) + Messages.MessageTable.WarningMessages(ListTabIndex) + StringTable.GetString(51462)
+			toolTipStr = Rendering.GridHelpers.PrintStrings(16) + StringTable.GetString(51436) + CStr(n) + Rendering.GridHelpers.PrintStrings(18) + StringTable.GetString(51442) + Format(CDbl(n) / CDbl(Rendering.GridHelpers.PixelsPerInchX) * 2.54, StringTable.GetString(51450)) + Rendering.GridHelpers.PrintStrings(ListTabIndex) + StringTable.GetString(51462)
 		End If
 		Me._tooltipText = toolTipStr
 
 		Me.SuspendLayout()
-		If Rendering.GridHelpers.UseThemes Then
+		If Rendering.GridHelpers.IsWindowsXPOrLater Then
 			'GCL_STYLE: adds CS_DROPSHADOW
 			If IntPtr.Size = 4 Then
 				NativeMethods.SetClassLongW(GetPaintSurface().Handle, -26, NativeMethods.GetClassLongW(GetPaintSurface().Handle, -26) Or 131072)
@@ -214,12 +214,12 @@ Partial Public Class Grid
 		End If
 		Dim graph As Graphics = GetPaintSurface().CreateGraphics()
 		Dim hdc As IntPtr = graph.GetHdc
-		Dim hfont As Integer = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.GetFontHeight(Rendering.GridHelpers.FontSize, Messages.MessageTable.BaseHeightTwips, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.FontName)
+		Dim hfont As Integer = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
 		Dim oldfont As Integer = NativeMethods.SelectObject(hdc.ToInt32(), hfont)
 		Dim flg As Integer = 3104
 		Dim spp As NativeMethods.Rect
 		NativeMethods.SetRect(spp, 0, 0, 0, 0)
-		Rendering.GridHelpers.DrawText(hdc.ToInt32(), _tooltipText, -1, spp, flg)
+		Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), _tooltipText, -1, spp, flg)
 		Dim w As Integer = spp.Right + 8
 		Dim h As Integer = spp.Bottom + 4
 		' The width is never below 120, so the box does not shrink to fit short values.
@@ -257,31 +257,31 @@ Partial Public Class Grid
 
 		' The sort state sits in the top two bits of SortFlags, 0 to 3. For example, SortFlags 133
 		' gives 133 And 192 = 128, and 128 \ 64 = 2.
-		Dim sortOrder As Byte = CByte((_columnInfos(col).SortFlags And 192) \ 64)
+		Dim sortOrder As Byte = CByte((_columnInfos(col).Alignment And 192) \ 64)
 
 		If sortOrder >= 0 AndAlso sortOrder <= 2 Then    'toggle sort order
 			Dim i As Integer
 			RaiseEvent BeforeUserSort(Me, New BeforeUserSortEventArgs(col))
-			For i = 1 To _layout.LastColumn
-				Select Case (_columnInfos(i).SortFlags And 192) \ 64
+			For i = 1 To _layout.MaxRow
+				Select Case (_columnInfos(i).Alignment And 192) \ 64
 					Case 0, 1, 2 'ok
 					Case 3 : Continue For
 					Case Else : Continue For
 				End Select
 				' And 63 keeps the low six bits, so the state goes to 0 for every column in 1 to
 				' LastColumn except those in state 3.
-				_columnInfos(i).SortFlags = CByte(_columnInfos(i).SortFlags And 63)
+				_columnInfos(i).Alignment = CByte(_columnInfos(i).Alignment And 63)
 			Next i
 			Select Case sortOrder
 				' After the clear, the column becomes state 1 (ascending) or 2 (descending), so
 				' repeated calls on a column in 1 to LastColumn toggle between the two.
 				Case 0, 2 'ascending
-					_columnInfos(col).SortFlags = CByte(_columnInfos(col).SortFlags Or 64)
+					_columnInfos(col).Alignment = CByte(_columnInfos(col).Alignment Or 64)
 					If Not SortColumn(col, SortEnum.Ascending) Then
 						RefreshLayout()
 					End If
 				Case 1 'descending
-					_columnInfos(col).SortFlags = CByte(_columnInfos(col).SortFlags Or 128)
+					_columnInfos(col).Alignment = CByte(_columnInfos(col).Alignment Or 128)
 					If Not SortColumn(col, SortEnum.Descending) Then
 						RefreshLayout()
 					End If
@@ -316,7 +316,7 @@ Partial Public Class Grid
 			If TypeOf _currencyManager.List Is IBindingList AndAlso CType(_currencyManager.List, IBindingList).SupportsSorting Then
 				' Direction 0 is ListSortDirection.Ascending and 1 is Descending. A bound list
 				' that does not support sorting is left unchanged.
-				CType(_currencyManager.List, IBindingList).ApplySort(_currencyManager.GetItemProperties()(_columnInfos(curCol).BoundFieldIndex), CType(Rendering.GridHelpers.IIfInteger(asc, 0, 1), ListSortDirection))
+				CType(_currencyManager.List, IBindingList).ApplySort(_currencyManager.GetItemProperties()(_columnInfos(curCol).FieldIndex), CType(Rendering.GridHelpers.ChooseInt(asc, 0, 1), ListSortDirection))
 				Return
 			End If
 		Else
@@ -357,8 +357,8 @@ Partial Public Class Grid
 							d(1).Add(sData, i)
 						Else
 							' IsNumeric is tested on the raw text, but the key is parsed after
-							' NonNumericChars are stripped.
-							d(0).Add(CDbl(Replace(sData, Rendering.GridHelpers.NonNumericChars, "")), i)
+							' thousands separators are stripped.
+							d(0).Add(CDbl(Replace(sData, Rendering.GridHelpers.ThousandsSeparator, "")), i)
 						End If
 				End Select
 			Next i
@@ -397,7 +397,7 @@ Partial Public Class Grid
 				If d(1) IsNot Nothing Then
 					For i = 0 To d(1).Count - 1
 						cellIdx = CInt(d(1).GetByIndex(i))
-						For k = 0 To _layout.LastColumn
+						For k = 0 To _layout.MaxRow
 							' All columns 0 to LastColumn move together with the RowInfo, so a
 							' row's cells, height, visibility and selection stay with it.
 							_cellHandles(k, targetRow) = tempAr(k, cellIdx)
@@ -410,7 +410,7 @@ Partial Public Class Grid
 				If d(0) IsNot Nothing Then
 					For i = 0 To d(0).Count - 1
 						cellIdx = CInt(d(0).GetByIndex(i))
-						For k = 0 To _layout.LastColumn
+						For k = 0 To _layout.MaxRow
 							_cellHandles(k, targetRow) = tempAr(k, cellIdx)
 						Next k
 						_rowInfos(targetRow) = tempPRows(cellIdx)
@@ -423,7 +423,7 @@ Partial Public Class Grid
 				If d(0) IsNot Nothing Then
 					For i = d(0).Count - 1 To 0 Step -1
 						cellIdx = CInt(d(0).GetByIndex(i))
-						For k = 0 To _layout.LastColumn
+						For k = 0 To _layout.MaxRow
 							_cellHandles(k, targetRow) = tempAr(k, cellIdx)
 						Next k
 						_rowInfos(targetRow) = tempPRows(cellIdx)
@@ -434,7 +434,7 @@ Partial Public Class Grid
 				If d(1) IsNot Nothing Then
 					For i = d(1).Count - 1 To 0 Step -1
 						cellIdx = CInt(d(1).GetByIndex(i))
-						For k = 0 To _layout.LastColumn
+						For k = 0 To _layout.MaxRow
 							_cellHandles(k, targetRow) = tempAr(k, cellIdx)
 						Next k
 						_rowInfos(targetRow) = tempPRows(cellIdx)

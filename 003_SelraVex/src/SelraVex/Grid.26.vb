@@ -28,9 +28,9 @@ Partial Public Class Grid
 		' Bit 16 set in the cell style's BoxLeft or in the column's Options stops keyboard
 		' editing.
 		If (ColumnHeaders(_currentCell.StyleIndex).BoxLeft And 16) <> 0 Then Exit Sub
-		If (_columnInfos(_currentCell.Column).Options And 16) <> 0 Then Exit Sub
+		If (_columnInfos(_currentCell.Column).Alignment And 16) <> 0 Then Exit Sub
 		
-		If _rowInfos(_currentCell.Row).IsReadOnly Then Exit Sub
+		If _rowInfos(_currentCell.Row).Locked Then Exit Sub
 		' Get out if we have AddItem, or Separator as current cell
 		If (_currentCell.Flags And &H20) <> 0 Then Exit Sub 'CELLHASADDITEM
 		If (_currentCell.Flags And &H40) <> 0 Then Exit Sub 'CELLHASSEPARATION
@@ -46,15 +46,15 @@ Partial Public Class Grid
 			cell_type = _columnInfos(_currentCell.Column).Kind2 'use the column cell's format, not of the row (which is always 0)
 		End If
 		' ### bug 329: support Ctrl+Space to close combobox
-		If cell_type = 2 AndAlso _layout.Selection.MinCol >= _layout.MinColumn Then
-			ScrollToCell(_layout.Selection.MinCol, _layout.Selection.MinRow)
+		If cell_type = 2 AndAlso _layout.ActiveRange.MinCol >= _layout.MinColumn Then
+			ScrollToCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
 			' For type 2 only Space is acted on; any other key just scrolls the cell into view.
 			If e.KeyCode = System.Windows.Forms.Keys.Space Then
 				ShowComboList(False)
 				Exit Sub
 			End If
 		Else
-			ScrollToCell(_layout.Selection.MinCol, _layout.Selection.MinRow)
+			ScrollToCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
 			
 			If e.KeyCode = System.Windows.Forms.Keys.F2 Then
 				' IsSuppressingRedraw is raised only around ActivateEditor and must be lowered
@@ -95,10 +95,10 @@ Partial Public Class Grid
 						' lands at that position.
 						GetCalendarEditor().Text = ""
 						If Len(GetCalendarEditor().Text) = 0 Then
-							GetCalendarEditor().SetSelectionStart(0)
-							GetCalendarEditor().SetSelectionLength(0)
+							GetCalendarEditor().SetEditorSelectionStart(0)
+							GetCalendarEditor().SetEditorSelectionLength(0)
 						Else
-							GetCalendarEditor().SetSelectionStart(Len(GetCalendarEditor().GetText()))
+							GetCalendarEditor().SetEditorSelectionStart(Len(GetCalendarEditor().GetEditorText()))
 						End If
 						' Pass the current keystroke to the control
 						NativeInterop.NativeMethods.keybd_event(CByte(e.KeyCode), 0, 0, 0)
@@ -207,9 +207,9 @@ Partial Public Class Grid
 		If ColumnSplitIndex < _layout.MinRow + FrozenColumnCount Then
 			' Distance from the column's left edge to the usable right edge. Example: width 500,
 			' scroll bar 17, border 2, column at 100 gives 381.
-			SplitterPosition = Me.ClientSize.Width - Messages.MessageTable.SelectValue(HasVerticalScroll, GetVerticalScrollBar().Width, 0) - _borderWidth - FrozenColumnPositions(ColumnSplitIndex)
+			SplitterPosition = Me.ClientSize.Width - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) - _borderWidth - FrozenColumnPositions(ColumnSplitIndex)
 		Else
-			SplitterPosition = Me.ClientSize.Width - Messages.MessageTable.SelectValue(HasVerticalScroll, GetVerticalScrollBar().Width, 0) - _borderWidth - ScrollableColumnOffsets(ColumnSplitIndex - FirstScrollableColumn + 1)
+			SplitterPosition = Me.ClientSize.Width - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) - _borderWidth - ScrollableColumnOffsets(ColumnSplitIndex - FirstScrollableColumn + 1)
 		End If
 		
 		System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.VSplit
@@ -244,7 +244,7 @@ Partial Public Class Grid
 		If RowSplitIndex < _layout.MinColumn + FrozenRowCount Then
 			' The trailing rows are taken off as well. Example: height 400, border 2, row top 50,
 			' scroll bar 17, two trailing rows of 20 gives 291.
-			SplitterPosition = Me.ClientSize.Height - _borderWidth - FrozenRowPositions(RowSplitIndex) - Messages.MessageTable.SelectValue(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
+			SplitterPosition = Me.ClientSize.Height - _borderWidth - FrozenRowPositions(RowSplitIndex) - Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
 			If FrozenTailCount > 0 Then
 				For I = _layout.MaxColumn - FrozenTailCount + 1 To _layout.MaxColumn
 					SplitterPosition = SplitterPosition - GetRowHeight(I)
@@ -252,7 +252,7 @@ Partial Public Class Grid
 			End If
 			ColumnScrollWidth = RowResizeLimit - ClipBounds.Bottom + 1
 		ElseIf RowSplitIndex <= _scrollRowStart + _scrollRowCount - 1 Then
-			SplitterPosition = Me.ClientSize.Height - _borderWidth - ScrollableRowOffsets(RowSplitIndex - _scrollRowStart + 1) - Messages.MessageTable.SelectValue(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
+			SplitterPosition = Me.ClientSize.Height - _borderWidth - ScrollableRowOffsets(RowSplitIndex - _scrollRowStart + 1) - Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
 			If FrozenTailCount > 0 Then
 				For I = _layout.MaxColumn - FrozenTailCount + 1 To _layout.MaxColumn
 					SplitterPosition = SplitterPosition - GetRowHeight(I)
@@ -364,7 +364,7 @@ Partial Public Class Grid
 		End If
 		' Removes every occurrence of the table string and upper-cases the result before the
 		' length check.
-		license = UCase(Replace(license, BsgPX2Achy0l4tmQRjp.StringTable.GetString(51468), ""))
+		license = UCase(Replace(license, StringTable.GetString(51468), ""))
 		' A longer key is cut to 25 characters; a shorter one is refused.
 		If Len(license) > 25 Then
 			license = license.Substring(0, 25)
@@ -397,11 +397,11 @@ Partial Public Class Grid
 		' ToHexString's form.
 		buffer = encoding.GetBytes(letters)
 		hash = hasher.ComputeHash(buffer)
-		If ToHexString(hash) <> BsgPX2Achy0l4tmQRjp.StringTable.GetString(51474) Then Return False
+		If ToHexString(hash) <> StringTable.GetString(51474) Then Return False
 		serial = CInt(Val(digits))
 		' The serial must lie between 10000 and 50000, both ends included.
 		If serial < 10000 Or serial > 50000 Then Return False
-		revokedHashes = New String() {BsgPX2Achy0l4tmQRjp.StringTable.GetString(51542), BsgPX2Achy0l4tmQRjp.StringTable.GetString(51610), BsgPX2Achy0l4tmQRjp.StringTable.GetString(51678), BsgPX2Achy0l4tmQRjp.StringTable.GetString(51746), BsgPX2Achy0l4tmQRjp.StringTable.GetString(51814), BsgPX2Achy0l4tmQRjp.StringTable.GetString(51882), BsgPX2Achy0l4tmQRjp.StringTable.GetString(51950), BsgPX2Achy0l4tmQRjp.StringTable.GetString(52018), BsgPX2Achy0l4tmQRjp.StringTable.GetString(52086), BsgPX2Achy0l4tmQRjp.StringTable.GetString(52154), BsgPX2Achy0l4tmQRjp.StringTable.GetString(52222), BsgPX2Achy0l4tmQRjp.StringTable.GetString(52290), BsgPX2Achy0l4tmQRjp.StringTable.GetString(52358)}
+		revokedHashes = New String() {StringTable.GetString(51542), StringTable.GetString(51610), StringTable.GetString(51678), StringTable.GetString(51746), StringTable.GetString(51814), StringTable.GetString(51882), StringTable.GetString(51950), StringTable.GetString(52018), StringTable.GetString(52086), StringTable.GetString(52154), StringTable.GetString(52222), StringTable.GetString(52290), StringTable.GetString(52358)}
 		' Revocation is checked against the hash of the normalised 25-character key, not the
 		' decoded one.
 		buffer = encoding.GetBytes(license)
@@ -441,7 +441,7 @@ Partial Public Class Grid
 		For I = 0 To UBound(bytes)
 			' Hex gives one digit for bytes below 16; taking the right two characters after the
 			' table prefix keeps each byte at a fixed width, in upper case.
-			result = result & Strings.Right(BsgPX2Achy0l4tmQRjp.StringTable.GetString(52426) & Hex(bytes(I)), 2)
+			result = result & Strings.Right(StringTable.GetString(52426) & Hex(bytes(I)), 2)
 		Next I
 		
 		Return result

@@ -94,15 +94,15 @@ Partial Public Class Grid
 		' block move up by aa. Merges overlapping the block are cut at the block.
 		For y = 0 To UBound(_mergedRanges)
 			If _mergedRanges(y).MinRow >= u And _mergedRanges(y).MinRow <= v Then
-				_cellHandles(_mergedRanges(y).MinRow, _mergedRanges(y).MinCol) = Messages.MessageTable.FreeHandle(_cellHandle, _cellHandles(_mergedRanges(y).MinRow, _mergedRanges(y).MinCol))
+				_cellHandles(_mergedRanges(y).MinRow, _mergedRanges(y).MinCol) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(_mergedRanges(y).MinRow, _mergedRanges(y).MinCol))
 				For ae = _mergedRanges(y).MinCol To _mergedRanges(y).EndColumn
-					For w = _mergedRanges(y).MinRow To _mergedRanges(y).MaxRow
+					For w = _mergedRanges(y).MinRow To _mergedRanges(y).EndRow
 						_cellHandles(w, ae) = IntPtr.Zero
 					Next w
 				Next ae
 				
 			Else
-				If _mergedRanges(y).MaxRow < u Then
+				If _mergedRanges(y).EndRow < u Then
 					ReDim Preserve o(ac)
 					o(ac) = _mergedRanges(y)
 					ac = ac + 1
@@ -113,13 +113,13 @@ Partial Public Class Grid
 							.MinCol = _mergedRanges(y).MinCol
 							.EndColumn = _mergedRanges(y).EndColumn
 							.MinRow = _mergedRanges(y).MinRow - aa
-							.MaxRow = _mergedRanges(y).MaxRow - aa
+							.EndRow = _mergedRanges(y).EndRow - aa
 						End With
 						ac = ac + 1
 					Else
 						' For example, MinRow=2, MaxRow=6, u=4 and v=8 give ag=1, which is clamped
 						' to 3, so the range is kept as 2..3.
-						ag = _mergedRanges(y).MaxRow - aa
+						ag = _mergedRanges(y).EndRow - aa
 						If ag < u - 1 Then ag = u - 1
 						If ag > _mergedRanges(y).MinRow Or (ag = _mergedRanges(y).MinRow And _mergedRanges(y).EndColumn > _mergedRanges(y).MinCol) Then
 							ReDim Preserve o(ac)
@@ -127,7 +127,7 @@ Partial Public Class Grid
 								.MinCol = _mergedRanges(y).MinCol
 								.EndColumn = _mergedRanges(y).EndColumn
 								.MinRow = _mergedRanges(y).MinRow
-								.MaxRow = ag
+								.EndRow = ag
 							End With
 							ac = ac + 1
 						Else
@@ -163,7 +163,7 @@ Partial Public Class Grid
 		For y = u To v
 			For ac = 0 To _layout.MaxColumn
 				If _cellHandles(y, ac).ToInt64 > 0 Then
-					_cellHandles(y, ac) = Messages.MessageTable.FreeHandle(_cellHandle, _cellHandles(y, ac))
+					_cellHandles(y, ac) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(y, ac))
 				End If
 			Next ac
 		Next y
@@ -196,22 +196,22 @@ Partial Public Class Grid
 			End If
 		End If
 		If _layout.ActiveRange.MinRow > _layout.MaxRow Then _layout.ActiveRange.MinRow = _layout.MaxRow
-		_layout.ActiveRange.MaxRow = _layout.ActiveRange.MinRow
+		_layout.ActiveRange.EndRow = _layout.ActiveRange.MinRow
 		_layout.ActiveRange.EndColumn = _layout.ActiveRange.MinCol
 		Call ExpandToMerges(_layout.ActiveRange)
-		_layout.SelectedRange = _layout.ActiveRange
+		_layout.SelectionRange = _layout.ActiveRange
 		If _layout.SelectionMode = 2 Then
-			_layout.SelectedRange.MinCol = _layout.MinColumn
-			_layout.SelectedRange.EndColumn = _layout.MaxColumn
+			_layout.SelectionRange.MinCol = _layout.MinColumn
+			_layout.SelectionRange.EndColumn = _layout.MaxColumn
 			_selection.MinCol = -1
 			_selection.EndColumn = -1
 			_selection.MinRow = _layout.ActiveRange.MinRow
-			_selection.MaxRow = _layout.ActiveRange.MaxRow
+			_selection.EndRow = _layout.ActiveRange.EndRow
 		End If
 		Call SetCurrentCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
 		If _layout.MinRow > _layout.MaxRow + 1 Then _layout.MinRow = _layout.MaxRow + 1
 		If FrozenColumnCount > _layout.MaxRow + 1 - _layout.MinRow Then FrozenColumnCount = _layout.MaxRow + 1 - _layout.MinRow
-		z = Me.ClientSize.Width - _borderWidth * 2 - Messages.MessageTable.SelectValue(HasVerticalScroll, GetVerticalScrollBar.Width, 0)
+		z = Me.ClientSize.Width - _borderWidth * 2 - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar.Width, 0)
 		For y = 0 To _layout.MinRow + FrozenColumnCount - 1
 			z = z - GetRowHeight(y)
 		Next y

@@ -146,7 +146,7 @@ Partial Public Class Grid
             ' every handle it covered is zeroed.
             If _mergedRanges(index).MinCol >= lowRow AndAlso _mergedRanges(index).MinCol <= highRow Then
                 'Free cell memory
-                _cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol) = Messages.MessageTable.ReleaseCell(_cellHandle, _cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol))
+                _cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol))
 
                 For rowIndex = _mergedRanges(index).MinCol To _mergedRanges(index).EndColumn
                     For colIndex = _mergedRanges(index).MinRow To _mergedRanges(index).EndRow
@@ -212,7 +212,7 @@ Partial Public Class Grid
         For index = 0 To UBound(_cellHandles, 1)
             For counter = lowRow To highRow
                 If _cellHandles(index, counter).ToInt64() > 0 Then
-                    _cellHandles(index, counter) = Messages.MessageTable.ReleaseCell(_cellHandle, _cellHandles(index, counter))
+                    _cellHandles(index, counter) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(index, counter))
                 End If
             Next
         Next
@@ -230,48 +230,48 @@ Partial Public Class Grid
         SetRangeBounds(_selection, -1, -1, -1, -1)
 
         'Shift active cell
-        If _layout.ActiveCell.MinCol >= lowRow Then
-            If _layout.ActiveCell.MinCol >= lowRow AndAlso _layout.ActiveCell.MinCol <= highRow Then
-                _layout.ActiveCell.MinCol = lowRow
+        If _layout.ActiveRange.MinCol >= lowRow Then
+            If _layout.ActiveRange.MinCol >= lowRow AndAlso _layout.ActiveRange.MinCol <= highRow Then
+                _layout.ActiveRange.MinCol = lowRow
             Else
-                _layout.ActiveCell.MinCol = _layout.ActiveCell.MinCol - deleteCount
+                _layout.ActiveRange.MinCol = _layout.ActiveRange.MinCol - deleteCount
             End If
         End If
 
-        If _layout.ActiveCell.MinCol > _layout.MaxColumn Then _layout.ActiveCell.MinCol = _layout.MaxColumn
+        If _layout.ActiveRange.MinCol > _layout.MaxColumn Then _layout.ActiveRange.MinCol = _layout.MaxColumn
 
-        _layout.ActiveCell.EndColumn = _layout.ActiveCell.MinCol
+        _layout.ActiveRange.EndColumn = _layout.ActiveRange.MinCol
 
         ' Keeps the active cell off the last row when rows can be added to a bound source.
-        If Not HasNoDataSource AndAlso CanAddRows AndAlso _layout.ActiveCell.MinCol = _layout.MaxColumn Then
-            _layout.ActiveCell.MinCol = _layout.MaxColumn - 1
+        If Not HasNoDataSource AndAlso CanAddRows AndAlso _layout.ActiveRange.MinCol = _layout.MaxColumn Then
+            _layout.ActiveRange.MinCol = _layout.MaxColumn - 1
         End If
 
-        _layout.ActiveCell.EndColumn = _layout.ActiveCell.MinCol
-        _layout.ActiveCell.EndRow = _layout.ActiveCell.MinRow
+        _layout.ActiveRange.EndColumn = _layout.ActiveRange.MinCol
+        _layout.ActiveRange.EndRow = _layout.ActiveRange.MinRow
 
-        ExpandToMerges(_layout.ActiveCell)
+        ExpandToMerges(_layout.ActiveRange)
 
-        _layout.SelectionRange = _layout.ActiveCell
+        _layout.SelectionRange = _layout.ActiveRange
 
         ' Selection mode 1 widens the selection across _layout.MinRow to _layout.MaxRow.
         If _layout.SelectionMode = 1 Then
             _layout.SelectionRange.MinRow = _layout.MinRow
             _layout.SelectionRange.EndRow = _layout.MaxRow
-            _selection.MinCol = _layout.ActiveCell.MinCol
-            _selection.EndColumn = _layout.ActiveCell.EndColumn
+            _selection.MinCol = _layout.ActiveRange.MinCol
+            _selection.EndColumn = _layout.ActiveRange.EndColumn
             _selection.MinRow = -1
             _selection.EndRow = -1
         End If
 
-        ShowCell(_layout.ActiveCell.MinCol, _layout.ActiveCell.MinRow)
+        ShowCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
 
         If _layout.MinColumn > _layout.MaxColumn + 1 Then _layout.MinColumn = _layout.MaxColumn + 1
 
         ' Frozen rows cannot outnumber the rows left after the deletion.
         If FrozenRowCount > _layout.MaxColumn + 1 - _layout.MinColumn Then FrozenRowCount = _layout.MaxColumn + 1 - _layout.MinColumn
 
-        availableHeight = Me.ClientSize.Height - _borderWidth * 2 - Messages.MessageTable.IfTrue(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
+        availableHeight = Me.ClientSize.Height - _borderWidth * 2 - Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
 
         For index = 0 To _layout.MinColumn + FrozenRowCount - 1
             availableHeight = availableHeight - GetRowHeight(index)
@@ -312,8 +312,8 @@ Partial Public Class Grid
         End If
 
         RefreshLayout()
-        SetEnteredRow(_layout.ActiveCell.MinCol)
-        SetActiveCell(_layout.ActiveCell.MinCol, _layout.ActiveCell.MinRow)
+        SetEnteredRow(_layout.ActiveRange.MinCol)
+        SetActiveCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
 
         _isEditingRow = False
 
@@ -385,15 +385,15 @@ Partial Public Class Grid
         ' Columns follow the same rules as rows, using _layout.MinRow, _layout.MaxRow, the column
         ' widths and the vertical scroll bar width.
         If targetCol >= FirstScrollableColumn AndAlso targetCol <= FirstScrollableColumn + ScrollableColumnCount - 1 Then
-            If ScrollableColumnOffsets(targetCol - FirstScrollableColumn + 1) + GetColumnWidth(targetCol) > Me.ClientSize.Width - Messages.MessageTable.IfTrue(HasVerticalScroll, GetVerticalScrollBar().Width, 0) - _borderWidth Then
+            If ScrollableColumnOffsets(targetCol - FirstScrollableColumn + 1) + GetColumnWidth(targetCol) > Me.ClientSize.Width - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) - _borderWidth Then
                 If targetCol < _layout.MaxRow Then
-                    If GetColumnWidth(targetCol) > Me.ClientSize.Width - ScrollAreaStart - Messages.MessageTable.IfTrue(HasVerticalScroll, GetVerticalScrollBar().Width, 0) - _borderWidth Then
+                    If GetColumnWidth(targetCol) > Me.ClientSize.Width - ScrollAreaStart - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) - _borderWidth Then
                         GetHorizontalScrollBar().Value = targetCol - _layout.MinRow - FrozenColumnCount
                     Else
                         position = _borderWidth
                         For colIndex = targetCol To _layout.MinRow + FrozenColumnCount Step -1
                             position = position + GetColumnWidth(colIndex)
-                            If position > Me.ClientSize.Width - ScrollAreaStart - Messages.MessageTable.IfTrue(HasVerticalScroll, GetVerticalScrollBar().Width, 0) - _borderWidth Then
+                            If position > Me.ClientSize.Width - ScrollAreaStart - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) - _borderWidth Then
                                 GetHorizontalScrollBar().Value = colIndex - _layout.MinRow - FrozenColumnCount + 1
                                 Exit For
                             End If
@@ -410,7 +410,7 @@ Partial Public Class Grid
                 position = _borderWidth
                 For colIndex = targetCol To _layout.MinRow + FrozenColumnCount Step -1
                     position = position + GetColumnWidth(colIndex)
-                    If position > Me.ClientSize.Width - ScrollAreaStart - Messages.MessageTable.IfTrue(HasVerticalScroll, GetVerticalScrollBar().Width, 0) - _borderWidth Then
+                    If position > Me.ClientSize.Width - ScrollAreaStart - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) - _borderWidth Then
                         If colIndex = targetCol Then
                             GetHorizontalScrollBar().Value = colIndex - _layout.MinRow - FrozenColumnCount
                             Exit For

@@ -42,12 +42,12 @@ Namespace SelraVex
             hdc = NativeMethods.GetDC(0)
             maxWidth = 0
             ' The format string is looked up once, since the column is fixed for the whole loop.
-            numberFormat = GetFormatString(_columnInfos(col).NumberFormat)
+            numberFormat = GetFormatString(_columnInfos(col).FormatIndex)
 
             For row = 0 To _layout.MaxColumn
                 LoadCellData(row, col, cell, False, True)
 
-                If _layout.ShowRowNumbers Then
+                If _layout.DisplayRowNumber Then
                     If col = 0 AndAlso row >= _layout.MinColumn Then
                         cell.Formula = CStr(row - _layout.MinColumn + _rowNumberOffset)
                     End If
@@ -61,7 +61,7 @@ Namespace SelraVex
                     ' and never widens the column.
                     If (cell.Flags And 128) <> 0 Then
                         mergeIndex = BinarySearchMerge(cell.Row, cell.Column)
-                        If _mergedRanges(mergeIndex).MinRow = _mergedRanges(mergeIndex).MaxRow Then
+                        If _mergedRanges(mergeIndex).MinRow = _mergedRanges(mergeIndex).EndRow Then
                             total = 0
                             ' The merge counts as visible only if GetRowHeight summed over
                             ' MinCol..EndColumn is above zero.
@@ -85,7 +85,7 @@ Namespace SelraVex
 
                     If isVisible Then
 
-                        If col = 0 AndAlso _layout.ShowRowNumbers AndAlso row >= _layout.MinColumn Then
+                        If col = 0 AndAlso _layout.DisplayRowNumber AndAlso row >= _layout.MinColumn Then
                             ' Moving row to the loop's upper bound makes this the last pass, so
                             ' the column's later rows are not measured. The widest row number is
                             ' measured instead, as a run of 9s with that number's digit count. For
@@ -94,7 +94,7 @@ Namespace SelraVex
                             row = _layout.MaxColumn
                             cellText = New String("9"c, Len(CStr(row - _layout.MinColumn + _rowNumberOffset)))
                         Else
-                            cellText = cell.FormattedText
+                            cellText = cell.DisplayText
                         End If
 
                         ' Rows before MinColumn are measured as loaded, without number or date
@@ -108,9 +108,9 @@ Namespace SelraVex
                             End If
 
                             ' An alignment of 0 in the style falls back to the column's alignment.
-                            alignment = CByte(ColumnHeaders(cell.AlignmentIndex).Alignment And 7)
+                            alignment = CByte(ColumnHeaders(cell.StyleIndex).BoxBottom And 7)
                             If alignment = 0 Then
-                                alignment = _columnInfos(col).Alignment
+                                alignment = _columnInfos(col).FormatKind
                             End If
 
                             If alignment = 6 Then
@@ -119,9 +119,9 @@ Namespace SelraVex
                                 ' that CDbl can parse the value. For example, DecimalPositions 2
                                 ' appends "00" to the string-table pattern.
                                 If Len(numberFormat) = 0 Then
-                                    If _columnInfos(col).DecimalPositions > 0 Then
+                                    If _columnInfos(col).DecimalPlaces > 0 Then
                                         If IsNumeric(cellText) Then
-                                            cellText = Format(CDbl(Replace(cellText, GridHelpers.ThousandsSeparator, "")), StringTable.GetString(27504) & New String("0"c, _columnInfos(col).DecimalPositions))
+                                            cellText = Format(CDbl(Replace(cellText, GridHelpers.ThousandsSeparator, "")), StringTable.GetString(27504) & New String("0"c, _columnInfos(col).DecimalPlaces))
                                         End If
                                     ElseIf cellText <> StringTable.GetString(27522) AndAlso IsNumeric(cellText) Then
                                         cellText = Format(CDbl(Replace(cellText, GridHelpers.ThousandsSeparator, "")), StringTable.GetString(27528))
@@ -152,9 +152,9 @@ Namespace SelraVex
                         ' other cells use ComboColumn bit 1. Weight 700 is bold and 400 is normal.
                         ' The negative height requests a character height.
                         If row = 0 OrElse col = 0 Then
-                            hFont = GridHelpers.CreateFont(-GridHelpers.GetFontHeight(_fontTable(cell.FontIndex).ComboRow, Messages.MessageTable.BaseHeightTwips, 72.0F), 0, 0, 0, GridHelpers.SelectValue(_landscapeMode, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
+                            hFont = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt(_landscapeMode, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                         Else
-                            hFont = GridHelpers.CreateFont(-GridHelpers.GetFontHeight(_fontTable(cell.FontIndex).ComboRow, Messages.MessageTable.BaseHeightTwips, 72.0F), 0, 0, 0, GridHelpers.SelectValue((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
+                            hFont = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                         End If
 
                         oldFont = NativeMethods.SelectObject(hdc, hFont)
@@ -162,8 +162,8 @@ Namespace SelraVex
                         ' With BoxRight bit 16 set, width and height swap roles. The row height
                         ' less 5 bounds the line, and the height DrawText returns, plus 5, becomes
                         ' the width. For example, a row height of 20 gives a bound of 15.
-                        If (ColumnHeaders(cell.AlignmentIndex).BoxRight And 16) <> 0 Then
-                            If (ColumnHeaders(cell.AlignmentIndex).BoxLeft And 64) <> 0 Then
+                        If (ColumnHeaders(cell.StyleIndex).BoxRight And 16) <> 0 Then
+                            If (ColumnHeaders(cell.StyleIndex).BoxLeft And 64) <> 0 Then
                                 drawFlags = 76816
                             Else
                                 drawFlags = 3104
@@ -173,15 +173,15 @@ Namespace SelraVex
                             Else
                                 NativeMethods.SetRect(rect, 0, 0, 1, 0)
                             End If
-                            textWidth = GridHelpers.DrawText(hdc, cellText, -1, rect, drawFlags) + 5
+                            textWidth = GridHelpers.DrawTextNative(hdc, cellText, -1, rect, drawFlags) + 5
 
-                        ElseIf (ColumnHeaders(cell.AlignmentIndex).BoxLeft And 64) <> 0 AndAlso (InStr(1, cellText, StringTable.GetString(27544)) > 0 OrElse InStr(1, cellText, StringTable.GetString(27550)) > 0) Then
+                        ElseIf (ColumnHeaders(cell.StyleIndex).BoxLeft And 64) <> 0 AndAlso (InStr(1, cellText, StringTable.GetString(27544)) > 0 OrElse InStr(1, cellText, StringTable.GetString(27550)) > 0) Then
                             drawFlags = 11264
                             NativeMethods.SetRect(rect, 0, 0, 0, 0)
                             ' The text is rewritten with string-table substitutions and measured
                             ' in an empty rectangle; only rect.Right is used.
                             cellText = Replace(Replace(cellText & StringTable.GetString(27556), StringTable.GetString(27562), StringTable.GetString(27568)), StringTable.GetString(27576), "")
-                            GridHelpers.DrawText(hdc, cellText, -1, rect, drawFlags)
+                            GridHelpers.DrawTextNative(hdc, cellText, -1, rect, drawFlags)
                             textWidth = rect.Right + 4
 
                         Else
@@ -190,7 +190,7 @@ Namespace SelraVex
                             ' The appended string-table text is part of what is measured, so it
                             ' widens the result.
                             cellText &= StringTable.GetString(27582)
-                            GridHelpers.DrawText(hdc, cellText, -1, rect, drawFlags)
+                            GridHelpers.DrawTextNative(hdc, cellText, -1, rect, drawFlags)
                             textWidth = rect.Right + 4
                         End If
 
@@ -249,12 +249,12 @@ Namespace SelraVex
             hdc = NativeMethods.GetDC(0)
             maxHeight = 0
 
-            For col = 0 To _layout.ColCount
+            For col = 0 To _layout.MaxRow
                 LoadCellData(row, col, cell, False, True)
 
                 ' Here row numbers count from 1 at MinColumn, and _rowNumberOffset is not applied.
                 ' This is set for column 0 even on rows before MinColumn.
-                If col = 0 AndAlso _layout.ShowRowNumbers Then
+                If col = 0 AndAlso _layout.DisplayRowNumber Then
                     cell.Formula = CStr(row - _layout.MinColumn + 1)
                 End If
 
@@ -262,11 +262,11 @@ Namespace SelraVex
                     If (cell.Flags And 128) <> 0 Then
                         mergeIndex = BinarySearchMerge(cell.Row, cell.Column)
                         ' Only merges with MinCol equal to EndColumn are measured. The value
-                        ' available sums _columnInfos(i).CellWidth over MinRow..MaxRow and is
+                        ' available sums _columnInfos(i).CellWidth over MinRow..EndRow and is
                         ' reused as the wrap width.
                         If _mergedRanges(mergeIndex).MinCol = _mergedRanges(mergeIndex).EndColumn Then
                             available = 0
-                            For i = _mergedRanges(mergeIndex).MinRow To _mergedRanges(mergeIndex).MaxRow
+                            For i = _mergedRanges(mergeIndex).MinRow To _mergedRanges(mergeIndex).EndRow
                                 available += _columnInfos(i).CellWidth
                             Next
                             If available > 0 Then
@@ -290,7 +290,7 @@ Namespace SelraVex
                     End If
 
                     If isVisible Then
-                        cellText = cell.FormattedText
+                        cellText = cell.DisplayText
 
                         ' Rows before MinColumn are measured without formatting.
                         If row >= _layout.MinColumn Then
@@ -300,20 +300,20 @@ Namespace SelraVex
                                 dataType = _columnInfos(col).Kind2
                             End If
 
-                            alignment = CByte(ColumnHeaders(cell.AlignmentIndex).Alignment And 7)
+                            alignment = CByte(ColumnHeaders(cell.StyleIndex).BoxBottom And 7)
                             If alignment = 0 Then
-                                alignment = _columnInfos(col).Alignment
+                                alignment = _columnInfos(col).FormatKind
                             End If
 
                             ' The format is looked up for each cell, because the column changes on
                             ' every pass.
-                            numberFormat = GetFormatString(_columnInfos(col).NumberFormat)
+                            numberFormat = GetFormatString(_columnInfos(col).FormatIndex)
 
                             If alignment = 6 Then
                                 If Len(numberFormat) = 0 Then
-                                    If _columnInfos(col).DecimalPositions > 0 Then
+                                    If _columnInfos(col).DecimalPlaces > 0 Then
                                         If IsNumeric(cellText) Then
-                                            cellText = Format(CDbl(Replace(cellText, GridHelpers.ThousandsSeparator, "")), StringTable.GetString(27588) & New String("0"c, _columnInfos(col).DecimalPositions))
+                                            cellText = Format(CDbl(Replace(cellText, GridHelpers.ThousandsSeparator, "")), StringTable.GetString(27588) & New String("0"c, _columnInfos(col).DecimalPlaces))
                                         End If
                                     ElseIf cellText <> StringTable.GetString(27606) AndAlso IsNumeric(cellText) Then
                                         cellText = Format(CDbl(Replace(cellText, GridHelpers.ThousandsSeparator, "")), StringTable.GetString(27612))
@@ -339,33 +339,33 @@ Namespace SelraVex
                         End If
 
                         If row = 0 OrElse col = 0 Then
-                            hFont = GridHelpers.CreateFont(-GridHelpers.GetFontHeight(_fontTable(cell.FontIndex).ComboRow, Messages.MessageTable.BaseHeightTwips, 72.0F), 0, 0, 0, GridHelpers.SelectValue(_landscapeMode, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
+                            hFont = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt(_landscapeMode, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                         Else
-                            hFont = GridHelpers.CreateFont(-GridHelpers.GetFontHeight(_fontTable(cell.FontIndex).ComboRow, Messages.MessageTable.BaseHeightTwips, 72.0F), 0, 0, 0, GridHelpers.SelectValue((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
+                            hFont = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                         End If
 
                         oldFont = NativeMethods.SelectObject(hdc, hFont)
 
                         ' With BoxRight bit 16 set, the roles swap here as well. The measured text
                         ' width, rect.Right plus 4, becomes the candidate row height.
-                        If (ColumnHeaders(cell.AlignmentIndex).BoxRight And 16) <> 0 Then
-                            If (ColumnHeaders(cell.AlignmentIndex).BoxLeft And 64) <> 0 AndAlso (InStr(1, cellText, StringTable.GetString(27628)) > 0 OrElse InStr(1, cellText, StringTable.GetString(27634)) > 0) Then
+                        If (ColumnHeaders(cell.StyleIndex).BoxRight And 16) <> 0 Then
+                            If (ColumnHeaders(cell.StyleIndex).BoxLeft And 64) <> 0 AndAlso (InStr(1, cellText, StringTable.GetString(27628)) > 0 OrElse InStr(1, cellText, StringTable.GetString(27634)) > 0) Then
                                 drawFlags = 11264
                                 NativeMethods.SetRect(rect, 0, 0, 0, 0)
                                 cellText = Replace(Replace(cellText & StringTable.GetString(27640), StringTable.GetString(27646), StringTable.GetString(27652)), StringTable.GetString(27660), "")
-                                GridHelpers.DrawText(hdc, cellText, -1, rect, drawFlags)
+                                GridHelpers.DrawTextNative(hdc, cellText, -1, rect, drawFlags)
                                 textHeight = rect.Right + 4
                             Else
                                 drawFlags = 3104
                                 NativeMethods.SetRect(rect, 0, 0, 0, 0)
                                 cellText &= StringTable.GetString(27666)
-                                GridHelpers.DrawText(hdc, cellText, -1, rect, drawFlags)
+                                GridHelpers.DrawTextNative(hdc, cellText, -1, rect, drawFlags)
                                 textHeight = rect.Right + 4
                             End If
                         Else
                             ' Only BoxLeft bit 64 changes the flags; the bound below is the same
                             ' either way.
-                            If (ColumnHeaders(cell.AlignmentIndex).BoxLeft And 64) <> 0 Then
+                            If (ColumnHeaders(cell.StyleIndex).BoxLeft And 64) <> 0 Then
                                 drawFlags = 76816
                             Else
                                 drawFlags = 3104
@@ -378,7 +378,7 @@ Namespace SelraVex
                             Else
                                 NativeMethods.SetRect(rect, 0, 0, 1, 0)
                             End If
-                            textHeight = GridHelpers.DrawText(hdc, cellText, -1, rect, drawFlags) + 5
+                            textHeight = GridHelpers.DrawTextNative(hdc, cellText, -1, rect, drawFlags) + 5
                         End If
 
                         NativeMethods.SelectObject(hdc, oldFont)

@@ -56,9 +56,9 @@ Namespace SelraVex
                         _rowInfos(i) = _rowInfos(i - 1)
                     Next
                     _rowInfos(toRow) = rowInfo
-                    ' Cols is inclusive, so every column from 0 through _layout.Cols moves with
+                    ' Cols is inclusive, so every column from 0 through _layout.MaxRow moves with
                     ' the row.
-                    For col = 0 To _layout.Cols
+                    For col = 0 To _layout.MaxRow
                         handle = CInt(_cellHandles(col, fromRow))
                         For i = fromRow To toRow + 1 Step -1
                             _cellHandles(col, i) = _cellHandles(col, i - 1)
@@ -107,7 +107,7 @@ Namespace SelraVex
                         _rowInfos(i) = _rowInfos(i + 1)
                     Next
                     _rowInfos(toRow - 1) = rowInfo
-                    For col = 0 To _layout.Cols
+                    For col = 0 To _layout.MaxRow
                         handle = CInt(_cellHandles(col, fromRow))
                         For i = fromRow To toRow - 2
                             _cellHandles(col, i) = _cellHandles(col, i + 1)
@@ -132,8 +132,8 @@ Namespace SelraVex
             Dim row As Integer
             ' The paste starts at the smaller end of each selection range, whichever way the
             ' selection was dragged.
-            Dim col As Integer = Messages.MessageTable.Pick((_layout.SelectionRange.MinCol < _layout.SelectionRange.EndColumn), _layout.SelectionRange.MinCol, _layout.SelectionRange.EndColumn)
-            row = Messages.MessageTable.Pick((_layout.SelectionRange.MinRow < _layout.SelectionRange.EndRow), _layout.SelectionRange.MinRow, _layout.SelectionRange.EndRow)
+            Dim col As Integer = Rendering.GridHelpers.ChooseInt((_layout.SelectionRange.MinCol < _layout.SelectionRange.EndColumn), _layout.SelectionRange.MinCol, _layout.SelectionRange.EndColumn)
+            row = Rendering.GridHelpers.ChooseInt((_layout.SelectionRange.MinRow < _layout.SelectionRange.EndRow), _layout.SelectionRange.MinRow, _layout.SelectionRange.EndRow)
             PasteFromClipboard(col, row, True)
         End Function
 

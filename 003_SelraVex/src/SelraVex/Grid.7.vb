@@ -57,7 +57,7 @@ Partial Public Class Grid
             End If
         End If
 
-        If Messages.MessageTable.UseUnicodeText Then
+        If Rendering.GridHelpers.IsWindows Then
 
             clipText = CStr(System.Windows.Forms.Clipboard.GetDataObject().GetData(DataFormats.UnicodeText))
         Else
@@ -87,9 +87,9 @@ Partial Public Class Grid
                     If lastRow > _layout.MaxColumn OrElse lastCol > _layout.MaxRow Then
                         NativeInterop.NativeMethods.CloseClipboard()
                         If _showMessages Then
-                            MsgBox(Messages.MessageTable.WarningMessages(4), MsgBoxStyle.Exclamation)
+                            MsgBox(Rendering.GridHelpers.PrintStrings(4), MsgBoxStyle.Exclamation)
                         End If
-                        lastMessage = Messages.MessageTable.WarningMessages(4)
+                        lastMessage = Rendering.GridHelpers.PrintStrings(4)
                         Return False
                     End If
 
@@ -99,7 +99,7 @@ Partial Public Class Grid
 
                     If Not blocked Then
                         For c = iCol To lastCol
-                            If (_columnInfos(c).Flags And 16) <> 0 Then
+                            If (_columnInfos(c).Alignment And 16) <> 0 Then
                                 blocked = True
                                 Exit For
                             End If
@@ -132,9 +132,9 @@ Partial Public Class Grid
                     If blocked Then
                         NativeInterop.NativeMethods.CloseClipboard()
                         If _showMessages Then
-                            MsgBox(Messages.MessageTable.WarningMessages(5), MsgBoxStyle.Exclamation)
+                            MsgBox(Rendering.GridHelpers.PrintStrings(5), MsgBoxStyle.Exclamation)
                         End If
-                        lastMessage = Messages.MessageTable.WarningMessages(5)
+                        lastMessage = Rendering.GridHelpers.PrintStrings(5)
                         Return False
                     End If
 
@@ -218,7 +218,7 @@ Partial Public Class Grid
                             If (cell.Flags And 32) <> 0 Then
                                 RemoveChart(r, c)
                             ElseIf (cell.Flags And 64) <> 0 Then
-                                SetCellText(r, c, "")
+                                SetCellImage(r, c, "")
                             End If
                         Next c
                     Next r
@@ -257,9 +257,9 @@ Partial Public Class Grid
                             cell.StyleIndex = GetStyleIndex(boxStyle)
 
                             cell.Flags = clipCells(index).Flags
-                            cell.Alignment = clipCells(index).Alignment
+                            cell.BarcodeType = clipCells(index).Alignment
 
-                            cell.Format = Replace(CStr(formats(index)), StringTable.GetString(27698), StringTable.GetString(27704), 1, -1, CompareMethod.Binary)
+                            cell.Comment = Replace(CStr(formats(index)), StringTable.GetString(27698), StringTable.GetString(27704), 1, -1, CompareMethod.Binary)
                             If UBound(lines) >= 0 Then
                                 If UBound(fields) >= 0 Then
                                     cell.Formula = Replace(CStr(fields(c - iCol)), StringTable.GetString(27710), StringTable.GetString(27716), 1, -1, CompareMethod.Binary)
@@ -386,8 +386,8 @@ Partial Public Class Grid
 
                 If blnSelect Then
                     Range(iRow, iCol, lastRow, lastCol).SelectCells()
-                ElseIf iRow <= _layout.Selection.EndColumn AndAlso iCol <= _layout.Selection.EndRow AndAlso lastRow >= _layout.Selection.MinCol AndAlso lastCol >= _layout.Selection.MinRow Then
-                    Range(_layout.Selection.MinCol, _layout.Selection.MinRow, _layout.Selection.EndColumn, _layout.Selection.EndRow).SelectCells()
+                ElseIf iRow <= _layout.SelectionRange.EndColumn AndAlso iCol <= _layout.SelectionRange.EndRow AndAlso lastRow >= _layout.SelectionRange.MinCol AndAlso lastCol >= _layout.SelectionRange.MinRow Then
+                    Range(_layout.SelectionRange.MinCol, _layout.SelectionRange.MinRow, _layout.SelectionRange.EndColumn, _layout.SelectionRange.EndRow).SelectCells()
                 End If
 
                 _isInitialized = oldInitialized
@@ -443,7 +443,7 @@ Partial Public Class Grid
 
         If Not blocked Then
             For c = pasteRange.MinRow To pasteRange.EndRow
-                If (_columnInfos(c).Flags And 16) <> 0 Then
+                If (_columnInfos(c).Alignment And 16) <> 0 Then
                     blocked = True
                     Exit For
                 End If
@@ -475,9 +475,9 @@ Partial Public Class Grid
 
         If blocked Then
             If _showMessages Then
-                MsgBox(Messages.MessageTable.WarningMessages(5), MsgBoxStyle.Exclamation)
+                MsgBox(Rendering.GridHelpers.PrintStrings(5), MsgBoxStyle.Exclamation)
             End If
-            lastMessage = Messages.MessageTable.WarningMessages(5)
+            lastMessage = Rendering.GridHelpers.PrintStrings(5)
             Exit Function
         End If
 
@@ -509,13 +509,13 @@ Partial Public Class Grid
 
         If blnSelect Then
             Range(pasteRange.MinCol, pasteRange.MinRow, pasteRange.EndColumn, pasteRange.EndRow).SelectCells()
-            SetRange(_layout.CurrentRange, pasteRange.MinCol, pasteRange.MinRow, pasteRange.MinCol, pasteRange.MinRow)
-        ElseIf _layout.Selection.MinCol <> 0 OrElse _layout.Selection.MinRow <> 0 OrElse _layout.Selection.EndColumn <> 0 OrElse _layout.Selection.EndRow <> 0 Then
-            Range(_layout.Selection.MinCol, _layout.Selection.MinRow, _layout.Selection.EndColumn, _layout.Selection.EndRow).SelectCells()
-            SetRange(_layout.CurrentRange, _layout.Selection.MinCol, _layout.Selection.MinRow, _layout.Selection.MinCol, _layout.Selection.MinRow)
+            SetRange(_layout.ActiveRange, pasteRange.MinCol, pasteRange.MinRow, pasteRange.MinCol, pasteRange.MinRow)
+        ElseIf _layout.SelectionRange.MinCol <> 0 OrElse _layout.SelectionRange.MinRow <> 0 OrElse _layout.SelectionRange.EndColumn <> 0 OrElse _layout.SelectionRange.EndRow <> 0 Then
+            Range(_layout.SelectionRange.MinCol, _layout.SelectionRange.MinRow, _layout.SelectionRange.EndColumn, _layout.SelectionRange.EndRow).SelectCells()
+            SetRange(_layout.ActiveRange, _layout.SelectionRange.MinCol, _layout.SelectionRange.MinRow, _layout.SelectionRange.MinCol, _layout.SelectionRange.MinRow)
         End If
 
-        ExpandToMerges(_layout.CurrentRange)
+        ExpandToMerges(_layout.ActiveRange)
 
         _isInitialized = oldInitialized
 

@@ -97,14 +97,14 @@ Namespace SelraVex
                         Case 3, 7, 8
                             ' The calendar editor keeps its caret position rather than moving the
                             ' caret to the end of the text.
-                            cellText = GetCalendarEditor().GetText()
-                            selectionStart = GetCalendarEditor().GetSelectionStart()
+                            cellText = GetCalendarEditor().GetEditorText()
+                            selectionStart = GetCalendarEditor().GetEditorSelectionStart()
                             _isRefreshingRows = True
                             ResizeRows(Rows + 1)
                             ActivateEditor()
                             _isRefreshingRows = False
-                            GetCalendarEditor().SetText(cellText)
-                            GetCalendarEditor().SetSelectionStart(selectionStart)
+                            GetCalendarEditor().SetEditorText(cellText)
+                            GetCalendarEditor().SetEditorSelectionStart(selectionStart)
                         Case 4
                             cellText = GetRowModel().Text
                             _isRefreshingRows = True
@@ -177,7 +177,7 @@ Namespace SelraVex
                                 End If
                             End Try
                         End If
-                    ElseIf newRow = _layout.MaxColumn AndAlso CanAddRows AndAlso Not _layout.IsReadOnly AndAlso Not _rowInfos(_layout.MaxColumn).IsLocked Then
+                    ElseIf newRow = _layout.MaxColumn AndAlso CanAddRows AndAlso Not _layout.IsReadOnly AndAlso Not _rowInfos(_layout.MaxColumn).Locked Then
                         ' Entering the row at _layout.MaxColumn while adding is allowed starts a
                         ' new item. _isAddingRow marks the time spent inside AddNew.
                         _isAddingRow = True
@@ -188,7 +188,7 @@ Namespace SelraVex
                             ' rows go back to Count + MinColumn plus one row for adding.
                             If _currencyManager.Count <= oldCount Then
                                 _currencyManager.CancelCurrentEdit()
-                                ResizeRows(_currencyManager.Count + _layout.MinColumn + Messages.MessageTable.IfInt(CanAddRows, 1, 0))
+                                ResizeRows(_currencyManager.Count + _layout.MinColumn + Rendering.GridHelpers.ChooseInt(CanAddRows, 1, 0))
                             End If
                         Catch ex As Exception
                             ' If Count did not change, the grid goes back to the same layout as a
@@ -197,7 +197,7 @@ Namespace SelraVex
                             If oldCount = _currencyManager.Count Then
                                 _currencyManager.CancelCurrentEdit()
                                 _currencyManager.Refresh()
-                                ResizeRows(_currencyManager.Count + _layout.MinColumn + Messages.MessageTable.IfInt(CanAddRows, 1, 0))
+                                ResizeRows(_currencyManager.Count + _layout.MinColumn + Rendering.GridHelpers.ChooseInt(CanAddRows, 1, 0))
                             Else
                                 _currencyManager.Position = newRow - _layout.MinColumn
                                 ResizeRows(_currencyManager.Count + _layout.MinColumn)
@@ -309,7 +309,7 @@ Namespace SelraVex
                 ' Any merged range overlapping the block cancels the whole sort, so merged cells
                 ' are never split.
                 For i = 0 To UBound(_mergedRanges, 1)
-                    If _mergedRanges(i).EndColumn >= row1 AndAlso _mergedRanges(i).MinCol <= row2 AndAlso _mergedRanges(i).MaxRow >= col1 AndAlso _mergedRanges(i).MinRow <= col2 Then
+                    If _mergedRanges(i).EndColumn >= row1 AndAlso _mergedRanges(i).MinCol <= row2 AndAlso _mergedRanges(i).EndRow >= col1 AndAlso _mergedRanges(i).MinRow <= col2 Then
                         Return
                     End If
                 Next
@@ -348,7 +348,7 @@ Namespace SelraVex
                             Else
                                 ' The group separator is removed before conversion. With "," as
                                 ' the separator, "1,234.5" becomes 1234.5.
-                                lists(0).Add(CDbl(Replace(cellText, Messages.MessageTable.GroupSeparator, "")), i)
+                                lists(0).Add(CDbl(Replace(cellText, Rendering.GridHelpers.ThousandsSeparator, "")), i)
                             End If
                     End Select
                 Next
@@ -364,14 +364,14 @@ Namespace SelraVex
                             currentKey = CStr(lists(i).GetKey(j))
                             If currentKey <> previousKey Then
                                 If j > groupStart + 1 Then
-                                    ReverseSortedRange(lists(i), groupStart, j - 1, Messages.MessageTable.IfBool(order = SortEnum.Ascending, True, False))
+                                    ReverseSortedRange(lists(i), groupStart, j - 1, Rendering.GridHelpers.ChooseBool(order = SortEnum.Ascending, True, False))
                                 End If
                                 groupStart = j
                                 previousKey = currentKey
                             End If
                         Next
                         If j > groupStart + 1 Then
-                            ReverseSortedRange(lists(i), groupStart, j - 1, Messages.MessageTable.IfBool(order = SortEnum.Ascending, True, False))
+                            ReverseSortedRange(lists(i), groupStart, j - 1, Rendering.GridHelpers.ChooseBool(order = SortEnum.Ascending, True, False))
                         End If
                     End If
                 Next
@@ -494,25 +494,25 @@ Namespace SelraVex
             If targetRow >= _layout.MinColumn AndAlso targetCol >= _layout.MinRow Then
                 If _layout.SelectionMode = 1 Then
                     _layout.SelectionRange.MinRow = _layout.MinRow
-                    _layout.SelectionRange.MaxRow = _layout.MaxRow
+                    _layout.SelectionRange.EndRow = _layout.MaxRow
                     _selection.MinCol = _layout.ActiveRange.MinCol
                     _selection.EndColumn = _layout.ActiveRange.EndColumn
                     _selection.MinRow = -1
-                    _selection.MaxRow = -1
+                    _selection.EndRow = -1
                 ElseIf _layout.SelectionMode = 2 Then
                     _layout.SelectionRange.MinCol = _layout.MinColumn
                     _layout.SelectionRange.EndColumn = _layout.MaxColumn
                     _selection.MinCol = -1
                     _selection.EndColumn = -1
                     _selection.MinRow = _layout.ActiveRange.MinRow
-                    _selection.MaxRow = _layout.ActiveRange.MaxRow
+                    _selection.EndRow = _layout.ActiveRange.EndRow
                 End If
             Else
                 ' A target in a header area clears every bound of _selection.
                 _selection.MinCol = -1
                 _selection.EndColumn = -1
                 _selection.MinRow = -1
-                _selection.MaxRow = -1
+                _selection.EndRow = -1
             End If
             ' The current cell is the first cell of the active range after merges are applied, so
             ' moving inside a merged area lands on its first cell.
@@ -539,7 +539,7 @@ Namespace SelraVex
             activeRange.MinCol = cellRow
             activeRange.EndColumn = cellRow
             activeRange.MinRow = cellCol
-            activeRange.MaxRow = cellCol
+            activeRange.EndRow = cellCol
             ExpandToMerges(activeRange)
             startRow = row1
             startCol = col1
@@ -588,7 +588,7 @@ Namespace SelraVex
                 _selection.MinCol = 0
                 _selection.EndColumn = _layout.MaxColumn
                 _selection.MinRow = 0
-                _selection.MaxRow = _layout.MaxRow
+                _selection.EndRow = _layout.MaxRow
             Else
                 ' When the row is in the header area or selection mode is 2, the selection spans
                 ' MinColumn to MaxColumn. Without multi-select the other bound shrinks to the
@@ -600,9 +600,9 @@ Namespace SelraVex
                     _selection.EndColumn = -1
                     _selection.MinRow = startCol
                     If _isMultiSelect Then
-                        _selection.MaxRow = endCol
+                        _selection.EndRow = endCol
                     Else
-                        _selection.MaxRow = startCol
+                        _selection.EndRow = startCol
                     End If
                 ElseIf Not _isMultiSelect Then
                     endRow = startRow
@@ -617,7 +617,7 @@ Namespace SelraVex
                         _selection.EndColumn = startRow
                     End If
                     _selection.MinRow = -1
-                    _selection.MaxRow = -1
+                    _selection.EndRow = -1
                 ElseIf Not _isMultiSelect Then
                     endCol = startCol
                 End If
@@ -635,7 +635,7 @@ Namespace SelraVex
             RefreshView(True)
             ' The editor opens only when no drag-select is under way and the selection equals the
             ' active cell.
-            If Not _layout.IsSelecting AndAlso _layout.ActiveRange.MinCol = _layout.SelectionRange.MinCol AndAlso _layout.ActiveRange.EndColumn = _layout.SelectionRange.EndColumn AndAlso _layout.ActiveRange.MinRow = _layout.SelectionRange.MinRow AndAlso _layout.ActiveRange.MaxRow = _layout.SelectionRange.MaxRow Then
+            If Not _layout.IsSelecting AndAlso _layout.ActiveRange.MinCol = _layout.SelectionRange.MinCol AndAlso _layout.ActiveRange.EndColumn = _layout.SelectionRange.EndColumn AndAlso _layout.ActiveRange.MinRow = _layout.SelectionRange.MinRow AndAlso _layout.ActiveRange.EndRow = _layout.SelectionRange.EndRow Then
                 ActivateEditor()
             End If
             ' EnterRow is raised before RowColChange and before the data source position is moved.

@@ -44,27 +44,39 @@ Namespace SelraVex
 		<SuppressUnmanagedCodeSecurity>
 		Private Shared Sub RtlMoveMemory(ByVal destination() As Int16, ByVal source As IntPtr, ByVal length As Integer)
 		End Sub
+		<DllImport("kernel32", EntryPoint:="RtlMoveMemory", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)>
+		<SuppressUnmanagedCodeSecurity>
+		Private Shared Sub RtlMoveMemory(ByVal destination As IntPtr, ByRef source As Byte, ByVal length As Integer)
+		End Sub
+		<DllImport("kernel32", EntryPoint:="RtlMoveMemory", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)>
+		<SuppressUnmanagedCodeSecurity>
+		Private Shared Sub RtlMoveMemory(ByVal destination As IntPtr, ByVal source() As Byte, ByVal length As Integer)
+		End Sub
+		<DllImport("kernel32", EntryPoint:="RtlMoveMemory", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)>
+		<SuppressUnmanagedCodeSecurity>
+		Private Shared Sub RtlMoveMemory(ByVal destination As IntPtr, ByRef source As Int16, ByVal length As Integer)
+		End Sub
 
 		Private Sub ReleaseNativeHandles()
 			Try
-				If Not GridHelpers.PrimaryHandle.Equals(IntPtr.Zero) Then
-					NativeMethods.FreeHandle(GridHelpers.PrimaryHandle)
+				If Not GridHelpers.CachedBitmapHandle.Equals(IntPtr.Zero) Then
+					NativeMethods.CloseThemeData(GridHelpers.CachedBitmapHandle)
 				End If
-				If Not GridHelpers.ZeroHandle.Equals(IntPtr.Zero) Then
-					NativeMethods.FreeHandle(GridHelpers.ZeroHandle)
+				If Not GridHelpers.CachedDeviceHandle.Equals(IntPtr.Zero) Then
+					NativeMethods.CloseThemeData(GridHelpers.CachedDeviceHandle)
 				End If
-				If Not GridHelpers.SecondaryHandle.Equals(IntPtr.Zero) Then
-					NativeMethods.FreeHandle(GridHelpers.SecondaryHandle)
+				If Not GridHelpers.CachedFontHandle.Equals(IntPtr.Zero) Then
+					NativeMethods.CloseThemeData(GridHelpers.CachedFontHandle)
 				End If
-				If Not GridHelpers.TertiaryHandle.Equals(IntPtr.Zero) Then
-					NativeMethods.FreeHandle(GridHelpers.TertiaryHandle)
+				If Not GridHelpers.CachedBrushHandle.Equals(IntPtr.Zero) Then
+					NativeMethods.CloseThemeData(GridHelpers.CachedBrushHandle)
 				End If
 			Catch ex As Exception
 			End Try
 		End Sub
 
 		''' <summary>
-		''' Drops style and box-style entries that no cell references and renumbers the rest, so
+		''' Drops font and style entries that no cell references and renumbers the rest, so
 		''' each cell's stored indices stay valid. Entry 0 is always kept.
 		''' </summary>
 		Private Sub RemoveHiddenCells()
@@ -85,13 +97,13 @@ Namespace SelraVex
 
 			'mark all used style entries
 			For i = 0 To _layout.MaxColumn
-				For StartColumn = 0 To _layout.LastColumn
+				For StartColumn = 0 To _layout.MaxRow
 					' Only cells with a positive handle own native data; the others have no
 					' indices to count or rewrite.
 					If _cellHandles(StartColumn, i).ToInt64 > 0 Then
 						LoadCellData(i, StartColumn, celli, True, True)
-						UsedColumn(celli.StyleIndex) = True
-						UsedRow(celli.BoxStyleIndex) = True
+						UsedColumn(celli.FontIndex) = True
+						UsedRow(celli.StyleIndex) = True
 					End If
 				Next
 			Next
@@ -117,11 +129,11 @@ Namespace SelraVex
 			Next
 
 			For i = 0 To _layout.MaxColumn
-				For StartColumn = 0 To _layout.LastColumn
+				For StartColumn = 0 To _layout.MaxRow
 					If _cellHandles(StartColumn, i).ToInt64 > 0 Then
 						lpPtr = _cellHandles(StartColumn, i)
 						' The first 4 bytes of each cell's block are two Int16 values: the
-						' box-style index, then the style index. The 4 is a byte count.
+						' style index, then the font index. The 4 is a byte count.
 						RtlMoveMemory(ColumnSwitch, lpPtr, 4)
 						ColumnSwitch(0) = NewRowIndex(ColumnSwitch(0))
 						ColumnSwitch(1) = NewColumnIndex(ColumnSwitch(1))
@@ -187,21 +199,21 @@ Namespace SelraVex
 				Exit Sub
 			End If
 
-			If _layout.LastColumn < _layout.MinRow OrElse _layout.MaxColumn < _layout.MinColumn Then
+			If _layout.MaxRow < _layout.MinRow OrElse _layout.MaxColumn < _layout.MinColumn Then
 				NativeMethods.SetRect(_highlightRange, -2, -2, -2, -2)
 				Exit Sub
 			End If
 
-			If _layout.Selection.MinCol < _layout.Selection.EndColumn Then
-				LeftCol = _layout.Selection.MinCol : RightCol = _layout.Selection.EndColumn
+			If _layout.SelectionRange.MinCol < _layout.SelectionRange.EndColumn Then
+				LeftCol = _layout.SelectionRange.MinCol : RightCol = _layout.SelectionRange.EndColumn
 			Else
-				LeftCol = _layout.Selection.EndColumn : RightCol = _layout.Selection.MinCol
+				LeftCol = _layout.SelectionRange.EndColumn : RightCol = _layout.SelectionRange.MinCol
 			End If
 
-			If _layout.Selection.MinRow < _layout.Selection.EndRow Then
-				TopRow = _layout.Selection.MinRow : BottomRow = _layout.Selection.EndRow
+			If _layout.SelectionRange.MinRow < _layout.SelectionRange.EndRow Then
+				TopRow = _layout.SelectionRange.MinRow : BottomRow = _layout.SelectionRange.EndRow
 			Else
-				TopRow = _layout.Selection.EndRow : BottomRow = _layout.Selection.MinRow
+				TopRow = _layout.SelectionRange.EndRow : BottomRow = _layout.SelectionRange.MinRow
 			End If
 
 			If RightCol < _layout.MinColumn OrElse BottomRow < _layout.MinRow Then
@@ -288,13 +300,13 @@ Namespace SelraVex
 				Row2 = ScrollableRowOffsets(RightCol - _scrollRowStart + 1) + GetColumnHeight(RightCol) - 1
 				' The bottom edge is clamped so it never overlaps the trailing rows and scrollbar
 				' held in _bottomMargin.
-				If (Row2 > Me.ClientSize.Height - _borderWidth - GridHelpers.SelectValue(FrozenTailCount = 0, -1, _bottomMargin) - 1) Then
-					Row2 = Me.ClientSize.Height - _borderWidth - GridHelpers.SelectValue(FrozenTailCount = 0, -1, _bottomMargin) - 1
+				If (Row2 > Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1) Then
+					Row2 = Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1
 				End If
 			ElseIf RightCol > _layout.MaxColumn - FrozenTailCount Then
 				Row2 = TrailingRowPositions(RightCol - (_layout.MaxColumn - FrozenTailCount + 1)) + GetColumnHeight(RightCol) - 1
 			Else
-				Row2 = Me.ClientSize.Height - _borderWidth - GridHelpers.SelectValue(FrozenTailCount = 0, -1, _bottomMargin) - 1
+				Row2 = Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1
 				_hasBottomBorder = False
 			End If
 
@@ -355,7 +367,7 @@ Namespace SelraVex
 			ScrollAreaStart = TmpSum * Sign(_hiddenRowCount) 'On-screen Left coordinate for the first non-prefix column
 			_totalWidth = ScrollAreaStart + _borderWidth
 
-			TmpSum = GridHelpers.SelectValue(HasHorizontalScroll, GetScrollBarSize().Height, 0)
+			TmpSum = GridHelpers.ChooseInt(HasHorizontalScroll, GetScrollBarSize().Height, 0)
 
 			If FrozenTailCount > 0 Then
 				For i = _layout.MaxColumn - FrozenTailCount + 1 To _layout.MaxColumn
@@ -391,7 +403,7 @@ Namespace SelraVex
 			End If
 
 			If FrozenTailCount > 0 Then
-				TmpSum = GridHelpers.SelectValue(HasHorizontalScroll, GetScrollBarSize().Height, 0)
+				TmpSum = GridHelpers.ChooseInt(HasHorizontalScroll, GetScrollBarSize().Height, 0)
 				' Trailing rows are stacked upward from the scrollbar. Example: height 300, border
 				' 1, scrollbar 17, two rows of 20. The last row gets 300-1-37=262 and the one
 				' above it gets 242.
@@ -399,13 +411,13 @@ Namespace SelraVex
 					TmpSum += GetColumnHeight(_layout.MaxColumn - (FrozenTailCount - i))
 					TrailingRowPositions(i - 1) = Me.ClientSize.Height - _borderWidth - TmpSum
 				Next i
-				_totalHeight = Me.ClientSize.Height - _borderWidth - GridHelpers.SelectValue(HasHorizontalScroll, GetScrollBarSize().Height, 0)
+				_totalHeight = Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(HasHorizontalScroll, GetScrollBarSize().Height, 0)
 			End If
 
 			'Calculate on-screen Left coordinates of the scrollable columns
 			TmpSum = ScrollAreaStart
 			ScrollableColumnCount = 0
-			For i = FirstScrollableColumn To _layout.LastColumn * Sign(_hiddenRowCount)
+			For i = FirstScrollableColumn To _layout.MaxRow * Sign(_hiddenRowCount)
 				ScrollableColumnCount = i - FirstScrollableColumn + 1
 				ReDim Preserve ScrollableColumnOffsets(ScrollableColumnCount)
 				ScrollableColumnOffsets(ScrollableColumnCount) = TmpSum + _borderWidth

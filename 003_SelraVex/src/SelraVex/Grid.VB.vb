@@ -60,7 +60,7 @@ Partial Public Class Grid
 					RaiseEvent MaskError(Me, New MaskErrorEventArgs(_currentCell.Row, _currentCell.Column))
 					Return ""
 				End If
-			' Accepts a sign, digits and the separator from GridHelpers.Pattern. Anything else
+			' Accepts a sign, digits and the separator from GridHelpers.DecimalSeparator. Anything else
 			' returns "" without raising MaskError.
 			Case 6
 				Select Case ch
@@ -71,7 +71,7 @@ Partial Public Class Grid
 					Case "０"c To "９"c
 						converted = Chr(Asc(ch) + 23680)
 						Return converted.ToString()
-					Case CChar(GridHelpers.Pattern)
+					Case CChar(GridHelpers.DecimalSeparator)
 						' The separator is accepted only when the column allows decimals.
 						If decimalPlaces > 0 Then
 							Return CStr(ch)
@@ -88,7 +88,7 @@ Partial Public Class Grid
 	Private Function IsColumnSelectable(ByVal col As Integer, ByVal checkLocked As Boolean) As Boolean
 		' Selectable means visible with a positive width. When checkLocked is set, option bit 32
 		' must also be clear.
-		IsColumnSelectable = (_columnInfos(col).Visible AndAlso (_columnInfos(col).CellWidth > 0) AndAlso (Not checkLocked OrElse (_columnInfos(col).Options And 32) = 0))
+		IsColumnSelectable = (_columnInfos(col).Visible AndAlso (_columnInfos(col).CellWidth > 0) AndAlso (Not checkLocked OrElse (_columnInfos(col).Alignment And 32) = 0))
 	End Function
 
 	Private Function FindColumnHeader(ByVal col As Integer) As ComboEditor

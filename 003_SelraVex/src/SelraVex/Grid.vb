@@ -194,13 +194,13 @@ Partial Public Class Grid
         GetColumnModel().SetShowDropDownButton(0)
         GetColumnModel().Size = New System.Drawing.Size(40, 13)
         GetColumnModel().TabIndex = 19
-        GetColumnModel().SetText("")
+        GetColumnModel().Text = ""
         GetColumnModel().Visible = False
         '
         'RowModel
         '
         GetRowModel().BackColor = System.Drawing.SystemColors.Window
-        GetRowModel().SetEditorBackColor(System.Drawing.SystemColors.Window)
+        GetRowModel().SetBackColor(System.Drawing.SystemColors.Window)
         GetRowModel().Cursor = System.Windows.Forms.Cursors.IBeam
         GetRowModel().DecimalLength = 0
         GetRowModel().EnableTabKey = True
@@ -208,7 +208,7 @@ Partial Public Class Grid
         GetRowModel().Location = New System.Drawing.Point(14, 36)
         GetRowModel().Mask = 0
         GetRowModel().SetMaxLength(32767)
-        GetRowModel().Name = TextResources.StringTable.GetString(22168)
+        GetRowModel().Name = StringTable.GetString(22168)
         GetRowModel().SetSelectionLength(0)
         GetRowModel().SetSelectionStart(0)
         GetRowModel().Size = New System.Drawing.Size(40, 13)

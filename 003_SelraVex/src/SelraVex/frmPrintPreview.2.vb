@@ -28,90 +28,90 @@ Partial Public Class frmPrintPreview
             Case System.Windows.Forms.Keys.Escape
                 Me.Close()
             Case System.Windows.Forms.Keys.Prior
-                Dim ScrollerH As Integer = GetViewPanel().Height - GetTopRuler().Height - GetHorizontalScrollBar().Height
+                Dim ScrollerH As Integer = PreviewPanel.Height - PictureBox1.Height - PreviewHScroll.Height
 
-                Dim lowMargin As Integer = GetPageBox().Top - GetTopRuler().Height
+                Dim lowMargin As Integer = PreviewBox.Top - PictureBox1.Height
                 ' Turn to the previous page only when the page top already sits within 20 px below
                 ' the ruler, meaning it is scrolled fully up. If there is no vertical scrolling,
                 ' the key turns the page directly.
-                If (_currentPage > 0 AndAlso lowMargin > 0 AndAlso lowMargin <= 20) OrElse Not (GetVerticalScrollBar().Enabled) Then
+                If (_currentPage > 0 AndAlso lowMargin > 0 AndAlso lowMargin <= 20) OrElse Not (PreviewVScroll.Enabled) Then
                     If _currentPage > 0 Then
                         _currentPage = _currentPage - 1
                         UpdatePageInfo()
                         PrintPreview(_zoom, True)
-                        If ScrollerH - 40 >= GetPageBox().Height Then
-                            GetPageBox().Top = (ScrollerH - GetPageBox().Height) / 2 + GetTopRuler().Height
+                        If ScrollerH - 40 >= PreviewBox.Height Then
+                            PreviewBox.Top = (ScrollerH - PreviewBox.Height) / 2 + PictureBox1.Height
                         Else
                             ' The largest value a WinForms scroll bar can reach by scrolling is
                             ' Maximum - LargeChange + 1, so this places the previous page scrolled
                             ' fully down and shows its bottom, continuing upward from the page
                             ' just left.
-                            GetPageBox().Top = GetTopRuler().Height + 20 - (GetVerticalScrollBar().Maximum - GetVerticalScrollBar().LargeChange + 1) * 5
+                            PreviewBox.Top = PictureBox1.Height + 20 - (PreviewVScroll.Maximum - PreviewVScroll.LargeChange + 1) * 5
                         End If
-                        GetPageBox().Invalidate()
+                        PreviewBox.Invalidate()
                         ' Converts the new position back to a scroll value. A centred page gives a
                         ' negative result, which is outside the bar's range, so it is not
                         ' assigned.
-                        Dim valuem As Integer = (GetTopRuler().Height + 20 - GetPageBox().Top) / 5
-                        If GetVerticalScrollBar().Enabled AndAlso valuem >= 0 Then GetVerticalScrollBar().Value = valuem
+                        Dim valuem As Integer = (PictureBox1.Height + 20 - PreviewBox.Top) / 5
+                        If PreviewVScroll.Enabled AndAlso valuem >= 0 Then PreviewVScroll.Value = valuem
                     End If
                 Else
-                    Dim p As Point = GetPageBox().Location
-                    If ScrollerH - 40 >= GetPageBox().Height Then
-                        p.Y = (ScrollerH - GetPageBox().Height) / 2 + GetTopRuler().Height
+                    Dim p As Point = PreviewBox.Location
+                    If ScrollerH - 40 >= PreviewBox.Height Then
+                        p.Y = (ScrollerH - PreviewBox.Height) / 2 + PictureBox1.Height
                     Else
 
                         ' Scroll up by one visible height, but never past the top position of
                         ' ruler height + 20.
                         p.Y += ScrollerH
-                        If p.Y > GetTopRuler().Height + 20 Then p.Y = GetTopRuler().Height + 20
+                        If p.Y > PictureBox1.Height + 20 Then p.Y = PictureBox1.Height + 20
                     End If
 
-                    If Not GetPageBox().Location.Equals(p) Then
-                        GetPageBox().Location = p
-                        GetPageBox().Invalidate()
-                        Dim valuem As Integer = (GetTopRuler().Height + 20 - GetPageBox().Top) / 5
-                        If GetVerticalScrollBar().Enabled AndAlso valuem >= 0 Then GetVerticalScrollBar().Value = valuem
+                    If Not PreviewBox.Location.Equals(p) Then
+                        PreviewBox.Location = p
+                        PreviewBox.Invalidate()
+                        Dim valuem As Integer = (PictureBox1.Height + 20 - PreviewBox.Top) / 5
+                        If PreviewVScroll.Enabled AndAlso valuem >= 0 Then PreviewVScroll.Value = valuem
                     End If
                 End If
 
             Case System.Windows.Forms.Keys.Next
-                Dim ScrollerH As Integer = GetViewPanel().Height - GetTopRuler().Height - GetHorizontalScrollBar().Height
+                Dim ScrollerH As Integer = PreviewPanel.Height - PictureBox1.Height - PreviewHScroll.Height
                 ' U is the gap between the page bottom and the horizontal bar. A value from 1 to
                 ' 20 means the page is scrolled fully down.
-                Dim U As Integer = GetViewPanel().Height - GetHorizontalScrollBar().Height - (GetPageBox().Top + GetPageBox().Height)
-                If (_currentPage < _pageCount - 1 AndAlso U > 0 AndAlso U <= 20) OrElse Not (GetVerticalScrollBar().Enabled) Then
+                Dim U As Integer = PreviewPanel.Height - PreviewHScroll.Height - (PreviewBox.Top + PreviewBox.Height)
+                If (_currentPage < _pageCount - 1 AndAlso U > 0 AndAlso U <= 20) OrElse Not (PreviewVScroll.Enabled) Then
                     If _currentPage < _pageCount - 1 Then
                         _currentPage = _currentPage + 1
                         UpdatePageInfo()
                         PrintPreview(_zoom, True)
-                        If ScrollerH - 40 >= GetPageBox().Height Then
-                            GetPageBox().Top = (ScrollerH - GetPageBox().Height) / 2 + GetTopRuler().Height
+                        If ScrollerH - 40 >= PreviewBox.Height Then
+                            PreviewBox.Top = (ScrollerH - PreviewBox.Height) / 2 + PictureBox1.Height
                         Else
                             ' The next page opens at its top, continuing downward.
-                            GetPageBox().Top = GetTopRuler().Height + 20
+                            PreviewBox.Top = PictureBox1.Height + 20
                         End If
-                        GetPageBox().Invalidate()
-                        Dim valuem As Integer = (GetTopRuler().Height + 20 - GetPageBox().Top) / 5
-                        If GetVerticalScrollBar().Enabled AndAlso valuem >= 0 Then GetVerticalScrollBar().Value = valuem
+                        PreviewBox.Invalidate()
+                        Dim valuem As Integer = (PictureBox1.Height + 20 - PreviewBox.Top) / 5
+                        If PreviewVScroll.Enabled AndAlso valuem >= 0 Then PreviewVScroll.Value = valuem
                     End If
                 Else
-                    Dim p As Point = GetPageBox().Location
-                    If ScrollerH - 40 >= GetPageBox().Height Then
-                        p.Y = (ScrollerH - GetPageBox().Height) / 2 + GetTopRuler().Height
+                    Dim p As Point = PreviewBox.Location
+                    If ScrollerH - 40 >= PreviewBox.Height Then
+                        p.Y = (ScrollerH - PreviewBox.Height) / 2 + PictureBox1.Height
                     Else
 
                         ' Scroll down by one visible height, clamped to the bottom position
                         ' derived from the largest reachable scroll value.
                         p.Y -= ScrollerH
-                        If p.Y < GetTopRuler().Height + 20 - (GetVerticalScrollBar().Maximum - GetVerticalScrollBar().LargeChange + 1) * 5 Then p.Y = GetTopRuler().Height + 20 - (GetVerticalScrollBar().Maximum - GetVerticalScrollBar().LargeChange + 1) * 5
+                        If p.Y < PictureBox1.Height + 20 - (PreviewVScroll.Maximum - PreviewVScroll.LargeChange + 1) * 5 Then p.Y = PictureBox1.Height + 20 - (PreviewVScroll.Maximum - PreviewVScroll.LargeChange + 1) * 5
                     End If
 
-                    If Not GetPageBox().Location.Equals(p) Then
-                        GetPageBox().Location = p
-                        GetPageBox().Invalidate()
-                        Dim valuem As Integer = (GetTopRuler().Height + 20 - GetPageBox().Top) / 5
-                        If GetVerticalScrollBar().Enabled AndAlso valuem >= 0 Then GetVerticalScrollBar().Value = valuem
+                    If Not PreviewBox.Location.Equals(p) Then
+                        PreviewBox.Location = p
+                        PreviewBox.Invalidate()
+                        Dim valuem As Integer = (PictureBox1.Height + 20 - PreviewBox.Top) / 5
+                        If PreviewVScroll.Enabled AndAlso valuem >= 0 Then PreviewVScroll.Value = valuem
                     End If
                 End If
 
@@ -123,34 +123,34 @@ Partial Public Class frmPrintPreview
         ' Any statement that throws is skipped and layout carries on with the remaining controls.
         On Error Resume Next
 
-        With GetToolbar()
+        With ToolbarPanel
             .Width = ClientSize.Width - 3
         End With
-        With GetViewPanel()
+        With PreviewPanel
             .Width = ClientSize.Width - 2
-            .Height = ClientSize.Height - GetViewPanel().Top - 1
+            .Height = ClientSize.Height - PreviewPanel.Top - 1
         End With
 
-        GetVerticalScrollBar().SetBounds(GetViewPanel().ClientSize.Width - GetVerticalScrollBar().Width, GetVerticalScrollBar().Top, GetVerticalScrollBar().Width, GetViewPanel().ClientSize.Height - GetHorizontalScrollBar().Height)
-        GetHorizontalScrollBar().SetBounds(0, GetViewPanel().ClientSize.Height - GetHorizontalScrollBar().Height, GetViewPanel().ClientSize.Width - GetVerticalScrollBar().Width, GetHorizontalScrollBar().Height)
+        PreviewVScroll.SetBounds(PreviewPanel.ClientSize.Width - PreviewVScroll.Width, PreviewVScroll.Top, PreviewVScroll.Width, PreviewPanel.ClientSize.Height - PreviewHScroll.Height)
+        PreviewHScroll.SetBounds(0, PreviewPanel.ClientSize.Height - PreviewHScroll.Height, PreviewPanel.ClientSize.Width - PreviewVScroll.Width, PreviewHScroll.Height)
 
-        GetTopRuler().Width = GetViewPanel().ClientSize.Width
-        GetLeftRuler().Height = GetViewPanel().ClientSize.Height
+        PictureBox1.Width = PreviewPanel.ClientSize.Width
+        PictureBox2.Height = PreviewPanel.ClientSize.Height
 
-        GetCornerBox().SetBounds(GetVerticalScrollBar().Left, GetHorizontalScrollBar().Top, GetVerticalScrollBar().Width, GetHorizontalScrollBar().Height)
-        GetCornerFiller().SetBounds(GetVerticalScrollBar().Left, GetHorizontalScrollBar().Top, GetVerticalScrollBar().Width, GetHorizontalScrollBar().Height)
+        CornerBox.SetBounds(PreviewVScroll.Left, PreviewHScroll.Top, PreviewVScroll.Width, PreviewHScroll.Height)
+        FocusTextBox.SetBounds(PreviewVScroll.Left, PreviewHScroll.Top, PreviewVScroll.Width, PreviewHScroll.Height)
 
         'fit the image in if possible
-        Dim width As Integer = GetViewPanel().Width - GetLeftRuler().Width - GetVerticalScrollBar().Width
-        Dim height As Integer = GetViewPanel().Height - GetTopRuler().Height - GetHorizontalScrollBar().Height
+        Dim width As Integer = PreviewPanel.Width - PictureBox2.Width - PreviewVScroll.Width
+        Dim height As Integer = PreviewPanel.Height - PictureBox1.Height - PreviewHScroll.Height
         Dim T As Integer
         ' A page that fits with 20 px on each side is centred and the bar is disabled. Otherwise
         ' the page is positioned from the current scroll value.
-        If width - 40 >= GetPageBox().Width Then
-            GetHorizontalScrollBar().Enabled = False
-            GetPageBox().Left = (width - GetPageBox().Width) / 2 + GetLeftRuler().Width
+        If width - 40 >= PreviewBox.Width Then
+            PreviewHScroll.Enabled = False
+            PreviewBox.Left = (width - PreviewBox.Width) / 2 + PictureBox2.Width
         Else
-            GetHorizontalScrollBar().Enabled = True
+            PreviewHScroll.Enabled = True
             ' One scroll unit is 5 pixels, and LargeChange spans the visible width plus both 20 px
             ' margins.
             T = (width + 40) / 5
@@ -159,26 +159,26 @@ Partial Public Class frmPrintPreview
             ' the overflow in 5-pixel units. For a 600 px view and an 800 px page, T = 128 and
             ' Maximum = 48 + 127 = 175; at the reachable 48 the page moves 240 px left, leaving a
             ' 20 px margin at its right edge.
-            GetHorizontalScrollBar().Maximum = ((GetPageBox().Width - width + 40) / 5) + T - 1
-            GetHorizontalScrollBar().LargeChange = T
-            GetPageBox().Left = GetLeftRuler().Width + 20 - GetHorizontalScrollBar().Value * 5
-            If GetPageBox().Left < GetLeftRuler().Width + 20 - GetHorizontalScrollBar().Maximum * 5 Then GetPageBox().Left = GetLeftRuler().Width + 20 - GetHorizontalScrollBar().Maximum * 5
+            PreviewHScroll.Maximum = ((PreviewBox.Width - width + 40) / 5) + T - 1
+            PreviewHScroll.LargeChange = T
+            PreviewBox.Left = PictureBox2.Width + 20 - PreviewHScroll.Value * 5
+            If PreviewBox.Left < PictureBox2.Width + 20 - PreviewHScroll.Maximum * 5 Then PreviewBox.Left = PictureBox2.Width + 20 - PreviewHScroll.Maximum * 5
         End If
-        If height - 40 > GetPageBox().Height Then
-            GetVerticalScrollBar().Enabled = False
-            GetPageBox().Top = (height - GetPageBox().Height) / 2 + GetTopRuler().Height
+        If height - 40 > PreviewBox.Height Then
+            PreviewVScroll.Enabled = False
+            PreviewBox.Top = (height - PreviewBox.Height) / 2 + PictureBox1.Height
         Else
-            GetVerticalScrollBar().Enabled = True
+            PreviewVScroll.Enabled = True
             T = (height + 40) / 5
             If T < 1 Then T = 1
-            GetVerticalScrollBar().Maximum = ((GetPageBox().Height - height + 40) / 5) + T - 1
-            GetVerticalScrollBar().LargeChange = T
-            GetPageBox().Top = GetTopRuler().Height + 20 - GetVerticalScrollBar().Value * 5
-            If GetPageBox().Top < GetTopRuler().Height + 20 - GetVerticalScrollBar().Maximum * 5 Then GetPageBox().Top = GetTopRuler().Height + 20 - GetVerticalScrollBar().Maximum * 5
+            PreviewVScroll.Maximum = ((PreviewBox.Height - height + 40) / 5) + T - 1
+            PreviewVScroll.LargeChange = T
+            PreviewBox.Top = PictureBox1.Height + 20 - PreviewVScroll.Value * 5
+            If PreviewBox.Top < PictureBox1.Height + 20 - PreviewVScroll.Maximum * 5 Then PreviewBox.Top = PictureBox1.Height + 20 - PreviewVScroll.Maximum * 5
         End If
-        GetHorizontalScrollBar().Refresh()
-        GetVerticalScrollBar().Refresh()
-        GetPageBox().Invalidate()
+        PreviewHScroll.Refresh()
+        PreviewVScroll.Refresh()
+        PreviewBox.Invalidate()
 
         ' Processes pending messages so the scroll bars and page box repaint before the form is
         ' invalidated.
@@ -190,79 +190,79 @@ Partial Public Class frmPrintPreview
     Private Sub OnVerticalScroll(ByVal e As Object, ByVal m As ScrollEventArgs)
         ' Inverse of the layout mapping: value 0 puts the page top 20 px below the ruler, and each
         ' unit moves it 5 px up.
-        GetPageBox().Top = GetTopRuler().Height + 20 - m.NewValue * 5
-        GetPageBox().Invalidate()
+        PreviewBox.Top = PictureBox1.Height + 20 - m.NewValue * 5
+        PreviewBox.Invalidate()
     End Sub
 
     Private Sub OnHorizontalScroll(ByVal e As Object, ByVal m As ScrollEventArgs)
-        GetPageBox().Left = GetLeftRuler().Width + 20 - m.NewValue * 5
-        GetPageBox().Invalidate()
+        PreviewBox.Left = PictureBox2.Width + 20 - m.NewValue * 5
+        PreviewBox.Invalidate()
     End Sub
 
     Private Sub HandleFormLoad(ByVal e As Object, ByVal m As EventArgs)
 
-        GetToolbar().Height = 30 * Messages.MessageTable.BaseHeightTwips / 96
+        ToolbarPanel.Height = 30 * Rendering.GridHelpers.PixelsPerInchY / 96
 
-        GetViewPanel().Top = GetToolbar().Top + GetToolbar().Height + 1
+        PreviewPanel.Top = ToolbarPanel.Top + ToolbarPanel.Height + 1
 
         ' Buttons take the toolbar client height less equal top and bottom gaps, so they sit
         ' vertically centred.
-        GetPrintButton().Height = GetToolbar().ClientSize.Height - GetPrintButton().Top * 2
-        GetExportButton().Height = GetPrintButton().Height
-        GetPreviousButton().Height = GetPrintButton().Height
-        GetNextButton().Height = GetPrintButton().Height
-        GetPageSetupButton().Height = GetPrintButton().Height
-        GetSetupButton().Height = GetPrintButton().Height
-        GetFirstSeparator().Height = GetToolbar().ClientSize.Height - GetFirstSeparator().Top * 2
-        GetSecondSeparator().Height = GetToolbar().ClientSize.Height - GetSecondSeparator().Top * 2
-        GetThirdSeparator().Height = GetToolbar().ClientSize.Height - GetThirdSeparator().Top * 2
-        GetZoomCombo().Width = 72
-        GetPageCombo().Width = 72
+        PrintButton.Height = ToolbarPanel.ClientSize.Height - PrintButton.Top * 2
+        PageSetupButton.Height = PrintButton.Height
+        PreviousPageButton.Height = PrintButton.Height
+        NextPageButton.Height = PrintButton.Height
+        CloseButton.Height = PrintButton.Height
+        ExportButton.Height = PrintButton.Height
+        Label1.Height = ToolbarPanel.ClientSize.Height - Label1.Top * 2
+        Label2.Height = ToolbarPanel.ClientSize.Height - Label2.Top * 2
+        Label3.Height = ToolbarPanel.ClientSize.Height - Label3.Top * 2
+        ZoomComboBox.Width = 72
+        PageTextBox.Width = 72
 
-        GetPrintButton().Text = Messages.MessageTable.WarningMessages(21)
+        PrintButton.Text = Rendering.GridHelpers.PrintStrings(21)
         Dim stream As Stream
         Try
             ' A missing resource leaves the button without an icon. A failure while loading it is
             ' ignored, so the form still opens.
             stream = Me.GetType().Assembly.GetManifestResourceStream(StringTable.GetString(7488))
             If Not stream Is Nothing Then
-                GetPrintButton().SetIcon(New Icon(stream))
+                PrintButton.SetNormalIcon(New Icon(stream))
                 stream.Close()
             End If
         Catch ex As Exception
         End Try
-        GetPrintButton().Refresh()
-        GetPrintButton().FitToContent()
+        PrintButton.Refresh()
+        PrintButton.AdjustWidth()
 
-        GetExportButton().Text = Messages.MessageTable.WarningMessages(22)
+        PageSetupButton.Text = Rendering.GridHelpers.PrintStrings(22)
         Try
             stream = Me.GetType().Assembly.GetManifestResourceStream(StringTable.GetString(7528))
             If Not stream Is Nothing Then
-                GetExportButton().SetIcon(New Icon(stream))
+                PageSetupButton.SetNormalIcon(New Icon(stream))
                 stream.Close()
             End If
         Catch ex As Exception
         End Try
-        GetExportButton().Refresh()
-        GetExportButton().FitToContent()
+        PageSetupButton.Refresh()
+        PageSetupButton.AdjustWidth()
 
-        GetSetupButton().Text = Messages.MessageTable.WarningMessages(23)
+        ExportButton.Text = Rendering.GridHelpers.PrintStrings(23)
         Try
             stream = Me.GetType().Assembly.GetManifestResourceStream(StringTable.GetString(7576))
             If Not stream Is Nothing Then
-                GetSetupButton().SetIcon(New Icon(stream))
+                ExportButton.SetNormalIcon(New Icon(stream))
                 stream.Close()
             End If
         Catch ex As Exception
         End Try
-        GetSetupButton().Refresh()
-        GetSetupButton().FitToContent()
+        ExportButton.Refresh()
+        ExportButton.AdjustWidth()
 
-        GetPreviousButton().Text = ""
+        PreviousPageButton.Text = ""
         Try
             stream = Me.GetType().Assembly.GetManifestResourceStream(StringTable.GetString(7618))
             If Not stream Is Nothing Then
-                GetPreviousButton().SetIcon(New Icon(stream))
+                PreviousPageButton.SetNormalIcon(New Icon(stream))
                 stream.Close()
             End If
         Catch ex As Exception
@@ -270,19 +270,19 @@ Partial Public Class frmPrintPreview
         Try
             stream = Me.GetType().Assembly.GetManifestResourceStream(StringTable.GetString(7664))
             If Not stream Is Nothing Then
-                GetPreviousButton().SetAlternateIcon(New Icon(stream))
+                PreviousPageButton.SetDisabledIcon(New Icon(stream))
                 stream.Close()
             End If
         Catch ex As Exception
         End Try
-        GetPreviousButton().Refresh()
-        GetPreviousButton().FitToContent()
+        PreviousPageButton.Refresh()
+        PreviousPageButton.AdjustWidth()
 
-        GetNextButton().Text = ""
+        NextPageButton.Text = ""
         Try
             stream = Me.GetType().Assembly.GetManifestResourceStream(StringTable.GetString(7714))
             If Not stream Is Nothing Then
-                GetNextButton().SetIcon(New Icon(stream))
+                NextPageButton.SetNormalIcon(New Icon(stream))
                 stream.Close()
             End If
         Catch ex As Exception
@@ -290,79 +290,79 @@ Partial Public Class frmPrintPreview
         Try
             stream = Me.GetType().Assembly.GetManifestResourceStream(StringTable.GetString(7752))
             If Not stream Is Nothing Then
-                GetNextButton().SetAlternateIcon(New Icon(stream))
+                NextPageButton.SetDisabledIcon(New Icon(stream))
                 stream.Close()
             End If
         Catch ex As Exception
         End Try
-        GetNextButton().Refresh()
-        GetNextButton().FitToContent()
+        NextPageButton.Refresh()
+        NextPageButton.AdjustWidth()
 
-        GetPageSetupButton().Text = Messages.MessageTable.WarningMessages(24)
-        GetPageSetupButton().SetIcon(Nothing)
-        GetPageSetupButton().Refresh()
-        GetPageSetupButton().FitToContent()
+        CloseButton.Text = Rendering.GridHelpers.PrintStrings(24)
+        CloseButton.SetNormalIcon(Nothing)
+        CloseButton.Refresh()
+        CloseButton.AdjustWidth()
 
         Dim x As Integer
         ' x runs left to right through the toolbar. Hidden buttons take no space, and the controls
         ' after them move left.
         If _leftPanelVisible Then
-            x = GetPrintButton().Left + GetPrintButton().Width
+            x = PrintButton.Left + PrintButton.Width
         Else
-            x = GetPrintButton().Left
-            GetPrintButton().Visible = False
+            x = PrintButton.Left
+            PrintButton.Visible = False
         End If
 
         If _middlePanelVisible Then
-            GetExportButton().Left = x
-            x = x + GetExportButton().Width
+            PageSetupButton.Left = x
+            x = x + PageSetupButton.Width
         Else
-            GetExportButton().Visible = False
+            PageSetupButton.Visible = False
         End If
 
         If _rightPanelVisible Then
-            GetSetupButton().Left = x
-            x = x + GetSetupButton().Width
+            ExportButton.Left = x
+            x = x + ExportButton.Width
         Else
-            GetSetupButton().Visible = False
+            ExportButton.Visible = False
         End If
 
         ' The separator gets 4 px before it and 5 px after. With all three buttons hidden, only a
         ' 2 px gap is left.
         If _leftPanelVisible OrElse _middlePanelVisible OrElse _rightPanelVisible Then
             x = x + 4
-            GetFirstSeparator().Left = x
+            Label1.Left = x
             x = x + 5
         Else
-            GetFirstSeparator().Visible = False
+            Label1.Visible = False
             x = x + 2
         End If
 
-        GetZoomCombo().Left = x
-        GetSecondSeparator().Left = GetZoomCombo().Left + GetZoomCombo().Width + 4
-        GetPreviousButton().Left = GetSecondSeparator().Left + 5
-        GetNextButton().Left = GetPreviousButton().Left + GetPreviousButton().Width
-        GetPageCombo().Left = GetNextButton().Left + GetNextButton().Width + 4
-        GetThirdSeparator().Left = GetPageCombo().Left + GetPageCombo().Width + 4
-        GetPageSetupButton().Left = GetThirdSeparator().Left + 5
+        ZoomComboBox.Left = x
+        Label2.Left = ZoomComboBox.Left + ZoomComboBox.Width + 4
+        PreviousPageButton.Left = Label2.Left + 5
+        NextPageButton.Left = PreviousPageButton.Left + PreviousPageButton.Width
+        PageTextBox.Left = NextPageButton.Left + NextPageButton.Width + 4
+        Label3.Left = PageTextBox.Left + PageTextBox.Width + 4
+        CloseButton.Left = Label3.Left + 5
 
-        GetZoomCombo().Top = (GetToolbar().ClientSize.Height - GetZoomCombo().Height) / 2
-        GetPageCombo().Top = (GetToolbar().ClientSize.Height - GetPageCombo().Height) / 2
+        ZoomComboBox.Top = (ToolbarPanel.ClientSize.Height - ZoomComboBox.Height) / 2
+        PageTextBox.Top = (ToolbarPanel.ClientSize.Height - PageTextBox.Height) / 2
 
-        GetZoomCombo().Items.Add(StringTable.GetString(7794))
-        GetZoomCombo().Items.Add(StringTable.GetString(7804))
-        GetZoomCombo().Items.Add(StringTable.GetString(7814))
-        GetZoomCombo().Items.Add(StringTable.GetString(7824))
-        GetZoomCombo().Items.Add(StringTable.GetString(7834))
-        GetZoomCombo().Items.Add(StringTable.GetString(7846))
-        GetZoomCombo().Items.Add(StringTable.GetString(7858))
+        ZoomComboBox.Items.Add(StringTable.GetString(7794))
+        ZoomComboBox.Items.Add(StringTable.GetString(7804))
+        ZoomComboBox.Items.Add(StringTable.GetString(7814))
+        ZoomComboBox.Items.Add(StringTable.GetString(7824))
+        ZoomComboBox.Items.Add(StringTable.GetString(7834))
+        ZoomComboBox.Items.Add(StringTable.GetString(7846))
+        ZoomComboBox.Items.Add(StringTable.GetString(7858))
 
         ' Setting the text of a ComboBox selects a matching preset. A zoom that matches no preset
         ' is appended and selected, so the combo always shows the current zoom.
-        GetZoomCombo().Text = CInt(_zoom * 100) & StringTable.GetString(7870)
-        If GetZoomCombo().SelectedIndex = -1 Then
-            GetZoomCombo().Items.Add(CInt(_zoom * 100) & StringTable.GetString(7876))
-            GetZoomCombo().SelectedIndex = GetZoomCombo().Items.Count - 1
+        ZoomComboBox.Text = CInt(_zoom * 100) & StringTable.GetString(7870)
+        If ZoomComboBox.SelectedIndex = -1 Then
+            ZoomComboBox.Items.Add(CInt(_zoom * 100) & StringTable.GetString(7876))
+            ZoomComboBox.SelectedIndex = ZoomComboBox.Items.Count - 1
         End If
         Try
             stream = Me.GetType().Assembly.GetManifestResourceStream(StringTable.GetString(7882))
@@ -385,7 +385,7 @@ Partial Public Class frmPrintPreview
             _dragCursor = Cursors.Arrow
         End Try
 
-        GetPageBox().Cursor = _normalCursor
+        PreviewBox.Cursor = _normalCursor
         stream = Nothing
         ' This is set only after the zoom combo is filled and selected. Text changes made during
         ' loading therefore do not reach ApplyZoomFromText and render a preview.
@@ -406,13 +406,13 @@ Partial Public Class frmPrintPreview
     Private Sub ApplyZoomFromText(ByVal e As Object, ByVal m As EventArgs)
         If _isReady Then
             ' A new zoom always starts at the top-left of the page.
-            GetHorizontalScrollBar().Value = 0
-            GetVerticalScrollBar().Value = 0
+            PreviewHScroll.Value = 0
+            PreviewVScroll.Value = 0
             ' Val reads only the leading number after the suffix is removed, so "150" gives 1.5.
             ' Text with no leading number gives 0.
-            Dim x As Single = Val(Replace(GetZoomCombo().Text, StringTable.GetString(7970), "")) / 100
+            Dim x As Single = Val(Replace(ZoomComboBox.Text, StringTable.GetString(7970), "")) / 100
             PrintPreview(x, False)
-            GetPageBox().Focus()
+            PreviewBox.Focus()
         End If
     End Sub
 
@@ -426,7 +426,7 @@ Partial Public Class frmPrintPreview
         If _grid.ShowPageSetupDialog() = DialogResult.OK Then
             ' Page setup can change paper size or margins, so pages are rebuilt before rendering
             ' the current one again.
-            ResetPages()
+            DisposePages()
             Initialize()
             PrintPreview(_zoom, True)
         End If
@@ -434,8 +434,8 @@ Partial Public Class frmPrintPreview
 
     Private Sub ExportDocument(ByVal e As Object, ByVal m As EventArgs)
         Dim saveFileDialog1 As SaveFileDialog = New SaveFileDialog()
-        saveFileDialog1.Title = Messages.MessageTable.WarningMessages(27)
-        saveFileDialog1.Filter = Messages.MessageTable.WarningMessages(33)
+        saveFileDialog1.Title = Rendering.GridHelpers.PrintStrings(27)
+        saveFileDialog1.Filter = Rendering.GridHelpers.PrintStrings(33)
         saveFileDialog1.FileName = ""
 
         Dim fName As String

@@ -61,12 +61,12 @@ Partial Public Class frmPrintPreview
             Case Keys.Return
                 ' Only the text before the separator from string entry 8048 is read as the page
                 ' number, so a box showing "page separator total" still parses.
-                slashPos = InStr(1, txtPage.Text, StringTable.GetString(8048))
+                slashPos = InStr(1, PageTextBox.Text, StringTable.GetString(8048))
                 Dim pageText As String
                 If (slashPos > 0) Then
-                    pageText = Microsoft.VisualBasic.Left(txtPage.Text, slashPos - 1)
+                    pageText = Microsoft.VisualBasic.Left(PageTextBox.Text, slashPos - 1)
                 Else
-                    pageText = txtPage.Text
+                    pageText = PageTextBox.Text
                 End If
 
                 If (IsNumeric(pageText)) Then
@@ -89,13 +89,13 @@ Partial Public Class frmPrintPreview
                 e.Handled = True
 
                 If (_currentPage < _pageCount - 1) Then
-                    ShowNextPage(btnNext, New System.EventArgs())
+                    ShowNextPage(NextPageButton, New System.EventArgs())
                 End If
             Case Keys.Up
                 e.Handled = True
 
                 If (_currentPage > 0) Then
-                    ShowPreviousPage(btnPrevious, New System.EventArgs())
+                    ShowPreviousPage(PreviousPageButton, New System.EventArgs())
                 End If
             ' Editing and cursor keys, along with digits, reach the text box. Every other key is
             ' swallowed by the Case Else branch.
@@ -112,7 +112,7 @@ Partial Public Class frmPrintPreview
     End Sub
 
     Private Sub HandleMouseWheel(ByVal sender As Object, ByVal e As MouseEventArgs)
-        If (vsbPreview.Enabled = True) Then
+        If (PreviewVScroll.Enabled = True) Then
             If (_isDragging <> True) Then
                 Dim stepSize, oldValue As Integer
 
@@ -120,37 +120,37 @@ Partial Public Class frmPrintPreview
                 ' scrollbar units. Each unit moves the picture 5 px, so one notch scrolls 20 px.
                 ' The sign of Delta only picks the direction.
                 stepSize = Math.Abs(e.Delta / 60) * 2
-                oldValue = vsbPreview.Value
+                oldValue = PreviewVScroll.Value
 
                 If (e.Delta < 0) Then
                     ' A scrollbar's Value can reach at most Maximum - LargeChange + 1 through user
                     ' input. Wheel scrolling clamps to that same limit, so it matches the drag and
                     ' scrollbar ranges.
-                    If (vsbPreview.Value < vsbPreview.Maximum - vsbPreview.LargeChange + 1) Then
-                        If (vsbPreview.Value + stepSize < vsbPreview.Maximum - vsbPreview.LargeChange + 1) Then
-                            vsbPreview.Value = vsbPreview.Value + stepSize
+                    If (PreviewVScroll.Value < PreviewVScroll.Maximum - PreviewVScroll.LargeChange + 1) Then
+                        If (PreviewVScroll.Value + stepSize < PreviewVScroll.Maximum - PreviewVScroll.LargeChange + 1) Then
+                            PreviewVScroll.Value = PreviewVScroll.Value + stepSize
                         Else
-                            vsbPreview.Value = vsbPreview.Maximum - vsbPreview.LargeChange + 1
+                            PreviewVScroll.Value = PreviewVScroll.Maximum - PreviewVScroll.LargeChange + 1
                         End If
                     End If
                 Else
                     ' Scrolling up within one step of the top snaps to 0 instead of going
                     ' negative.
-                    If (vsbPreview.Value > stepSize) Then
-                        vsbPreview.Value = vsbPreview.Value - stepSize
+                    If (PreviewVScroll.Value > stepSize) Then
+                        PreviewVScroll.Value = PreviewVScroll.Value - stepSize
                     Else
-                        If (vsbPreview.Value > 0) Then
-                            vsbPreview.Value = 0
+                        If (PreviewVScroll.Value > 0) Then
+                            PreviewVScroll.Value = 0
                         End If
                     End If
                 End If
 
-                If (vsbPreview.Value <> oldValue) Then
+                If (PreviewVScroll.Value <> oldValue) Then
                     ' The picture sits 20 px below the toolbar at Value 0 and moves up 5 px per
                     ' unit. For example, a 25 px toolbar with Value 4 gives Top = 25 + 20 - 20 =
                     ' 25.
-                    picPreview.Top = tlbPreview.Height + 20 - vsbPreview.Value * 5
-                    picPreview.Invalidate()
+                    PreviewBox.Top = PictureBox1.Height + 20 - PreviewVScroll.Value * 5
+                    PreviewBox.Invalidate()
                 End If
             End If
         End If
@@ -160,11 +160,11 @@ Partial Public Class frmPrintPreview
         Dim g As Graphics = e.Graphics
         Dim frame As New Rectangle()
 
-        frame.Width = picPreview.Width - 3
-        frame.Height = picPreview.Height - 3
+        frame.Width = PreviewBox.Width - 3
+        frame.Height = PreviewBox.Height - 3
         Dim ratioX, ratioY As Single
 
-        If (cboRender.Text = StringTable.GetString(8054) And _printDeviceContext <> 0) Then
+        If (ZoomComboBox.Text = StringTable.GetString(8054) And _printDeviceContext <> 0) Then
             Dim hdc As IntPtr = e.Graphics.GetHdc()
             ' &HCC0020 is SRCCOPY. The clip rectangle is copied 1:1 from the memory DC at the same
             ' coordinates, so the picture box and the rendered page share one pixel grid in this
@@ -191,14 +191,14 @@ Partial Public Class frmPrintPreview
         ' bottom-left corners are then repainted in the workspace colour so the shadow looks
         ' offset.
         g.DrawRectangle(Pens.Black, frame)
-        frame = New Rectangle(picPreview.Width - 3, 0, 3, picPreview.Height)
+        frame = New Rectangle(PreviewBox.Width - 3, 0, 3, PreviewBox.Height)
         g.FillRectangle(Brushes.Black, frame)
-        frame = New Rectangle(picPreview.Width - 2, 0, 3, 3)
+        frame = New Rectangle(PreviewBox.Width - 2, 0, 3, 3)
         g.FillRectangle(New SolidBrush(SystemColors.AppWorkspace), frame)
 
-        frame = New Rectangle(0, picPreview.Height - 3, picPreview.Width, 3)
+        frame = New Rectangle(0, PreviewBox.Height - 3, PreviewBox.Width, 3)
         g.FillRectangle(Brushes.Black, frame)
-        frame = New Rectangle(0, picPreview.Height - 2, 3, 3)
+        frame = New Rectangle(0, PreviewBox.Height - 2, 3, 3)
         g.FillRectangle(New SolidBrush(SystemColors.AppWorkspace), frame)
     End Sub
 
@@ -217,60 +217,60 @@ Partial Public Class frmPrintPreview
         Dim availableWidth, availableHeight As Long
 
         If _isDragging Then
-            location = picPreview.Location
-            availableWidth = (pnlContainer.Width - pnlLeft.Width - vsbPreview.Width)
-            availableHeight = pnlContainer.Height - tlbPreview.Height - hsbPreview.Height
+            location = PreviewBox.Location
+            availableWidth = (PreviewPanel.Width - PictureBox2.Width - PreviewVScroll.Width)
+            availableHeight = PreviewPanel.Height - PictureBox1.Height - PreviewHScroll.Height
 
             ' When the page fits with at least 20 px on each side, it is centred and the
             ' horizontal drag is ignored.
-            If (picPreview.Width <= availableWidth - 40) Then
-                location.X = pnlLeft.Width + (availableWidth - picPreview.Width) / 2
+            If (PreviewBox.Width <= availableWidth - 40) Then
+                location.X = PictureBox2.Width + (availableWidth - PreviewBox.Width) / 2
             Else
-                ' The left edge may move from 20 px right of pnlLeft down to 20 - maxValue * 5.
+                ' The left edge may move from 20 px right of PictureBox2 down to 20 - maxValue * 5.
                 ' Inside that range the picture follows the mouse and the scrollbar value is
                 ' derived back from the position. Outside it, the picture clamps to the nearer
                 ' end.
-                If (picPreview.Left + e.X - _dragStartX - pnlLeft.Width <= 20 And picPreview.Left + e.X - _dragStartX - pnlLeft.Width >= 20 - (hsbPreview.Maximum - hsbPreview.LargeChange + 1) * 5) Then
+                If (PreviewBox.Left + e.X - _dragStartX - PictureBox2.Width <= 20 And PreviewBox.Left + e.X - _dragStartX - PictureBox2.Width >= 20 - (PreviewHScroll.Maximum - PreviewHScroll.LargeChange + 1) * 5) Then
                     If e.X <> _dragStartX Then
-                        location.X = picPreview.Left + e.X - _dragStartX
-                        hsbPreview.Value = (pnlLeft.Width + 20 - picPreview.Left) / 5
+                        location.X = PreviewBox.Left + e.X - _dragStartX
+                        PreviewHScroll.Value = (PictureBox2.Width + 20 - PreviewBox.Left) / 5
                     End If
                 Else
-                    If (picPreview.Left + e.X - _dragStartX - pnlLeft.Width > 20) Then
-                        hsbPreview.Value = 0
-                        location.X = pnlLeft.Width + 20
+                    If (PreviewBox.Left + e.X - _dragStartX - PictureBox2.Width > 20) Then
+                        PreviewHScroll.Value = 0
+                        location.X = PictureBox2.Width + 20
                     Else
-                        hsbPreview.Value = hsbPreview.Maximum - hsbPreview.LargeChange + 1
-                        location.X = pnlLeft.Width + 20 - hsbPreview.Value * 5
+                        PreviewHScroll.Value = PreviewHScroll.Maximum - PreviewHScroll.LargeChange + 1
+                        location.X = PictureBox2.Width + 20 - PreviewHScroll.Value * 5
                     End If
                 End If
             End If
 
             ' The vertical axis follows the same rules as the horizontal one, measured from the
-            ' toolbar instead of pnlLeft.
-            If (picPreview.Height <= availableHeight - 40) Then
-                location.Y = tlbPreview.Height + (availableHeight - picPreview.Height) / 2
+            ' toolbar instead of PictureBox2.
+            If (PreviewBox.Height <= availableHeight - 40) Then
+                location.Y = PictureBox1.Height + (availableHeight - PreviewBox.Height) / 2
             Else
-                If (picPreview.Top + e.Y - _dragStartY - tlbPreview.Height <= 20 And picPreview.Top + e.Y - _dragStartY - tlbPreview.Height >= 20 - (vsbPreview.Maximum - vsbPreview.LargeChange + 1) * 5) Then
+                If (PreviewBox.Top + e.Y - _dragStartY - PictureBox1.Height <= 20 And PreviewBox.Top + e.Y - _dragStartY - PictureBox1.Height >= 20 - (PreviewVScroll.Maximum - PreviewVScroll.LargeChange + 1) * 5) Then
                     If e.Y <> _dragStartY Then
-                        location.Y = picPreview.Top + e.Y - _dragStartY
-                        vsbPreview.Value = (tlbPreview.Height + 20 - picPreview.Top) / 5
+                        location.Y = PreviewBox.Top + e.Y - _dragStartY
+                        PreviewVScroll.Value = (PictureBox1.Height + 20 - PreviewBox.Top) / 5
                     End If
                 Else
-                    If (picPreview.Top + e.Y - _dragStartY - tlbPreview.Height > 20) Then
-                        vsbPreview.Value = 0
-                        location.Y = tlbPreview.Height + 20
+                    If (PreviewBox.Top + e.Y - _dragStartY - PictureBox1.Height > 20) Then
+                        PreviewVScroll.Value = 0
+                        location.Y = PictureBox1.Height + 20
                     Else
-                        vsbPreview.Value = vsbPreview.Maximum - vsbPreview.LargeChange + 1
-                        location.Y = tlbPreview.Height + 20 - vsbPreview.Value * 5
+                        PreviewVScroll.Value = PreviewVScroll.Maximum - PreviewVScroll.LargeChange + 1
+                        location.Y = PictureBox1.Height + 20 - PreviewVScroll.Value * 5
                     End If
                 End If
             End If
 
 
-            If (Not picPreview.Location.Equals(location)) Then
-                picPreview.Location = location
-                picPreview.Invalidate()
+            If (Not PreviewBox.Location.Equals(location)) Then
+                PreviewBox.Location = location
+                PreviewBox.Invalidate()
             End If
         End If
     End Sub
@@ -281,11 +281,11 @@ Partial Public Class frmPrintPreview
         End If
 
         ' Focus returns to the panel so the arrow keys keep paging after a drag.
-        pnlPreview.Focus()
+        FocusTextBox.Focus()
     End Sub
 
     Private Sub FocusPreviewPanel(ByVal sender As Object, ByVal e As System.EventArgs)
-        pnlPreview.Focus()
+        FocusTextBox.Focus()
     End Sub
 
     Private Sub DisposePages()
@@ -439,8 +439,8 @@ Partial Public Class frmPrintPreview
         _fixedRowSpacing2 = _cellPaddingX * _baseZoom
         _firstPagePadding = _evenPageOffset * _baseZoom
         _fixedColumnPaddingX = _oddPageOffset * _baseZoom
-        _pageWidth = _pageBounds.Width * Messages.MessageTable.BaseWidthTwips / 100
-        _pageHeight = _pageBounds.Height * Messages.MessageTable.BaseHeightTwips / 100
+        _pageWidth = _pageBounds.Width * Rendering.GridHelpers.PixelsPerInchX / 100
+        _pageHeight = _pageBounds.Height * Rendering.GridHelpers.PixelsPerInchY / 100
 
         _scaleX = _baseZoom
         _scaleY = _baseZoom
@@ -448,11 +448,11 @@ Partial Public Class frmPrintPreview
         Dim screenDc As Integer
 
         screenDc = NativeInterop.NativeMethods.GetDC(0)
-        _printDeviceContext = Messages.MessageTable.CreateMemoryDc(screenDc, _pageWidth, _pageHeight, _printHandleOut)
+        _printDeviceContext = Rendering.GridHelpers.CaptureRegion(screenDc, _pageWidth, _pageHeight, _printHandleOut)
         NativeInterop.NativeMethods.ReleaseDC(0, screenDc)
 
         ' 16777215 is white (&HFFFFFF) as a Win32 colour, so unpainted areas look like paper.
-        Messages.MessageTable.FillSolidRect(_printDeviceContext, 0, 0, _pageWidth, _pageHeight, 16777215)
+        Rendering.GridHelpers.FillRectangleByRect(_printDeviceContext, 0, 0, _pageWidth, _pageHeight, 16777215)
 
         _printGraphics = Graphics.FromHdc(New IntPtr(_printDeviceContext))
         PaintPage(_printDeviceContext)
@@ -471,7 +471,7 @@ Partial Public Class frmPrintPreview
     ''' <summary>
     ''' Uses the same layout setup as RenderPage but with a temporary DC that is deleted before
     ''' returning. It raises no PrintPage event and leaves _printDeviceContext untouched. It returns
-    ''' the result of ReadBitmapBytes.
+    ''' the result of CompressBitmapData.
     ''' </summary>
     Private Function TryRenderPageData(ByVal pageIndex As Integer, ByRef data() As Byte) As Boolean
         _pageIndex = pageIndex
@@ -509,8 +509,8 @@ Partial Public Class frmPrintPreview
         _fixedRowSpacing2 = _cellPaddingX * _baseZoom
         _firstPagePadding = _evenPageOffset * _baseZoom
         _fixedColumnPaddingX = _oddPageOffset * _baseZoom
-        _pageWidth = _pageBounds.Width * Messages.MessageTable.BaseWidthTwips / 100
-        _pageHeight = _pageBounds.Height * Messages.MessageTable.BaseHeightTwips / 100
+        _pageWidth = _pageBounds.Width * Rendering.GridHelpers.PixelsPerInchX / 100
+        _pageHeight = _pageBounds.Height * Rendering.GridHelpers.PixelsPerInchY / 100
 
         _scaleX = _baseZoom
         _scaleY = _baseZoom
@@ -519,16 +519,16 @@ Partial Public Class frmPrintPreview
         Dim screenDc As Integer
         Dim oldObject As Integer
         screenDc = NativeInterop.NativeMethods.GetDC(0)
-        memoryDc = Messages.MessageTable.CreateMemoryDc(screenDc, _pageWidth, _pageHeight, oldObject)
+        memoryDc = Rendering.GridHelpers.CaptureRegion(screenDc, _pageWidth, _pageHeight, oldObject)
         NativeInterop.NativeMethods.ReleaseDC(0, screenDc)
-        Messages.MessageTable.FillSolidRect(memoryDc, 0, 0, _pageWidth, _pageHeight, 16777215)
+        Rendering.GridHelpers.FillRectangleByRect(memoryDc, 0, 0, _pageWidth, _pageHeight, 16777215)
         _printGraphics = Graphics.FromHdc(New IntPtr(memoryDc))
         PaintPage(memoryDc)
         If Not _printGraphics Is Nothing Then
             _printGraphics.Dispose()
         End If
         Dim result As Boolean
-        result = Messages.MessageTable.ReadBitmapBytes(memoryDc, _pageWidth, _pageHeight, data)
+        result = Rendering.GridHelpers.CompressBitmapData(memoryDc, _pageWidth, _pageHeight, data)
         NativeInterop.NativeMethods.SelectObject(memoryDc, oldObject)
         NativeInterop.NativeMethods.DeleteDC(memoryDc)
         Return (result)
@@ -539,9 +539,9 @@ Partial Public Class frmPrintPreview
         ' mode falls through and returns 0.
         If _grid.PageSetup.BlackAndWhite Then
             Select Case mode
-                Case ColorMode.Foreground
+                Case ColorMode.ForeColor
                     Return 0
-                Case ColorMode.Background
+                Case ColorMode.BackColor
                     Return 16777215
             End Select
         Else

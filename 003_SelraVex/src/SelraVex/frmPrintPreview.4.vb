@@ -38,23 +38,23 @@ Partial Public Class frmPrintPreview
 						'text or formula based title
 						Dim titleRect As NativeInterop.NativeMethods.Rect
 						
-						titleText = p7jc81plcA(_grid.ReportTitles.Item(i).Text)
+						titleText = PrnPrvConvertAmpersands(_grid.ReportTitles.Item(i).Text)
 						' The rectangle starts empty, and its Bottom is read afterwards as the
 						' title height.
 						NativeInterop.NativeMethods.SetRect(titleRect, 0, 0, 0, 0)
 						
                         'create the font
-						hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.GetFontHeight(_grid.ReportTitles.Item(i).Font.Size, Messages.MessageTable.BaseHeightTwips, 72), 0, 0, 0, Rendering.GridHelpers.pBTDydYUQS(_grid.ReportTitles.Item(i).Font.Bold, 700, 400), CInt(_grid.ReportTitles.Item(i).Font.Italic), CInt(_grid.ReportTitles.Item(i).Font.Underline), CInt(_grid.ReportTitles.Item(i).Font.Strikeout), 1, 0, 0, Rendering.GridHelpers.pBTDydYUQS(_firstPass, 0, 3), 48, _grid.ReportTitles.Item(i).Font.Name)
+						hFont = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(_grid.ReportTitles.Item(i).Font.Size, Rendering.GridHelpers.PixelsPerInchY, 72), 0, 0, 0, Rendering.GridHelpers.ChooseInt(_grid.ReportTitles.Item(i).Font.Bold, 700, 400), CInt(_grid.ReportTitles.Item(i).Font.Italic), CInt(_grid.ReportTitles.Item(i).Font.Underline), CInt(_grid.ReportTitles.Item(i).Font.Strikeout), 1, 0, 0, Rendering.GridHelpers.ChooseInt(_firstPass, 0, 3), 48, _grid.ReportTitles.Item(i).Font.Name)
 
 						' The font must stay selected while measuring. It is reselected out before
 						' DeleteObject, because GDI objects should not be deleted while selected
 						' into a DC.
 						hOldFont = NativeInterop.NativeMethods.SelectObject(hDC, hFont)
 						
-						If InStr(1, titleText, BsgPX2Achy0l4tmQRjp.StringTable.GetString(8066), CompareMethod.Binary) > 0 Then
-							Rendering.GridHelpers.tRMLZFUjXe(hDC, titleText, -1, titleRect, 11264)
+						If InStr(1, titleText, StringTable.GetString(8066), CompareMethod.Binary) > 0 Then
+							Rendering.GridHelpers.DrawTextNative(hDC, titleText, -1, titleRect, 11264)
 						Else
-							Rendering.GridHelpers.tRMLZFUjXe(hDC, titleText, -1, titleRect, 3104)
+							Rendering.GridHelpers.DrawTextNative(hDC, titleText, -1, titleRect, 3104)
 						End If
 
                         'unselect the hfont.
@@ -63,7 +63,7 @@ Partial Public Class frmPrintPreview
 						NativeInterop.NativeMethods.DeleteObject(hFont)
 						
 						' Measured height plus 10% spacing, e.g. Bottom 40 gives CInt(44.0) = 44.
-						.vKd0BicBw5(CInt(titleRect.Bottom * 1.1))
+						.SetPrintHeight(CInt(titleRect.Bottom * 1.1))
 					Else
 						'image based title
 						Dim titleImage As Bitmap
@@ -71,23 +71,23 @@ Partial Public Class frmPrintPreview
 						
 						If titleImage Is Nothing Then
 							' A missing picture gives the title zero height, so it takes no space.
-							.vKd0BicBw5(0)
+							.SetPrintHeight(0)
 						Else
-							.vKd0BicBw5(CInt(titleImage.Height * 1.1))
+							.SetPrintHeight(CInt(titleImage.Height * 1.1))
 						End If
 					End If
 					
 				Else
-					.vKd0BicBw5(_grid.ReportTitles.Item(i).Height)
+					.SetPrintHeight(_grid.ReportTitles.Item(i).Height)
 				End If
 				
                 'keep the total current Title height
-				_totalTitleHeight = _totalTitleHeight + _grid.ReportTitles.Item(i).kOk09QA7a4()
+				_totalTitleHeight = _totalTitleHeight + _grid.ReportTitles.Item(i).GetPrintHeight()
 				
                 'keep the total Title height for all pages
 				If _grid.ReportTitles.Item(i).PrintOnAllPages Then
 					' This sums the heights of titles repeated on every page.
-					_fixedColumnPaddingX = _fixedColumnPaddingX + _grid.ReportTitles.Item(i).kOk09QA7a4()
+					_fixedColumnPaddingX = _fixedColumnPaddingX + _grid.ReportTitles.Item(i).GetPrintHeight()
 				End If
 				
 			End With
@@ -110,14 +110,14 @@ Partial Public Class frmPrintPreview
 
         End If
         Dim displayText As String
-        displayText = p7jc81plcA(text)
+        displayText = PrnPrvConvertAmpersands(text)
 
         'create the font
-        hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.GetFontHeight(textFont.Size * _baseZoom, NativeInterop.NativeMethods.GetDeviceCaps(hDC, 90), 72), 0, 0, 0, Rendering.GridHelpers.pBTDydYUQS(textFont.Bold, 700, 400), CInt(textFont.Italic), CInt(textFont.Underline), CInt(textFont.Strikeout), 1, 0, 0, Rendering.GridHelpers.pBTDydYUQS(_firstPass, 0, 3), 48, textFont.Name)
+        hFont = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(textFont.Size * _baseZoom, NativeInterop.NativeMethods.GetDeviceCaps(hDC, 90), 72), 0, 0, 0, Rendering.GridHelpers.ChooseInt(textFont.Bold, 700, 400), CInt(textFont.Italic), CInt(textFont.Underline), CInt(textFont.Strikeout), 1, 0, 0, Rendering.GridHelpers.ChooseInt(_firstPass, 0, 3), 48, textFont.Name)
 
         hOldFont = NativeInterop.NativeMethods.SelectObject(hDC, hFont)
 
-        If InStr(1, displayText, BsgPX2Achy0l4tmQRjp.StringTable.GetString(8072), CompareMethod.Binary) > 0 Then
+        If InStr(1, displayText, StringTable.GetString(8072), CompareMethod.Binary) > 0 Then
             drawFlags = 76816
         Else
             drawFlags = 3104
@@ -125,7 +125,7 @@ Partial Public Class frmPrintPreview
 
         'text or formula based cell
         NativeInterop.NativeMethods.SetRect(textRect, 0, 0, width, 0)
-        Rendering.GridHelpers.tRMLZFUjXe(hDC, displayText, -1, textRect, drawFlags)
+        Rendering.GridHelpers.DrawTextNative(hDC, displayText, -1, textRect, drawFlags)
 
         MeasureTextHeight = textRect.Bottom
 
@@ -155,10 +155,10 @@ Partial Public Class frmPrintPreview
 
         'find out what the rectangle would be in the screen were it rendered on the screen
         '(as compared to on the printer)
-        screenRect.Left = cellRect.Left / _scaleX * _baseZoom * 100 / Messages.MessageTable.BaseWidthTwips
-        screenRect.Right = cellRect.Right / _scaleX * _baseZoom * 100 / Messages.MessageTable.BaseWidthTwips
-        screenRect.Top = cellRect.Top / _scaleY * _baseZoom * 100 / Messages.MessageTable.BaseHeightTwips
-        screenRect.Bottom = cellRect.Bottom / _scaleY * _baseZoom * 100 / Messages.MessageTable.BaseHeightTwips
+        screenRect.Left = cellRect.Left / _scaleX * _baseZoom * 100 / Rendering.GridHelpers.PixelsPerInchX
+        screenRect.Right = cellRect.Right / _scaleX * _baseZoom * 100 / Rendering.GridHelpers.PixelsPerInchX
+        screenRect.Top = cellRect.Top / _scaleY * _baseZoom * 100 / Rendering.GridHelpers.PixelsPerInchY
+        screenRect.Bottom = cellRect.Bottom / _scaleY * _baseZoom * 100 / Rendering.GridHelpers.PixelsPerInchY
 
         ' Mode 0 draws content, 1 draws the top, bottom and diagonal edges, and 2 draws the left
         ' and right edges. Any other value draws nothing.
@@ -224,14 +224,14 @@ Partial Public Class frmPrintPreview
             ' A style 1 edge and a grid line share one thin stroke. Styles 2 and 3 draw on top of
             ' that stroke when grid lines are on.
             If lineStyle = 1 OrElse _grid.PageSetup.PrintGridLines = True Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Top, _borderColor, thinWidth, 0, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Top, _borderColor, thinWidth, 0, True)
             End If
 
             If lineStyle = 2 Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Top, _borderColor, thickWidth, 0, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Top, _borderColor, thickWidth, 0, True)
             ElseIf lineStyle = 3 Then
                 ' Style 3 always uses width 1 with the extra argument 2, whatever the scale.
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Top, _borderColor, 1, 2, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Top, _borderColor, 1, 2, True)
             End If
 
             'bottom edge
@@ -242,13 +242,13 @@ Partial Public Class frmPrintPreview
             End If
 
             If lineStyle = 1 OrElse _grid.PageSetup.PrintGridLines = True Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Bottom, _borderColor, thinWidth, 0, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Bottom, _borderColor, thinWidth, 0, True)
             End If
 
             If lineStyle = 2 Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Bottom, _borderColor, thickWidth, 0, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Bottom, _borderColor, thickWidth, 0, True)
             ElseIf lineStyle = 3 Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Bottom, _borderColor, 1, 2, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Bottom, _borderColor, 1, 2, True)
             End If
 
             'Diagonal Up
@@ -260,13 +260,13 @@ Partial Public Class frmPrintPreview
 
             ' Diagonals ignore PrintGridLines and draw only from the cell's own edge style.
             If lineStyle = 1 Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Top, _borderColor, thinWidth, 0, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Top, _borderColor, thinWidth, 0, True)
             End If
 
             If lineStyle = 2 Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Top, _borderColor, thickWidth, 0, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Top, _borderColor, thickWidth, 0, True)
             ElseIf lineStyle = 3 Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Top, _borderColor, 1, 2, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Top, _borderColor, 1, 2, True)
             End If
 
             'Diagonal Down
@@ -277,13 +277,13 @@ Partial Public Class frmPrintPreview
             End If
 
             If lineStyle = 1 Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Bottom, _borderColor, thinWidth, 0, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Bottom, _borderColor, thinWidth, 0, True)
             End If
 
             If lineStyle = 2 Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Bottom, _borderColor, thickWidth, 0, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Bottom, _borderColor, thickWidth, 0, True)
             ElseIf lineStyle = 3 Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Bottom, _borderColor, 1, 2, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Bottom, _borderColor, 1, 2, True)
             End If
         Else
             If _grid.PageSetup.PrintCellBorders = True Then
@@ -293,13 +293,13 @@ Partial Public Class frmPrintPreview
             End If
 
             If lineStyle = 1 OrElse _grid.PageSetup.PrintGridLines = True Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Top, cellRect.Left, cellRect.Bottom, _borderColor, thinWidth, 0, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Left, cellRect.Bottom, _borderColor, thinWidth, 0, True)
             End If
 
             If lineStyle = 2 Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Top, cellRect.Left, cellRect.Bottom, _borderColor, thickWidth, 0, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Left, cellRect.Bottom, _borderColor, thickWidth, 0, True)
             ElseIf lineStyle = 3 Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Left, cellRect.Top, cellRect.Left, cellRect.Bottom, _borderColor, 1, 2, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Left, cellRect.Bottom, _borderColor, 1, 2, True)
             End If
 
             If _grid.PageSetup.PrintCellBorders = True Then
@@ -310,13 +310,13 @@ Partial Public Class frmPrintPreview
 
             If lineStyle = 1 OrElse _grid.PageSetup.PrintGridLines = True Then
                 ' The right edge runs one unit past Bottom, while the left edge stops at Bottom.
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Right, cellRect.Top, cellRect.Right, cellRect.Bottom + 1, _borderColor, thinWidth, 0, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Right, cellRect.Top, cellRect.Right, cellRect.Bottom + 1, _borderColor, thinWidth, 0, True)
             End If
 
             If lineStyle = 2 Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Right, cellRect.Top, cellRect.Right, cellRect.Bottom + 1, _borderColor, thickWidth, 0, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Right, cellRect.Top, cellRect.Right, cellRect.Bottom + 1, _borderColor, thickWidth, 0, True)
             ElseIf lineStyle = 3 Then
-                Rendering.GridHelpers.RjHLAK41hx(hDC, cellRect.Right, cellRect.Top, cellRect.Right, cellRect.Bottom + 1, _borderColor, 1, 2, True)
+                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Right, cellRect.Top, cellRect.Right, cellRect.Bottom + 1, _borderColor, 1, 2, True)
             End If
         End If
     End Sub

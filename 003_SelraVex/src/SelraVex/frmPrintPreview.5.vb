@@ -61,7 +61,7 @@ Partial Public Class frmPrintPreview
         ' it.
         If _grid.PageSetup.BlackAndWhite = False Then
             iMorphLineColor = ToPrintColor(_grid.GetCellBackColor(tRow, tCol), ColorMode.BackColor)
-            GridHelpers.FillRectangle(lDC, tCellRect.Left, tCellRect.Top, lWInner, lHInner, iMorphLineColor)
+            GridHelpers.FillRectangleByRect(lDC, tCellRect.Left, tCellRect.Top, lWInner, lHInner, iMorphLineColor)
         End If
 
         Dim lOldTextColor As Integer
@@ -336,24 +336,24 @@ Partial Public Class frmPrintPreview
                     End If
 
                     If _grid.PageSetup.BlackAndWhite Then
-                        GridHelpers.DrawImageGrayscale(lDC, lImageBackgroundX, lImageBackgroundY, lImageBackgroundWidth, lImageBackgroundHeight, tImage, lImageForegroundX, lImageForegroundY, lImageForegroundWidth, lImageForegroundHeight, &HCC0020L)
+                        GridHelpers.ConvertBitmapToGrayscale(lDC, lImageBackgroundX, lImageBackgroundY, lImageBackgroundWidth, lImageBackgroundHeight, tImage, lImageForegroundX, lImageForegroundY, lImageForegroundWidth, lImageForegroundHeight, &HCC0020L)
 
                     Else
-                        GridHelpers.DrawImage(lDC, lImageBackgroundX, lImageBackgroundY, lImageBackgroundWidth, lImageBackgroundHeight, tImage, lImageForegroundX, lImageForegroundY, lImageForegroundWidth, lImageForegroundHeight, &HCC0020L)
+                        GridHelpers.DrawBitmapStretched(lDC, lImageBackgroundX, lImageBackgroundY, lImageBackgroundWidth, lImageBackgroundHeight, tImage, lImageForegroundX, lImageForegroundY, lImageForegroundWidth, lImageForegroundHeight, &HCC0020L)
                     End If
                 End If
 
             Else
                 ' TypeColumnDefault on the cell means the column's cell type is used.
                 eCellType = CByte(_grid.Cell(tRow, tCol).CellType)
-                If eCellType = CellTypeEnum.TypeColumnDefault Then
+                If eCellType = CellTypeEnum.DefaultType Then
                     eCellType = CByte(_grid.Column(tCol).CellType)
 
                 End If
 
                 strTempValue = _grid.Cell(tRow, tCol).DisplayText
 
-                If eCellType = CellTypeEnum.TypeCheckBox Then
+                If eCellType = CellTypeEnum.CheckBox Then
                     ' The text counts as checked when it equals the first table string, or when
                     ' its lower-case form equals the second. Any other text, empty text included,
                     ' draws the unchecked image.
@@ -369,9 +369,9 @@ Partial Public Class frmPrintPreview
                         If _grid.PageSetup.BlackAndWhite Then
                             ' The image is centred in the cell at page scale. Its position is
                             ' floored with Int before the conversion.
-                            GridHelpers.DrawImageGrayscale(lDC, CLng(Int(tCellRect.Left + (tCellRect.Right - tCellRect.Left - tImage.Width * Me._scaleX) / 2)), CLng(Int(tCellRect.Top + (tCellRect.Bottom - tCellRect.Top - tImage.Height * Me._scaleY) / 2)), CLng(tImage.Width * Me._scaleX), CLng(tImage.Height * Me._scaleY), tImage, 0L, 0L, tImage.Width, tImage.Height, &H8800C6L)
+                            GridHelpers.ConvertBitmapToGrayscale(lDC, CLng(Int(tCellRect.Left + (tCellRect.Right - tCellRect.Left - tImage.Width * Me._scaleX) / 2)), CLng(Int(tCellRect.Top + (tCellRect.Bottom - tCellRect.Top - tImage.Height * Me._scaleY) / 2)), CLng(tImage.Width * Me._scaleX), CLng(tImage.Height * Me._scaleY), tImage, 0L, 0L, tImage.Width, tImage.Height, &H8800C6L)
                         Else
-                            GridHelpers.DrawImage(lDC, CLng(Int(tCellRect.Left + (tCellRect.Right - tCellRect.Left - tImage.Width * Me._scaleX) / 2)), CLng(Int(tCellRect.Top + (tCellRect.Bottom - tCellRect.Top - tImage.Height * Me._scaleY) / 2)), CLng(tImage.Width * Me._scaleX), CLng(tImage.Height * Me._scaleY), tImage, 0L, 0L, tImage.Width, tImage.Height, &H8800C6L)
+                            GridHelpers.DrawBitmapStretched(lDC, CLng(Int(tCellRect.Left + (tCellRect.Right - tCellRect.Left - tImage.Width * Me._scaleX) / 2)), CLng(Int(tCellRect.Top + (tCellRect.Bottom - tCellRect.Top - tImage.Height * Me._scaleY) / 2)), CLng(tImage.Width * Me._scaleX), CLng(tImage.Height * Me._scaleY), tImage, 0L, 0L, tImage.Width, tImage.Height, &H8800C6L)
                         End If
                         ' A check-box cell never draws its text, because both image branches leave
                         ' here.
@@ -384,13 +384,13 @@ Partial Public Class frmPrintPreview
                         End If
 
                         If _grid.PageSetup.BlackAndWhite Then
-                            GridHelpers.DrawImageGrayscale(lDC, CLng(Int(tCellRect.Left + (tCellRect.Right - tCellRect.Left - tImage.Width * Me._scaleX) / 2)), CLng(Int(tCellRect.Top + (tCellRect.Bottom - tCellRect.Top - tImage.Height * Me._scaleY) / 2)), CLng(tImage.Width * Me._scaleX), CLng(tImage.Height * Me._scaleY), tImage, 0L, 0L, tImage.Width, tImage.Height, &H8800C6L)
+                            GridHelpers.ConvertBitmapToGrayscale(lDC, CLng(Int(tCellRect.Left + (tCellRect.Right - tCellRect.Left - tImage.Width * Me._scaleX) / 2)), CLng(Int(tCellRect.Top + (tCellRect.Bottom - tCellRect.Top - tImage.Height * Me._scaleY) / 2)), CLng(tImage.Width * Me._scaleX), CLng(tImage.Height * Me._scaleY), tImage, 0L, 0L, tImage.Width, tImage.Height, &H8800C6L)
                         Else
-                            GridHelpers.DrawImage(lDC, CLng(Int(tCellRect.Left + (tCellRect.Right - tCellRect.Left - tImage.Width * Me._scaleX) / 2)), CLng(Int(tCellRect.Top + (tCellRect.Bottom - tCellRect.Top - tImage.Height * Me._scaleY) / 2)), CLng(tImage.Width * Me._scaleX), CLng(tImage.Height * Me._scaleY), tImage, 0L, 0L, tImage.Width, tImage.Height, &H8800C6L)
+                            GridHelpers.DrawBitmapStretched(lDC, CLng(Int(tCellRect.Left + (tCellRect.Right - tCellRect.Left - tImage.Width * Me._scaleX) / 2)), CLng(Int(tCellRect.Top + (tCellRect.Bottom - tCellRect.Top - tImage.Height * Me._scaleY) / 2)), CLng(tImage.Width * Me._scaleX), CLng(tImage.Height * Me._scaleY), tImage, 0L, 0L, tImage.Width, tImage.Height, &H8800C6L)
                         End If
                         Exit Sub
                     End If
-                ElseIf eCellType = CellTypeEnum.TypeQRCode Then
+                ElseIf eCellType = CellTypeEnum.QRCode Then
                     ' Empty text draws no QR code, and the Exit Sub below still skips the text
                     ' drawing.
                     If Len(strTempValue) > 0 Then
@@ -444,7 +444,7 @@ Partial Public Class frmPrintPreview
                         tBarcode = Nothing
                     End If
                     Exit Sub
-                ElseIf eCellType = CellTypeEnum.TypeBarcode Then
+                ElseIf eCellType = CellTypeEnum.BarCode Then
 
                     ' The barcode alignment code is 1 for left, 2 for centre and 3 for right. A
                     ' General cell defers to the column, and a General column counts as left here,
@@ -469,11 +469,11 @@ Partial Public Class frmPrintPreview
 
                     iCellBarcodeType = CByte(_grid.Cell(tRow, tCol).BarcodeType)
                     ' DefaultColumn on the cell means the column's barcode type is used.
-                    If iCellBarcodeType = BarcodeTypeEnum.DefaultColumn Then
+                    If iCellBarcodeType = BarcodeTypeEnum.DefaultType Then
                         iCellBarcodeType = CByte(_grid.Column(tCol).BarcodeType)
                     End If
                     Dim tfontFB As Font = _grid.Cell(tRow, tCol).Font
-                    lFontHandle = GridHelpers.CreateFont(-GridHelpers.GetFontHeight(tfontFB.Size * Me._baseZoom, NativeMethods.GetDeviceCaps(lDC, 90), 72.0!), 0, 0, 0, GridHelpers.IIfInteger(tfontFB.Bold, 700, 400), CInt(tfontFB.Italic), CInt(GridHelpers.IIfBoolean(eCellType = CellTypeEnum.TypeURL, True, tfontFB.Underline)), CInt(tfontFB.Strikeout), 1, 0, 0, GridHelpers.IIfInteger(_firstPass, 0, 3), 48, tfontFB.Name)
+                    lFontHandle = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(tfontFB.Size * Me._baseZoom, NativeMethods.GetDeviceCaps(lDC, 90), 72.0!), 0, 0, 0, GridHelpers.ChooseInt(tfontFB.Bold, 700, 400), CInt(tfontFB.Italic), CInt(GridHelpers.ChooseBool(eCellType = CellTypeEnum.HyperLink, True, tfontFB.Underline)), CInt(tfontFB.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, tfontFB.Name)
                     tfontFB = Nothing
                     ' The cell font stays selected into lDC for the whole barcode draw and is
                     ' restored afterwards.
@@ -482,27 +482,27 @@ Partial Public Class frmPrintPreview
                     lForeColor = ToPrintColor(_grid.Cell(tRow, tCol).ForeColor, ColorMode.ForeColor)
 
                     Select Case iCellBarcodeType
-                        Case BarcodeTypeEnum.Code39Barcode, BarcodeTypeEnum.Extended39Barcode
+                        Case BarcodeTypeEnum.CODE39, BarcodeTypeEnum.Extended39
                             ' Every barcode is drawn inside an inset of 2 scaled units on each
                             ' side, so the width and height are reduced by 4 scaled units.
                             bCheckRet = BarcodeRenderer.DrawCode39(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
-                        Case BarcodeTypeEnum.Code93Barcode
+                        Case BarcodeTypeEnum.CODE93
                             bCheckRet = BarcodeRenderer.DrawBarcode(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 1, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
-                        Case BarcodeTypeEnum.Code128Barcode
+                        Case BarcodeTypeEnum.CODE128B
                             bCheckRet = BarcodeRenderer.DrawBarcode(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 2, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
-                        Case BarcodeTypeEnum.EAN13Barcode
+                        Case BarcodeTypeEnum.EAN13
                             bCheckRet = BarcodeRenderer.DrawBarcode(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 3, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
-                        Case BarcodeTypeEnum.EAN8Barcode
+                        Case BarcodeTypeEnum.EAN8
                             bCheckRet = BarcodeRenderer.DrawBarcode(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 4, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
-                        Case BarcodeTypeEnum.UPCABarcode
+                        Case BarcodeTypeEnum.UPCA
                             bCheckRet = BarcodeRenderer.DrawUPCA(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
-                        Case BarcodeTypeEnum.CodabarBarcode
+                        Case BarcodeTypeEnum.Codabar
                             bCheckRet = BarcodeRenderer.DrawCodabar(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
                     End Select
@@ -545,33 +545,33 @@ Partial Public Class frmPrintPreview
                     strFmt = _grid.Column(tCol).FormatString
                     iMaskType = CByte(_grid.Cell(tRow, tCol).Mask)
                     ' DefaultColumn on the cell mask means the column's mask is used.
-                    If iMaskType = CellMaskEnum.DefaultColumn Then
+                    If iMaskType = MaskEnum.DefaultMask Then
                         iMaskType = CByte(_grid.Column(tCol).Mask)
                     End If
                     ' The numeric mask is checked before the cell type. A masked date column is
                     ' therefore formatted as a number.
-                    If iMaskType = CellMaskEnum.NumericMask Then
+                    If iMaskType = MaskEnum.Numeric Then
                         If Len(strFmt) = 0 Then
 
                             If _grid.Column(tCol).DecimalLength > 0 Then
                                 ' INVARIANT_CURRENCY_SYMBOL is removed before CDbl. The pattern
                                 ' ends with DecimalLength zeros, one per decimal place.
-                                If IsNumeric(strTempValue) Then strTempValue = Format(CDbl(Replace(strTempValue, GridHelpers.INVARIANT_CURRENCY_SYMBOL, "")), StringTable.GetString(8096) & New String("0"c, _grid.Column(tCol).DecimalLength))
+                                If IsNumeric(strTempValue) Then strTempValue = Format(CDbl(Replace(strTempValue, Messages.MessageTable.INVARIANT_CURRENCY_SYMBOL, "")), StringTable.GetString(8096) & New String("0"c, _grid.Column(tCol).DecimalLength))
                             Else
                                 If IsNumeric(strTempValue) Then
                                     ' One particular value gets a fixed replacement instead of
                                     ' being formatted.
                                     If strTempValue <> StringTable.GetString(8114) Then
-                                        strTempValue = Format(CDbl(Replace(strTempValue, GridHelpers.INVARIANT_CURRENCY_SYMBOL, "")), StringTable.GetString(8120))
+                                        strTempValue = Format(CDbl(Replace(strTempValue, Messages.MessageTable.INVARIANT_CURRENCY_SYMBOL, "")), StringTable.GetString(8120))
                                     Else
                                         strTempValue = StringTable.GetString(8136)
                                     End If
                                 End If
                             End If
                         Else
-                            If IsNumeric(strTempValue) Then strTempValue = Format(CDbl(Replace(strTempValue, GridHelpers.INVARIANT_CURRENCY_SYMBOL, "")), strFmt)
+                            If IsNumeric(strTempValue) Then strTempValue = Format(CDbl(Replace(strTempValue, Messages.MessageTable.INVARIANT_CURRENCY_SYMBOL, "")), strFmt)
                         End If
-                    ElseIf eCellType = CellTypeEnum.TypeDateTime OrElse eCellType = CellTypeEnum.TypeTime Then
+                    ElseIf eCellType = CellTypeEnum.DateTime OrElse eCellType = CellTypeEnum.Time Then
                         ' Date and time cells are reformatted only when the text parses as a date
                         ' and the column has a format. Otherwise the display text is kept as it
                         ' is.
@@ -585,7 +585,7 @@ Partial Public Class frmPrintPreview
                             ' For other cell types a format is tried as a number first and then as
                             ' a date. Text that is neither stays unchanged.
                             If IsNumeric(strTempValue) Then
-                                strTempValue = Format(CDbl(Replace(strTempValue, GridHelpers.INVARIANT_CURRENCY_SYMBOL, "")), strFmt)
+                                strTempValue = Format(CDbl(Replace(strTempValue, Messages.MessageTable.INVARIANT_CURRENCY_SYMBOL, "")), strFmt)
                             ElseIf IsDate(strTempValue) Then
                                 strTempValue = Format(CDate(strTempValue), strFmt)
                             End If
@@ -595,9 +595,9 @@ Partial Public Class frmPrintPreview
                     ' repeated on the page) and for the trailing rows. For example, with
                     ' _bodyRowLimit 50 and _trailingRows 2, rows 49 and 50 qualify.
                     If tRow < _grid.FixedRows + _fixedRowsOnPage Then
-                        strTempValue = ReplacePageFields(strTempValue)
+                        strTempValue = PrnPrvConvertAmpersands(strTempValue)
                     ElseIf tRow >= _bodyRowLimit - _trailingRows + 1 Then
-                        strTempValue = ReplacePageFields(strTempValue)
+                        strTempValue = PrnPrvConvertAmpersands(strTempValue)
                     End If
                     ' The base flags differ with wrapping. The horizontal choice below adds 0, 1
                     ' or 2 and the vertical choice adds 0, 4 or 8, so the two steps combine
@@ -651,19 +651,19 @@ Partial Public Class frmPrintPreview
                     ' Vertical text is drawn through _printGraphics into tOuterRect, so the inset
                     ' above does not apply to it.
                     If _grid.Cell(tRow, tCol).Orientation = TextOrientationEnum.Vertical Then
-                        GridHelpers.DrawVerticalText(_printGraphics, _grid.Cell(tRow, tCol).Font, _grid.Cell(tRow, tCol).ForeColor, strTempValue, tOuterRect, lTextFormat)
+                        GridHelpers.DrawRotatedText(_printGraphics, _grid.Cell(tRow, tCol).Font, _grid.Cell(tRow, tCol).ForeColor, strTempValue, tOuterRect, lTextFormat)
                     Else
                         Dim tfontFB As Font = _grid.Cell(tRow, tCol).Font
                         ' The font size is scaled by _baseZoom before it is turned into a device
                         ' height at 72 points per inch. URL cells are always underlined.
-                        lFontHandle = GridHelpers.CreateFont(-GridHelpers.GetFontHeight(tfontFB.Size * Me._baseZoom, NativeMethods.GetDeviceCaps(lDC, 90), 72.0!), 0, 0, 0, GridHelpers.IIfInteger(tfontFB.Bold, 700, 400), CInt(tfontFB.Italic), CInt(GridHelpers.IIfBoolean(eCellType = CellTypeEnum.TypeURL, True, tfontFB.Underline)), CInt(tfontFB.Strikeout), 1, 0, 0, GridHelpers.IIfInteger(_firstPass, 0, 3), 48, tfontFB.Name)
+                        lFontHandle = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(tfontFB.Size * Me._baseZoom, NativeMethods.GetDeviceCaps(lDC, 90), 72.0!), 0, 0, 0, GridHelpers.ChooseInt(tfontFB.Bold, 700, 400), CInt(tfontFB.Italic), CInt(GridHelpers.ChooseBool(eCellType = CellTypeEnum.HyperLink, True, tfontFB.Underline)), CInt(tfontFB.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, tfontFB.Name)
                         tfontFB = Nothing
                         lOldFont = NativeMethods.SelectObject(lDC, lFontHandle)
 
                         ' The previous text colour and font are put back after drawing, so later
                         ' cells and page elements are not affected by this cell's settings.
                         lOldTextColor = NativeMethods.SetTextColor(lDC, ToPrintColor(_grid.Cell(tRow, tCol).ForeColor, ColorMode.ForeColor))
-                        GridHelpers.DrawText(lDC, strTempValue, tCellRect, lTextFormat)
+                        GridHelpers.DrawAlignedText(lDC, strTempValue, tCellRect, lTextFormat)
 
                         NativeMethods.SetTextColor(lDC, lOldTextColor)
 
@@ -736,7 +736,7 @@ Partial Public Class frmPrintPreview
             ' set, column 0 of the other fixed-column rows shows a running number instead. For
             ' example, FixedRows 1 and StartRowNumber 1 number row 1 as "1".
             If tRow < _grid.FixedRows Then
-                strTempValue = ReplacePageFields(_grid.Cell(tRow, tCol).Text)
+                strTempValue = PrnPrvConvertAmpersands(_grid.Cell(tRow, tCol).Text)
             ElseIf _grid.DisplayRowNumber AndAlso tCol = 0 Then
                 strTempValue = CStr(tRow - _grid.FixedRows + _grid.StartRowNumber)
             Else
@@ -744,17 +744,17 @@ Partial Public Class frmPrintPreview
             End If
 
             If _grid.Cell(tRow, tCol).Orientation = TextOrientationEnum.Vertical Then
-                GridHelpers.DrawVerticalText(_printGraphics, _grid.Cell(tRow, tCol).Font, _grid.Cell(tRow, tCol).ForeColor, strTempValue, tOuterRect, lTextFormat)
+                GridHelpers.DrawRotatedText(_printGraphics, _grid.Cell(tRow, tCol).Font, _grid.Cell(tRow, tCol).ForeColor, strTempValue, tOuterRect, lTextFormat)
             Else
                 Dim tfontF As Font = _grid.Cell(tRow, tCol).Font
                 ' Fixed cells use the same font construction as body text, but underline comes
                 ' only from the font.
-                lFontHandle = GridHelpers.CreateFont(-GridHelpers.GetFontHeight(tfontF.Size * Me._baseZoom, NativeMethods.GetDeviceCaps(lDC, 90), 72.0!), 0, 0, 0, GridHelpers.IIfInteger(tfontF.Bold, 700, 400), CInt(tfontF.Italic), CInt(tfontF.Underline), CInt(tfontF.Strikeout), 1, 0, 0, GridHelpers.IIfInteger(_firstPass, 0, 3), 48, tfontF.Name)
+                lFontHandle = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(tfontF.Size * Me._baseZoom, NativeMethods.GetDeviceCaps(lDC, 90), 72.0!), 0, 0, 0, GridHelpers.ChooseInt(tfontF.Bold, 700, 400), CInt(tfontF.Italic), CInt(tfontF.Underline), CInt(tfontF.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, tfontF.Name)
                 tfontF = Nothing
                 lOldFont = NativeMethods.SelectObject(lDC, lFontHandle)
 
                 lOldTextColor = NativeMethods.SetTextColor(lDC, ToPrintColor(_grid.Cell(tRow, tCol).ForeColor, ColorMode.ForeColor))
-                GridHelpers.DrawText(lDC, strTempValue, tCellRect, lTextFormat)
+                GridHelpers.DrawAlignedText(lDC, strTempValue, tCellRect, lTextFormat)
 
                 NativeMethods.SetTextColor(lDC, lOldTextColor)
 

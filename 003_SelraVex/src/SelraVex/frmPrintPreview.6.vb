@@ -241,10 +241,10 @@ Partial Public Class frmPrintPreview
         End If
         ' we are done with the cell coord
 
-        printingRectTrg.Left = CInt(printingRectSrc.Left / _scaleX * _baseZoom * 100.0F / Messages.MessageTable.BaseWidthTwips)
-        printingRectTrg.Right = CInt(printingRectSrc.Right / _scaleX * _baseZoom * 100.0F / Messages.MessageTable.BaseWidthTwips)
-        printingRectTrg.Top = CInt(printingRectSrc.Top / _scaleY * _baseZoom * 100.0F / Messages.MessageTable.BaseHeightTwips)
-        printingRectTrg.Bottom = CInt(printingRectSrc.Bottom / _scaleY * _baseZoom * 100.0F / Messages.MessageTable.BaseHeightTwips)
+        printingRectTrg.Left = CInt(printingRectSrc.Left / _scaleX * _baseZoom * 100.0F / Rendering.GridHelpers.PixelsPerInchX)
+        printingRectTrg.Right = CInt(printingRectSrc.Right / _scaleX * _baseZoom * 100.0F / Rendering.GridHelpers.PixelsPerInchX)
+        printingRectTrg.Top = CInt(printingRectSrc.Top / _scaleY * _baseZoom * 100.0F / Rendering.GridHelpers.PixelsPerInchY)
+        printingRectTrg.Bottom = CInt(printingRectSrc.Bottom / _scaleY * _baseZoom * 100.0F / Rendering.GridHelpers.PixelsPerInchY)
 
         ' The target rect undoes the print scale and applies _baseZoom. It is used unless
         ' _drawSimpleBorders is set, in which case the source rect is passed twice.
@@ -328,7 +328,7 @@ Partial Public Class frmPrintPreview
                         ' The running sums are unscaled grid units and are scaled here. For
                         ' example, widths 1000 + 500 at _scaleX 0.5 put the third cell 750 units
                         ' right of StartX.
-                        PaintSimpleCell(hDC, row, col, StartX + accumulateWidth * _scaleX, StartY + accumulateHeight * _scaleY, OffsetX, OffsetY, PaintType)
+                        PrintCell(hDC, row, col, StartX + accumulateWidth * _scaleX, StartY + accumulateHeight * _scaleY, OffsetX, OffsetY, PaintType)
                     End If
                 End If
                 ' Widths and heights are added even for skipped cells, so the cells after them
@@ -491,7 +491,7 @@ Partial Public Class frmPrintPreview
         Dim l As String
         l = PrnPrvConvertAmpersands(sText)
         ' convert font height to logical units
-        htfont = GridHelpers.CreateFont(0 - GridHelpers.GetFontHeight(sFont.Size * _baseZoom, NativeMethods.GetDeviceCaps(hDC, 90), 72.0F), 0, 0, 0, GridHelpers.Choose(sFont.Bold, 700, 400), -CInt(sFont.Italic), -CInt(sFont.Underline), -CInt(sFont.Strikeout), 1, 0, 0, GridHelpers.Choose(_firstPass, 0, 3), 48, sFont.Name)
+        htfont = GridHelpers.DrawFormattedText(0 - GridHelpers.ScaleValue(sFont.Size * _baseZoom, NativeMethods.GetDeviceCaps(hDC, 90), 72.0F), 0, 0, 0, GridHelpers.ChooseInt(sFont.Bold, 700, 400), -CInt(sFont.Italic), -CInt(sFont.Underline), -CInt(sFont.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, sFont.Name)
 
         ' The negative height asks GDI to match character height rather than cell height. Index 90
         ' is LOGPIXELSY, and 72 is points per inch. The old font is kept so it can be reselected
@@ -507,7 +507,7 @@ Partial Public Class frmPrintPreview
 
         ' The text box runs from the header margin to the page bottom, between the side margins.
         NativeMethods.SetRect(displRect, _leftMargin - accumulateStoreX, _headerMargin - accumulateStoreY, _pageWidth - _rightMargin - accumulateStoreX, _pageHeight - accumulateStoreY)
-        GridHelpers.DrawText(hDC, l, displRect, iFlags)
+        GridHelpers.DrawAlignedText(hDC, l, displRect, iFlags)
 
         ' The old font is restored first, so the created font is no longer selected when it is
         ' deleted.

@@ -56,14 +56,14 @@ Partial Public Class frmPrintPreview
         CornerBox.Width = PreviewVScroll.Width
         CornerBox.Height = PreviewHScroll.Height
         _toolTip = New ToolTip
-        _toolTip.SetToolTip(PrintButton, Messages.MessageTable.WarningMessages(25))
-        _toolTip.SetToolTip(PageSetupButton, Messages.MessageTable.WarningMessages(26))
-        _toolTip.SetToolTip(ExportButton, Messages.MessageTable.WarningMessages(27))
-        _toolTip.SetToolTip(ZoomComboBox, Messages.MessageTable.WarningMessages(28))
-        _toolTip.SetToolTip(PreviousPageButton, Messages.MessageTable.WarningMessages(29))
-        _toolTip.SetToolTip(NextPageButton, Messages.MessageTable.WarningMessages(30))
-        _toolTip.SetToolTip(PageTextBox, Messages.MessageTable.WarningMessages(31))
-        _toolTip.SetToolTip(CloseButton, Messages.MessageTable.WarningMessages(32))
+        _toolTip.SetToolTip(PrintButton, Rendering.GridHelpers.PrintStrings(25))
+        _toolTip.SetToolTip(PageSetupButton, Rendering.GridHelpers.PrintStrings(26))
+        _toolTip.SetToolTip(ExportButton, Rendering.GridHelpers.PrintStrings(27))
+        _toolTip.SetToolTip(ZoomComboBox, Rendering.GridHelpers.PrintStrings(28))
+        _toolTip.SetToolTip(PreviousPageButton, Rendering.GridHelpers.PrintStrings(29))
+        _toolTip.SetToolTip(NextPageButton, Rendering.GridHelpers.PrintStrings(30))
+        _toolTip.SetToolTip(PageTextBox, Rendering.GridHelpers.PrintStrings(31))
+        _toolTip.SetToolTip(CloseButton, Rendering.GridHelpers.PrintStrings(32))
     End Sub
 
     Private Sub HandlePrintPage(ByVal e As Object, ByVal m As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
@@ -78,8 +78,8 @@ Partial Public Class frmPrintPreview
         Dim v As Integer = NativeInterop.NativeMethods.GetDeviceCaps(o.ToInt32, 90)
 
         ' Dots per inch over the base unit turns grid units into printer dots.
-        _scaleX = u / Messages.MessageTable.BaseWidthTwips    ' compute factor for conversion from screen to print resolution
-        _scaleY = v / Messages.MessageTable.BaseHeightTwips
+        _scaleX = u / Rendering.GridHelpers.PixelsPerInchX    ' compute factor for conversion from screen to print resolution
+        _scaleY = v / Rendering.GridHelpers.PixelsPerInchY
 
         ' With mirrored margins, odd indexes (the second, fourth... pages) swap inner and outer so
         ' facing pages mirror each other. Without mirroring every page keeps outer on the left.

@@ -30,7 +30,7 @@ Namespace ThemedControls
         <System.Diagnostics.DebuggerStepThrough()>
         Private Sub InitializeComponent()
             SuspendLayout()
-            Name = StringTable.QUYilpHb1T(49156)
+            Name = StringTable.GetString(49156)
             ResumeLayout(False)
 
         End Sub

@@ -21,7 +21,7 @@ Namespace ThemedControls
             InitializeComponent()
             mImageEnabled = True
 
-            Font = New Font(ThemeResources.rUiF8ee6VL, ThemeResources.AcFFU60fF8)
+            Font = New Font(Rendering.GridHelpers.DefaultFontName, Rendering.GridHelpers.DefaultFontSize)
         End Sub
 
         Protected Overrides Sub OnMouseEnter(ByVal e As EventArgs)
@@ -48,7 +48,7 @@ Namespace ThemedControls
             If Not mImageEnabled Then Exit Sub
             mState = 1
             Invalidate()
-            NativeDrawing.fs7eL3kQjh()
+            NativeInterop.NativeMethods.ReleaseCapture()
             ' DoEvents processes pending messages, so the repaint queued by Invalidate can run
             ' before the Pressed handlers do.
             Application.DoEvents()
@@ -78,11 +78,11 @@ Namespace ThemedControls
             Dim iCanvas As Integer
             Dim OldDc As Integer
 
-            iCanvas = ThemeResources.D1ngfL1mIc(hdc.ToInt32(), ClientSize.Width, ClientSize.Height, OldDc)
+            iCanvas = Rendering.GridHelpers.CaptureRegion(hdc.ToInt32(), ClientSize.Width, ClientSize.Height, OldDc)
 
-            ThemeResources.zprgBvFytS(iCanvas, 0, 0, ClientSize.Width, ClientSize.Height, ColorTranslator.ToWin32(SystemColors.Control), ColorTranslator.ToWin32(SystemColors.Control), False, 1)
+            Rendering.GridHelpers.FillRegion(iCanvas, 0, 0, ClientSize.Width, ClientSize.Height, ColorTranslator.ToWin32(SystemColors.Control), ColorTranslator.ToWin32(SystemColors.Control), False, 1)
 
-            Dim r As NativeDrawing.NativeRect
+            Dim r As NativeInterop.NativeMethods.Rect
 
             ' When images are disabled, no border is drawn and mHoverIcon is shown at 32x32, one
             ' pixel lower.
@@ -92,13 +92,13 @@ Namespace ThemedControls
                         'Leave the borders in the button face color.
 
                     Case 1
-                        NativeDrawing.PUItVUcMvZ(r, 0, 0, ClientSize.Width, ClientSize.Height)
-                        If ThemeResources.Ce6FvUbU5K Then
+                        NativeInterop.NativeMethods.SetRect(r, 0, 0, ClientSize.Width, ClientSize.Height)
+                        If Rendering.GridHelpers.IsWindowsXPOrLater Then
                             ' Any exception on the themed path is swallowed, leaving ActiveX False
                             ' so the fallback border is drawn.
                             Try
-                                If NativeDrawing.DeItF9cYE0() AndAlso Not ThemeResources.eDbFY2ColT.Equals(IntPtr.Zero) Then
-                                    Dim ret As Integer = NativeDrawing.xP2tKCqMeC(ThemeResources.eDbFY2ColT, New IntPtr(iCanvas), 1, 2, r, 0) 'Draw a raised button rect
+                                If NativeInterop.NativeMethods.IsAppThemed() AndAlso Not Rendering.GridHelpers.CachedDeviceHandle.Equals(IntPtr.Zero) Then
+                                    Dim ret As Integer = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedDeviceHandle, New IntPtr(iCanvas), 1, 2, r, 0) 'Draw a raised button rect
                                     If ret = 0 Then ActiveX = True
                                 End If
 
@@ -108,15 +108,15 @@ Namespace ThemedControls
 
                         ' Runs when themed drawing is off, unavailable, returned nonzero or threw.
                         If Not ActiveX Then
-                            NativeDrawing.rVJenS4Dna(iCanvas, r, 4, 15)
+                            NativeInterop.NativeMethods.DrawEdge(iCanvas, r, 4, 15)
                         End If
 
                     Case 2
-                        NativeDrawing.PUItVUcMvZ(r, 0, 0, ClientSize.Width, ClientSize.Height)
-                        If ThemeResources.Ce6FvUbU5K Then
+                        NativeInterop.NativeMethods.SetRect(r, 0, 0, ClientSize.Width, ClientSize.Height)
+                        If Rendering.GridHelpers.IsWindowsXPOrLater Then
                             Try
-                                If NativeDrawing.DeItF9cYE0() AndAlso Not ThemeResources.eDbFY2ColT.Equals(IntPtr.Zero) Then
-                                    Dim ret As Integer = NativeDrawing.xP2tKCqMeC(ThemeResources.eDbFY2ColT, New IntPtr(iCanvas), 1, 3, r, 0) 'Draw a sunken button rect
+                                If NativeInterop.NativeMethods.IsAppThemed() AndAlso Not Rendering.GridHelpers.CachedDeviceHandle.Equals(IntPtr.Zero) Then
+                                    Dim ret As Integer = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedDeviceHandle, New IntPtr(iCanvas), 1, 3, r, 0) 'Draw a sunken button rect
                                     If ret = 0 Then ActiveX = True
                                 End If
 
@@ -125,52 +125,52 @@ Namespace ThemedControls
                         End If
 
                         If Not ActiveX Then
-                            NativeDrawing.rVJenS4Dna(iCanvas, r, 2, 15)
+                            NativeInterop.NativeMethods.DrawEdge(iCanvas, r, 2, 15)
                         End If
                 End Select
 
                 If mNormalIcon IsNot Nothing Then
-                    NativeDrawing.Yukeebjo6V(iCanvas, iconX, iconY, mNormalIcon.Handle.ToInt32, 16, 16, 0, 0, 3)
+                    NativeInterop.NativeMethods.DrawIconEx(iCanvas, iconX, iconY, mNormalIcon.Handle.ToInt32, 16, 16, 0, 0, 3)
                     TextPainted = True
                 End If
             ElseIf mHoverIcon IsNot Nothing Then
-                NativeDrawing.Yukeebjo6V(iCanvas, iconX, iconY + 1, mHoverIcon.Handle.ToInt32, 32, 32, 0, 0, 3)
+                NativeInterop.NativeMethods.DrawIconEx(iCanvas, iconX, iconY + 1, mHoverIcon.Handle.ToInt32, 32, 32, 0, 0, 3)
                 TextPainted = True
             End If
 
             Dim Font As Integer
-            Font = ThemeResources.GD0gDfBKLB(-ThemeResources.hPhgZumaFL(ThemeResources.AcFFU60fF8, NativeDrawing.e2ue7uqPxI(iCanvas, 90), 72.0F),
+            Font = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, NativeInterop.NativeMethods.GetDeviceCaps(iCanvas, 90), 72.0F),
               0, 0, 0, 400, 0, 0, 0,
               1,
               0,
               0,
               0,
               48,
-              ThemeResources.rUiF8ee6VL)
+              Rendering.GridHelpers.DefaultFontName)
 
             Dim OldFont As Integer
-            OldFont = NativeDrawing.vqDeomJUT8(iCanvas, Font)
+            OldFont = NativeInterop.NativeMethods.SelectObject(iCanvas, Font)
 
             If TextPainted Then
                 ' Text starts at x=20 to clear the 16 px icon drawn at x=4.
-                NativeDrawing.PUItVUcMvZ(r, 20, 0, ClientSize.Width, ClientSize.Height)
-                ThemeResources.qYIgWBjtSf(iCanvas, mText, r, 37)
+                NativeInterop.NativeMethods.SetRect(r, 20, 0, ClientSize.Width, ClientSize.Height)
+                Rendering.GridHelpers.DrawAlignedText(iCanvas, mText, r, 37)
             Else
-                NativeDrawing.PUItVUcMvZ(r, 0, 0, ClientSize.Width, ClientSize.Height)
-                ThemeResources.qYIgWBjtSf(iCanvas, mText, r, 37)
+                NativeInterop.NativeMethods.SetRect(r, 0, 0, ClientSize.Width, ClientSize.Height)
+                Rendering.GridHelpers.DrawAlignedText(iCanvas, mText, r, 37)
             End If
 
-            NativeDrawing.vqDeomJUT8(iCanvas, OldFont)
-            NativeDrawing.aahe02b599(Font)
+            NativeInterop.NativeMethods.SelectObject(iCanvas, OldFont)
+            NativeInterop.NativeMethods.DeleteObject(Font)
 
             ' Every paint resets the state to 0, so a hover or pressed border lasts only until the
             ' next repaint.
             mState = 0
 
-            NativeDrawing.wyxC5ndUNm(hdc.ToInt32, 0, 0, ClientSize.Width, ClientSize.Height, iCanvas, 0, 0, 13369376)
-            ' OldDc from the D1ngfL1mIc call is passed back before iCanvas is released.
-            NativeDrawing.vqDeomJUT8(iCanvas, OldDc)
-            NativeDrawing.CafeXAtVtS(iCanvas)
+            NativeInterop.NativeMethods.BitBlt(hdc.ToInt32, 0, 0, ClientSize.Width, ClientSize.Height, iCanvas, 0, 0, 13369376)
+            ' OldDc from the CaptureRegion call is passed back before iCanvas is released.
+            NativeInterop.NativeMethods.SelectObject(iCanvas, OldDc)
+            NativeInterop.NativeMethods.DeleteDC(iCanvas)
 
             ' The Graphics object can't be used until this HDC is released.
             e.Graphics.ReleaseHdc(hdc)
@@ -231,7 +231,7 @@ Namespace ThemedControls
             Dim font As Font
             Dim Width As Integer
             If Len(mText) > 0 Then
-                font = New Font(StringTable.QUYilpHb1T(49184), 9)
+                font = New Font(StringTable.GetString(49184), 9)
                 Width = CInt(CreateGraphics.MeasureString(mText, font).Width)
             Else
                 ' With no text and no icon, the width is -4+8=4, then raised to Height. A 50 px

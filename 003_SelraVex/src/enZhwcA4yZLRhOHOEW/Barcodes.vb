@@ -2,13 +2,13 @@ Option Strict Off
 Option Explicit On
 
 '     Barcodes
-Namespace enZhwcA4yZLRhOHOEW
+Namespace BarcodeRendering
     ''' <summary>
     ''' Holds the pattern tables shared by the three Draw functions. InitBarcodes must run before
     ''' any of them, because Code39Patterns stays Nothing and the Code 128 tables stay empty until
     ''' it does.
     ''' </summary>
-    Friend Module Barcodes
+    Friend Module BarcodeRenderer
         Public Ean13Parity(9) As String
         Public EanSetA(9) As String
         Public EanSetB(9) As String
@@ -421,7 +421,7 @@ Namespace enZhwcA4yZLRhOHOEW
 
             Dim chars As Char(), i As Integer, barHeight As Integer, startX As Integer
             Dim oldFont As Integer, textWidth As Integer, moduleWidth As Integer, posX As Integer
-            Dim rc As KEyr60qvujxh9D6BMf.qUEB5ki51WkAkrkNPR.mHdbNKWGiN6aHg2e47
+            Dim rc As NativeInterop.NativeMethods.Rect
             Dim digits As String, rest As String
             Dim pattern As String
 
@@ -471,9 +471,9 @@ Namespace enZhwcA4yZLRhOHOEW
             ' digit, measured alone. The whole string is then measured into rc, and those values
             ' are reused for bar heights and text placement.
             If showText Then
-                KEyr60qvujxh9D6BMf.qUEB5ki51WkAkrkNPR.ufgTAewtwt(rc, 0, 0, 0, 0)
-                FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.kts2ybLHp8(hdc, digits.Substring(0, 1), -1, rc, 1056)
-                textWidth = rc.wlW5ofvU8f
+                NativeInterop.NativeMethods.SetRect(rc, 0, 0, 0, 0)
+                Rendering.GridHelpers.DrawTextNative(hdc, digits.Substring(0, 1), -1, rc, 1056)
+                textWidth = rc.Right
                 If fitWidth Then
                     If width - textWidth < chars.Length + 1 Then ' check for single pixel scaling factor
                         moduleWidth = 1  ' to allow maximum size bar code in selected region
@@ -488,11 +488,11 @@ Namespace enZhwcA4yZLRhOHOEW
                     ' and anything up to 1 gives 1.
                     If scaleX > 1 Then moduleWidth = CInt(Math.Floor(scaleX))
                 End If
-                KEyr60qvujxh9D6BMf.qUEB5ki51WkAkrkNPR.ufgTAewtwt(rc, 0, 0, 0, 0)
-                FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.kts2ybLHp8(hdc, digits, -1, rc, 1056)
+                NativeInterop.NativeMethods.SetRect(rc, 0, 0, 0, 0)
+                Rendering.GridHelpers.DrawTextNative(hdc, digits, -1, rc, 1056)
                 ' With too little height left for bars under the text, setting textWidth to 0
                 ' drops both the label and the space kept for the first digit.
-                If height - rc.PAy5SfyJwp < 15 * scaleY Then textWidth = 0
+                If height - rc.Bottom < 15 * scaleY Then textWidth = 0
             Else
                 textWidth = 0
                 If fitWidth Then
@@ -526,40 +526,40 @@ Namespace enZhwcA4yZLRhOHOEW
                 ' These are the dark modules of the start, centre and end guards, which get a
                 ' different height from the data bars.
                 If (i = 0) Or (i = 2) Or (i = 46) Or (i = 48) Or (i = 92) Or (i = 94) Then
-                    barHeight = height - FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.TpZ2SbxyoB(textWidth = 0, 0, CInt((rc.PAy5SfyJwp - 4) / 2))
+                    barHeight = height - Rendering.GridHelpers.ChooseInt(textWidth = 0, 0, CInt((rc.Bottom - 4) / 2))
                 Else
-                    barHeight = height - FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.TpZ2SbxyoB(textWidth = 0, 0, rc.PAy5SfyJwp - 4)
+                    barHeight = height - Rendering.GridHelpers.ChooseInt(textWidth = 0, 0, rc.Bottom - 4)
                 End If
                 ' Only dark modules are filled; light ones just advance posX.
                 If chars(i) = "1"c Then
-                    FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.a232UKnYfm(hdc, posX, y, moduleWidth, barHeight, hFont)
+                    Rendering.GridHelpers.FillRectangleByRect(hdc, posX, y, moduleWidth, barHeight, hFont)
                 End If
                 posX = posX + moduleWidth
             Next i
             If textWidth > 0 Then
                 ' The font is selected only for drawing the text and is restored before returning.
-                oldFont = KEyr60qvujxh9D6BMf.qUEB5ki51WkAkrkNPR.pj9TTRNjaw(hdc, hFont)
-                rc.sVD5O1nO5w = startX
-                rc.wlW5ofvU8f = rc.sVD5O1nO5w + textWidth
+                oldFont = NativeInterop.NativeMethods.SetTextColor(hdc, hFont)
+                rc.Left = startX
+                rc.Right = rc.Left + textWidth
                 ' Must come before the next line, which overwrites the measured value read here.
                 ' The text box ends 3 px below y + height, outside the given height.
-                rc.Bny5Kx0oAK = y + height - rc.PAy5SfyJwp
-                rc.PAy5SfyJwp = y + height + 3
-                FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.kts2ybLHp8(hdc, digits.Substring(0, 1), 1, rc, 41)
+                rc.Top = y + height - rc.Bottom
+                rc.Bottom = y + height + 3
+                Rendering.GridHelpers.DrawTextNative(hdc, digits.Substring(0, 1), 1, rc, 41)
                 For i = 1 To 6
                     ' Each digit gets a 7-module box. Digits 1-6 start at module 5 after the kept
                     ' space and digits 7-12 at module 51. With moduleWidth 3, digit 1 starts at 15
                     ' px and digit 7 at 153 px.
-                    rc.sVD5O1nO5w = startX + textWidth + (((i - 1) * 7) + 5) * moduleWidth
-                    rc.wlW5ofvU8f = rc.sVD5O1nO5w + (7) * moduleWidth
-                    FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.kts2ybLHp8(hdc, digits.Substring(i, 1), 1, rc, 41)
+                    rc.Left = startX + textWidth + (((i - 1) * 7) + 5) * moduleWidth
+                    rc.Right = rc.Left + (7) * moduleWidth
+                    Rendering.GridHelpers.DrawTextNative(hdc, digits.Substring(i, 1), 1, rc, 41)
                 Next i
                 For i = 7 To 12
-                    rc.sVD5O1nO5w = startX + textWidth + (((i - 7) * 7) + 51) * moduleWidth
-                    rc.wlW5ofvU8f = rc.sVD5O1nO5w + (7) * moduleWidth
-                    FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.kts2ybLHp8(hdc, digits.Substring(i, 1), 1, rc, 41)
+                    rc.Left = startX + textWidth + (((i - 7) * 7) + 51) * moduleWidth
+                    rc.Right = rc.Left + (7) * moduleWidth
+                    Rendering.GridHelpers.DrawTextNative(hdc, digits.Substring(i, 1), 1, rc, 41)
                 Next i
-                KEyr60qvujxh9D6BMf.qUEB5ki51WkAkrkNPR.pj9TTRNjaw(hdc, oldFont)
+                NativeInterop.NativeMethods.SetTextColor(hdc, oldFont)
             End If
             Return True
         End Function
@@ -580,7 +580,7 @@ Namespace enZhwcA4yZLRhOHOEW
         Public Function DrawCode39(ByVal hdc As Integer, ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer, ByVal data As String, ByVal showText As Boolean, ByVal fitWidth As Boolean, ByVal hFont As Integer, ByVal align As Integer, ByVal scaleX As Single, ByVal scaleY As Single) As Boolean
             Dim chars As Char(), found As Boolean, showLabel As Boolean, withStartStop As Boolean
             Dim i As Integer, barHeight As Integer, startX As Integer, oldFont As Integer, moduleWidth As Integer, posX As Integer
-            Dim rc As KEyr60qvujxh9D6BMf.qUEB5ki51WkAkrkNPR.mHdbNKWGiN6aHg2e47
+            Dim rc As NativeInterop.NativeMethods.Rect
             Dim encoded As String
             Dim upper As String = ""
 
@@ -647,12 +647,12 @@ Namespace enZhwcA4yZLRhOHOEW
 
             ' showLabel keeps its default False when showText is False.
             If showText Then
-                KEyr60qvujxh9D6BMf.qUEB5ki51WkAkrkNPR.ufgTAewtwt(rc, 0, 0, 0, 0)
-                FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.kts2ybLHp8(hdc, data, -1, rc, 1056)
+                NativeInterop.NativeMethods.SetRect(rc, 0, 0, 0, 0)
+                Rendering.GridHelpers.DrawTextNative(hdc, data, -1, rc, 1056)
                 ' The label is dropped when fewer than 15 * scaleY pixels would remain after the
                 ' measured text. For example, height 30, measured 16 and scaleY 1 leave 14, so
                 ' only bars are drawn.
-                If height - rc.PAy5SfyJwp < 15 * scaleY Then
+                If height - rc.Bottom < 15 * scaleY Then
                     showLabel = False
                 Else
                     showLabel = True
@@ -661,25 +661,25 @@ Namespace enZhwcA4yZLRhOHOEW
             If showLabel Then
                 ' Example: height 60 and measured 16 give bars 48 px tall. The text box then runs
                 ' from y + 48 to y + 63, 3 px below y + height.
-                barHeight = height - rc.PAy5SfyJwp + 4
+                barHeight = height - rc.Bottom + 4
             Else
                 barHeight = height
             End If
             posX = startX
             For i = 0 To chars.Length - 1
                 If chars(i) = "1"c Then
-                    FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.a232UKnYfm(hdc, posX, y, moduleWidth, barHeight, hFont)
+                    Rendering.GridHelpers.FillRectangleByRect(hdc, posX, y, moduleWidth, barHeight, hFont)
                 End If
                 posX = posX + moduleWidth
             Next i
             If showLabel Then
-                oldFont = KEyr60qvujxh9D6BMf.qUEB5ki51WkAkrkNPR.pj9TTRNjaw(hdc, hFont)
-                rc.sVD5O1nO5w = startX
-                rc.wlW5ofvU8f = rc.sVD5O1nO5w + chars.Length * moduleWidth
-                rc.Bny5Kx0oAK = y + barHeight
-                rc.PAy5SfyJwp = y + height + 3
-                FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.kts2ybLHp8(hdc, data, -1, rc, 41)
-                KEyr60qvujxh9D6BMf.qUEB5ki51WkAkrkNPR.pj9TTRNjaw(hdc, oldFont)
+                oldFont = NativeInterop.NativeMethods.SetTextColor(hdc, hFont)
+                rc.Left = startX
+                rc.Right = rc.Left + chars.Length * moduleWidth
+                rc.Top = y + barHeight
+                rc.Bottom = y + height + 3
+                Rendering.GridHelpers.DrawTextNative(hdc, data, -1, rc, 41)
+                NativeInterop.NativeMethods.SetTextColor(hdc, oldFont)
             End If
             Return True
         End Function
@@ -698,7 +698,7 @@ Namespace enZhwcA4yZLRhOHOEW
             Dim startX As Integer, oldFont As Integer, barWidth As Integer
             Dim moduleWidth As Integer, totalModules As Integer, posX As Integer
             Dim values As IList(Of Integer)
-            Dim rc As KEyr60qvujxh9D6BMf.qUEB5ki51WkAkrkNPR.mHdbNKWGiN6aHg2e47
+            Dim rc As NativeInterop.NativeMethods.Rect
             Dim rest As String = data
             Dim pattern As String = ""
             values = New List(Of Integer)
@@ -830,11 +830,11 @@ Namespace enZhwcA4yZLRhOHOEW
             End Select
 
             If showText Then
-                KEyr60qvujxh9D6BMf.qUEB5ki51WkAkrkNPR.ufgTAewtwt(rc, 0, 0, 0, 0)
-                FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.kts2ybLHp8(hdc, data, -1, rc, 1056)
+                NativeInterop.NativeMethods.SetRect(rc, 0, 0, 0, 0)
+                Rendering.GridHelpers.DrawTextNative(hdc, data, -1, rc, 1056)
                 ' Same label rule as DrawCode39: the label is dropped below 15 * scaleY pixels of
                 ' remaining height.
-                If height - rc.PAy5SfyJwp < 15 * scaleY Then
+                If height - rc.Bottom < 15 * scaleY Then
                     showLabel = False
                 Else
                     showLabel = True
@@ -842,7 +842,7 @@ Namespace enZhwcA4yZLRhOHOEW
             End If
 
             If showLabel Then
-                barHeight = height - rc.PAy5SfyJwp + 4
+                barHeight = height - rc.Bottom + 4
             Else
                 barHeight = height
             End If
@@ -854,21 +854,21 @@ Namespace enZhwcA4yZLRhOHOEW
                 ' symbol has six widths and only the last one, the seven-width stop pattern, has
                 ' an odd count.
                 If i Mod 2 = 0 Then
-                    FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.a232UKnYfm(hdc, posX, y, barWidth, barHeight, hFont)
+                    Rendering.GridHelpers.FillRectangleByRect(hdc, posX, y, barWidth, barHeight, hFont)
                 End If
                 posX = posX + barWidth
             Next i
 
             If showLabel Then
-                oldFont = KEyr60qvujxh9D6BMf.qUEB5ki51WkAkrkNPR.pj9TTRNjaw(hdc, hFont)
-                rc.sVD5O1nO5w = startX
-                rc.wlW5ofvU8f = rc.sVD5O1nO5w + (totalModules * moduleWidth)
-                rc.Bny5Kx0oAK = y + barHeight
-                rc.PAy5SfyJwp = y + height + 3
+                oldFont = NativeInterop.NativeMethods.SetTextColor(hdc, hFont)
+                rc.Left = startX
+                rc.Right = rc.Left + (totalModules * moduleWidth)
+                rc.Top = y + barHeight
+                rc.Bottom = y + height + 3
                 ' The label shows data as passed, so set C shows only the digits, without FNC1 or
                 ' checksum.
-                FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.kts2ybLHp8(hdc, data, -1, rc, 41)
-                KEyr60qvujxh9D6BMf.qUEB5ki51WkAkrkNPR.pj9TTRNjaw(hdc, oldFont)
+                Rendering.GridHelpers.DrawTextNative(hdc, data, -1, rc, 41)
+                NativeInterop.NativeMethods.SetTextColor(hdc, oldFont)
             End If
             Return True
         End Function
@@ -885,7 +885,7 @@ Namespace enZhwcA4yZLRhOHOEW
             For Each c In text
                 If "0123456789".IndexOf(c) >= 0 Then
                     sum = sum + (Asc(c) - 48) * weight
-                    weight = FNcSoikD9joy0BUpe8.kFhY4fZLe7oRkNnguK.TpZ2SbxyoB(weight = 1, 3, 1)
+                    weight = Rendering.GridHelpers.ChooseInt(weight = 1, 3, 1)
                 End If
             Next
             ' Mod binds tighter than minus, so the index is 1-10, and the trailing "0" maps a sum
