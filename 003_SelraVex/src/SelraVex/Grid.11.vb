@@ -266,7 +266,7 @@ Partial Public Class Grid
       If _cellHandles(pGrid.Column, pGrid.Row).ToInt64() > 0 Then
 
         TempCell = _cellHandles(pGrid.Column, pGrid.Row)
-        ' The five Shorts (style index, font index, text, comment and tag lengths) fill the first 10 bytes,
+        ' The five Shorts (style, font, text, comment, tag) fill the first 10 bytes,
         ' which equals GripHeight. BarcodeType and Flags follow as one byte each, so the fixed
         ' header is 12 bytes.
         RtlMoveMemory(TempCell, l, GripHeight)
@@ -365,7 +365,7 @@ Partial Public Class Grid
 
       TempCell = _cellHandles(nCol, nRow)
 
-      ' An existing block is updated in place, because the style and font indexes are the first two Shorts
+      ' An existing block is updated in place, because style and font are the first two Shorts
       ' of the header.
       RtlMoveMemory(TempCell, cx, 2)
       TempCell = OffsetPointer(TempCell, 2)
