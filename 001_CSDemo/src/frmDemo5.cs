@@ -208,7 +208,7 @@ namespace CSDemo
 			Chart oChart = this.grid1.Chart(6, 1);
 
 			//Specify the data source.
-			oChart.PlotBy = Chart.PlotTypeEnum.RowPlot;
+			oChart.PlotBy = Chart.PlotTypeEnum.Rows;
 			// Rows 2 to 4 and columns 1 to 7 hold the month names, the row captions and the two
 			// series of six figures each. With RowPlot each row becomes one series.
 			oChart.SetDataSource(2, 1, 4, 7);

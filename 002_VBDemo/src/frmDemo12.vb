@@ -113,7 +113,7 @@ Public Class frmDemo12
 
         '============================================================================================
         ' QR Code
-        Grid1.CorrectionLevel = SelraVex.CorrectionLevelEnum.flexLevelL
+        Grid1.CorrectionLevel = SelraVex.CorrectionLevelEnum.L
 
         Grid1.Cell(1, 3).Text = "http://www.barcode-demo.example"
         Grid1.Cell(1, 3).BackColor = Color.LightBlue

@@ -43,7 +43,7 @@ Public Class frmDemo14
             .ExtendLastCol = True
             .MultiSelect = False
             .AllowUserPaste = ClipboardDataEnum.flexPasteNone
-            .HighLightMode = HighLightModeEnum.flexHighLightRaised
+            .HighLightMode = HighLightModeEnum.Raised
             .SelectionBorderColor = Color.White
             .DefaultRowHeight = 20
             ' Column 0 is a narrow 15-pixel margin, and columns 1 to 4 carry the data. Rows = 1

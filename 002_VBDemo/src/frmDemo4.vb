@@ -233,7 +233,7 @@ Public Class frmDemo4
         grd.ExtendLastCol = True
         grd.BoldFixedCell = False
         grd.AllowUserPaste = ClipboardDataEnum.flexPasteValues
-        grd.AdditionalSettings = OptionSettingsEnum.flexNoVerticalSizing
+        grd.AdditionalSettings = OptionSettingsEnum.NoVerticalSizing
         grd.DefaultFont = New Font("Tahoma", 8)
         grd.Cell(0, 1).Text = "列名"
         grd.Cell(0, 2).Text = "数据类型"

@@ -65,11 +65,11 @@ Public Class frmDemo5
             ' All three charts use rows 2 to 4 and columns 1 to 7 as their source, so row 2
             ' (months) and column 1 (row names) are inside that range.
             With .Chart(6, 1)
-                .PlotBy = SelraVex.Chart.PlotTypeEnum.PlotRow
+                .PlotBy = SelraVex.Chart.PlotTypeEnum.Rows
                 '设置数据源和数据的方向。
                 .SetDataSource(2, 1, 4, 7)
                 '设置图表类型，在这里选择为条形图
-                .ChartType = SelraVex.Chart.ChartTypeEnum.Bar
+                .ChartType = SelraVex.Chart.ChartTypeEnum.ColumnClustered
                 .DisplayDataLabels = True
                 .ScaleFont = False
             End With

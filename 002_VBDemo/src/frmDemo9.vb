@@ -19,7 +19,7 @@ Public Class frmDemo9
         Grid1.BoldFixedCell = False
         Grid1.DisplayClientBorder = False
         Grid1.FixedRowColStyle = SelraVex.FixedRowColStyleEnum.XP
-        Grid1.ScrollBarStyle = ScrollBarStyleEnum.XP
+        Grid1.ScrollBarStyle = ScrollBarStyleEnum.XPStyle
 
         Grid1.BorderStyle = BorderStyleEnum.FixedSingle
         Grid1.BorderColor = Color.FromArgb(101, 147, 207)

@@ -191,7 +191,7 @@ int GetClipRgn() { return 0; }          /* no clip region */
 int SelectClipRgn() { return 2; }       /* SIMPLEREGION */
 int CombineRgn() { return 2; }
 #define DONE(f) int f() { return 1; }
-DONE(BitBlt) DONE(StretchBlt) DONE(Rectangle) DONE(MoveToEx) DONE(LineTo) DONE(SetPixelV) DONE(DeleteObject)
+DONE(BitBlt) DONE(StretchBlt) DONE(Rectangle) DONE(Pie) DONE(MoveToEx) DONE(LineTo) DONE(SetPixelV) DONE(DeleteObject)
 DONE(FillRect) DONE(DrawEdge) DONE(DrawFocusRect) DONE(DrawIconEx) DONE(SetTextJustification)
 
 /* ---- windows, input, themes, input method ---- */
