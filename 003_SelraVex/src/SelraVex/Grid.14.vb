@@ -300,11 +300,11 @@ Partial Public Class Grid
                     ' whenever those values are equal.
                     If Len(cellText) > 0 Then
                         Try
-                            barcode = BarcodeEncoding.BarcodeEncoder.Encode(cellText)
+                            barcode = BarcodeEncoding.BarcodeEncoder.Encode(cellText, CorrectionLevel)
                             ' The same barSize is used for both the horizontal and the vertical
                             ' placement. For example, a size of 21 with a module width of 3 gives
                             ' 63 px each way.
-                            barSize = barcode.GetSize() * _barcodeModuleWidth
+                            barSize = barcode.GetModuleCount() * _barcodeModuleWidth
 
                             Select Case ColumnHeaders(cell.StyleIndex).BoxLeft And 3
                                 ' Style alignment 0 falls back to the column alignment, where 0
@@ -383,19 +383,19 @@ Partial Public Class Grid
                             Case 0, 1
                                 ' Every symbology is drawn into the cell rectangle inset by 2 px
                                 ' on each side.
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawLinearCode(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode39(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 2
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawTypedCode(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 1, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 1, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 3
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawTypedCode(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 2, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 2, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 4
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawTypedCode(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 3, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 3, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 5
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawTypedCode(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 4, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 4, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 6
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawStackedCode(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawEan13(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 7
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawMatrixCode(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawInterleaved2of5(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                         End Select
                     Catch ex As Exception
                         barcodeDrawn = False

@@ -394,7 +394,7 @@ Partial Public Class frmPrintPreview
                     ' Empty text draws no QR code, and the Exit Sub below still skips the text
                     ' drawing.
                     If Len(strTempValue) > 0 Then
-                        tBarcode = BarcodeEncoder.Encode(strTempValue)
+                        tBarcode = BarcodeEncoder.Encode(strTempValue, _grid.CorrectionLevel)
                         ' The module size uses only _scaleX, and the same width serves for height
                         ' below, so the code stays square. For example, a QRCodeModuleSize of 3 at
                         ' scale 2 gives modules of 6. With 25 modules the code is 150 wide, and in
@@ -488,16 +488,16 @@ Partial Public Class frmPrintPreview
                             bCheckRet = BarcodeRenderer.DrawCode39(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
                         Case BarcodeTypeEnum.CODE93
-                            bCheckRet = BarcodeRenderer.DrawBarcode(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 1, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
+                            bCheckRet = BarcodeRenderer.DrawCode128(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 1, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
                         Case BarcodeTypeEnum.CODE128B
-                            bCheckRet = BarcodeRenderer.DrawBarcode(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 2, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
+                            bCheckRet = BarcodeRenderer.DrawCode128(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 2, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
                         Case BarcodeTypeEnum.EAN13
-                            bCheckRet = BarcodeRenderer.DrawBarcode(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 3, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
+                            bCheckRet = BarcodeRenderer.DrawCode128(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 3, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
                         Case BarcodeTypeEnum.EAN8
-                            bCheckRet = BarcodeRenderer.DrawBarcode(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 4, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
+                            bCheckRet = BarcodeRenderer.DrawCode128(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 4, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
                         Case BarcodeTypeEnum.UPCA
                             bCheckRet = BarcodeRenderer.DrawUPCA(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)

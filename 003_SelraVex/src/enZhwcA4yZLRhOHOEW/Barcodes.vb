@@ -4,7 +4,7 @@ Option Explicit On
 '     Barcodes
 Namespace BarcodeRendering
     ''' <summary>
-    ''' Holds the pattern tables shared by the three Draw functions. InitBarcodes must run before
+    ''' Holds the pattern tables shared by the Draw functions. InitBarcodes must run before
     ''' any of them, because Code39Patterns stays Nothing and the Code 128 tables stay empty until
     ''' it does.
     ''' </summary>
@@ -578,46 +578,18 @@ Namespace BarcodeRendering
         'scaleX - horizontal scaling factor.
         'scaleY - vertical scaling factor.
         Public Function DrawCode39(ByVal hdc As Integer, ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer, ByVal data As String, ByVal showText As Boolean, ByVal fitWidth As Boolean, ByVal hFont As Integer, ByVal align As Integer, ByVal scaleX As Single, ByVal scaleY As Single) As Boolean
-            Dim chars As Char(), found As Boolean, showLabel As Boolean, withStartStop As Boolean
+            Dim chars As Char(), showLabel As Boolean
             Dim i As Integer, barHeight As Integer, startX As Integer, oldFont As Integer, moduleWidth As Integer, posX As Integer
             Dim rc As NativeInterop.NativeMethods.Rect
             Dim encoded As String
-            Dim upper As String = ""
 
             'make sure the value is within scope
             encoded = ""
             ' Len returns 0 for Nothing, so null data returns False here before ToUpper is
             ' reached.
             If Len(data) = 0 Or width <= 0 Or height <= 0 Then Return False
-
-            ' Lowercase is accepted by upper-casing for the bars. The label still draws data as
-            ' passed.
-            upper = data.ToUpper
-            chars = upper.ToCharArray()
-
-            withStartStop = True
-            If withStartStop Then
-                encoded = encoded & Code39Patterns("*")
-            End If
-
-            For i = 0 To chars.Length - 1
-                ' "*" marks start and stop, so it cannot appear inside the data.
-                If withStartStop And (chars(i) = "*"c) Then
-                    Return False
-                End If
-
-                ' Any character outside the table fails the whole call. No check character is
-                ' added.
-                found = Code39Patterns.ContainsKey(chars(i).ToString())
-                If found Then
-                    encoded = encoded & Code39Patterns(chars(i).ToString()).ToString
-                Else
-                    Return False
-                End If
-            Next i
-            If withStartStop Then
-                encoded = encoded & Code39Patterns("*")
-            End If
+            encoded = Code39Pattern(data)
+            If encoded Is Nothing Then Return False
             chars = Nothing
             ' Example: "AB" gives 13 * (2 + 2) = 52 modules.
             chars = encoded.ToCharArray()
@@ -684,21 +656,64 @@ Namespace BarcodeRendering
             Return True
         End Function
 
+        ''' <summary>
+        ''' The Code 39 modules of data framed by "*" start and stop, "1" dark and "0" light, or
+        ''' Nothing when data holds a "*" or a character outside the table.
+        ''' </summary>
+        Friend Function Code39Pattern(ByVal data As String) As String
+            Dim chars As Char(), found As Boolean, withStartStop As Boolean, i As Integer
+            Dim encoded As String = ""
+            Dim upper As String = ""
+            ' Lowercase is accepted by upper-casing for the bars. The label still draws data as
+            ' passed.
+            upper = data.ToUpper
+            chars = upper.ToCharArray()
+
+            withStartStop = True
+            If withStartStop Then
+                encoded = encoded & Code39Patterns("*")
+            End If
+
+            For i = 0 To chars.Length - 1
+                ' "*" marks start and stop, so it cannot appear inside the data.
+                If withStartStop And (chars(i) = "*"c) Then
+                    Return Nothing
+                End If
+
+                ' Any character outside the table fails the whole call. No check character is
+                ' added.
+                found = Code39Patterns.ContainsKey(chars(i).ToString())
+                If found Then
+                    encoded = encoded & Code39Patterns(chars(i).ToString()).ToString
+                Else
+                    Return Nothing
+                End If
+            Next i
+            If withStartStop Then
+                encoded = encoded & Code39Patterns("*")
+            End If
+            Return encoded
+        End Function
+
         '*******************************************************************
         'Code128
         '
-        'codeSet - 1 = set A, 2 = set B, 3 = set C, 4 = set C with FNC1
+        'codeSet - 1 = set A, 2 = set B, 3 = set C, 4 = set C with FNC1 (EAN-128)
         '*******************************************************************
         Public Function DrawCode128(ByVal hdc As Integer, ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer, ByVal codeSet As Integer, ByVal data As String, ByVal showText As Boolean, ByVal fitWidth As Boolean, ByVal hFont As Integer, ByVal align As Integer, ByVal scaleX As Single, ByVal scaleY As Single) As Boolean
             ' Len returns 0 for Nothing, so null data returns False.
             If Len(data) = 0 Or width <= 0 Or height <= 0 Then Return False
+            Return DrawWidths(hdc, x, y, width, height, Code128Pattern(codeSet, data), data, showText, fitWidth, hFont, align, scaleX, scaleY)
+        End Function
 
-            Dim chars As Char(), found As Boolean, showLabel As Boolean, i As Integer
-            Dim checksum As Integer = 0, barHeight As Integer, value As Integer = 0
-            Dim startX As Integer, oldFont As Integer, barWidth As Integer
-            Dim moduleWidth As Integer, totalModules As Integer, posX As Integer
+        ''' <summary>
+        ''' The Code 128 bar and space widths of data in codeSet, start, checksum and stop
+        ''' included, or Nothing when data does not fit the set.
+        ''' </summary>
+        Friend Function Code128Pattern(ByVal codeSet As Integer, ByVal data As String) As String
+            Dim chars As Char(), found As Boolean, i As Integer
+            Dim checksum As Integer = 0, value As Integer = 0
             Dim values As IList(Of Integer)
-            Dim rc As NativeInterop.NativeMethods.Rect
             Dim rest As String = data
             Dim pattern As String = ""
             values = New List(Of Integer)
@@ -714,7 +729,7 @@ Namespace BarcodeRendering
                         If found Then
                             value = CInt(Code128SetA(rest.Substring(0, 1)))
                         Else
-                            Return False
+                            Return Nothing
                         End If
                         pattern = pattern & Code128Patterns(value)
                         values.Add(value)
@@ -727,7 +742,7 @@ Namespace BarcodeRendering
                         If found Then
                             value = CInt(Code128SetB(rest.Substring(0, 1)))
                         Else
-                            Return False
+                            Return Nothing
                         End If
                         pattern = pattern & Code128Patterns(value)
                         values.Add(value)
@@ -738,18 +753,18 @@ Namespace BarcodeRendering
                     checksum = 105
                     ' Set C packs two digits per symbol, so odd lengths are rejected. For example,
                     ' "0712" becomes values 7 and 12.
-                    If (rest.Length And 1) <> 0 Then Return False
+                    If (rest.Length And 1) <> 0 Then Return Nothing
                     chars = rest.ToCharArray
                     For i = 0 To chars.Length - 1
                         If (chars(i) < "0"c Or chars(i) > "9"c) Then
-                            Return False
+                            Return Nothing
                         End If
                     Next i
                     Do Until rest.Length = 0
                         If IsNumeric(rest.Substring(0, 2)) Then
                             value = Integer.Parse(rest.Substring(0, 2))
                         Else
-                            Return False
+                            Return Nothing
                         End If
                         pattern = pattern & Code128Patterns(value)
                         values.Add(value)
@@ -757,22 +772,25 @@ Namespace BarcodeRendering
                     Loop
                 Case 4
                     checksum = 105
-                    If (rest.Length And 1) <> 0 Then Return False
-                    chars = rest.ToCharArray
+                    If (rest.Length And 1) <> 0 Then Return Nothing
+                    chars = rest.Replace("\F", "").ToCharArray
                     For i = 0 To chars.Length - 1
                         If (chars(i) < "0"c Or chars(i) > "9"c) Then
-                            Return False
+                            Return Nothing
                         End If
                     Next i
                     ' FNC1 (value 102, same widths as Code128Patterns(102)) goes first and takes
-                    ' weight 1 in the checksum.
+                    ' weight 1 in the checksum. "\F" in data is a further FNC1, the separator
+                    ' between two fields, so each field must hold an even count of digits.
                     values.Add(102)
                     pattern = pattern & "411131"
                     Do Until rest.Length = 0
-                        If IsNumeric(rest.Substring(0, 2)) Then
+                        If rest.StartsWith("\F") Then
+                            value = 102
+                        ElseIf IsNumeric(rest.Substring(0, 2)) Then
                             value = Integer.Parse(rest.Substring(0, 2))
                         Else
-                            Return False
+                            Return Nothing
                         End If
                         pattern = pattern & Code128Patterns(value)
                         values.Add(value)
@@ -783,7 +801,7 @@ Namespace BarcodeRendering
 
             ' Only reached with an empty values list for a codeSet other than 1-4, since data is
             ' not empty.
-            If values.Count = 0 Then Return False
+            If values.Count = 0 Then Return Nothing
             ' Must run before the loop below. checksum still holds the start value here, and that
             ' start symbol is drawn first.
             pattern = pattern.Insert(0, Code128Patterns(checksum))
@@ -796,6 +814,19 @@ Namespace BarcodeRendering
             checksum = checksum Mod 103
             ' The literal is the stop pattern, the same as Code128Patterns(106).
             pattern = pattern & Code128Patterns(checksum) & "2331112"
+            Return pattern
+        End Function
+
+        ''' <summary>
+        ''' Draws bar and space widths in modules, starting with a bar (Code 128, Interleaved 2 of
+        ''' 5). A pattern of Nothing draws nothing and returns False.
+        ''' </summary>
+        Private Function DrawWidths(ByVal hdc As Integer, ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer, ByVal pattern As String, ByVal data As String, ByVal showText As Boolean, ByVal fitWidth As Boolean, ByVal hFont As Integer, ByVal align As Integer, ByVal scaleX As Single, ByVal scaleY As Single) As Boolean
+            If pattern Is Nothing Then Return False
+            Dim chars As Char(), showLabel As Boolean, i As Integer
+            Dim barHeight As Integer, startX As Integer, oldFont As Integer, barWidth As Integer
+            Dim moduleWidth As Integer, totalModules As Integer, posX As Integer
+            Dim rc As NativeInterop.NativeMethods.Rect
             chars = Nothing
             chars = pattern.ToCharArray
 
@@ -871,6 +902,35 @@ Namespace BarcodeRendering
                 NativeInterop.NativeMethods.SetTextColor(hdc, oldFont)
             End If
             Return True
+        End Function
+
+        '*******************************************************************
+        'Interleaved 2 of 5: same parameters as DrawCode39.
+        '*******************************************************************
+        Public Function DrawInterleaved2of5(ByVal hdc As Integer, ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer, ByVal data As String, ByVal showText As Boolean, ByVal fitWidth As Boolean, ByVal hFont As Integer, ByVal align As Integer, ByVal scaleX As Single, ByVal scaleY As Single) As Boolean
+            If Len(data) = 0 Or width <= 0 Or height <= 0 Then Return False
+            Return DrawWidths(hdc, x, y, width, height, Interleaved2of5Pattern(data), data, showText, fitWidth, hFont, align, scaleX, scaleY)
+        End Function
+
+        ''' <summary>
+        ''' Bar and space widths, narrow 1 and wide 3 modules: start 1111, then the digits in pairs,
+        ''' the first of a pair in the five bars and the second in the five spaces between them,
+        ''' then stop 311. No check digit is added. Nothing for an odd count or a non-digit.
+        ''' </summary>
+        Friend Function Interleaved2of5Pattern(ByVal data As String) As String
+            ' Five widths per digit 0-9, bars or spaces alike.
+            Const Widths As String = "11331311131311333111113133131113311111333113113131"
+            Dim pattern As String = "1111"
+            If (data.Length And 1) <> 0 Then Return Nothing
+            For Each c As Char In data
+                If c < "0"c Or c > "9"c Then Return Nothing
+            Next
+            For i As Integer = 0 To data.Length - 1 Step 2
+                For k As Integer = 0 To 4
+                    pattern = pattern & Widths.Chars((Asc(data.Chars(i)) - 48) * 5 + k) & Widths.Chars((Asc(data.Chars(i + 1)) - 48) * 5 + k)
+                Next k
+            Next i
+            Return pattern & "311"
         End Function
 
         ''' <summary>
