@@ -128,7 +128,7 @@ namespace CSDemo
 			dropdownGrid.Column(1).Width = 100;  //设置列的宽度
 
 			// Covers data rows 1 to Rows-1 of column 2 only. The fixed header row keeps its style.
-			dropdownGrid.Range(1, 2, dropdownGrid.Rows - 1, 2).set_Borders(SelraVex.EdgeEnum.Left, SelraVex.LineStyleEnum.Dotted);  //设置下拉表格的"演示程序"列为输入样式
+			dropdownGrid.Range(1, 2, dropdownGrid.Rows - 1, 2).set_Borders(SelraVex.EdgeEnum.Left, SelraVex.LineStyleEnum.Dot);  //设置下拉表格的"演示程序"列为输入样式
 
 			dropdownGrid.AutoRedraw = true;
 			dropdownGrid.Refresh();
@@ -200,7 +200,7 @@ namespace CSDemo
 			grid1.BorderStyle = SelraVex.BorderStyleEnum.FixedSingle;
 			grid1.FixedRowColStyle = SelraVex.FixedRowColStyleEnum.Flat;
 			grid1.ScrollBarStyle = SelraVex.ScrollBarStyleEnum.Flat;
-			grid1.AllowUserPaste = SelraVex.ClipboardDataEnum.UnicodeText;
+			grid1.AllowUserPaste = SelraVex.ClipboardDataEnum.Text;
 			
 			//设置表格的主题色
 			grid1.BackColorFixed = Color.FromArgb(90, 158, 214);

@@ -117,7 +117,7 @@ public partial class frmDemo10 : Form {
 		grid1.Column(3).CellType = CellTypeEnum.ComboBox;
 		// The category column stores a byte ID but shows the name from categoryTable; the mask
 		// stops free typing, so only IDs present in that table can be entered.
-		grid1.Column(3).Mask = MaskEnum.XMask;	// 强制用户从列表中选择值
+		grid1.Column(3).Mask = MaskEnum.Digital;	// 强制用户从列表中选择值
 		grid1.ComboBox(3).DropDownFont = new System.Drawing.Font("Tahoma", 8);
 		grid1.ComboBox(3).DataSource = categoryTable;
 		grid1.ComboBox(3).ValueMember = "ID";

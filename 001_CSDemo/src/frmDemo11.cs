@@ -38,8 +38,8 @@ namespace CSDemo {
             // 固定区单元格不使用粗边框。
             grid1.BoldFixedCell = false;
 
-            // 将ReadonlyFocusRect设成VisibleOnTableAndEditableCells，不显示光标。
-            grid1.ReadonlyFocusRect = FocusRectEnum.VisibleOnTableAndEditableCells;
+            // 将ReadonlyFocusRect设成None，不显示光标。
+            grid1.ReadonlyFocusRect = FocusRectEnum.None;
 
             // 使用OwnerDraw模式。
             grid1.DrawMode = DrawModeEnum.OwnerDraw;
@@ -57,8 +57,8 @@ namespace CSDemo {
             grid1.Column(1).Width = 90;
             grid1.Column(2).Width = 420;
             grid1.Column(3).Width = 90;
-            grid1.Column(1).Alignment = AlignmentEnum.MiddleCenter;
-            grid1.Range(0, 1, 0, 3).Alignment = AlignmentEnum.MiddleCenter;
+            grid1.Column(1).Alignment = AlignmentEnum.CenterCenter;
+            grid1.Range(0, 1, 0, 3).Alignment = AlignmentEnum.CenterCenter;
             grid1.Cell(0, 1).Text = "任务";
             grid1.Cell(0, 2).Text = "进度";
             grid1.Cell(0, 3).Text = "评分";
@@ -76,7 +76,7 @@ namespace CSDemo {
             grid1.CellBorderColor = Color.FromArgb(210, 210, 210);
             // Rows start at 1 so the header keeps its own styling.
             grid1.Range(1, 1, grid1.Rows - 1, grid1.Cols - 1).BackColor = Color.White;
-            grid1.Range(1, 1, grid1.Rows - 1, grid1.Cols - 1).set_Borders(EdgeEnum.HorizontalBorderFlag, LineStyleEnum.Thin);
+            grid1.Range(1, 1, grid1.Rows - 1, grid1.Cols - 1).set_Borders(EdgeEnum.InsideHorizontal, LineStyleEnum.Thin);
 
             grid1.Locked = true;
 

@@ -194,7 +194,7 @@ namespace CSDemo
 				grid1.QRCodeModuleSize = (int)(3f * g.DpiX / 96f);
 			}
 
-			grid1.Range(0, 1, 0, 2).Alignment = SelraVex.AlignmentEnum.Center;
+			grid1.Range(0, 1, 0, 2).Alignment = SelraVex.AlignmentEnum.CenterCenter;
 			grid1.Cell(0, 1).Text = "类型";
 			grid1.Cell(0, 2).Text = "条形码";
 			grid1.Cell(0, 3).Text = "二维码";
@@ -202,8 +202,8 @@ namespace CSDemo
 			grid1.Column(1).Width = 120;
 			grid1.Column(2).Width = 300;
 			grid1.Column(3).Width = 120;
-			grid1.Column(1).Alignment = SelraVex.AlignmentEnum.Left;
-			grid1.Column(2).Alignment = SelraVex.AlignmentEnum.Center;
+			grid1.Column(1).Alignment = SelraVex.AlignmentEnum.LeftCenter;
+			grid1.Column(2).Alignment = SelraVex.AlignmentEnum.CenterCenter;
 
 			grid1.Range(1, 2, 10, 2).Font = new Font("Arial", 8, FontStyle.Bold);
 
@@ -213,36 +213,36 @@ namespace CSDemo
 			// The last digit is the check digit of the first twelve: odd positions sum to 26, even
 			// positions to 22, and 26 + 3 × 22 = 92, so the check digit is 8.
 			grid1.Cell(1, 2).Text = "1234567890128";
-			grid1.Cell(1, 2).CellType = SelraVex.CellTypeEnum.Barcode;
+			grid1.Cell(1, 2).CellType = SelraVex.CellTypeEnum.BarCode;
 			grid1.Cell(1, 2).BarcodeType = SelraVex.BarcodeTypeEnum.EAN13;
 
 			//CODE39条形码
 			grid1.Cell(2, 1).Text = "CODE39";
 			grid1.Cell(2, 1).Comment = "CODE39支持的字符：空格, 数字, 大写字母, $, %, *, +, -, ., /。";
 			grid1.Cell(2, 2).Text = "202201010888";
-			grid1.Cell(2, 2).CellType = SelraVex.CellTypeEnum.Barcode;
-			grid1.Cell(2, 2).BarcodeType = SelraVex.BarcodeTypeEnum.Code39;
+			grid1.Cell(2, 2).CellType = SelraVex.CellTypeEnum.BarCode;
+			grid1.Cell(2, 2).BarcodeType = SelraVex.BarcodeTypeEnum.CODE39;
 
 			//CODE128A条形码
 			grid1.Cell(3, 1).Text = "CODE128A";
 			grid1.Cell(3, 1).Comment = "CODE128A支持的字符：空格, 数字, 大写字母, 标点符号, @, #, $, %, ^, &, +, -, *, /。";
 			grid1.Cell(3, 2).Text = "123-456-7890";
-			grid1.Cell(3, 2).CellType = SelraVex.CellTypeEnum.Barcode;
-			grid1.Cell(3, 2).BarcodeType = SelraVex.BarcodeTypeEnum.Code128A;
+			grid1.Cell(3, 2).CellType = SelraVex.CellTypeEnum.BarCode;
+			grid1.Cell(3, 2).BarcodeType = SelraVex.BarcodeTypeEnum.CODE128A;
 
 			//CODE128B条形码
 			grid1.Cell(4, 1).Text = "CODE128B";
 			grid1.Cell(4, 1).Comment = "CODE128B支持的字符：空格, 数字, 小写字母, 大写字母, 标点符号, @, #, $, %, ^, &, +, -, *, /, ~。";
 			grid1.Cell(4, 2).Text = "FLEX-20220101";
-			grid1.Cell(4, 2).CellType = SelraVex.CellTypeEnum.Barcode;
-			grid1.Cell(4, 2).BarcodeType = SelraVex.BarcodeTypeEnum.Code128B;
+			grid1.Cell(4, 2).CellType = SelraVex.CellTypeEnum.BarCode;
+			grid1.Cell(4, 2).BarcodeType = SelraVex.BarcodeTypeEnum.CODE128B;
 
 			//CODE128C条形码
 			grid1.Cell(5, 1).Text = "CODE128C";
 			grid1.Cell(5, 1).Comment = "CODE128C只能包含数字。";
 			grid1.Cell(5, 2).Text = "20220101001010020001";
-			grid1.Cell(5, 2).CellType = SelraVex.CellTypeEnum.Barcode;
-			grid1.Cell(5, 2).BarcodeType = SelraVex.BarcodeTypeEnum.Code128C;
+			grid1.Cell(5, 2).CellType = SelraVex.CellTypeEnum.BarCode;
+			grid1.Cell(5, 2).BarcodeType = SelraVex.BarcodeTypeEnum.CODE128C;
 
 			//EAN128条形码
 			grid1.Cell(6, 1).Text = "EAN128";
@@ -250,7 +250,7 @@ namespace CSDemo
 			// The escaped backslash makes the cell text hold \F, the FNC1 separator between the
 			// two data fields.
 			grid1.Cell(6, 2).Text = "0199310095000358\\F3008";
-			grid1.Cell(6, 2).CellType = SelraVex.CellTypeEnum.Barcode;
+			grid1.Cell(6, 2).CellType = SelraVex.CellTypeEnum.BarCode;
 			grid1.Cell(6, 2).BarcodeType = SelraVex.BarcodeTypeEnum.EAN128;
 
 			//Interleaved2of5条形码
@@ -258,7 +258,7 @@ namespace CSDemo
 			grid1.Cell(7, 1).Comment = "Interleaved2of5只能包含数字，数字的长度必须为偶数。";
 			// Twenty digits, an even count as this type requires.
 			grid1.Cell(7, 2).Text = "20220101001010020001";
-			grid1.Cell(7, 2).CellType = SelraVex.CellTypeEnum.Barcode;
+			grid1.Cell(7, 2).CellType = SelraVex.CellTypeEnum.BarCode;
 			grid1.Cell(7, 2).BarcodeType = SelraVex.BarcodeTypeEnum.Interleaved2of5;
 
 			//QRCode码

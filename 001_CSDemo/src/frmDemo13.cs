@@ -53,7 +53,7 @@ public partial class frmDemo13 : Form
 
     grid1.Cell(0,1).Text = "Type";
     grid1.Cell(0,2).Text = "Value";
-    grid1.Range(0,1,0,2).Alignment = AlignmentEnum.CenterMiddle;
+    grid1.Range(0,1,0,2).Alignment = AlignmentEnum.CenterCenter;
 
 
     for (int i = 1; i <= 5; i += 1)
@@ -67,8 +67,8 @@ public partial class frmDemo13 : Form
     grid1.CellBorderColor = grid1.GridColor;
     // Formatting starts at row 1, column 1, which skips the header row and the hidden column 0.
     grid1.Range(1,1,grid1.Rows - 1, grid1.Cols - 1).BackColor = Color.White;
-    grid1.Range(1,1,grid1.Rows - 1,grid1.Cols - 1).set_Borders(EdgeEnum.Inside, LineStyleEnum.Solid);
-    grid1.Range(1,1,grid1.Rows - 1,grid1.Cols - 1).set_Borders(EdgeEnum.Outside, LineStyleEnum.Solid);
+    grid1.Range(1,1,grid1.Rows - 1,grid1.Cols - 1).set_Borders(EdgeEnum.Inside, LineStyleEnum.Thin);
+    grid1.Range(1,1,grid1.Rows - 1,grid1.Cols - 1).set_Borders(EdgeEnum.Outside, LineStyleEnum.Thin);
     grid1.AutoRedraw = true;
     grid1.Refresh();
 
@@ -133,7 +133,7 @@ public partial class frmDemo13 : Form
         // border as the rows made at load.
         grid1.AddItem(lItem.Text, true);
         grid1.Range(grid1.Rows - 1, 1, grid1.Rows - 1, grid1.Cols - 1).BackColor = System.Drawing.Color.White;
-        grid1.Range(grid1.Rows - 1, 1, grid1.Rows - 1, grid1.Cols - 1).set_Borders(EdgeEnum.Outside, LineStyleEnum.Solid);
+        grid1.Range(grid1.Rows - 1, 1, grid1.Rows - 1, grid1.Cols - 1).set_Borders(EdgeEnum.Outside, LineStyleEnum.Thin);
         grid1.Cell(grid1.Rows - 1, 1).EnsureVisible();
 
         // 删除源节点

@@ -101,7 +101,7 @@ public partial class frmDemo14 : Form
     grid1.ExtendLastCol = true;
     grid1.MultiSelect = false;
 
-    grid1.AllowUserPaste = ClipboardDataEnum.ClipAll;
+    grid1.AllowUserPaste = ClipboardDataEnum.TextAndFormat;
     grid1.HighLightMode = HighLightModeEnum.Cell;
     grid1.SelectionBorderColor = Color.White;
     grid1.DefaultFont = new Font("Tahoma", 8F);

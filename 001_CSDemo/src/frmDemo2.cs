@@ -415,28 +415,28 @@ namespace CSDemo
 
 		private void mnuBorder_None_Click(object sender, System.EventArgs e)
 		{
-			// AllEdges with LineStyleEnum.None removes every border in the selection.
-			grid1.Selection.set_Borders(EdgeEnum.AllEdges, LineStyleEnum.None);
+			// All edges with LineStyleEnum.None removes every border in the selection.
+			grid1.Selection.set_Borders(EdgeEnum.Outside | EdgeEnum.Inside | EdgeEnum.DiagonalUp | EdgeEnum.DiagonalDown, LineStyleEnum.None);
 		}
 
 		private void mnuBorder_Left_Click(object sender, System.EventArgs e)
 		{
-			grid1.Selection.set_Borders(EdgeEnum.LeftEdge, LineStyleEnum.Thin);
+			grid1.Selection.set_Borders(EdgeEnum.Left, LineStyleEnum.Thin);
 		}
 
 		private void mnuBorder_Right_Click(object sender, System.EventArgs e)
 		{
-			grid1.Selection.set_Borders(EdgeEnum.RightEdge, LineStyleEnum.Thin);
+			grid1.Selection.set_Borders(EdgeEnum.Right, LineStyleEnum.Thin);
 		}
 
 		private void mnuBorder_Top_Click(object sender, System.EventArgs e)
 		{
-			grid1.Selection.set_Borders(EdgeEnum.TopEdge, LineStyleEnum.Thin);
+			grid1.Selection.set_Borders(EdgeEnum.Top, LineStyleEnum.Thin);
 		}
 
 		private void mnuBorder_Bottom_Click(object sender, System.EventArgs e)
 		{
-			grid1.Selection.set_Borders(EdgeEnum.BottomEdge, LineStyleEnum.Thin);
+			grid1.Selection.set_Borders(EdgeEnum.Bottom, LineStyleEnum.Thin);
 		}
 
 		private void mnuBorder_DiagonalUp_Click(object sender, System.EventArgs e)
@@ -453,25 +453,25 @@ namespace CSDemo
 		{
 			// The edge flags are combined with a bitwise OR, so one call sets both the vertical
 			// and the horizontal inner lines.
-			grid1.Selection.set_Borders(EdgeEnum.VerticalEdge | EdgeEnum.HorizontalEdge, LineStyleEnum.Thin);
+			grid1.Selection.set_Borders(EdgeEnum.InsideVertical | EdgeEnum.InsideHorizontal, LineStyleEnum.Thin);
 		}
 
 		private void mnuBorder_OutsideThin_Click(object sender, System.EventArgs e)
 		{
-			grid1.Selection.set_Borders(EdgeEnum.OutsideEdge, LineStyleEnum.Thin);
+			grid1.Selection.set_Borders(EdgeEnum.Outside, LineStyleEnum.Thin);
 		}
 
 		private void mnuBorder_OutsideThick_Click(object sender, System.EventArgs e)
 		{
 			// This is the same edge set as the thin outside border. Only the line style differs.
-			grid1.Selection.set_Borders(EdgeEnum.OutsideEdge, LineStyleEnum.Thick);
+			grid1.Selection.set_Borders(EdgeEnum.Outside, LineStyleEnum.Thick);
 		}
 
 		private void mnuBorder_All_Click(object sender, System.EventArgs e)
 		{
 			// The outside edges plus the inner vertical and horizontal lines make up the full grid
 			// of borders. Diagonals are not included.
-			grid1.Selection.set_Borders(EdgeEnum.OutsideEdge | EdgeEnum.VerticalEdge | EdgeEnum.HorizontalEdge, LineStyleEnum.Thin);
+			grid1.Selection.set_Borders(EdgeEnum.Outside | EdgeEnum.InsideVertical | EdgeEnum.InsideHorizontal, LineStyleEnum.Thin);
 		}
 
 		private void mnuType_TextBox_Click(object sender, System.EventArgs e)
@@ -517,7 +517,7 @@ namespace CSDemo
 		private void mnuType_Default_Click(object sender, System.EventArgs e)
 		{
 			// Default is a separate value from TextBox and is assigned as-is.
-			grid1.Selection.CellType = CellTypeEnum.Default;
+			grid1.Selection.CellType = CellTypeEnum.DefaultType;
 		}
 
 		private void mnuMask_None_Click(object sender, System.EventArgs e)
@@ -553,7 +553,7 @@ namespace CSDemo
 		private void mnuMask_Default_Click(object sender, System.EventArgs e)
 		{
 			// Default and None are distinct mask values. Each menu item assigns its own value.
-			grid1.Selection.Mask = MaskEnum.Default;
+			grid1.Selection.Mask = MaskEnum.DefaultMask;
 		}
 
 		private void mnuAlign_GeneralGeneral_Click(object sender, System.EventArgs e)

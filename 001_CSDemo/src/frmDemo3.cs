@@ -32,7 +32,7 @@ namespace CSDemo
             grid1.ExtendLastCol = true;
             grid1.DisplayFocusRect = false;
             grid1.LockButton = true;
-            grid1.ReadonlyFocusRect = SelraVex.FocusRectEnum.Disabled;
+            grid1.ReadonlyFocusRect = SelraVex.FocusRectEnum.None;
             grid1.BorderStyle = SelraVex.BorderStyleEnum.Fixed3D;
             grid1.ScrollBars = SelraVex.ScrollBarsEnum.Vertical;
             grid1.BackColorBkg = SystemColors.Control;
@@ -42,7 +42,7 @@ namespace CSDemo
             // Column 1 for rows 1 to Rows - 1 (1..24 here) becomes the grey margin that holds the
             // group images.
             SelraVex.Range Range = grid1.Range(1, 1, grid1.Rows - 1, 1);
-            Range.Alignment = SelraVex.AlignmentEnum.GeneralLeft | SelraVex.AlignmentEnum.VCenter;
+            Range.Alignment = SelraVex.AlignmentEnum.LeftCenter;
             Range.BackColor = SystemColors.Control;
             grid1.Images.Add((Image)CSDemo.Properties.Resources.Image1, "Image1");
             grid1.Images.Add((Image)CSDemo.Properties.Resources.Image2, "Image2");

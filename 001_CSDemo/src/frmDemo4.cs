@@ -62,8 +62,8 @@ namespace CSDemo
 			grid1.DisplayFocusRect = false;
 			grid1.ExtendLastCol = true;
 			grid1.BoldFixedCell = false;
-			grid1.AllowUserPaste = SelraVex.ClipboardDataEnum.cellClipboardReplaceData;	//设置允许用户粘贴
-			grid1.DrawMode = SelraVex.DrawModeEnum.cellOwnerDraw;
+			grid1.AllowUserPaste = SelraVex.ClipboardDataEnum.TextAndFormat;	//设置允许用户粘贴
+			grid1.DrawMode = SelraVex.DrawModeEnum.OwnerDraw;
 
 			grid1.AdditionalSettings = 32;	//设置当输入信息不符合列属性时，单元格自动以默认信息填充
 			grid1.DefaultFont = new Font("Tahoma", 8);
@@ -76,16 +76,16 @@ namespace CSDemo
 			grid1.Cell(0, 5).Text = "描述";
 
 			//设置列类型
-			grid1.Column(1).CellType = SelraVex.CellTypeEnum.cellEdit;
-			grid1.Column(2).CellType = SelraVex.CellTypeEnum.cellComboBox;
-			grid1.Column(3).CellType = SelraVex.CellTypeEnum.cellEdit;
-			grid1.Column(4).CellType = SelraVex.CellTypeEnum.cellCheckBox;
-			grid1.Column(5).CellType = SelraVex.CellTypeEnum.cellEdit;
+			grid1.Column(1).CellType = SelraVex.CellTypeEnum.TextBox;
+			grid1.Column(2).CellType = SelraVex.CellTypeEnum.ComboBox;
+			grid1.Column(3).CellType = SelraVex.CellTypeEnum.TextBox;
+			grid1.Column(4).CellType = SelraVex.CellTypeEnum.CheckBox;
+			grid1.Column(5).CellType = SelraVex.CellTypeEnum.TextBox;
 
 			//设置列属性
-			grid1.Column(1).Mask = SelraVex.MaskEnum.cellMaskChar;
-			grid1.Column(2).Mask = SelraVex.MaskEnum.cellMaskChar;
-			grid1.Column(3).Mask = SelraVex.MaskEnum.cellMaskRegular;
+			grid1.Column(1).Mask = SelraVex.MaskEnum.Letter;
+			grid1.Column(2).Mask = SelraVex.MaskEnum.Letter;
+			grid1.Column(3).Mask = SelraVex.MaskEnum.Digital;
 			grid1.Column(3).DecimalLength = 0;	//设置列只能输入整数
 			grid1.Column(1).MaxLength = 16;	//设置列最大字符长度
 			grid1.Column(2).MaxLength = 16;	//设置列最大字符长度

@@ -226,7 +226,7 @@ namespace CSDemo
 			oRange.Merge();
 
 			//Set the chart border.
-			oRange.set_Borders(EdgeEnum.LeftTopRightBottom, LineStyleEnum.ThinSolid);
+			oRange.set_Borders(EdgeEnum.Outside, LineStyleEnum.Thin);
 
 
 			//*******************************************************
@@ -248,7 +248,7 @@ namespace CSDemo
 			oRange2.Merge();
 
 			//Set the chart border.
-			oRange2.set_Borders(EdgeEnum.LeftTopRightBottom, LineStyleEnum.ThinSolid);
+			oRange2.set_Borders(EdgeEnum.Outside, LineStyleEnum.Thin);
 
 
 			//*******************************************************
@@ -273,7 +273,7 @@ namespace CSDemo
 			oRange3.Merge();
 
 			//Set the chart border.
-			oRange3.set_Borders(EdgeEnum.LeftTopRightBottom, LineStyleEnum.ThinSolid);
+			oRange3.set_Borders(EdgeEnum.Outside, LineStyleEnum.Thin);
 
 
 			//Set the other cell properties.
@@ -281,13 +281,13 @@ namespace CSDemo
 			// The title spans the same seven columns as the table and the charts.
 			this.grid1.Range(1, 1, 1, 7).Merge();
 
-			this.grid1.Range(1, 1, 2, 7).Alignment = AlignmentEnum.CenterMiddle;
-			this.grid1.Range(3, 1, 4, 1).Alignment = AlignmentEnum.CenterMiddle;
-			this.grid1.Range(3, 2, 4, 7).Alignment = AlignmentEnum.RightMiddle;
+			this.grid1.Range(1, 1, 2, 7).Alignment = AlignmentEnum.CenterCenter;
+			this.grid1.Range(3, 1, 4, 1).Alignment = AlignmentEnum.CenterCenter;
+			this.grid1.Range(3, 2, 4, 7).Alignment = AlignmentEnum.RightCenter;
 
 			this.grid1.Range(2, 1, 2, 7).BackColor = Color.Gold;
 
-			this.grid1.Range(2, 1, 4, 7).set_Borders(EdgeEnum.LeftTopRightInsideHorizontalVertical, LineStyleEnum.ThinSolid);
+			this.grid1.Range(2, 1, 4, 7).set_Borders(EdgeEnum.Outside | EdgeEnum.Inside, LineStyleEnum.Thin);
 
 			//Setup the printed page.
 			this.grid1.PageSetup.TopMargin = 2;

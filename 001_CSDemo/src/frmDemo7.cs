@@ -36,15 +36,15 @@ namespace CSDemo
 
             //Set the flexsetting of the grid control so users can interact with the grid to
             //select cells, change columns width, print etc.
-            grid1.AllowUserPaste = SelraVex.ClipboardDataEnum.cellNothingAllowed;
-            grid1.AllowUserResizing = SelraVex.ResizeEnum.flexResizeRows;
+            grid1.AllowUserPaste = SelraVex.ClipboardDataEnum.None;
+            grid1.AllowUserResizing = SelraVex.ResizeEnum.Rows;
             // 允许用户排序
             grid1.AllowUserSort = true;
             grid1.AutoScale = true;
             grid1.DisplayFocusRect = false;
             grid1.ExtendLastCol = true;
-            grid1.SelectionMode = SelraVex.SelectionModeEnum.flexSelectionByRow;
-            grid1.FixedRowColStyle = SelraVex.FixedRowColStyleEnum.flexStyleRaised;
+            grid1.SelectionMode = SelraVex.SelectionModeEnum.ByRow;
+            grid1.FixedRowColStyle = SelraVex.FixedRowColStyleEnum.Light3D;
             grid1.SortIndicatorColor = System.Drawing.Color.White;
             grid1.BoldFixedCell = false;
             grid1.CommentWindowWidth = System.Convert.ToInt16(250); 
@@ -66,11 +66,11 @@ namespace CSDemo
             grid1.Range(0,3,0,5).Merge();
 
             //Set the alignment of some cells.
-            grid1.Range(0,1,1,5).Alignment=SelraVex.AlignmentEnum.cellMiddleCenter;
+            grid1.Range(0,1,1,5).Alignment=SelraVex.AlignmentEnum.CenterCenter;
             // Rows-1 is the frozen total row, so this relies on Rows being set above.
             grid1.Cell(grid1.Rows-1,3).Text="合计：";
             grid1.Cell(grid1.Rows-1,3).Comment="这是一个冻结行，不参与排序，会一直显示在表格的底部。";
-            grid1.Cell(grid1.Rows-1,3).Alignment=SelraVex.AlignmentEnum.cellMiddleRight;
+            grid1.Cell(grid1.Rows-1,3).Alignment=SelraVex.AlignmentEnum.RightCenter;
 
             // The total row is styled like a fixed row and locked so users cannot type into it.
             grid1.Range(grid1.Rows-1,1,grid1.Rows-1,5).BackColor=grid1.BackColorFixed;
@@ -83,13 +83,13 @@ namespace CSDemo
             grid1.Column(3).Width = System.Convert.ToInt16(80); 
             grid1.Column(4).Width = System.Convert.ToInt16(80); 
             grid1.Column(5).Width = System.Convert.ToInt16(80); 
-            grid1.Column(3).Alignment = SelraVex.AlignmentEnum.cellMiddleRight;
-            grid1.Column(4).Alignment = SelraVex.AlignmentEnum.cellMiddleRight;
-            grid1.Column(5).Alignment = SelraVex.AlignmentEnum.cellMiddleRight;
+            grid1.Column(3).Alignment = SelraVex.AlignmentEnum.RightCenter;
+            grid1.Column(4).Alignment = SelraVex.AlignmentEnum.RightCenter;
+            grid1.Column(5).Alignment = SelraVex.AlignmentEnum.RightCenter;
 
-            grid1.Column(3).Mask = MaskEnum.maskNumericPositive;
-            grid1.Column(4).Mask = MaskEnum.maskNumericPositive;
-            grid1.Column(5).Mask = MaskEnum.maskNumericPositive;
+            grid1.Column(3).Mask = MaskEnum.Numeric;
+            grid1.Column(4).Mask = MaskEnum.Numeric;
+            grid1.Column(5).Mask = MaskEnum.Numeric;
 
             // Price and amount show two decimals, while quantity keeps the mask's default.
             grid1.Column(3).DecimalLength = 2;
@@ -148,9 +148,9 @@ namespace CSDemo
             grid1.Cell(9,3).Text="159";
             grid1.Cell(9,4).Text="1";
 
-            grid1.Column(5).Sort(SortEnum.flexSortGenericAscending);
+            grid1.Column(5).Sort(SortEnum.Ascending);
             // Sets the header arrow to match the sort just applied.
-            grid1.Column(5).UserSortIndicator=SortIndicatorEnum.sortIndicatorAscending;
+            grid1.Column(5).UserSortIndicator=SortIndicatorEnum.Ascending;
 
             
 

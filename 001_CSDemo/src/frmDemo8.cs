@@ -58,7 +58,7 @@ namespace CSDemo
             grid1.DisplayRowNumber = true;	//显示行号
             grid1.BoldFixedCell = false;	//固定行列文字不加粗
             grid1.BorderStyle = SelraVex.BorderStyleEnum.FixedSingle;	//边框风格
-            grid1.FixedRowColStyle = SelraVex.FixedRowColStyleEnum.Flat3D;	//固定行列风格
+            grid1.FixedRowColStyle = SelraVex.FixedRowColStyleEnum.Light3D;	//固定行列风格
 
             grid1.BackColorFixed = Color.FromArgb(240, 240, 240);		//固定行列颜色
             grid1.BackColorBkg = Color.FromArgb(240, 240, 240);			//背景区域颜色

@@ -37,7 +37,7 @@ namespace CSDemo {
 			grid1.AutoScale = true;
 			grid1.BoldFixedCell = false;
 			grid1.DisplayClientBorder = false;
-			grid1.FixedRowColStyle = SelraVex.FixedRowColStyleEnum.XPStyle;
+			grid1.FixedRowColStyle = SelraVex.FixedRowColStyleEnum.VisualStyles;
 			grid1.ScrollBarStyle = SelraVex.ScrollBarStyleEnum.XPStyle;
 			grid1.BorderStyle = SelraVex.BorderStyleEnum.FixedSingle;
 			grid1.BorderColor = Color.FromArgb(101, 147, 207);
@@ -93,7 +93,7 @@ namespace CSDemo {
 			grid1.ReportTitles.Add(new SelraVex.ReportTitle("Date: &D|Test|Page &P of &N", new Font("Times New Roman", 10.5f, FontStyle.Regular), HorizontalAlignment.Left, Color.Black, true, 0));
 			// This moves the footer line, which was added left-aligned, to the footer's right
 			// side.
-			grid1.ReportTitles.Item(3).AlignTo = SelraVex.AlignToEnum.FooterRight;
+			grid1.ReportTitles.Item(3).AlignTo = SelraVex.AlignToEnum.Grid;
 
 		}
 

@@ -105,7 +105,7 @@ Partial Public Class frmDemo1
         dropdownGrid.Column("演示程序").Width = 100
 
         ' 设置内边框虚线
-        dropdownGrid.Range(1, 2, dropdownGrid.Rows - 1, 2).Borders(EdgeEnum.Vertical) = 3
+        dropdownGrid.Range(1, 2, dropdownGrid.Rows - 1, 2).Borders(EdgeEnum.Left) = 3
 
         dropdownGrid.AutoRedraw = True
         dropdownGrid.Refresh()
@@ -190,7 +190,7 @@ Partial Public Class frmDemo1
             .BorderStyle = BorderStyleEnum.FixedSingle
             .FixedRowColStyle = FixedRowColStyleEnum.Flat
             .ScrollBarStyle = ScrollBarStyleEnum.Flat
-            .AllowUserPaste = ClipboardDataEnum.AllData
+            .AllowUserPaste = ClipboardDataEnum.TextAndFormat
             .BackColorFixed = Color.FromArgb(90, 158, 214)
             .BackColorFixedSel = Color.FromArgb(110, 180, 230)
             .BackColorBkg = Color.FromArgb(90, 158, 214)

@@ -197,7 +197,7 @@ Public Class frmDemo10
     Grid1.Column(3).CellType = CellTypeEnum.ComboBox
 
     'Set column(3) as masked edit with Digit only masking ..
-    Grid1.Column(3).Mask = MaskEnum.DigitOnly
+    Grid1.Column(3).Mask = MaskEnum.Digital
 
     'Set column(3) as ComboBox ..
     Grid1.Column(3).CellType = CellTypeEnum.ComboBox

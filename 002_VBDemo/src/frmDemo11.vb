@@ -24,7 +24,7 @@ Public Class frmDemo11
         Grid1.AutoScale = True
         Grid1.DisplayRowNumber = True
         Grid1.BoldFixedCell = False
-        Grid1.ReadonlyFocusRect = SelraVex.FocusRectEnum.FullCell
+        Grid1.ReadonlyFocusRect = SelraVex.FocusRectEnum.None
         Grid1.DrawMode = SelraVex.DrawModeEnum.OwnerDraw
         Grid1.ExtendLastCol = True
         Grid1.DefaultFont = New System.Drawing.Font("Tahoma", 8)
@@ -36,8 +36,8 @@ Public Class frmDemo11
         Grid1.Column(1).Width = 90
         Grid1.Column(2).Width = 420
         Grid1.Column(3).Width = 90
-        Grid1.Column(1).Alignment = SelraVex.AlignmentEnum.MiddleCenter
-        Grid1.Range(0, 1, 0, 3).Alignment = SelraVex.AlignmentEnum.MiddleCenter
+        Grid1.Column(1).Alignment = SelraVex.AlignmentEnum.CenterCenter
+        Grid1.Range(0, 1, 0, 3).Alignment = SelraVex.AlignmentEnum.CenterCenter
 
         Grid1.Cell(0, 1).Text = "任务"
         Grid1.Cell(0, 2).Text = "进度"
@@ -54,7 +54,7 @@ Public Class frmDemo11
         Grid1.CellBorderColor = System.Drawing.Color.FromArgb(210, 210, 210)
         With Grid1.Range(1, 1, 30, 3)
             .BackColor = System.Drawing.Color.White
-            .Borders(SelraVex.EdgeEnum.AllEdges) = SelraVex.LineStyleEnum.Thin
+            .Borders(SelraVex.EdgeEnum.Outside Or SelraVex.EdgeEnum.Inside) = SelraVex.LineStyleEnum.Thin
         End With
 
         Grid1.Locked = True

@@ -31,7 +31,7 @@ Public Class frmDemo12
         g.Dispose()
 
         ' Set header alignment and text.
-        Grid1.Range(0, 1, 0, 2).Alignment = SelraVex.AlignmentEnum.flexAlignCenterCenter
+        Grid1.Range(0, 1, 0, 2).Alignment = SelraVex.AlignmentEnum.CenterCenter
         Grid1.Cell(0, 1).Text = "类型"
         Grid1.Cell(0, 2).Text = "条形码"
         Grid1.Cell(0, 3).Text = "二维码"
@@ -42,8 +42,8 @@ Public Class frmDemo12
         Grid1.Column(3).Width = 120
 
         ' Set column alignment.
-        Grid1.Column(1).Alignment = SelraVex.AlignmentEnum.flexAlignRightCenter
-        Grid1.Column(2).Alignment = SelraVex.AlignmentEnum.flexAlignCenterCenter
+        Grid1.Column(1).Alignment = SelraVex.AlignmentEnum.RightCenter
+        Grid1.Column(2).Alignment = SelraVex.AlignmentEnum.CenterCenter
 
         ' Set font.
         Grid1.Range(1, 2, 10, 2).Font = New Font("Arial", 8, FontStyle.Bold)
@@ -57,40 +57,40 @@ Public Class frmDemo12
         ' positions to 22 * 3 = 66, and 92 rounds up to 100, giving 8. Changing any digit means
         ' recomputing it.
         Grid1.Cell(1, 2).Text = "1234567890128"
-        Grid1.Cell(1, 2).CellType = SelraVex.CellTypeEnum.selraVexTypeBarcode
-        Grid1.Cell(1, 2).BarcodeType = SelraVex.BarcodeTypeEnum.bcUPC_EAN13
+        Grid1.Cell(1, 2).CellType = SelraVex.CellTypeEnum.BarCode
+        Grid1.Cell(1, 2).BarcodeType = SelraVex.BarcodeTypeEnum.EAN13
 
 
         Grid1.Cell(2, 1).Text = "CODE39"
         Grid1.Cell(2, 1).Comment = "CODE39支持的字符：空格, 数字, 大写字母, $, %, *, +, -, ., /。"
 
         Grid1.Cell(2, 2).Text = "202201010888"
-        Grid1.Cell(2, 2).CellType = SelraVex.CellTypeEnum.selraVexTypeBarcode
-        Grid1.Cell(2, 2).BarcodeType = SelraVex.BarcodeTypeEnum.bcCODE39
+        Grid1.Cell(2, 2).CellType = SelraVex.CellTypeEnum.BarCode
+        Grid1.Cell(2, 2).BarcodeType = SelraVex.BarcodeTypeEnum.CODE39
 
 
         Grid1.Cell(3, 1).Text = "CODE128A"
         Grid1.Cell(3, 1).Comment = "CODE128A支持的字符：空格, 数字, 大写字母, 标点符号, @, #, $, %, ^, &, +, -, *, /。"
 
         Grid1.Cell(3, 2).Text = "123-456-7890"
-        Grid1.Cell(3, 2).CellType = SelraVex.CellTypeEnum.selraVexTypeBarcode
-        Grid1.Cell(3, 2).BarcodeType = SelraVex.BarcodeTypeEnum.bCode128A
+        Grid1.Cell(3, 2).CellType = SelraVex.CellTypeEnum.BarCode
+        Grid1.Cell(3, 2).BarcodeType = SelraVex.BarcodeTypeEnum.CODE128A
 
 
         Grid1.Cell(4, 1).Text = "CODE128B"
         Grid1.Cell(4, 1).Comment = "CODE128B支持的字符：空格, 数字, 小写字母, 大写字母, 标点符号, @, #, $, %, ^, &, +, -, *, /, ~。"
 
         Grid1.Cell(4, 2).Text = "FLEX-20220101"
-        Grid1.Cell(4, 2).CellType = SelraVex.CellTypeEnum.selraVexTypeBarcode
-        Grid1.Cell(4, 2).BarcodeType = SelraVex.BarcodeTypeEnum.bCode128B
+        Grid1.Cell(4, 2).CellType = SelraVex.CellTypeEnum.BarCode
+        Grid1.Cell(4, 2).BarcodeType = SelraVex.BarcodeTypeEnum.CODE128B
 
 
         Grid1.Cell(5, 1).Text = "CODE128C"
         Grid1.Cell(5, 1).Comment = "CODE128C只能包含数字。"
 
         Grid1.Cell(5, 2).Text = "20220101001010020001"
-        Grid1.Cell(5, 2).CellType = SelraVex.CellTypeEnum.selraVexTypeBarcode
-        Grid1.Cell(5, 2).BarcodeType = SelraVex.BarcodeTypeEnum.bcCODE128
+        Grid1.Cell(5, 2).CellType = SelraVex.CellTypeEnum.BarCode
+        Grid1.Cell(5, 2).BarcodeType = SelraVex.BarcodeTypeEnum.CODE128C
 
 
         Grid1.Cell(6, 1).Text = "EAN128"
@@ -99,8 +99,8 @@ Public Class frmDemo12
         ' VB strings do not escape backslashes, so "\F" reaches the grid as two characters, the
         ' FNC1 marker described in the comment.
         Grid1.Cell(6, 2).Text = "0199310095000358\F3008"
-        Grid1.Cell(6, 2).CellType = SelraVex.CellTypeEnum.selraVexTypeBarcode
-        Grid1.Cell(6, 2).BarcodeType = SelraVex.BarcodeTypeEnum.bcEAN_128
+        Grid1.Cell(6, 2).CellType = SelraVex.CellTypeEnum.BarCode
+        Grid1.Cell(6, 2).BarcodeType = SelraVex.BarcodeTypeEnum.EAN128
 
 
         Grid1.Cell(7, 1).Text = "INTERLEAVED2OF5"
@@ -108,8 +108,8 @@ Public Class frmDemo12
 
         ' The value has 20 digits, an even count as Interleaved 2 of 5 requires.
         Grid1.Cell(7, 2).Text = "20220101001010020001"
-        Grid1.Cell(7, 2).CellType = SelraVex.CellTypeEnum.selraVexTypeBarcode
-        Grid1.Cell(7, 2).BarcodeType = SelraVex.BarcodeTypeEnum.bcInterleaved2of5
+        Grid1.Cell(7, 2).CellType = SelraVex.CellTypeEnum.BarCode
+        Grid1.Cell(7, 2).BarcodeType = SelraVex.BarcodeTypeEnum.Interleaved2of5
 
         '============================================================================================
         ' QR Code
@@ -117,7 +117,7 @@ Public Class frmDemo12
 
         Grid1.Cell(1, 3).Text = "http://www.barcode-demo.example"
         Grid1.Cell(1, 3).BackColor = Color.LightBlue
-        Grid1.Cell(1, 3).CellType = SelraVex.CellTypeEnum.selraVexTypeQRCode
+        Grid1.Cell(1, 3).CellType = SelraVex.CellTypeEnum.QRCode
 
         ' Text and colour go on the top-left cell (1, 3) because the merge spans barcode rows 1 to
         ' 7.

@@ -19,7 +19,7 @@ Public Class frmDemo13
             .ExtendLastCol = True
             .BoldFixedCell = False
             .MultiSelect = False
-            .SelectionMode = SelraVex.SelectionModeEnum.FullRow
+            .SelectionMode = SelraVex.SelectionModeEnum.ByRow
             ' The active cell uses the selection colour, so a selected row looks uniform.
             .BackColorActiveCellSel = .BackColorSel
             .SelectionBorderColor = Color.White
@@ -46,7 +46,7 @@ Public Class frmDemo13
             ' The range starts at row 1 so the header keeps its own style.
             With .Range(1, 1, Grid1.Rows - 1, Grid1.Cols - 1)
                 .BackColor = Color.White
-                .Borders(SelraVex.EdgeEnum.All) = SelraVex.LineStyleEnum.Thin
+                .Borders(SelraVex.EdgeEnum.Inside) = SelraVex.LineStyleEnum.Thin
                 .Borders(SelraVex.EdgeEnum.Outside) = SelraVex.LineStyleEnum.Thin
             End With
             .AutoRedraw = True

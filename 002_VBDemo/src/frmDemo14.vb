@@ -42,7 +42,7 @@ Public Class frmDemo14
             .AutoScale = True
             .ExtendLastCol = True
             .MultiSelect = False
-            .AllowUserPaste = ClipboardDataEnum.flexPasteNone
+            .AllowUserPaste = ClipboardDataEnum.None
             .HighLightMode = HighLightModeEnum.Raised
             .SelectionBorderColor = Color.White
             .DefaultRowHeight = 20
@@ -60,7 +60,7 @@ Public Class frmDemo14
             .Column(2).Width = 110
             .Column(3).Width = 230
             .Column(4).Width = 80
-            .Column(4).Alignment = AlignmentEnum.flexAlignRightCenter
+            .Column(4).Alignment = AlignmentEnum.RightCenter
             ' These keys must match the ImageKey strings in Items and the "File" key used by
             ' mnuAdd.
             .Images.Add(My.Resources.Folder, "Folder")

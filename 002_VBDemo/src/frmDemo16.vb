@@ -24,7 +24,7 @@ Public Class frmDemo16
         Grid1.AutoScale = True
         Grid1.DrawMode = SelraVex.DrawModeEnum.OwnerDraw
 
-        Grid1.FixedRowColStyle = FixedRowColStyleEnum.themed
+        Grid1.FixedRowColStyle = FixedRowColStyleEnum.VisualStyles
         Grid1.BoldFixedCell = False
 
         Grid1.DisplayRowArrow = True
@@ -61,8 +61,8 @@ Public Class frmDemo16
         Grid1.Column(4).DecimalLength = 2
         Grid1.Column(5).DecimalLength = 2
 
-        Grid1.Column(4).Alignment = AlignmentEnum.CenterRight
-        Grid1.Column(5).Alignment = AlignmentEnum.CenterRight
+        Grid1.Column(4).Alignment = AlignmentEnum.RightCenter
+        Grid1.Column(5).Alignment = AlignmentEnum.RightCenter
 
         Grid1.Cell(2, 1).Text = "2024-02-06"
         Grid1.Cell(2, 2).Text = "1001"

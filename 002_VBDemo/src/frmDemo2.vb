@@ -353,7 +353,7 @@ Public Class frmDemo2
         ' edge flags into a single mask.
         Grid1.Selection.Borders(SelraVex.EdgeEnum.Left Or SelraVex.EdgeEnum.Right Or SelraVex.EdgeEnum.Top Or SelraVex.EdgeEnum.Bottom Or _
                                 SelraVex.EdgeEnum.DiagonalUp Or SelraVex.EdgeEnum.DiagonalDown Or _
-                                SelraVex.EdgeEnum.Inside) = SelraVex.LineStyleEnum.Empty
+                                SelraVex.EdgeEnum.Inside) = SelraVex.LineStyleEnum.None
     End Sub
 
     Private Sub mnuBorder_Left_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuBorder_Left.Click
@@ -437,7 +437,7 @@ Public Class frmDemo2
     End Sub
 
     Private Sub mnuType_Default_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuType_Default.Click
-        Grid1.Selection.CellType = CellTypeEnum.Default
+        Grid1.Selection.CellType = CellTypeEnum.DefaultType
     End Sub
 #End Region
 
@@ -467,7 +467,7 @@ Public Class frmDemo2
     End Sub
 
     Private Sub mnuMask_Default_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuMask_Default.Click
-        Grid1.Selection.Mask = MaskEnum.Default
+        Grid1.Selection.Mask = MaskEnum.DefaultMask
     End Sub
 #End Region
 

@@ -42,7 +42,7 @@ Public Class frmDemo3
         Grid1.ExtendLastCol = True
         Grid1.LockButton = True
         Grid1.ReadonlyFocusRect = SelraVex.FocusRectEnum.None
-        Grid1.BorderStyle = SelraVex.BorderStyleEnum.AdjustableSingleBorder
+        Grid1.BorderStyle = SelraVex.BorderStyleEnum.FixedSingle
         Grid1.ScrollBars = SelraVex.ScrollBarsEnum.Vertical
         Grid1.BackColorBkg = SystemColors.Control
         Grid1.GridColor = SystemColors.Control
@@ -50,7 +50,7 @@ Public Class frmDemo3
 
         ' Set the form's 1st columns as images.
         rng = Grid1.Range(1, 1, Grid1.Rows - 1, 1)
-        rng.Alignment = SelraVex.AlignmentEnum.GeneralCenterAlign
+        rng.Alignment = SelraVex.AlignmentEnum.GeneralCenter
         rng.BackColor = SystemColors.Control
 
         ' Images must be added before SetImage refers to their keys.
@@ -64,13 +64,13 @@ Public Class frmDemo3
         ' Header text spans the name and value columns.
         Grid1.Range(1, 2, 1, 3).Merge()
 
-        Grid1.[Cell](2, 3).CellType = SelraVex.CellTypeEnum.ComboCell
-        Grid1.[Cell](4, 3).CellType = SelraVex.CellTypeEnum.ComboCell
-        Grid1.[Cell](7, 3).CellType = SelraVex.CellTypeEnum.ComboCell
-        Grid1.[Cell](3, 3).CellType = SelraVex.CellTypeEnum.ButtonCell
-        Grid1.[Cell](6, 3).CellType = SelraVex.CellTypeEnum.ButtonCell
-        Grid1.[Cell](8, 3).CellType = SelraVex.CellTypeEnum.ButtonCell
-        Grid1.[Cell](9, 3).CellType = SelraVex.CellTypeEnum.ButtonCell
+        Grid1.[Cell](2, 3).CellType = SelraVex.CellTypeEnum.ComboBox
+        Grid1.[Cell](4, 3).CellType = SelraVex.CellTypeEnum.ComboBox
+        Grid1.[Cell](7, 3).CellType = SelraVex.CellTypeEnum.ComboBox
+        Grid1.[Cell](3, 3).CellType = SelraVex.CellTypeEnum.Button
+        Grid1.[Cell](6, 3).CellType = SelraVex.CellTypeEnum.Button
+        Grid1.[Cell](8, 3).CellType = SelraVex.CellTypeEnum.Button
+        Grid1.[Cell](9, 3).CellType = SelraVex.CellTypeEnum.Button
 
         Grid1.[Cell](2, 2).Text = "Appearance"
         Grid1.[Cell](2, 3).Text = "1 - 3D"
@@ -94,10 +94,10 @@ Public Class frmDemo3
         Grid1.[Cell](10, 2).FontBold = True
         Grid1.Range(10, 2, 10, 3).Merge()
 
-        Grid1.[Cell](12, 3).CellType = SelraVex.CellTypeEnum.ComboCell
-        Grid1.[Cell](13, 3).CellType = SelraVex.CellTypeEnum.ComboCell
-        Grid1.[Cell](14, 3).CellType = SelraVex.CellTypeEnum.ComboCell
-        Grid1.[Cell](11, 3).CellType = SelraVex.CellTypeEnum.ComboCell
+        Grid1.[Cell](12, 3).CellType = SelraVex.CellTypeEnum.ComboBox
+        Grid1.[Cell](13, 3).CellType = SelraVex.CellTypeEnum.ComboBox
+        Grid1.[Cell](14, 3).CellType = SelraVex.CellTypeEnum.ComboBox
+        Grid1.[Cell](11, 3).CellType = SelraVex.CellTypeEnum.ComboBox
 
         Grid1.[Cell](11, 2).Text = "AutoRedraw"
         Grid1.[Cell](11, 3).Text = "False"
@@ -113,7 +113,7 @@ Public Class frmDemo3
         Grid1.[Cell](15, 2).FontBold = True
         Grid1.Range(15, 2, 15, 3).Merge()
 
-        Grid1.[Cell](16, 3).CellType = SelraVex.CellTypeEnum.ButtonCell
+        Grid1.[Cell](16, 3).CellType = SelraVex.CellTypeEnum.Button
         Grid1.[Cell](16, 2).Text = "Font"
         Grid1.[Cell](16, 3).Text = "Tahoma"
 
@@ -139,12 +139,12 @@ Public Class frmDemo3
         Grid1.[Cell](23, 2).Text = "HomePage"
         Grid1.[Cell](23, 3).Text = "SelraVex Technologies"
         Grid1.[Cell](23, 3).Tag = "http://www.grid2000.com/cn"
-        Grid1.[Cell](23, 3).CellType = SelraVex.CellTypeEnum.HyperLinkCell
+        Grid1.[Cell](23, 3).CellType = SelraVex.CellTypeEnum.HyperLink
         Grid1.[Cell](23, 3).ForeColor = Color.Blue
 
         Grid1.[Cell](24, 2).Text = "About"
         Grid1.[Cell](24, 3).Text = "About SelraVex"
-        Grid1.[Cell](24, 3).CellType = SelraVex.CellTypeEnum.HyperLinkCell
+        Grid1.[Cell](24, 3).CellType = SelraVex.CellTypeEnum.HyperLink
         Grid1.[Cell](24, 3).ForeColor = Color.Blue
 
         Grid1.Column(1).Width = 18

@@ -229,10 +229,10 @@ Public Class frmDemo4
         grd.AutoScale = True
         grd.DisplayFocusRect = False
         ' Owner drawing lets OwnerDrawCell paint the icons in column 0.
-        grd.DrawMode = DrawModeEnum.flexOwnerDrawFixed
+        grd.DrawMode = DrawModeEnum.OwnerDraw
         grd.ExtendLastCol = True
         grd.BoldFixedCell = False
-        grd.AllowUserPaste = ClipboardDataEnum.flexPasteValues
+        grd.AllowUserPaste = ClipboardDataEnum.Text
         grd.AdditionalSettings = OptionSettingsEnum.NoVerticalSizing
         grd.DefaultFont = New Font("Tahoma", 8)
         grd.Cell(0, 1).Text = "列名"
@@ -240,14 +240,14 @@ Public Class frmDemo4
         grd.Cell(0, 3).Text = "长度"
         grd.Cell(0, 4).Text = "允许空"
         grd.Cell(0, 5).Text = "描述"
-        grd.Column(1).CellType = CellTypeEnum.flexTextBox
-        grd.Column(2).CellType = CellTypeEnum.flexComboBox
-        grd.Column(3).CellType = CellTypeEnum.flexTextBox
-        grd.Column(4).CellType = CellTypeEnum.flexCheckBox
-        grd.Column(5).CellType = CellTypeEnum.flexTextBox
-        grd.Column(1).Mask = MaskEnum.flexMaskAnyPrintableChars
-        grd.Column(2).Mask = MaskEnum.flexMaskAnyPrintableChars
-        grd.Column(3).Mask = MaskEnum.flexMaskDecimal
+        grd.Column(1).CellType = CellTypeEnum.TextBox
+        grd.Column(2).CellType = CellTypeEnum.ComboBox
+        grd.Column(3).CellType = CellTypeEnum.TextBox
+        grd.Column(4).CellType = CellTypeEnum.CheckBox
+        grd.Column(5).CellType = CellTypeEnum.TextBox
+        grd.Column(1).Mask = MaskEnum.Letter
+        grd.Column(2).Mask = MaskEnum.Letter
+        grd.Column(3).Mask = MaskEnum.Digital
         grd.Column(3).DecimalLength = 0
         grd.Column(1).MaxLength = 16
         ' 16 fits "uniqueidentifier", the longest type name.

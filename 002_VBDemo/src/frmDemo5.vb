@@ -78,10 +78,10 @@ Public Class frmDemo5
             With .Range(6, 1, 15, 7)
                 .Merge()
                 .Borders( _
-                    SelraVex.EdgeEnum.BottomEdge + _
-                    SelraVex.EdgeEnum.TopEdge + _
-                    SelraVex.EdgeEnum.LeftEdge + _
-                    SelraVex.EdgeEnum.RightEdge) = SelraVex.LineStyleEnum.Thin
+                    SelraVex.EdgeEnum.Bottom + _
+                    SelraVex.EdgeEnum.Top + _
+                    SelraVex.EdgeEnum.Left + _
+                    SelraVex.EdgeEnum.Right) = SelraVex.LineStyleEnum.Thin
             End With
             .AddChart(17, 1)
             With .Chart(17, 1)
@@ -94,10 +94,10 @@ Public Class frmDemo5
             With .Range(17, 1, 26, 7)
                 .Merge()
                 .Borders( _
-                    SelraVex.EdgeEnum.BottomEdge + _
-                    SelraVex.EdgeEnum.TopEdge + _
-                    SelraVex.EdgeEnum.LeftEdge + _
-                    SelraVex.EdgeEnum.RightEdge) = SelraVex.LineStyleEnum.Thin
+                    SelraVex.EdgeEnum.Bottom + _
+                    SelraVex.EdgeEnum.Top + _
+                    SelraVex.EdgeEnum.Left + _
+                    SelraVex.EdgeEnum.Right) = SelraVex.LineStyleEnum.Thin
             End With
 
             .AddChart(28, 1)
@@ -111,10 +111,10 @@ Public Class frmDemo5
             With .Range(28, 1, 37, 7)
                 .Merge()
                 .Borders( _
-                    SelraVex.EdgeEnum.BottomEdge + _
-                    SelraVex.EdgeEnum.TopEdge + _
-                    SelraVex.EdgeEnum.LeftEdge + _
-                    SelraVex.EdgeEnum.RightEdge) = SelraVex.LineStyleEnum.Thin
+                    SelraVex.EdgeEnum.Bottom + _
+                    SelraVex.EdgeEnum.Top + _
+                    SelraVex.EdgeEnum.Left + _
+                    SelraVex.EdgeEnum.Right) = SelraVex.LineStyleEnum.Thin
             End With
 
             .Cell(1, 1).Font = New Font("宋体", 12, FontStyle.Bold)
@@ -125,12 +125,12 @@ Public Class frmDemo5
             .Range(2, 1, 2, 7).BackColor = System.Drawing.Color.Gold
 
             .Range(2, 1, 4, 7).Borders( _
-                SelraVex.EdgeEnum.xlInsideVertical + _
-                SelraVex.EdgeEnum.xlInsideHorizontal + _
-                SelraVex.EdgeEnum.BottomEdge + _
-                SelraVex.EdgeEnum.TopEdge + _
-                SelraVex.EdgeEnum.LeftEdge + _
-                SelraVex.EdgeEnum.RightEdge) = SelraVex.LineStyleEnum.Thin
+                SelraVex.EdgeEnum.InsideVertical + _
+                SelraVex.EdgeEnum.InsideHorizontal + _
+                SelraVex.EdgeEnum.Bottom + _
+                SelraVex.EdgeEnum.Top + _
+                SelraVex.EdgeEnum.Left + _
+                SelraVex.EdgeEnum.Right) = SelraVex.LineStyleEnum.Thin
 
             .PageSetup.TopMargin = 2
             .PageSetup.BottomMargin = 2

@@ -26,7 +26,7 @@ Public Class frmDemo6
         Grid1.DisplayClientBorder = False
         Grid1.MultiSelect = False
         Grid1.DisplayFocusRect = False
-        Grid1.ReadonlyFocusRect = SelraVex.FocusRectEnum.Light
+        Grid1.ReadonlyFocusRect = SelraVex.FocusRectEnum.Dot
         Grid1.BorderStyle = SelraVex.BorderStyleEnum.FixedSingle
         Grid1.DefaultFont = New Font("Tahoma", 8)
 
@@ -148,10 +148,10 @@ Public Class frmDemo6
         ' The member icons are centred in their column.
         Grid1.Range(7, 3, 16, 3).Alignment = SelraVex.AlignmentEnum.CenterCenter
 
-        Grid1.Range(6, 2, 16, 4).Borders(SelraVex.EdgeEnum.Outside) = SelraVex.LineStyleEnum.Solid
-        Grid1.Range(6, 2, 6, 4).Borders(SelraVex.EdgeEnum.Bottom) = SelraVex.LineStyleEnum.Solid
-        Grid1.Cell(6, 2).Border(SelraVex.EdgeEnum.Top) = SelraVex.LineStyleEnum.Solid
-        Grid1.Range(7, 2, 16, 2).Borders(SelraVex.EdgeEnum.Top) = SelraVex.LineStyleEnum.Dotted
+        Grid1.Range(6, 2, 16, 4).Borders(SelraVex.EdgeEnum.Outside) = SelraVex.LineStyleEnum.Thin
+        Grid1.Range(6, 2, 6, 4).Borders(SelraVex.EdgeEnum.Bottom) = SelraVex.LineStyleEnum.Thin
+        Grid1.Cell(6, 2).Border(SelraVex.EdgeEnum.Top) = SelraVex.LineStyleEnum.Thin
+        Grid1.Range(7, 2, 16, 2).Borders(SelraVex.EdgeEnum.Top) = SelraVex.LineStyleEnum.Dot
 
         ' 锁定单元格
         Dim i As Integer

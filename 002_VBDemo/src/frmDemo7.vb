@@ -20,14 +20,14 @@ Public Class frmDemo7
             ' Drawing stays off while the grid is built and comes back with one Refresh at the
             ' end.
             .AutoRedraw = false
-            .AllowUserPaste = ClipboardDataEnum.flexPasteRemove
-            .AllowUserResizing = ResizeEnum.flexResizeBoth
+            .AllowUserPaste = ClipboardDataEnum.None
+            .AllowUserResizing = ResizeEnum.Both
             .AllowUserSort = True
             .AutoScale = True
             .DisplayFocusRect = False
             .ExtendLastCol = true
-            .SelectionMode = SelectionModeEnum.flexSelectionFree
-            .FixedRowColStyle = FixedRowColStyleEnum.flexFixedRowColWHITE
+            .SelectionMode = SelectionModeEnum.Free
+            .FixedRowColStyle = FixedRowColStyleEnum.Flat
             .SortIndicatorColor = Color.White
             .BoldFixedCell = false
             .CommentWindowWidth = 250
@@ -45,11 +45,11 @@ Public Class frmDemo7
             .Range(0, 2, 1, 2).Merge
             .Range(0, 3, 0, 5).Merge
 
-            .Range(0, 1, 1, 5).Alignment = AlignmentEnum.flexAlignCenterCenter
+            .Range(0, 1, 1, 5).Alignment = AlignmentEnum.CenterCenter
 
             .Cell(.Rows - 1, 3).Text = "合计："
             .Cell(.Rows - 1, 3).Comment = "这是一个冻结行，不参与排序，会一直显示在表格的底部。"
-            .Cell(.Rows - 1, 3).Alignment = AlignmentEnum.flexAlignRightCenter
+            .Cell(.Rows - 1, 3).Alignment = AlignmentEnum.RightCenter
 
             With .Range(.Rows - 1, 1, .Rows - 1, 5)
                 .BackColor = SystemColors.Control
@@ -64,13 +64,13 @@ Public Class frmDemo7
             .Column(4).Width = 80
             .Column(5).Width = 80
 
-            .Column(3).Alignment = AlignmentEnum.flexAlignRightCenter
-            .Column(4).Alignment = AlignmentEnum.flexAlignRightCenter
-            .Column(5).Alignment = AlignmentEnum.flexAlignRightCenter
+            .Column(3).Alignment = AlignmentEnum.RightCenter
+            .Column(4).Alignment = AlignmentEnum.RightCenter
+            .Column(5).Alignment = AlignmentEnum.RightCenter
 
-            .Column(3).Mask = MaskEnum.flexMaskNumeric
-            .Column(4).Mask = MaskEnum.flexMaskNumeric
-            .Column(5).Mask = MaskEnum.flexMaskNumeric
+            .Column(3).Mask = MaskEnum.Numeric
+            .Column(4).Mask = MaskEnum.Numeric
+            .Column(5).Mask = MaskEnum.Numeric
             .Column(3).DecimalLength = 2
             .Column(5).DecimalLength = 2
 
@@ -125,8 +125,8 @@ Public Class frmDemo7
             .Cell(9, 4).Text = "1"
 
             ' Start sorted by amount, largest first, and show the matching arrow on its header.
-            .Column(5).Sort(SortEnum.flexSortDescending)
-            .Column(5).UserSortIndicator = SortIndicatorEnum.flexSortDescending
+            .Column(5).Sort(SortEnum.Descending)
+            .Column(5).UserSortIndicator = SortIndicatorEnum.Descending
 
             .AutoRedraw = True
             .Refresh

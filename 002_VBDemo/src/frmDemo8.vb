@@ -40,8 +40,8 @@ Public Class frmDemo8
             .AutoScale = True
             .DisplayRowNumber = True
             .BoldFixedCell = False
-            .BorderStyle = BorderStyleEnum.flex3DInset
-            .FixedRowColStyle = FixedRowColStyleEnum.flexFixedRowColWHITE3D
+            .BorderStyle = BorderStyleEnum.Fixed3D
+            .FixedRowColStyle = FixedRowColStyleEnum.Light3D
             .BackColorFixed = Color.FromArgb(240, 240, 240)
             .BackColorBkg = Color.FromArgb(240, 240, 240)
             .BackColorSel = Color.FromArgb(160, 160, 160)

@@ -18,7 +18,7 @@ Public Class frmDemo9
         Grid1.AutoScale = True
         Grid1.BoldFixedCell = False
         Grid1.DisplayClientBorder = False
-        Grid1.FixedRowColStyle = SelraVex.FixedRowColStyleEnum.XP
+        Grid1.FixedRowColStyle = SelraVex.FixedRowColStyleEnum.VisualStyles
         Grid1.ScrollBarStyle = ScrollBarStyleEnum.XPStyle
 
         Grid1.BorderStyle = BorderStyleEnum.FixedSingle
@@ -84,7 +84,7 @@ Public Class frmDemo9
         Grid1.ReportTitles.Add(New SelraVex.ReportTitle("Date: &D|Test|Page &P of &N", New Font("Times New Roman", 10.5, FontStyle.Regular), HorizontalAlignment.Left, Color.Black, True, 0))
 
         ' 使页眉微调对齐
-        Grid1.ReportTitles.Item(3).AlignTo = SelraVex.AlignToEnum.LeftColumn
+        Grid1.ReportTitles.Item(3).AlignTo = SelraVex.AlignToEnum.Grid
 
     End Sub
     Private Sub mnuPrintPreview_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPrintPreview.Click

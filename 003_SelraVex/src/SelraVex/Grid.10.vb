@@ -108,16 +108,16 @@ Partial Public Class Grid
 		End If
 
 		If rightCol < _layout.MinRow + FrozenColumnCount Then
-			rectRight = FrozenColumnPositions(rightCol) + GetColWidth(rightCol) - 1
+			rectRight = FrozenColumnPositions(rightCol) + GetColumnWidth(rightCol) - 1
 		ElseIf rightCol < FirstScrollableColumn Then
 			rectRight = ScrollAreaStart + _borderWidth - 1
 			_hasRightBorder = False
 		ElseIf rightCol > FirstScrollableColumn + ScrollableColumnCount - 1 Then
 			' A right end past the visible columns is clamped to the right edge of the last
 			' visible column.
-			rectRight = ScrollableColumnOffsets(ScrollableColumnCount) + GetColWidth(ScrollableColumnCount + FirstScrollableColumn - 1)
+			rectRight = ScrollableColumnOffsets(ScrollableColumnCount) + GetColumnWidth(ScrollableColumnCount + FirstScrollableColumn - 1)
 		Else
-			rectRight = ScrollableColumnOffsets(rightCol - FirstScrollableColumn + 1) + GetColWidth(rightCol) - 1
+			rectRight = ScrollableColumnOffsets(rightCol - FirstScrollableColumn + 1) + GetColumnWidth(rightCol) - 1
 		End If
 
 		' Rows fall into five zones: frozen at the top, scrolled above, visible, hidden between
@@ -169,7 +169,7 @@ Partial Public Class Grid
 
 		NativeMethods.SetRect(_activeRange, 0, 0, 0, 0)
 		_drawsOverlay = False
-		ResetSelectionState()
+		ComputeSelectionRange()
 
 		' The first load skips the data-source lookup. The low four bits of Flags give the cell
 		' kind, and 6 means the column's Kind2 applies.

@@ -407,11 +407,11 @@ Partial Public Class Grid
     StoreCell(pGrid, True)
 
     If nCol < _layout.MinColumn OrElse nRow < _layout.MinRow Then
-      RedrawGrid(True)
+      Redraw()
     Else
       ' Bound cells are reloaded so the painted value is the one the data source accepted.
       If Not HasNoDataSource Then LoadCellData(pGrid.Row, pGrid.Column, pGrid, False, True)
-      CellPaint(pGrid)
+      RefreshCell(pGrid)
     End If
 
     If _currentCell.Row = nCol AndAlso _currentCell.Column = nRow Then
@@ -503,13 +503,13 @@ Partial Public Class Grid
 
     totalWidth = 0
     For i = firstCol To lastCol
-      totalWidth += GetColumnPixelWidth(i)
+      totalWidth += GetColumnWidth(i)
     Next
     If totalWidth = 0 Then Exit Sub
 
     totalHeight = 0
     For i = firstRow To lastRow
-      totalHeight += GetRowPixelHeight(i)
+      totalHeight += GetRowHeight(i)
     Next
     If totalHeight = 0 Then Exit Sub
 
@@ -548,7 +548,7 @@ Partial Public Class Grid
     If startRow = 0 AndAlso endRow = 0 Then
       offsetPos = 0
       For i = firstRow To lastRow
-        cellSize = GetRowPixelHeight(i)
+        cellSize = GetRowHeight(i)
         ' Rows of zero height are skipped so a hidden row never takes the anchor.
         If cellSize > 0 Then
           If topOffset >= offsetPos AndAlso topOffset <= offsetPos + cellSize Then
@@ -565,7 +565,7 @@ Partial Public Class Grid
 
       offsetPos = 0
       For i = firstRow To lastRow
-        cellSize = GetRowPixelHeight(i)
+        cellSize = GetRowHeight(i)
         If cellSize > 0 Then
           If bottomOffset >= offsetPos AndAlso bottomOffset <= offsetPos + cellSize Then
             endRow = i
@@ -577,7 +577,7 @@ Partial Public Class Grid
       Next
 
       If endRow < startRow Then
-        cellSize = GetRowPixelHeight(startRow)
+        cellSize = GetRowHeight(startRow)
         If cellSize = 0 Then
           endRow = lastRow + 1
           bottomOffset = 0
@@ -591,7 +591,7 @@ Partial Public Class Grid
     If startCol = 0 AndAlso endCol = 0 Then
       offsetPos = 0
       For i = firstCol To lastCol
-        cellSize = GetColumnPixelWidth(i)
+        cellSize = GetColumnWidth(i)
         If cellSize > 0 Then
           If leftOffset >= offsetPos AndAlso leftOffset <= offsetPos + cellSize Then
             startCol = i
@@ -606,7 +606,7 @@ Partial Public Class Grid
 
       offsetPos = 0
       For i = firstCol To lastCol
-        cellSize = GetColumnPixelWidth(i)
+        cellSize = GetColumnWidth(i)
         If cellSize > 0 Then
           If rightOffset >= offsetPos AndAlso rightOffset <= offsetPos + cellSize Then
             endCol = i
@@ -618,7 +618,7 @@ Partial Public Class Grid
       Next
 
       If endCol < startCol Then
-        cellSize = GetColumnPixelWidth(startCol)
+        cellSize = GetColumnWidth(startCol)
         If cellSize = 0 Then
           endCol = lastCol + 1
           rightOffset = 0

@@ -62,9 +62,9 @@ Namespace SelraVex
                 Case 4
                     clipRegion = NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt((FrozenColumnCount > 0), 1, 0), bounds.Left - 1), Math.Max(TrailingWidth + _borderWidth - Rendering.GridHelpers.ChooseInt((FrozenRowCount > 0), 1, 0), bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.ChooseInt(FrozenTailCount = 0, 0, 1), bounds.Bottom + 1)))
                 Case 5
-                    clipRegion = NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth, bounds.Right + 1), Math.Min(_footerBottom, bounds.Bottom + 1))
+                    clipRegion = NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth, bounds.Right + 1), Math.Min(TotalHeight, bounds.Bottom + 1))
                 Case 6
-                    clipRegion = NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt((FrozenColumnCount > 0), 1, 0), bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(_footerBottom, bounds.Bottom + 1))
+                    clipRegion = NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt((FrozenColumnCount > 0), 1, 0), bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(TotalHeight, bounds.Bottom + 1))
             End Select
             If excludeRegion <> 0 Then
                 ' Mode 1 is RGN_AND, so the clip keeps only the part that also lies inside

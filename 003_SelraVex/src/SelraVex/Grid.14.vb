@@ -26,7 +26,7 @@ Partial Public Class Grid
             ' Odd areas span from FixedColumnsWidth to ScrollAreaStart, and even areas from
             ' ScrollAreaStart to TotalWidth. Areas 1 and 2 run from _scrollOffsetY to
             ' TrailingWidth, 3 and 4 from TrailingWidth down to the bottom margin, and 5 and 6
-            ' from there to _footerBottom.
+            ' from there to TotalHeight.
             Case 1
                 ' The region reaches one pixel beyond the cell on each side, which matches the
                 ' enlarged selection fill below. It is then clamped to the pane edges.
@@ -38,9 +38,9 @@ Partial Public Class Grid
             Case 4
                 hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth, bounds.Left - 1), Math.Max(TrailingWidth + _borderWidth, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(bounds.Bottom + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.ChooseInt(FrozenTailCount = 0, 0, 1))))
             Case 5
-                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt(FirstScrollableColumn <= _layout.MinRow + FrozenColumnCount, 0, 1), bounds.Right + 1), Math.Min(_footerBottom, bounds.Bottom + 1))
+                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt(FirstScrollableColumn <= _layout.MinRow + FrozenColumnCount, 0, 1), bounds.Right + 1), Math.Min(TotalHeight, bounds.Bottom + 1))
             Case 6
-                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth, bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(_footerBottom, bounds.Bottom + 1))
+                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth, bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(TotalHeight, bounds.Bottom + 1))
         End Select
 
         NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hRgn)
@@ -103,8 +103,8 @@ Partial Public Class Grid
             If (cell.Flags And 32) <> 0 Then
 
                 ' Chart
-                cellChart = GetChart(cell.Row, cell.Column)
-                PrepareChart(cellChart)
+                cellChart = Chart(cell.Row, cell.Column)
+                LoadChartData(cellChart)
                 ' The font table's style bits map one-to-one onto FontStyle Bold, Italic,
                 ' Underline and Strikeout.
                 chartStyle = CType(Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 1, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0, 2, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0, 4, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0, 8, 0), FontStyle)
@@ -254,7 +254,7 @@ Partial Public Class Grid
                 ' Text, glyphs and barcodes
                 If (cell.Flags And 16) <> 0 Then
                     ' Flag 16 replaces the cell's formula with the shared override text.
-                    cellText = _overrideText
+                    cellText = NullText
                 Else
                     cellText = cell.Formula
                 End If
@@ -304,7 +304,7 @@ Partial Public Class Grid
                             ' The same barSize is used for both the horizontal and the vertical
                             ' placement. For example, a size of 21 with a module width of 3 gives
                             ' 63 px each way.
-                            barSize = barcode.GetModuleCount() * _barcodeModuleWidth
+                            barSize = barcode.GetModuleCount() * QRCodeModuleSize
 
                             Select Case ColumnHeaders(cell.StyleIndex).BoxLeft And 3
                                 ' Style alignment 0 falls back to the column alignment, where 0
@@ -313,42 +313,42 @@ Partial Public Class Grid
                                 Case 0
                                     Select Case _columnInfos(cell.Column).Alignment And 3
                                         Case 1
-                                            barX = cellRect.Left + _barcodeModuleWidth
+                                            barX = cellRect.Left + QRCodeModuleSize
                                         Case 0, 2
                                             ' Division with / gives a Double, and CInt rounds
                                             ' halves to even. With Left = 10, a 100 px cell and a
                                             ' 63 px barcode, 28.5 becomes 28.
                                             barX = CInt(cellRect.Left + (cellRect.Right - cellRect.Left - barSize) / 2)
                                         Case 3
-                                            barX = cellRect.Right - barSize - _barcodeModuleWidth
+                                            barX = cellRect.Right - barSize - QRCodeModuleSize
                                     End Select
                                 Case 1
-                                    barX = cellRect.Left + _barcodeModuleWidth
+                                    barX = cellRect.Left + QRCodeModuleSize
                                 Case 2
                                     barX = CInt(cellRect.Left + (cellRect.Right - cellRect.Left - barSize) / 2)
                                 Case 3
-                                    barX = cellRect.Right - barSize - _barcodeModuleWidth
+                                    barX = cellRect.Right - barSize - QRCodeModuleSize
                             End Select
 
                             Select Case (ColumnHeaders(cell.StyleIndex).BoxLeft And 12) / 4
                                 Case 0
                                     Select Case (_columnInfos(cell.Column).Alignment And 12) / 4
                                         Case 1
-                                            barY = cellRect.Top + _barcodeModuleWidth
+                                            barY = cellRect.Top + QRCodeModuleSize
                                         Case 0, 2
                                             barY = CInt(cellRect.Top + (cellRect.Bottom - cellRect.Top - barSize) / 2)
                                         Case 3
-                                            barY = cellRect.Bottom - barSize - _barcodeModuleWidth
+                                            barY = cellRect.Bottom - barSize - QRCodeModuleSize
                                     End Select
                                 Case 1
-                                    barY = cellRect.Top + _barcodeModuleWidth
+                                    barY = cellRect.Top + QRCodeModuleSize
                                 Case 2
                                     barY = CInt(cellRect.Top + (cellRect.Bottom - cellRect.Top - barSize) / 2)
                                 Case 3
-                                    barY = cellRect.Bottom - barSize - _barcodeModuleWidth
+                                    barY = cellRect.Bottom - barSize - QRCodeModuleSize
                             End Select
 
-                            BarcodeEncoding.BarcodeEncoder.Draw(HostHandle, barX, barY, barcode, _barcodeModuleWidth, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor))
+                            BarcodeEncoding.BarcodeEncoder.Draw(HostHandle, barX, barY, barcode, QRCodeModuleSize, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor))
                             barcode = Nothing
                         Catch ex As Exception
                         End Try
@@ -383,19 +383,19 @@ Partial Public Class Grid
                             Case 0, 1
                                 ' Every symbology is drawn into the cell rectangle inset by 2 px
                                 ' on each side.
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode39(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode39(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 2
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 1, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 1, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 3
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 2, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 2, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 4
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 3, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 3, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 5
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 4, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 6
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawEan13(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawEan13(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 7
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawInterleaved2of5(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, _barcodeShowText, _barcodeCheckSum, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawInterleaved2of5(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                         End Select
                     Catch ex As Exception
                         barcodeDrawn = False

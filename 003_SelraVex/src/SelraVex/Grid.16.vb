@@ -368,7 +368,7 @@ Partial Public Class Grid
             End If
 
             AddChart(ObjData.ChartRow, ObjData.ChartColumn)
-            chartItem = GetChart(ObjData.ChartRow, ObjData.ChartColumn)
+            chartItem = Chart(ObjData.ChartRow, ObjData.ChartColumn)
             chartItem.SetDataSource(ObjData.DataFirstRow, ObjData.DataFirstCol, ObjData.DataLastRow, ObjData.DataLastCol)
             chartItem.AxesColor = ReadColorFromFile(FileDescriptor)
             chartItem.GridLinesColor = ReadColorFromFile(FileDescriptor)
@@ -469,14 +469,14 @@ Partial Public Class Grid
         If VersionNum >= 112 AndAlso VersionNum < GW202 Then
             printSettings.ReportTitle = ReadString(FileDescriptor)
         End If
-        printSettings.LeftHeaderFont = ReadFontFromFile(FileDescriptor)
-        printSettings.CenterHeaderFont = ReadFontFromFile(FileDescriptor)
-        printSettings.RightHeaderFont = ReadFontFromFile(FileDescriptor)
-        printSettings.LeftFooterFont = ReadFontFromFile(FileDescriptor)
-        printSettings.CenterFooterFont = ReadFontFromFile(FileDescriptor)
-        printSettings.RightFooterFont = ReadFontFromFile(FileDescriptor)
+        printSettings.LeftHeaderFont = ReadFont(FileDescriptor)
+        printSettings.CenterHeaderFont = ReadFont(FileDescriptor)
+        printSettings.RightHeaderFont = ReadFont(FileDescriptor)
+        printSettings.LeftFooterFont = ReadFont(FileDescriptor)
+        printSettings.CenterFooterFont = ReadFont(FileDescriptor)
+        printSettings.RightFooterFont = ReadFont(FileDescriptor)
         If VersionNum >= 112 AndAlso VersionNum < GW202 Then
-            printSettings.SetFont(ReadFontFromFile(FileDescriptor))
+            printSettings.SetFont(ReadFont(FileDescriptor))
         End If
 
         If VersionNum >= GW202 Then
@@ -492,7 +492,7 @@ Partial Public Class Grid
 
                 FileGet(FileDescriptor, tmpBool2)
                 tmp = ReadString(FileDescriptor)
-                fn = ReadFontFromFile(FileDescriptor)
+                fn = ReadFont(FileDescriptor)
                 tmpColor = ReadColorFromFile(FileDescriptor)
                 reportTitles.Add(New ReportTitle(tmp, fn, TmpHorizontalAlignment, tmpColor, tmpBool2, tmpLong * zoomy))
                 reportTitles.Item(i).AlignTo = tmpInt8
@@ -506,7 +506,7 @@ Partial Public Class Grid
 
         For i = 1 To _layout.MaxRow
             If _columnInfos(i).Kind2 = 1 Then
-                CreateComboEditor(i)
+                EnsureComboEditor(i)
                 ListBoxControl = FindColumnHeader(i)
 
                 FileGet(FileDescriptor, ChartInfo)

@@ -106,7 +106,7 @@ Namespace SelraVex
                                 Case StringTable.GetString(40200)
                                     _landscapeMode = (LCase$(item.InnerText) = StringTable.GetString(40230))
                                 Case StringTable.GetString(40242), StringTable.GetString(40266)
-                                    _optionFlag1 = (LCase$(item.InnerText) = StringTable.GetString(40294))
+                                    _readOnly = (LCase$(item.InnerText) = StringTable.GetString(40294))
                                 Case StringTable.GetString(40306)
                                     _layout.ScrollBarMode = CByte(Rendering.GridHelpers.ChooseInt(LCase$(item.InnerText) = StringTable.GetString(40330), 1, 2))
                                 Case StringTable.GetString(40342)
@@ -123,28 +123,28 @@ Namespace SelraVex
                                 Case StringTable.GetString(40442)
                                     Select Case LCase$(item.InnerText)
                                         Case StringTable.GetString(40482)
-                                            _optionValue = 1
+                                            _cellBorderStyle = 1
                                         Case StringTable.GetString(40490)
-                                            _optionValue = 1
+                                            _cellBorderStyle = 1
                                     End Select
                                 Case StringTable.GetString(40508)
-                                    _optionCount = CInt(Math.Max(0.0, Val(item.InnerText)))
+                                    _maxUndoSteps = CInt(Math.Max(0.0, Val(item.InnerText)))
                                 Case StringTable.GetString(40530)
                                     If LCase$(item.InnerText) = StringTable.GetString(40550) Then
-                                        _optionMode = 1
+                                        _scrollMode = 1
                                     Else
-                                        _optionMode = 0
+                                        _scrollMode = 0
                                     End If
                                 Case StringTable.GetString(40572)
                                     _layout.HeaderMode = CByte(Rendering.GridHelpers.ChooseInt(LCase$(item.InnerText) = StringTable.GetString(40604), 1, 0))
                                 Case StringTable.GetString(40622), StringTable.GetString(40652)
                                     _drawsSecondPass = (LCase$(item.InnerText) = StringTable.GetString(40676))
                                 Case StringTable.GetString(40688)
-                                    _optionFlag2 = (LCase$(item.InnerText) = StringTable.GetString(40716))
+                                    _showFocusRect = (LCase$(item.InnerText) = StringTable.GetString(40716))
                                 Case StringTable.GetString(40728)
-                                    _optionFlag3 = (LCase$(item.InnerText) = StringTable.GetString(40768))
+                                    _showScrollTips = (LCase$(item.InnerText) = StringTable.GetString(40768))
                                 Case StringTable.GetString(40780)
-                                    _optionFlag4 = (LCase$(item.InnerText) = StringTable.GetString(40810))
+                                    _allowUserPaste = (LCase$(item.InnerText) = StringTable.GetString(40810))
                                 Case StringTable.GetString(40822)
                                     _isMultiSelect = (LCase$(item.InnerText) = StringTable.GetString(40848))
                                 Case StringTable.GetString(40860)
@@ -181,49 +181,49 @@ Namespace SelraVex
                                 Case StringTable.GetString(41100)
                                     Select Case LCase$(item.InnerText)
                                         Case StringTable.GetString(41132)
-                                            _optionStyle = 1
+                                            _dragMode = 1
                                         Case StringTable.GetString(41178), StringTable.GetString(41190)
-                                            _optionStyle = 2
+                                            _dragMode = 2
                                         Case StringTable.GetString(41210), StringTable.GetString(41222)
-                                            _optionStyle = 3
+                                            _dragMode = 3
                                     End Select
                                 Case StringTable.GetString(41246)
                                     _layout.AutoFilter = (LCase$(item.InnerText) = StringTable.GetString(41294))
                                 Case StringTable.GetString(41306)
                                     Select Case LCase$(item.InnerText)
                                         Case StringTable.GetString(41344), StringTable.GetString(41358)
-                                            _optionKind = 0
+                                            _selectionMode = 0
                                         Case StringTable.GetString(41370)
-                                            _optionKind = 1
+                                            _selectionMode = 1
                                         Case StringTable.GetString(41382)
-                                            _optionKind = 2
+                                            _selectionMode = 2
                                         Case StringTable.GetString(41400)
-                                            _optionKind = 3
+                                            _selectionMode = 3
                                     End Select
                                 Case StringTable.GetString(41412)
                                     _layout.CellDragFill = (LCase$(item.InnerText) = StringTable.GetString(41442))
                                 Case StringTable.GetString(41454), StringTable.GetString(41470)
                                     _layout.Locked = (LCase$(item.InnerText) = StringTable.GetString(41490))
                                 Case StringTable.GetString(41502)
-                                    _optionFlag5 = (LCase$(item.InnerText) = StringTable.GetString(41534))
+                                    _allowUserSort = (LCase$(item.InnerText) = StringTable.GetString(41534))
                                 Case StringTable.GetString(41546)
                                     _layout.ShowHScroll = (LCase$(item.InnerText) = StringTable.GetString(41588))
                                 Case StringTable.GetString(41600)
                                     _layout.ShowVScroll = (LCase$(item.InnerText) = StringTable.GetString(41636))
                                 Case StringTable.GetString(41648)
-                                    _optionFlag6 = (LCase$(item.InnerText) = StringTable.GetString(41682))
+                                    _extendLastColumn = (LCase$(item.InnerText) = StringTable.GetString(41682))
                                 Case StringTable.GetString(41694), StringTable.GetString(41730)
                                     _layout.WrapText = (LCase$(item.InnerText) = StringTable.GetString(41764))
                                 Case StringTable.GetString(41776)
                                     _displayDateMask = (LCase$(item.InnerText) = StringTable.GetString(41818))
                                 Case StringTable.GetString(41830)
-                                    _optionFlag7 = (LCase$(item.InnerText) = StringTable.GetString(41870))
+                                    _allowUserResizing = (LCase$(item.InnerText) = StringTable.GetString(41870))
                                 Case StringTable.GetString(41882)
                                     If Val(item.InnerText) >= 2 And Val(item.InnerText) <= 15 Then
-                                        _optionRange = CInt(Val(item.InnerText))
+                                        _errorMode = CInt(Val(item.InnerText))
                                     End If
                                 Case StringTable.GetString(41918)
-                                    _optionFlag8 = (LCase$(item.InnerText) = StringTable.GetString(41950))
+                                    _hideSelection = (LCase$(item.InnerText) = StringTable.GetString(41950))
                                 Case StringTable.GetString(41962)
                                     _layout.SelectionStyle = CByte(Rendering.GridHelpers.ChooseInt(LCase$(item.InnerText) = StringTable.GetString(42000), 0, 1))
                                 Case StringTable.GetString(42014)
@@ -282,7 +282,7 @@ Namespace SelraVex
                                 Case StringTable.GetString(42472)
                                     _rowNumberOffset = CInt(Val(item.InnerText))
                                 Case StringTable.GetString(42504)
-                                    _optionByte = CByte(Rendering.GridHelpers.ChooseInt(LCase$(item.InnerText) = StringTable.GetString(42532), 0, 1))
+                                    _gridLineMode = CByte(Rendering.GridHelpers.ChooseInt(LCase$(item.InnerText) = StringTable.GetString(42532), 0, 1))
                                 Case StringTable.GetString(42556)
                                     _maxTooltipWidth = CShort(Val(item.InnerText))
                                 Case StringTable.GetString(42596)
@@ -984,69 +984,69 @@ Namespace SelraVex
                                 AndAlso chartRange.MinRow >= 0 AndAlso chartRange.MinRow <= _layout.MaxRow _
                                 AndAlso chartRange.EndRow >= 0 AndAlso chartRange.EndRow <= _layout.MaxRow Then
                                     AddChart(rowIndex, colIndex)
-                                    GetChart(rowIndex, colIndex).SetDataSource(chartRange.MinCol, chartRange.MinRow, chartRange.EndColumn, chartRange.EndRow)
+                                    Chart(rowIndex, colIndex).SetDataSource(chartRange.MinCol, chartRange.MinRow, chartRange.EndColumn, chartRange.EndRow)
                                     For Each child As XmlNode In item.ChildNodes
                                         Select Case LCase$(child.Name)
                                             Case StringTable.GetString(47604)
-                                                GetChart(rowIndex, colIndex).AxesColor = ReadColorFromXml(CType(child, XmlElement))
+                                                Chart(rowIndex, colIndex).AxesColor = ReadColorFromXml(CType(child, XmlElement))
                                             Case StringTable.GetString(47626)
-                                                GetChart(rowIndex, colIndex).GridLinesColor = ReadColorFromXml(CType(child, XmlElement))
+                                                Chart(rowIndex, colIndex).GridLinesColor = ReadColorFromXml(CType(child, XmlElement))
                                             Case StringTable.GetString(47658)
-                                                GetChart(rowIndex, colIndex).WallColor = ReadColorFromXml(CType(child, XmlElement))
+                                                Chart(rowIndex, colIndex).WallColor = ReadColorFromXml(CType(child, XmlElement))
                                             Case StringTable.GetString(47680)
-                                                GetChart(rowIndex, colIndex).DisplayAxes = (LCase$(child.InnerText) = StringTable.GetString(47706))
+                                                Chart(rowIndex, colIndex).DisplayAxes = (LCase$(child.InnerText) = StringTable.GetString(47706))
                                             Case StringTable.GetString(47718)
                                                 Select Case LCase$(child.InnerText)
                                                     Case StringTable.GetString(47756)
-                                                        GetChart(rowIndex, colIndex).DisplayAxesLabels = SelraVex.Chart.AxesLabelsEnum.None
+                                                        Chart(rowIndex, colIndex).DisplayAxesLabels = SelraVex.Chart.AxesLabelsEnum.None
                                                     Case StringTable.GetString(47768)
-                                                        GetChart(rowIndex, colIndex).DisplayAxesLabels = SelraVex.Chart.AxesLabelsEnum.XAxis
+                                                        Chart(rowIndex, colIndex).DisplayAxesLabels = SelraVex.Chart.AxesLabelsEnum.XAxis
                                                     Case StringTable.GetString(47782)
-                                                        GetChart(rowIndex, colIndex).DisplayAxesLabels = SelraVex.Chart.AxesLabelsEnum.YAxis
+                                                        Chart(rowIndex, colIndex).DisplayAxesLabels = SelraVex.Chart.AxesLabelsEnum.YAxis
                                                     Case StringTable.GetString(47796)
-                                                        GetChart(rowIndex, colIndex).DisplayAxesLabels = SelraVex.Chart.AxesLabelsEnum.Both
+                                                        Chart(rowIndex, colIndex).DisplayAxesLabels = SelraVex.Chart.AxesLabelsEnum.Both
                                                 End Select
                                             Case StringTable.GetString(47808)
-                                                GetChart(rowIndex, colIndex).DisplayCategoryName = (LCase$(child.InnerText) = StringTable.GetString(47850))
+                                                Chart(rowIndex, colIndex).DisplayCategoryName = (LCase$(child.InnerText) = StringTable.GetString(47850))
                                             Case StringTable.GetString(47862)
-                                                GetChart(rowIndex, colIndex).DisplayGridLines = (LCase$(child.InnerText) = StringTable.GetString(47898))
+                                                Chart(rowIndex, colIndex).DisplayGridLines = (LCase$(child.InnerText) = StringTable.GetString(47898))
                                             Case StringTable.GetString(47910)
-                                                GetChart(rowIndex, colIndex).DisplayLegend = (LCase$(child.InnerText) = StringTable.GetString(47940))
+                                                Chart(rowIndex, colIndex).DisplayLegend = (LCase$(child.InnerText) = StringTable.GetString(47940))
                                             Case StringTable.GetString(47952)
-                                                GetChart(rowIndex, colIndex).DisplayDataLabels = (LCase$(child.InnerText) = StringTable.GetString(47990))
+                                                Chart(rowIndex, colIndex).DisplayDataLabels = (LCase$(child.InnerText) = StringTable.GetString(47990))
                                             Case StringTable.GetString(48002)
-                                                GetChart(rowIndex, colIndex).HideDecimalAxisLabel = (LCase$(child.InnerText) = StringTable.GetString(48046))
+                                                Chart(rowIndex, colIndex).HideDecimalAxisLabel = (LCase$(child.InnerText) = StringTable.GetString(48046))
                                             Case StringTable.GetString(48058)
-                                                GetChart(rowIndex, colIndex).ScaleFont = (LCase$(child.InnerText) = StringTable.GetString(48080))
+                                                Chart(rowIndex, colIndex).ScaleFont = (LCase$(child.InnerText) = StringTable.GetString(48080))
                                             Case StringTable.GetString(48092)
                                                 Select Case LCase$(child.InnerText)
                                                     Case StringTable.GetString(48114)
-                                                        GetChart(rowIndex, colIndex).ChartType = SelraVex.Chart.ChartTypeEnum.ColumnClustered
+                                                        Chart(rowIndex, colIndex).ChartType = SelraVex.Chart.ChartTypeEnum.ColumnClustered
                                                     Case StringTable.GetString(48148)
-                                                        GetChart(rowIndex, colIndex).ChartType = SelraVex.Chart.ChartTypeEnum.Line
+                                                        Chart(rowIndex, colIndex).ChartType = SelraVex.Chart.ChartTypeEnum.Line
                                                     Case StringTable.GetString(48160)
-                                                        GetChart(rowIndex, colIndex).ChartType = SelraVex.Chart.ChartTypeEnum.Pie
+                                                        Chart(rowIndex, colIndex).ChartType = SelraVex.Chart.ChartTypeEnum.Pie
                                                     Case StringTable.GetString(48170), StringTable.GetString(48208)
-                                                        GetChart(rowIndex, colIndex).ChartType = SelraVex.Chart.ChartTypeEnum.ColumnClustered3D
+                                                        Chart(rowIndex, colIndex).ChartType = SelraVex.Chart.ChartTypeEnum.ColumnClustered3D
                                                     Case StringTable.GetString(48246), StringTable.GetString(48262)
-                                                        GetChart(rowIndex, colIndex).ChartType = SelraVex.Chart.ChartTypeEnum.Line3D
+                                                        Chart(rowIndex, colIndex).ChartType = SelraVex.Chart.ChartTypeEnum.Line3D
                                                     Case StringTable.GetString(48278), StringTable.GetString(48292)
-                                                        GetChart(rowIndex, colIndex).ChartType = SelraVex.Chart.ChartTypeEnum.Pie3D
+                                                        Chart(rowIndex, colIndex).ChartType = SelraVex.Chart.ChartTypeEnum.Pie3D
                                                 End Select
                                             Case StringTable.GetString(48306)
-                                                GetChart(rowIndex, colIndex).PlotBy = CType(CByte(Rendering.GridHelpers.ChooseInt(LCase$(child.InnerText) = StringTable.GetString(48322), 0, 1)), Chart.PlotTypeEnum)
+                                                Chart(rowIndex, colIndex).PlotBy = CType(CByte(Rendering.GridHelpers.ChooseInt(LCase$(child.InnerText) = StringTable.GetString(48322), 0, 1)), Chart.PlotTypeEnum)
                                             Case StringTable.GetString(48340)
-                                                GetChart(rowIndex, colIndex).LineWidth = CInt(Val(child.InnerText))
+                                                Chart(rowIndex, colIndex).LineWidth = CInt(Val(child.InnerText))
                                             Case StringTable.GetString(48362)
-                                                GetChart(rowIndex, colIndex).XAxisLabelAngle = CInt(Val(child.InnerText))
+                                                Chart(rowIndex, colIndex).XAxisLabelAngle = CInt(Val(child.InnerText))
                                             Case StringTable.GetString(48396)
-                                                GetChart(rowIndex, colIndex).HideSmallPercentage = CInt(Val(child.InnerText))
+                                                Chart(rowIndex, colIndex).HideSmallPercentage = CInt(Val(child.InnerText))
                                             Case StringTable.GetString(48438)
-                                                GetChart(rowIndex, colIndex).YMin = Val(child.InnerText)
+                                                Chart(rowIndex, colIndex).YMin = Val(child.InnerText)
                                             Case StringTable.GetString(48450)
                                                 index = 0
                                                 For Each grandChild As XmlNode In child.ChildNodes
-                                                    GetChart(rowIndex, colIndex).SetSeriesColor(index, ReadColorFromXml(CType(grandChild, XmlElement)))
+                                                    Chart(rowIndex, colIndex).SetSeriesColor(index, ReadColorFromXml(CType(grandChild, XmlElement)))
                                                     index = index + 1
                                                     progressCount = progressCount + 1
                                                     RaisePercentComplete(StringTable.GetString(48478), CInt(100 * progressCount / totalNodes))
@@ -1209,7 +1209,7 @@ Namespace SelraVex
                             progressCount = progressCount + 1
                             RaisePercentComplete(StringTable.GetString(49036), CInt(100 * progressCount / totalNodes))
                         Next
-                        ResetCellHandles()
+                        DoInitSinglCellMerge()
                         For index = 0 To UBound(_mergedRanges)
                             LoadCellData(_mergedRanges(index).MinCol, _mergedRanges(index).MinRow, cell, False, True)
                             cell.Flags = CByte(cell.Flags Or 128)

@@ -274,7 +274,7 @@ Partial Public Class Grid
                                 End If
                                 ' Redraws once at the end, unless something during the update
                                 ' already set _selectionRedrawn.
-                                If _selectionRedrawn = False Then RedrawSelection()
+                                If _selectionRedrawn = False Then Redraw()
                                 ' False: the selection was changed here rather than through m and
                                 ' o.
                                 Return False
@@ -444,7 +444,7 @@ Partial Public Class Grid
                                         End If
                                     End If
                                 End If
-                                If _selectionRedrawn = False Then RedrawSelection()
+                                If _selectionRedrawn = False Then Redraw()
                                 Return False
                             End If
                         End If
@@ -616,7 +616,7 @@ Partial Public Class Grid
                                         End If
                                     End If
                                 End If
-                                If _selectionRedrawn = False Then RedrawSelection()
+                                If _selectionRedrawn = False Then Redraw()
                                 Return False
                             End If
                         End If
@@ -775,7 +775,7 @@ Partial Public Class Grid
                                         End If
                                     End If
                                 End If
-                                If _selectionRedrawn = False Then RedrawSelection()
+                                If _selectionRedrawn = False Then Redraw()
                                 Return False
                             End If
                         End If

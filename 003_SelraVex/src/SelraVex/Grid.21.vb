@@ -14,11 +14,11 @@ Partial Public Class Grid
 	Private _drawsSecondPass As Boolean
 
 	''' <summary>
-	''' Paints the cells from firstRow..lastRow and firstCol..lastCol into targetDc in up to three
-	''' passes: content, then the optional second border pass, then the final border pass. If the
-	''' range is empty in either direction, nothing is drawn.
+	''' Paints the cells from firstRow..lastRow and firstCol..lastCol of pane area (1 to 6) in up to
+	''' three passes: content, then the optional second border pass, then the final border pass. If
+	''' the range is empty in either direction, nothing is drawn.
 	''' </summary>
-	Private Sub PaintCellRange(ByVal firstRow As Integer, ByVal firstCol As Integer, ByVal lastRow As Integer, ByVal lastCol As Integer, ByVal targetDc As Integer)
+	Private Sub PaintCellRange(ByVal firstRow As Integer, ByVal firstCol As Integer, ByVal lastRow As Integer, ByVal lastCol As Integer, ByVal area As Integer)
 		Dim covered(,) As Boolean
 		Dim needsText As Boolean
 		Dim mergeCol As Integer
@@ -131,7 +131,7 @@ Partial Public Class Grid
 										info.DisplayText = FormatCellText(rowIndex, colIndex, info.Flags, info.Formula)
 									End If
 								End If
-								Call PaintCellContent(info, False, targetDc)
+								Call DrawCell(GetCellRect(info.Row, info.Column, area), info, area, False)
 							End If
 						Catch ex As Exception
 						End Try
@@ -148,7 +148,7 @@ Partial Public Class Grid
 							Try
 								If Not covered(rowIndex - firstRow, colIndex - firstCol) Then
 									Call LoadCellData(rowIndex, colIndex, info, True, True)
-									Call PaintCellBorders(info, False, 0, 0, targetDc)
+									Call DrawCellBorders(info, False, 0, 0, area)
 								End If
 							Catch ex As Exception
 							End Try
@@ -164,7 +164,7 @@ Partial Public Class Grid
 						Try
 							If Not covered(rowIndex - firstRow, colIndex - firstCol) Then
 								Call LoadCellData(rowIndex, colIndex, info, True, True)
-								Call PaintCellBorders(info, True, 0, 0, targetDc)
+								Call DrawCellBorders(info, True, 0, 0, area)
 							End If
 						Catch ex As Exception
 						End Try

@@ -254,7 +254,7 @@ Namespace SelraVex
                     ' last column.
                     If FirstScrollableColumn > _layout.MaxRow Then
                         FirstScrollableColumn = _layout.MinRow
-                        GetHScrollBar().Value = 0
+                        GetHorizontalScrollBar().Value = 0
                     End If
 
                     ' The selection is cleared with -1 bounds when it reaches past the new last

@@ -70,7 +70,7 @@ Namespace SelraVex
                 End If
             End If
             ' A zero-width or zero-height cell opens an editor only when flag 128 is set.
-            If GetColumnDisplayWidth(_currentCell.Column) = 0 OrElse GetRowHeight(_currentCell.Row) = 0 Then
+            If GetColumnWidth(_currentCell.Column) = 0 OrElse GetRowHeight(_currentCell.Row) = 0 Then
                 If (_currentCell.Flags And 128) = 0 Then
                     Exit Sub
                 End If
@@ -318,6 +318,12 @@ Namespace SelraVex
                             Me.ResumeLayout(False)
                             Exit Sub
                         End If
+                    End If
+                    ' A ComboDropDown handler fills the list as the cell's editor opens; the shared
+                    ' list starts empty for it.
+                    If ComboDropDownEvent IsNot Nothing Then
+                        If oCellDef Is GetColumnModel() Then oCellDef.GetItems().Clear()
+                        RaiseEvent ComboDropDown(Me, New ComboDropDownEventArgs(_currentCell.Row))
                     End If
                     With oCellDef
                         .ForeColor = ColumnHeaders(_currentCell.StyleIndex).BoxBackColor

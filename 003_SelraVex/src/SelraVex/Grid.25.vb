@@ -309,7 +309,7 @@ Partial Public Class Grid
 
 
 		' The pending edit is committed first, so the sort reads the edited value.
-		CommitEdit()
+		EndEditing()
 
 		If Not HasNoDataSource Then
 			'bound grid: let the data source sort itself

@@ -214,7 +214,7 @@ Partial Public Class Grid
 		
 		System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.VSplit
 		' The size tooltip appears 30 pixels above the cursor.
-		ShowSizeTooltip(GetColumnWidthValue(ColumnSplitIndex), False, System.Windows.Forms.Cursor.Position.X, System.Windows.Forms.Cursor.Position.Y - 30)
+		ShowSizeTooltip(GetColumnWidth(ColumnSplitIndex), False, System.Windows.Forms.Cursor.Position.X, System.Windows.Forms.Cursor.Position.Y - 30)
 	End Sub
 	'=========================================================
 	' Use by the Grid to draw a line at the side of the row

@@ -38,7 +38,7 @@ Partial Public Class Grid
 		If e > _layout.MaxRow Or e < 1 Then Exit Sub
 		If m > _layout.MaxRow Or m < 1 Then Exit Sub
 		
-		Call EndCellEdit()
+		Call EndEditing()
 		' The two bounds may come in either order; u is always the lower and v the upper. For
 		' example, e=5 and m=3 give u=3, v=5 and aa=3.
 		If e < m Then
@@ -213,13 +213,13 @@ Partial Public Class Grid
 		If FrozenColumnCount > _layout.MaxRow + 1 - _layout.MinRow Then FrozenColumnCount = _layout.MaxRow + 1 - _layout.MinRow
 		z = Me.ClientSize.Width - _borderWidth * 2 - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar.Width, 0)
 		For y = 0 To _layout.MinRow + FrozenColumnCount - 1
-			z = z - GetRowHeight(y)
+			z = z - GetColumnWidth(y)
 		Next y
 		ac = 0
 		' Adds line extents from the end until they exceed z; y+1 is then the first line from
 		' which the tail fits. FirstScrollableColumn is only ever lowered here.
 		For y = _layout.MaxRow To _layout.MinRow + FrozenColumnCount Step -1
-			ac = ac + GetRowHeight(y)
+			ac = ac + GetColumnWidth(y)
 			If ac > z Then
 				y = y + 1
 				Exit For

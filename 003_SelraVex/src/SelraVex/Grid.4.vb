@@ -9,7 +9,6 @@ Partial Public Class Grid
     Private _currencyManager As CurrencyManager
     Private _isScrollingCells As Boolean
     Private CanAddRows As Boolean
-    Private CanDeleteRows As Boolean
     Private HasNoDataSource As Boolean
     Private _isAddingRow As Boolean
     Private HasHorizontalScroll As Boolean
@@ -35,7 +34,7 @@ Partial Public Class Grid
     ''' </summary>
     ''' <param name="firstRow">Index of the first row to be deleted</param>
     ''' <param name="lastRow">Index of the last row to be deleted</param>
-    ''' <param name="updateDataSource">Specifies if the rows are also removed from the bound data source</param>
+    ''' <param name="updateDataSource">Specifies a user delete: BeforeUserDeleteRow is raised first, and the rows are also removed from the bound data source</param>
     Friend Sub DeleteRows(ByVal firstRow As Integer, ByVal lastRow As Integer, ByVal updateDataSource As Boolean)
         Dim keptRanges(-1) As CellRange
         Dim colIndex As Integer
@@ -64,9 +63,15 @@ Partial Public Class Grid
 
         EndEditing()
 
+        If updateDataSource Then
+            Dim deleteArgs As New BeforeUserDeleteRowEventArgs
+            RaiseEvent BeforeUserDeleteRow(Me, deleteArgs)
+            If deleteArgs.Cancel Then Exit Sub
+        End If
+
         If Not HasNoDataSource Then
             If updateDataSource Then
-                If Not CanDeleteRows Then Exit Sub
+                If Not CanRemoveRows Then Exit Sub
                 If startRow < _layout.MinColumn Then startRow = _layout.MinColumn
                 ' With CanAddRows the last grid row is never deleted from the data source, so
                 ' endRow stops one short of it.
@@ -227,7 +232,7 @@ Partial Public Class Grid
         ' _cellHandles for this trim to work.
         ReDim Preserve _cellHandles(UBound(_cellHandles, 1), UBound(_cellHandles, 2) - (highRow - lowRow) - 1)
 
-        SetRangeBounds(_selection, -1, -1, -1, -1)
+        SetRange(_selection, -1, -1, -1, -1)
 
         'Shift active cell
         If _layout.ActiveRange.MinCol >= lowRow Then
@@ -264,7 +269,7 @@ Partial Public Class Grid
             _selection.EndRow = -1
         End If
 
-        ShowCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
+        ScrollToCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
 
         If _layout.MinColumn > _layout.MaxColumn + 1 Then _layout.MinColumn = _layout.MaxColumn + 1
 

@@ -14,7 +14,7 @@ Namespace SelraVex
                     Return
                 End If
                 ' Ends any edit before the cell handles are rearranged.
-                EndEdit()
+                EndEditing()
                 Dim i As Integer
                 Dim col As Integer
                 Dim handle As Integer

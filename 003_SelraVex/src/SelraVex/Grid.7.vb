@@ -86,7 +86,7 @@ Partial Public Class Grid
 
                     If lastRow > _layout.MaxColumn OrElse lastCol > _layout.MaxRow Then
                         NativeInterop.NativeMethods.CloseClipboard()
-                        If _showMessages Then
+                        If UseMsgBox Then
                             MsgBox(Rendering.GridHelpers.PrintStrings(4), MsgBoxStyle.Exclamation)
                         End If
                         lastMessage = Rendering.GridHelpers.PrintStrings(4)
@@ -131,7 +131,7 @@ Partial Public Class Grid
 
                     If blocked Then
                         NativeInterop.NativeMethods.CloseClipboard()
-                        If _showMessages Then
+                        If UseMsgBox Then
                             MsgBox(Rendering.GridHelpers.PrintStrings(5), MsgBoxStyle.Exclamation)
                         End If
                         lastMessage = Rendering.GridHelpers.PrintStrings(5)
@@ -332,7 +332,7 @@ Partial Public Class Grid
 
                             AddChart(iRow + chartDesc.PTopRow, iCol + chartDesc.PLeftCol)
 
-                            With GetChart(iRow + chartDesc.PTopRow, iCol + chartDesc.PLeftCol)
+                            With Chart(iRow + chartDesc.PTopRow, iCol + chartDesc.PLeftCol)
 
                                 .SetDataSource(chartDesc.PDSN1Range, chartDesc.PDSN2Range, chartDesc.PDSX1Range, chartDesc.PDSX2Range)
 
@@ -474,7 +474,7 @@ Partial Public Class Grid
         End If
 
         If blocked Then
-            If _showMessages Then
+            If UseMsgBox Then
                 MsgBox(Rendering.GridHelpers.PrintStrings(5), MsgBoxStyle.Exclamation)
             End If
             lastMessage = Rendering.GridHelpers.PrintStrings(5)

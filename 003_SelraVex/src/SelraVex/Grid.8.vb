@@ -270,9 +270,9 @@ Namespace SelraVex
                 End If
             End If
             If order = SortEnum.Ascending Then
-                SortColumnRange(sortCol, sortType, _layout.MinColumn, lastUsedRow, True)
+                SortRows(sortCol, sortType, _layout.MinColumn, lastUsedRow, True)
             Else
-                SortColumnRange(sortCol, sortType, _layout.MinColumn, lastUsedRow, False)
+                SortRows(sortCol, sortType, _layout.MinColumn, lastUsedRow, False)
             End If
             ' _isLocked is True only while RefreshLayout runs after the sort.
             _isLocked = True
@@ -314,7 +314,7 @@ Namespace SelraVex
                     End If
                 Next
                 ' The editor is closed first so that an open edit does not end up on a moved row.
-                CloseEditor()
+                EndEditing()
                 ' Rows are copied back from this snapshot. Writing into _cellHandles in place
                 ' would otherwise overwrite source rows that are still to be read. Only handles
                 ' move, and columns outside col1 to col2 keep their cells.
@@ -481,7 +481,7 @@ Namespace SelraVex
                     End If
                 End If
             End If
-            CloseEditor()
+            EndEditing()
             _selectedRow = targetRow
             _selectedCol = targetCol
             ScrollToCell(targetRow, targetCol)
@@ -516,8 +516,8 @@ Namespace SelraVex
             End If
             ' The current cell is the first cell of the active range after merges are applied, so
             ' moving inside a merged area lands on its first cell.
-            UpdateCurrentCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
-            RefreshView(True)
+            SetCurrentCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
+            Redraw()
             If raiseEvents Then
                 ' The editor opens only for moves that raised events. This function returns False
                 ' only when a handler cancels.
@@ -629,10 +629,10 @@ Namespace SelraVex
             _selectedRow = _layout.ActiveRange.MinCol
             _selectedCol = _layout.ActiveRange.MinRow
             ScrollToCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
-            RefreshSelection(True)
-            CloseEditor()
-            UpdateCurrentCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
-            RefreshView(True)
+            Redraw()
+            EndEditing()
+            SetCurrentCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
+            Redraw()
             ' The editor opens only when no drag-select is under way and the selection equals the
             ' active cell.
             If Not _layout.IsSelecting AndAlso _layout.ActiveRange.MinCol = _layout.SelectionRange.MinCol AndAlso _layout.ActiveRange.EndColumn = _layout.SelectionRange.EndColumn AndAlso _layout.ActiveRange.MinRow = _layout.SelectionRange.MinRow AndAlso _layout.ActiveRange.EndRow = _layout.SelectionRange.EndRow Then

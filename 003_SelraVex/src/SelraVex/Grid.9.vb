@@ -292,19 +292,19 @@ Namespace SelraVex
 			End If
 
 			If (RightCol < _layout.MinColumn + FrozenRowCount) Then
-				Row2 = FrozenRowPositions(RightCol) + GetColumnHeight(RightCol) - 1
+				Row2 = FrozenRowPositions(RightCol) + GetRowHeight(RightCol) - 1
 			ElseIf RightCol < _scrollRowStart Then
 				Row2 = TrailingWidth + _borderWidth - 1
 				_hasBottomBorder = False
 			ElseIf RightCol <= _scrollRowStart + _scrollRowCount - 1 Then
-				Row2 = ScrollableRowOffsets(RightCol - _scrollRowStart + 1) + GetColumnHeight(RightCol) - 1
+				Row2 = ScrollableRowOffsets(RightCol - _scrollRowStart + 1) + GetRowHeight(RightCol) - 1
 				' The bottom edge is clamped so it never overlaps the trailing rows and scrollbar
 				' held in _bottomMargin.
 				If (Row2 > Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1) Then
 					Row2 = Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1
 				End If
 			ElseIf RightCol > _layout.MaxColumn - FrozenTailCount Then
-				Row2 = TrailingRowPositions(RightCol - (_layout.MaxColumn - FrozenTailCount + 1)) + GetColumnHeight(RightCol) - 1
+				Row2 = TrailingRowPositions(RightCol - (_layout.MaxColumn - FrozenTailCount + 1)) + GetRowHeight(RightCol) - 1
 			Else
 				Row2 = Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1
 				_hasBottomBorder = False
@@ -336,14 +336,14 @@ Namespace SelraVex
 			'they do not depend of the first visible row
 			For i = 0 To _layout.MinColumn - 1
 				FrozenRowPositions(i) = TmpSum + _borderWidth
-				TmpSum += GetColumnHeight(i)
+				TmpSum += GetRowHeight(i)
 			Next
 
 			'remember the positions of the freeze line, too
 			_scrollOffsetY = TmpSum 'On-screen Bottom coordinate for the freeze area
 			For i = _layout.MinColumn To _layout.MinColumn + FrozenRowCount - 1
 				FrozenRowPositions(i) = TmpSum + _borderWidth
-				TmpSum += GetColumnHeight(i)
+				TmpSum += GetRowHeight(i)
 			Next
 			' When _hiddenRowCount is 0, Sign gives 0. This start and the upper bounds of both
 			' scroll loops below then become 0.
@@ -367,11 +367,11 @@ Namespace SelraVex
 			ScrollAreaStart = TmpSum * Sign(_hiddenRowCount) 'On-screen Left coordinate for the first non-prefix column
 			_totalWidth = ScrollAreaStart + _borderWidth
 
-			TmpSum = GridHelpers.ChooseInt(HasHorizontalScroll, GetScrollBarSize().Height, 0)
+			TmpSum = GridHelpers.ChooseInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
 
 			If FrozenTailCount > 0 Then
 				For i = _layout.MaxColumn - FrozenTailCount + 1 To _layout.MaxColumn
-					TmpSum += GetColumnHeight(i)
+					TmpSum += GetRowHeight(i)
 				Next
 			End If
 			' _bottomMargin is the scrollbar height, when present, plus the heights of all
@@ -386,7 +386,7 @@ Namespace SelraVex
 					_scrollRowCount = i - _scrollRowStart + 1
 					ReDim Preserve ScrollableRowOffsets(_scrollRowCount)
 					ScrollableRowOffsets(_scrollRowCount) = TmpSum + _borderWidth
-					TmpSum += GetColumnHeight(i)
+					TmpSum += GetRowHeight(i)
 					_totalHeight = TmpSum + _borderWidth
 					' Stops at the first row that reaches the space above the bottom margin. Later
 					' rows get no offset, and _scrollRowCount counts only rows that start on
@@ -403,15 +403,15 @@ Namespace SelraVex
 			End If
 
 			If FrozenTailCount > 0 Then
-				TmpSum = GridHelpers.ChooseInt(HasHorizontalScroll, GetScrollBarSize().Height, 0)
+				TmpSum = GridHelpers.ChooseInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
 				' Trailing rows are stacked upward from the scrollbar. Example: height 300, border
 				' 1, scrollbar 17, two rows of 20. The last row gets 300-1-37=262 and the one
 				' above it gets 242.
 				For i = FrozenTailCount * Sign(_hiddenRowCount) To 1 Step -1
-					TmpSum += GetColumnHeight(_layout.MaxColumn - (FrozenTailCount - i))
+					TmpSum += GetRowHeight(_layout.MaxColumn - (FrozenTailCount - i))
 					TrailingRowPositions(i - 1) = Me.ClientSize.Height - _borderWidth - TmpSum
 				Next i
-				_totalHeight = Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(HasHorizontalScroll, GetScrollBarSize().Height, 0)
+				_totalHeight = Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
 			End If
 
 			'Calculate on-screen Left coordinates of the scrollable columns

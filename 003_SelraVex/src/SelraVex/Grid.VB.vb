@@ -442,14 +442,14 @@ Partial Public Class Grid
 		areaWidth = 0
 
 		For index = col1 To col2
-			areaWidth = areaWidth + ColumnPixelWidth(index)
+			areaWidth = areaWidth + GetColumnWidth(index)
 		Next index
 
 		If areaWidth = 0 Then Return ""
 		areaHeight = 0
 
 		For index = row1 To row2
-			areaHeight = areaHeight + RowPixelHeight(index)
+			areaHeight = areaHeight + GetRowHeight(index)
 		Next index
 
 		If areaHeight = 0 Then Return ""

@@ -169,7 +169,7 @@ Partial Public Class frmPrintPreview
             ' &HCC0020 is SRCCOPY. The clip rectangle is copied 1:1 from the memory DC at the same
             ' coordinates, so the picture box and the rendered page share one pixel grid in this
             ' mode.
-            NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), e.ClipRectangle.Left, e.ClipRectangle.Top, e.ClipRectangle.Width, e.ClipRectangle.Height, _printDeviceContext, e.ClipRectangle.Left, e.ClipRectangle.Top, &HCC0020)
+            NativeInterop.NativeMethods.BitBlt(CInt(hdc.ToInt64 << 32 >> 32), e.ClipRectangle.Left, e.ClipRectangle.Top, e.ClipRectangle.Width, e.ClipRectangle.Height, _printDeviceContext, e.ClipRectangle.Left, e.ClipRectangle.Top, &HCC0020)
             e.Graphics.ReleaseHdc(hdc)
         Else
             If (Not _pages(0).Image Is Nothing) Then
@@ -322,12 +322,12 @@ Partial Public Class frmPrintPreview
         _columnStarts(0) = _grid.FixedCols + _fixedColumnsOnPage
 
         For index = _fixedColumnsOnPage + _grid.FixedCols To _bodyColumnLimit
-            extent = extent + _grid.ColumnWidthPixels(index)
+            extent = extent + _grid.GetColumnWidth(index)
             If (extent * _baseZoom <= availableWidth) Then
                 ' A column starts a new page when the extent overflows, when the column alone is
                 ' wider than the page, or when a manual break is set on it. Breaks at index
                 ' _fixedColumnsOnPage + 1 or below are ignored.
-                If (_grid.ColumnWidthPixels(index) * _baseZoom <= availableWidth AndAlso (index <= _fixedColumnsOnPage + 1 OrElse Not _grid.VPageBreaks.HasBreak(index))) Then
+                If (_grid.GetColumnWidth(index) * _baseZoom <= availableWidth AndAlso (index <= _fixedColumnsOnPage + 1 OrElse Not _grid.VPageBreaks.HasBreak(index))) Then
                     Continue For
                 End If
             End If
@@ -341,7 +341,7 @@ Partial Public Class frmPrintPreview
                 extent = _columnSpacingAfter
             Else
                 _columnEnds(columnPage) = index - 1
-                extent = _grid.ColumnWidthPixels(index) + _columnSpacingAfter
+                extent = _grid.GetColumnWidth(index) + _columnSpacingAfter
             End If
 
             columnPage = columnPage + 1
@@ -362,10 +362,10 @@ Partial Public Class frmPrintPreview
         _pageRowStarts(0) = _grid.FixedRows + _fixedRowsOnPage
         ' The last _trailingRows rows are never placed in a row page.
         For index = _fixedRowsOnPage + _grid.FixedRows To _bodyRowLimit - _trailingRows
-            extent = extent + _grid.RowHeightPixels(index)
+            extent = extent + _grid.GetRowHeight(index)
 
             If (extent * _baseZoom <= availableHeight) Then
-                If (_grid.RowHeightPixels(index) * _baseZoom <= availableHeight AndAlso (index <= _fixedRowsOnPage + 1 OrElse Not _grid.HPageBreaks.HasBreak(index))) Then
+                If (_grid.GetRowHeight(index) * _baseZoom <= availableHeight AndAlso (index <= _fixedRowsOnPage + 1 OrElse Not _grid.HPageBreaks.HasBreak(index))) Then
                     Continue For
                 End If
             End If
@@ -375,7 +375,7 @@ Partial Public Class frmPrintPreview
                 extent = _fixedRowSpacing2 + _fixedColumnPaddingX
             Else
                 _pageRowEnds(rowPage) = index - 1
-                extent = _grid.RowHeightPixels(index) + _fixedRowSpacing2 + _fixedColumnPaddingX
+                extent = _grid.GetRowHeight(index) + _fixedRowSpacing2 + _fixedColumnPaddingX
             End If
 
             rowPage = rowPage + 1
@@ -454,7 +454,7 @@ Partial Public Class frmPrintPreview
         ' 16777215 is white (&HFFFFFF) as a Win32 colour, so unpainted areas look like paper.
         Rendering.GridHelpers.FillRectangleByRect(_printDeviceContext, 0, 0, _pageWidth, _pageHeight, 16777215)
 
-        _printGraphics = Graphics.FromHdc(New IntPtr(_printDeviceContext))
+        _printGraphics = Graphics.FromImage(New Bitmap(_pageWidth, _pageHeight))
         PaintPage(_printDeviceContext)
         ' PrintPage is raised after the grid has painted, so handlers draw on top of it. The page
         ' number passed is 1-based. The Graphics is disposed right after the event, so handlers
@@ -473,7 +473,7 @@ Partial Public Class frmPrintPreview
     ''' returning. It raises no PrintPage event and leaves _printDeviceContext untouched. It returns
     ''' the result of CompressBitmapData.
     ''' </summary>
-    Private Function TryRenderPageData(ByVal pageIndex As Integer, ByRef data() As Byte) As Boolean
+    Friend Function TryRenderPageData(ByVal pageIndex As Integer, ByRef data() As Byte) As Boolean
         _pageIndex = pageIndex
         _scrollOffsetX = 0
         _scrollOffsetY = 0
@@ -522,7 +522,7 @@ Partial Public Class frmPrintPreview
         memoryDc = Rendering.GridHelpers.CaptureRegion(screenDc, _pageWidth, _pageHeight, oldObject)
         NativeInterop.NativeMethods.ReleaseDC(0, screenDc)
         Rendering.GridHelpers.FillRectangleByRect(memoryDc, 0, 0, _pageWidth, _pageHeight, 16777215)
-        _printGraphics = Graphics.FromHdc(New IntPtr(memoryDc))
+        _printGraphics = Graphics.FromImage(New Bitmap(_pageWidth, _pageHeight))
         PaintPage(memoryDc)
         If Not _printGraphics Is Nothing Then
             _printGraphics.Dispose()

@@ -139,8 +139,8 @@ Partial Public Class frmPrintPreview
         Dim cellRect As NativeInterop.NativeMethods.Rect
         Dim screenRect As NativeInterop.NativeMethods.Rect
 
-        ' Cells for which YhYuyCIl6N returns False are skipped in every draw mode.
-        If _grid.YhYuyCIl6N(row, col) = False Then
+        ' Cells that are not printable are skipped in every draw mode.
+        If _grid.IsCellPrintable(row, col) = False Then
             Exit Sub
         End If
 
@@ -149,9 +149,9 @@ Partial Public Class frmPrintPreview
         cellRect.Left = originX + offsetX
         ' Grid units times the printer scale, e.g. width 100 at _scaleX 2.5 spans 250 device
         ' units.
-        cellRect.Right = originX + offsetX + (_grid.BYkta51sAU(col) * _scaleX)
+        cellRect.Right = originX + offsetX + (_grid.GetColumnWidth(col) * _scaleX)
         cellRect.Top = originY + offsetY
-        cellRect.Bottom = originY + offsetY + (_grid.aDKttFWsv7(row) * _scaleY)
+        cellRect.Bottom = originY + offsetY + (_grid.GetRowHeight(row) * _scaleY)
 
         'find out what the rectangle would be in the screen were it rendered on the screen
         '(as compared to on the printer)
@@ -216,7 +216,7 @@ Partial Public Class frmPrintPreview
             ' With PrintCellBorders off, lineStyle stays 0, so each edge draws only the thin grid
             ' line when PrintGridLines is set. Diagonals then draw nothing.
             If _grid.PageSetup.PrintCellBorders = True Then
-                lineStyle = targetCell(EdgeEnum.Top)
+                lineStyle = targetCell.Border(EdgeEnum.Top)
             Else
                 lineStyle = 0
             End If
@@ -236,7 +236,7 @@ Partial Public Class frmPrintPreview
 
             'bottom edge
             If _grid.PageSetup.PrintCellBorders = True Then
-                lineStyle = targetCell(EdgeEnum.Bottom)
+                lineStyle = targetCell.Border(EdgeEnum.Bottom)
             Else
                 lineStyle = 0
             End If
@@ -253,7 +253,7 @@ Partial Public Class frmPrintPreview
 
             'Diagonal Up
             If _grid.PageSetup.PrintCellBorders = True Then
-                lineStyle = targetCell(EdgeEnum.DiagonalUp)
+                lineStyle = targetCell.Border(EdgeEnum.DiagonalUp)
             Else
                 lineStyle = 0
             End If
@@ -271,7 +271,7 @@ Partial Public Class frmPrintPreview
 
             'Diagonal Down
             If _grid.PageSetup.PrintCellBorders = True Then
-                lineStyle = targetCell(EdgeEnum.DiagonalDown)
+                lineStyle = targetCell.Border(EdgeEnum.DiagonalDown)
             Else
                 lineStyle = 0
             End If
@@ -287,7 +287,7 @@ Partial Public Class frmPrintPreview
             End If
         Else
             If _grid.PageSetup.PrintCellBorders = True Then
-                lineStyle = targetCell(EdgeEnum.Left)
+                lineStyle = targetCell.Border(EdgeEnum.Left)
             Else
                 lineStyle = 0
             End If
@@ -303,7 +303,7 @@ Partial Public Class frmPrintPreview
             End If
 
             If _grid.PageSetup.PrintCellBorders = True Then
-                lineStyle = targetCell(EdgeEnum.Right)
+                lineStyle = targetCell.Border(EdgeEnum.Right)
             Else
                 lineStyle = 0
             End If

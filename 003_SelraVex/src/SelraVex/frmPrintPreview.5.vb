@@ -60,7 +60,7 @@ Partial Public Class frmPrintPreview
         ' backgrounds. The fill comes before the owner-draw event, so a handler draws on top of
         ' it.
         If _grid.PageSetup.BlackAndWhite = False Then
-            iMorphLineColor = ToPrintColor(_grid.GetCellBackColor(tRow, tCol), ColorMode.BackColor)
+            iMorphLineColor = ToPrintColor(_grid.ReadBackColor(tRow, tCol), ColorMode.BackColor)
             GridHelpers.FillRectangleByRect(lDC, tCellRect.Left, tCellRect.Top, lWInner, lHInner, iMorphLineColor)
         End If
 
@@ -97,7 +97,7 @@ Partial Public Class frmPrintPreview
 
                 With tChart
                     .BlackAndWhite = _grid.PageSetup.BlackAndWhite
-                    .Font = _grid.GetChartFont(tRow, tCol)
+                    .Font = _grid.ReadFont(tRow, tCol)
                     ' The chart font is rescaled by _baseZoom so that its text matches the printed
                     ' cell text.
                     .Font = New System.Drawing.Font(.Font.FontFamily, .Font.Size * _baseZoom, .Font.Style)
@@ -498,12 +498,6 @@ Partial Public Class frmPrintPreview
 
                         Case BarcodeTypeEnum.EAN8
                             bCheckRet = BarcodeRenderer.DrawCode128(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 4, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
-
-                        Case BarcodeTypeEnum.UPCA
-                            bCheckRet = BarcodeRenderer.DrawUPCA(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
-
-                        Case BarcodeTypeEnum.Codabar
-                            bCheckRet = BarcodeRenderer.DrawCodabar(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
                     End Select
 

@@ -179,12 +179,12 @@ Partial Public Class frmPrintPreview
             ' accumulate column width 
             I = 0
             For tCol = 0 To (FromCol - 1)
-                I = I + _grid.GetColWidth(tCol)
+                I = I + _grid.GetColumnWidth(tCol)
             Next
             printingRectSrc.Left = CInt(tLeft + I * _scaleX)
             ' Then calculate the right side
             For tCol = FromCol To ToCol
-                I = I + _grid.GetColWidth(tCol)
+                I = I + _grid.GetColumnWidth(tCol)
             Next
             printingRectSrc.Right = CInt(tLeft + I * _scaleX)
 
@@ -194,12 +194,12 @@ Partial Public Class frmPrintPreview
             ' accumulate column width 
             I = 0
             For tCol = _grid.FixedCols To (FromCol - 1)
-                I = I + _grid.GetColWidth(tCol)
+                I = I + _grid.GetColumnWidth(tCol)
             Next
             printingRectSrc.Left = CInt(tLeft + I * _scaleX)
             ' Then calculate the right side
             For tCol = FromCol To ToCol
-                I = I + _grid.GetColWidth(tCol)
+                I = I + _grid.GetColumnWidth(tCol)
             Next
             printingRectSrc.Right = CInt(tLeft + I * _scaleX)
 
@@ -213,7 +213,7 @@ Partial Public Class frmPrintPreview
             ' Same as the row case. A cell that began in an earlier column area gets a negative
             ' Left, so only the part inside this area shows after clipping.
             For tCol = _columnStarts(colArrayIndex) - 1 To FromCol Step -1
-                I = I - _grid.GetColWidth(tCol)
+                I = I - _grid.GetColumnWidth(tCol)
             Next
             printingRectSrc.Left = CInt(tLeft + I * _scaleX)
             ' Then calculate the right side
@@ -221,7 +221,7 @@ Partial Public Class frmPrintPreview
             ' accumulate column width 
             I = 0
             For tCol = _columnStarts(colArrayIndex) To ToCol
-                I = I + _grid.GetColWidth(tCol)
+                I = I + _grid.GetColumnWidth(tCol)
             Next
             printingRectSrc.Right = CInt(tLeft + I * _scaleX)
 
@@ -230,12 +230,12 @@ Partial Public Class frmPrintPreview
             ' accumulate column width 
             I = 0
             For tCol = _columnStarts(colArrayIndex) To FromCol - 1
-                I = I + _grid.GetColWidth(tCol)
+                I = I + _grid.GetColumnWidth(tCol)
             Next
             printingRectSrc.Left = CInt(tLeft + I * _scaleX)
             ' Then calculate the right side
             For tCol = FromCol To ToCol
-                I = I + _grid.GetColWidth(tCol)
+                I = I + _grid.GetColumnWidth(tCol)
             Next
             printingRectSrc.Right = CInt(tLeft + I * _scaleX)
         End If
@@ -333,7 +333,7 @@ Partial Public Class frmPrintPreview
                 End If
                 ' Widths and heights are added even for skipped cells, so the cells after them
                 ' keep their positions.
-                accumulateWidth = accumulateWidth + _grid.GetColWidth(col)
+                accumulateWidth = accumulateWidth + _grid.GetColumnWidth(col)
             Next
             accumulateHeight = accumulateHeight + _grid.GetRowHeight(row)
         Next
@@ -357,7 +357,7 @@ Partial Public Class frmPrintPreview
         ' accumulate column width of the area
         _contentWidth = 0
         For I = _columnStarts(colArrayIndex) To _columnEnds(colArrayIndex)
-            _contentWidth = _contentWidth + _grid.GetColWidth(I)
+            _contentWidth = _contentWidth + _grid.GetColumnWidth(I)
         Next
         ' The area's column widths are scaled, and the left repeated-column spacing is added. For
         ' example, widths 1000 + 1500 at scale 0.5 give 1250 + _columnSpacingAfter.

@@ -182,7 +182,7 @@ Partial Class frmPrintPreview
         _footerSpacing = 0
         If setup.PrintFixedColumn Then
             For i = 0 To _grid.FixedCols - 1
-                _headerSpacing = _headerSpacing + _grid.GetColWidth(i)
+                _headerSpacing = _headerSpacing + _grid.GetColumnWidth(i)
             Next
         End If
         If setup.PrintFixedRow Then
@@ -192,7 +192,7 @@ Partial Class frmPrintPreview
         End If
         _fixedColumnBase = _headerSpacing
         For i = _grid.FixedCols To _grid.FixedCols + _fixedColumnsOnPage - 1
-            _fixedColumnBase = _fixedColumnBase + _grid.GetColWidth(i)
+            _fixedColumnBase = _fixedColumnBase + _grid.GetColumnWidth(i)
         Next
         _fixedRowBase = _footerSpacing
         For i = _grid.FixedRows To _grid.FixedRows + _fixedRowsOnPage - 1

@@ -39,8 +39,8 @@ Partial Public Class frmPrintPreview
     Dim _columnSpacingAfter As Integer
     Dim _rowSpacingAfter As Integer
     Dim _fixedRowSpacing2 As Integer
-    Dim _pageWidth As Integer
-    Dim _pageHeight As Integer
+    Friend _pageWidth As Integer
+    Friend _pageHeight As Integer
     Dim _pageTopOffset As Integer
     Dim _printerSettings As New PrinterSettings
     Dim _printGraphics As Graphics
@@ -68,14 +68,17 @@ Partial Public Class frmPrintPreview
 
     Private Sub HandlePrintPage(ByVal e As Object, ByVal m As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
 
+        ' GDI handles carry 32 significant bits (Mono's GetHdc gives a 64-bit pointer). The Graphics
+        ' handed to handlers is a page-sized bitmap's: on Mono FromHdc(o) would share m.Graphics.
         Dim o As IntPtr = m.Graphics.GetHdc
-        _printGraphics = Graphics.FromHdc(o)
+        Dim h As Integer = CInt(o.ToInt64 << 32 >> 32)
+        _printGraphics = Graphics.FromImage(New Bitmap(m.PageBounds.Width, m.PageBounds.Height))
 
-        _scrollOffsetX = NativeInterop.NativeMethods.GetDeviceCaps(o.ToInt32, 112)        ' PHYSICALOFFSETX
-        _scrollOffsetY = NativeInterop.NativeMethods.GetDeviceCaps(o.ToInt32, 113)        ' PHYSICALOFFSETY
+        _scrollOffsetX = NativeInterop.NativeMethods.GetDeviceCaps(h, 112)        ' PHYSICALOFFSETX
+        _scrollOffsetY = NativeInterop.NativeMethods.GetDeviceCaps(h, 113)        ' PHYSICALOFFSETY
 
-        Dim u As Integer = NativeInterop.NativeMethods.GetDeviceCaps(o.ToInt32, 88)        ' resolution of printer
-        Dim v As Integer = NativeInterop.NativeMethods.GetDeviceCaps(o.ToInt32, 90)
+        Dim u As Integer = NativeInterop.NativeMethods.GetDeviceCaps(h, 88)        ' resolution of printer
+        Dim v As Integer = NativeInterop.NativeMethods.GetDeviceCaps(h, 90)
 
         ' Dots per inch over the base unit turns grid units into printer dots.
         _scaleX = u / Rendering.GridHelpers.PixelsPerInchX    ' compute factor for conversion from screen to print resolution
@@ -120,7 +123,7 @@ Partial Public Class frmPrintPreview
         _scaleX *= _baseZoom
         _scaleY *= _baseZoom
 
-        PaintPage(o.ToInt32)
+        PaintPage(h)
 
         ' Handlers receive a 1-based page number.
         Dim w As New Grid.PrintPageEventArgs(_pageIndex + 1, _printGraphics, o, m.PageBounds, _firstPass)

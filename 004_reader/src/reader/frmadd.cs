@@ -280,7 +280,7 @@ namespace reader
             this.grid1.Rows = 10;
             this.grid1.Size = new System.Drawing.Size(409, 326);
             this.grid1.TabIndex = 1;
-            this.grid1.TabKeyMoveTo = SelraVex.TabKeyMoveToEnum.NextCol;
+            this.grid1.TabKeyMoveTo = SelraVex.TabKeyMoveToEnum.CurrentRow;
             this.grid1.UncheckedImage = ((System.Drawing.Bitmap)(resources.GetObject("grid1.UncheckedImage")));
             this.grid1.CellChanging += new SelraVex.Grid.CellChangingEventHandler(this.grid1_CellChanging);
             //

@@ -25,8 +25,12 @@ Namespace SelraVex.Controls
         Public Property ListRows As Integer = 8
         Public Property Mask As MaskEnum
         Public Property SearchMode As SearchModeEnum
+        ''' <summary>A drop-down of the caller's own, which the button shows instead of the item list.</summary>
+        Public Property ToolStripDropDown As ToolStripDropDown
 
         Public Sub New()
+            ' The list binds its DataSource by itself, as it has no form to lend it one.
+            _list.BindingContext = New BindingContext()
             _dropDown.Items.Add(New ToolStripControlHost(_list) With {.Padding = Padding.Empty, .Margin = Padding.Empty, .AutoSize = False})
             Me.Controls.AddRange(New Control() {_text, _button})
         End Sub
@@ -51,6 +55,35 @@ Namespace SelraVex.Controls
         End Property
 
         ''' <summary>A locked editor takes no typing; the text comes from the list only.</summary>
+        Public Property ValueMember As String
+            Get
+                Return _list.ValueMember
+            End Get
+            Set(ByVal value As String)
+                _list.ValueMember = value
+            End Set
+        End Property
+
+        Public Property DisplayMember As String
+            Get
+                Return _list.DisplayMember
+            End Get
+            Set(ByVal value As String)
+                _list.DisplayMember = value
+            End Set
+        End Property
+
+        ''' <summary>The chosen item's ValueMember value; setting it chooses that item and shows its text.</summary>
+        Public Property Value As Object
+            Get
+                Return _list.SelectedValue
+            End Get
+            Set(ByVal value As Object)
+                _list.SelectedValue = value
+                If _list.SelectedIndex >= 0 Then Text = _list.GetItemText(_list.SelectedItem)
+            End Set
+        End Property
+
         Public Property Locked As Boolean
             Get
                 Return _text.ReadOnly
@@ -143,6 +176,10 @@ Namespace SelraVex.Controls
 
         ''' <summary>Drops the list down under the editor, ListRows items high, with the current text's item selected.</summary>
         Private Sub ShowList()
+            If ToolStripDropDown IsNot Nothing Then
+                ToolStripDropDown.Show(Me, New Point(0, Height))
+                Return
+            End If
             If _list.Items.Count = 0 Then Return
             _list.SelectedIndex = _list.FindStringExact(_text.Text)
             _list.Size = New Size(If(DropdownListWidth > 0, DropdownListWidth, Width), _list.ItemHeight * Math.Max(1, Math.Min(ListRows, _list.Items.Count)) + 2)
