@@ -34,7 +34,7 @@ Public Class FileExportTests
         Assert.Equal(File.ReadAllBytes(first), File.ReadAllBytes(second))
     End Sub
 
-    <Fact(Skip:="The XML writer and reader name the same elements through different string-table offsets, which the stand-in table does not join yet")>
+    <Fact>
     Public Sub ExportedXmlLoadsBack()
         Dim first As String = Path.GetTempFileName(), second As String = Path.GetTempFileName()
         Using g As Grid = SmallSheet()
@@ -45,7 +45,12 @@ Public Class FileExportTests
             Assert.Equal("a,b", g.Cell(1, 1).Text)
             Assert.True(g.ExportToXML(second))
         End Using
-        Assert.Equal(File.ReadAllText(first), File.ReadAllText(second))
+        ' The first section holds the time of writing; every other section comes back unchanged.
+        Dim written As New Xml.XmlDocument, rewritten As New Xml.XmlDocument
+        written.Load(first) : rewritten.Load(second)
+        written.DocumentElement.RemoveChild(written.DocumentElement.FirstChild)
+        rewritten.DocumentElement.RemoveChild(rewritten.DocumentElement.FirstChild)
+        Assert.Equal(written.OuterXml, rewritten.OuterXml)
     End Sub
 
     <Fact>

@@ -762,6 +762,7 @@ Namespace SelraVex
                             ReDim ColumnHeaders(section.ChildNodes.Count - 1)
                             index = 0
                             For Each item As XmlNode In section.ChildNodes
+                                ColumnHeaders(index).BoxBackColor = Color.Black
                                 For Each child As XmlNode In item.ChildNodes
                                     Select Case LCase$(child.Name)
                                         Case StringTable.GetString(46430)

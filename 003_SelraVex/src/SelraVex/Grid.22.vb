@@ -208,6 +208,7 @@ Namespace SelraVex
                             ' CInt raises an OverflowException if the Long value is outside the
                             ' Integer range.
                             _columnInfos(columnIndex).CellWidth = CInt(_defaultColumnTag)
+                            _columnInfos(columnIndex).Visible = True
                             _columnInfos(columnIndex).IsBindable = True
                         Next
 

@@ -65,8 +65,9 @@ Partial Public Class Grid
         _selectedObject = NativeInterop.NativeMethods.CreateCompatibleBitmap(screenDc, Screen.PrimaryScreen.Bounds.Width, Screen.PrimaryScreen.Bounds.Height)
         _savedValueOne = NativeInterop.NativeMethods.SelectObject(HostHandle, _selectedObject)
         NativeInterop.NativeMethods.ReleaseDC(0, screenDc)
-        ' GDI+ draws on the back buffer only where the DC is a real one.
-        If Rendering.GridHelpers.IsWindows Then _bufferGraphics = Graphics.FromHdc(New IntPtr(HostHandle))
+        ' GDI+ draws on the back buffer only where the DC is a real one; elsewhere on a 1-pixel bitmap.
+        _bufferGraphics = If(Rendering.GridHelpers.IsWindows, Graphics.FromHdc(New IntPtr(HostHandle)), Graphics.FromImage(New Bitmap(1, 1)))
+        _dropdownBitmap = My.Resources.Resources.Arrow : _checkBitmap = My.Resources.Resources.NewRow
         SetRange(_selection, -1, -1, -1, -1)
         SetRange(_layout.ActiveRange, 1, 1, 1, 1)
         _layout.SelectionRange = _layout.ActiveRange
@@ -379,6 +380,36 @@ Partial Public Class Grid
     Protected Overrides Sub OnResize(ByVal e As EventArgs)
         MyBase.OnResize(e)
         RefreshLayout()
+    End Sub
+
+    ' A click on a body cell makes it the current cell, after the grid's MouseDown has been raised.
+    Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+        MyBase.OnMouseDown(e)
+        RaiseEvent MouseDown(Me, e)
+        Dim hit As Cell = HitTest(e.X, e.Y)
+        If hit IsNot Nothing AndAlso hit.Row >= FixedRows AndAlso hit.Col >= FixedCols Then TryMoveCell(hit.Row, hit.Col, True)
+    End Sub
+
+    Protected Overrides Sub OnClick(ByVal e As EventArgs)
+        MyBase.OnClick(e)
+        RaiseEvent Click(Me, e)
+    End Sub
+
+    Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
+        MyBase.OnKeyDown(e)
+        RaiseEvent KeyDown(Me, e)
+    End Sub
+
+    ' Leaving the grid stores the open editor's text.
+    Protected Overrides Sub OnLeave(ByVal e As EventArgs)
+        EndEditing()
+        MyBase.OnLeave(e)
+    End Sub
+
+    ' Enter in the text editor stores its text and moves on as ProcessNavigationKey directs.
+    Private Sub TextEditor_EditorKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles TextEditor.EditorKeyDown
+        Dim row As Integer = _currentCell.Row, col As Integer = _currentCell.Column
+        If e.KeyCode = Keys.Enter AndAlso ProcessNavigationKey(e, row, col, False) Then TryMoveCell(row, col, True)
     End Sub
 
     Private Sub VScrollBar_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles VScrollBar.ValueChanged
@@ -737,7 +768,8 @@ Partial Public Class Grid
 #Region "XML layout"
 
     Private Sub AddXmlNode(ByVal document As Xml.XmlDocument, ByVal parent As Xml.XmlElement, ByVal name As String, ByVal text As String)
-        parent.AppendChild(document.CreateElement(name)).InnerText = text
+        Dim element As Xml.XmlNode = parent.AppendChild(document.CreateElement(name))
+        If Len(text) > 0 Then element.InnerText = text
     End Sub
 
     ''' <summary>A colour as HTML gives it: a known colour by its name, any other as #RRGGBB.</summary>

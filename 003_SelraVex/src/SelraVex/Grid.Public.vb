@@ -75,7 +75,7 @@ Partial Public Class Grid
 
     Public Property DefaultRowHeight As Short
         Get
-            Return _layout.RowHeightFactor
+            Return CShort(If(_layout.RowHeightFactor = 0, _defaultRowHeight, _layout.RowHeightFactor))
         End Get
         Set(ByVal value As Short)
             _layout.RowHeightFactor = value
