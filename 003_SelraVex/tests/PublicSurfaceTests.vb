@@ -145,4 +145,41 @@ Public Class PublicSurfaceTests
         End Using
     End Sub
 
+    Private Class ClickedGrid
+        Inherits Grid
+        ''' <summary>A left click at the first point of the cell, as the mouse would give it.</summary>
+        Public Sub ClickCell(ByVal row As Integer, ByVal col As Integer)
+            For y As Integer = 0 To Height
+                For x As Integer = 0 To Width
+                    Dim hit As Cell = HitTest(x, y)
+                    If hit IsNot Nothing AndAlso hit.Row = row AndAlso hit.Col = col Then
+                        OnMouseDown(New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, x, y, 0))
+                        Return
+                    End If
+                Next
+            Next
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub ClickOnHyperLinkCellHandsItsTextToHyperLinkClick()
+        Using form As New System.Windows.Forms.Form
+            Dim g As New ClickedGrid With {.Dock = System.Windows.Forms.DockStyle.Fill}
+            form.Controls.Add(g)
+            form.Show()
+            g.AutoRedraw = True
+            g.Column(1).CellType = CellTypeEnum.HyperLink
+            g.Cell(1, 1).Text = "link"
+            g.Cell(1, 2).Text = "plain"
+            Dim seen As New List(Of String)
+            AddHandler g.HyperLinkClick, Sub(sender As Object, e As Grid.HyperLinkClickEventArgs)
+                                             seen.Add(e.URL)
+                                             e.URL = ""
+                                         End Sub
+            g.ClickCell(1, 2)
+            g.ClickCell(1, 1)
+            Assert.Equal(New String() {"link"}, seen.ToArray())
+        End Using
+    End Sub
+
 End Class

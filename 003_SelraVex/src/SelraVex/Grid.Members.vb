@@ -388,6 +388,12 @@ Partial Public Class Grid
         RaiseEvent MouseDown(Me, e)
         Dim hit As Cell = HitTest(e.X, e.Y)
         If hit IsNot Nothing AndAlso hit.Row >= FixedRows AndAlso hit.Col >= FixedCols Then TryMoveCell(hit.Row, hit.Col, True)
+        ' A hyperlink cell opens its text as the address, or the one the HyperLinkClick handler sets.
+        If e.Button = MouseButtons.Left AndAlso HasFormulaAt(e.X, e.Y) Then
+            Dim link As New HyperLinkClickEventArgs(hit.Row, hit.Col, hit.Text)
+            RaiseEvent HyperLinkClick(Me, link)
+            If link.URL <> "" Then Process.Start(link.URL)
+        End If
     End Sub
 
     Protected Overrides Sub OnClick(ByVal e As EventArgs)
