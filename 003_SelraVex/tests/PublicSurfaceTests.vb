@@ -147,6 +147,10 @@ Public Class PublicSurfaceTests
 
     Private Class ClickedGrid
         Inherits Grid
+        Public Sub Press(ByVal key As System.Windows.Forms.Keys)
+            OnKeyDown(New System.Windows.Forms.KeyEventArgs(key))
+        End Sub
+
         ''' <summary>A left click at the first point of the cell, as the mouse would give it.</summary>
         Public Sub ClickCell(ByVal row As Integer, ByVal col As Integer)
             For y As Integer = 0 To Height
@@ -179,6 +183,22 @@ Public Class PublicSurfaceTests
             g.ClickCell(1, 2)
             g.ClickCell(1, 1)
             Assert.Equal(New String() {"link"}, seen.ToArray())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ArrowKeysMoveTheActiveCell()
+        Using form As New System.Windows.Forms.Form
+            Dim g As New ClickedGrid With {.Dock = System.Windows.Forms.DockStyle.Fill}
+            form.Controls.Add(g)
+            form.Show()
+            g.AutoRedraw = True
+            g.Column(1).CellType = CellTypeEnum.CheckBox
+            g.ClickCell(1, 1)
+            g.Press(System.Windows.Forms.Keys.Down)
+            g.Press(System.Windows.Forms.Keys.Right)
+            Assert.Equal(2, g.ActiveCell.Row)
+            Assert.Equal(2, g.ActiveCell.Col)
         End Using
     End Sub
 

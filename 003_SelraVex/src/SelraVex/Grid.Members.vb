@@ -184,7 +184,7 @@ Partial Public Class Grid
         If Not _isEditing Then Return
         _isEditing = False
         For Each editor As Control In Me.Controls
-            If editor.Visible AndAlso (editor Is TextEditor OrElse editor Is CalendarEditor OrElse editor Is RowModel OrElse TypeOf editor Is Global.SelraVex.Controls.ComboEditor) Then text = editor.Text
+            If editor.Visible AndAlso (editor Is TextEditor OrElse editor Is CalendarEditor OrElse editor Is RowModel OrElse TypeOf editor Is Global.SelraVex.Controls.ComboEditor) Then text = If(TypeOf editor Is Global.SelraVex.Controls.ComboEditor, CType(editor, Global.SelraVex.Controls.ComboEditor).MapItem(editor.Text, False), editor.Text)
         Next
         HideEditors(True)
         If text IsNot Nothing Then SetCellText2(_currentCell.Row, _currentCell.Column, text)
@@ -401,10 +401,25 @@ Partial Public Class Grid
         RaiseEvent Click(Me, e)
     End Sub
 
+    ' The arrow keys move the current cell; other keys may start editing it.
     Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
         MyBase.OnKeyDown(e)
         RaiseEvent KeyDown(Me, e)
+        Dim row As Integer = _currentCell.Row, col As Integer = _currentCell.Column
+        If ProcessNavigationKey(e, row, col, False) Then
+            TryMoveCell(row, col, True)
+        Else
+            ProcessKeyDown(e)
+        End If
     End Sub
+
+    Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
+        Select Case keyData And Keys.KeyCode
+            Case Keys.Up, Keys.Down, Keys.Left, Keys.Right
+                Return True
+        End Select
+        Return MyBase.IsInputKey(keyData)
+    End Function
 
     ' Leaving the grid stores the open editor's text.
     Protected Overrides Sub OnLeave(ByVal e As EventArgs)
@@ -448,7 +463,8 @@ Partial Public Class Grid
     ''' the item chosen, so this is the stored text itself.
     ''' </summary>
     Private Function FormatCellText(ByVal row As Integer, ByVal col As Integer, ByVal flags As Byte, ByVal text As String) As String
-        Return text
+        Dim combo As Global.SelraVex.Controls.ComboEditor = If(col > 0, FindColumnHeader(col), Nothing)
+        Return If(combo Is Nothing, text, combo.MapItem(text, True))
     End Function
 
     Private Function GetCellBackColor(ByVal cell As CellInfo) As Color
