@@ -392,7 +392,11 @@ Partial Public Class Grid
         If e.Button = MouseButtons.Left AndAlso HasFormulaAt(e.X, e.Y) Then
             Dim link As New HyperLinkClickEventArgs(hit.Row, hit.Col, hit.Text)
             RaiseEvent HyperLinkClick(Me, link)
-            If link.URL <> "" Then Process.Start(link.URL)
+            ' Where no program is registered to open the address (no browser), the click opens nothing.
+            Try
+                If link.URL <> "" Then Process.Start(link.URL)
+            Catch ex As System.ComponentModel.Win32Exception
+            End Try
         End If
     End Sub
 

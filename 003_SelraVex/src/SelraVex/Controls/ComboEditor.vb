@@ -84,6 +84,18 @@ Namespace SelraVex.Controls
             End Set
         End Property
 
+        ''' <summary>With a ValueMember: the display text of the item whose value is text (toDisplay), or the value
+        ''' of the item shown as text; text itself when no item matches.</summary>
+        Public Function MapItem(ByVal text As String, ByVal toDisplay As Boolean) As String
+            If ValueMember = "" Then Return text
+            For Each item As Object In _list.Items
+                Dim value As String = CStr(System.ComponentModel.TypeDescriptor.GetProperties(item)(ValueMember).GetValue(item))
+                If toDisplay AndAlso value = text Then Return _list.GetItemText(item)
+                If Not toDisplay AndAlso _list.GetItemText(item) = text Then Return value
+            Next
+            Return text
+        End Function
+
         Public Property Locked As Boolean
             Get
                 Return _text.ReadOnly

@@ -1,0 +1,2 @@
+' The demo forms share one UI thread, the mouse and the clipboard: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
