@@ -202,4 +202,20 @@ Public Class PublicSurfaceTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ClickOnCheckBoxCellTogglesIt()
+        Using form As New System.Windows.Forms.Form
+            Dim g As New ClickedGrid With {.Dock = System.Windows.Forms.DockStyle.Fill}
+            form.Controls.Add(g)
+            form.Show()
+            g.AutoRedraw = True
+            g.Column(1).CellType = CellTypeEnum.CheckBox
+            g.ClickCell(1, 1)
+            Dim checkedText As String = g.Cell(1, 1).Text
+            g.ClickCell(1, 1)
+            Assert.NotEqual("", checkedText)
+            Assert.Equal("", g.Cell(1, 1).Text)
+        End Using
+    End Sub
+
 End Class

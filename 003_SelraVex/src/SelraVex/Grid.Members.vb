@@ -387,7 +387,13 @@ Partial Public Class Grid
         MyBase.OnMouseDown(e)
         RaiseEvent MouseDown(Me, e)
         Dim hit As Cell = HitTest(e.X, e.Y)
-        If hit IsNot Nothing AndAlso hit.Row >= FixedRows AndAlso hit.Col >= FixedCols Then TryMoveCell(hit.Row, hit.Col, True)
+        If hit IsNot Nothing AndAlso hit.Row >= FixedRows AndAlso hit.Col >= FixedCols Then
+            TryMoveCell(hit.Row, hit.Col, True)
+            ' A click on a check box cell toggles it as Space does, through the same checks.
+            Dim kind As Integer = hit.CellType
+            If kind = 6 Then kind = _columnInfos(hit.Col).Kind2
+            If kind = CellTypeEnum.CheckBox AndAlso e.Button = MouseButtons.Left Then ProcessKeyDown(New KeyEventArgs(Keys.Space))
+        End If
         ' A hyperlink cell opens its text as the address, or the one the HyperLinkClick handler sets.
         If e.Button = MouseButtons.Left AndAlso HasFormulaAt(e.X, e.Y) Then
             Dim link As New HyperLinkClickEventArgs(hit.Row, hit.Col, hit.Text)
