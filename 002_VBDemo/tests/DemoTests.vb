@@ -1,6 +1,3 @@
-Imports SelraVex
-Imports VBDemo
-
 ''' <summary>Each demo opened as frmMain opens it (shown here without blocking), one of its jobs done as a user
 ''' does it, and closed through its Quit menu.</summary>
 Public Class DemoTests

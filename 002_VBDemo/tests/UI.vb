@@ -76,7 +76,7 @@ Module UI
     End Function
 
     Private Sub Type(c As Control, input As String)
-        If TypeOf c Is TextBox OrElse TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then c.Text = input
+        If TypeOf c Is TextBox OrElse TypeOf c Is System.Windows.Forms.ComboBox AndAlso CType(c, System.Windows.Forms.ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then c.Text = input
         For Each child As Control In c.Controls
             Type(child, input)
         Next

@@ -1,5 +1,3 @@
-Imports SelraVex
-
 Public Class FileExportTests
 
     Private Shared Function SmallSheet() As Grid

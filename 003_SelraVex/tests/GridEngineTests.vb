@@ -1,5 +1,3 @@
-Imports SelraVex
-
 ' Windows Forms under Mono is not thread-safe: test classes that build grids must not run at once.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
