@@ -38,6 +38,7 @@ Partial Public Class Grid
         Dim screenDc As Integer
         Rendering.GridHelpers.InitializeResources()
         Rendering.GridHelpers.QueryDeviceResolution()
+        BarcodeRendering.BarcodeRenderer.InitBarcodes()
         InitializeComponent()
         _cellHandle = NativeInterop.NativeMethods.HeapCreate(0, 0, 0)
         _layout.MinColumn = 1 : _layout.MinRow = 1 : _layout.MaxColumn = 49 : _layout.MaxRow = 9
