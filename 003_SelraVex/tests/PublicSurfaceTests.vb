@@ -1,8 +1,9 @@
 ''' <summary>Each public object reads and writes a shown grid through the engine.</summary>
 Public Class PublicSurfaceTests
 
-    Private Shared Function ShowGrid(ByVal form As System.Windows.Forms.Form, ByVal rows As Integer, ByVal cols As Integer) As Grid
-        Dim g As New Grid With {.Dock = System.Windows.Forms.DockStyle.Fill}
+    Private Shared Function ShowGrid(ByVal form As System.Windows.Forms.Form, ByVal rows As Integer, ByVal cols As Integer, Optional ByVal g As Grid = Nothing) As Grid
+        If g Is Nothing Then g = New Grid
+        g.Dock = System.Windows.Forms.DockStyle.Fill
         form.Controls.Add(g)
         form.Show()
         g.AutoRedraw = True
@@ -168,10 +169,8 @@ Public Class PublicSurfaceTests
     <Fact>
     Public Sub ClickOnHyperLinkCellHandsItsTextToHyperLinkClick()
         Using form As New System.Windows.Forms.Form
-            Dim g As New ClickedGrid With {.Dock = System.Windows.Forms.DockStyle.Fill}
-            form.Controls.Add(g)
-            form.Show()
-            g.AutoRedraw = True
+            Dim g As New ClickedGrid
+            ShowGrid(form, 4, 4, g)
             g.Column(1).CellType = CellTypeEnum.HyperLink
             g.Cell(1, 1).Text = "link"
             g.Cell(1, 2).Text = "plain"
@@ -189,10 +188,8 @@ Public Class PublicSurfaceTests
     <Fact>
     Public Sub ArrowKeysMoveTheActiveCell()
         Using form As New System.Windows.Forms.Form
-            Dim g As New ClickedGrid With {.Dock = System.Windows.Forms.DockStyle.Fill}
-            form.Controls.Add(g)
-            form.Show()
-            g.AutoRedraw = True
+            Dim g As New ClickedGrid
+            ShowGrid(form, 4, 4, g)
             g.Column(1).CellType = CellTypeEnum.CheckBox
             g.ClickCell(1, 1)
             g.Press(System.Windows.Forms.Keys.Down)
@@ -205,10 +202,8 @@ Public Class PublicSurfaceTests
     <Fact>
     Public Sub ClickOnCheckBoxCellTogglesIt()
         Using form As New System.Windows.Forms.Form
-            Dim g As New ClickedGrid With {.Dock = System.Windows.Forms.DockStyle.Fill}
-            form.Controls.Add(g)
-            form.Show()
-            g.AutoRedraw = True
+            Dim g As New ClickedGrid
+            ShowGrid(form, 4, 4, g)
             g.Column(1).CellType = CellTypeEnum.CheckBox
             g.ClickCell(1, 1)
             Dim checkedText As String = g.Cell(1, 1).Text
