@@ -7,7 +7,8 @@ Friend Module StringTable
     ' The layout XML is written (Grid.12) and read (Grid.17) through separate entries that hold the same
     ' names and values. Each pair joins an offset to the writer's offset for the same element, attribute
     ' or value (entries of equal length): the reader's offsets first, then the writer's repeats of one
-    ' element name across the cases of a Select.
+    ' element name across the cases of a Select; last, the field separator of the paste's writing pass
+    ' joins the one its counting pass and the copy use.
     Private ReadOnly Joins As Integer() = {
         39564, 28226, 39618, 28412, 39650, 28444, 39674, 28468, 39698, 28556, 39746, 28492, 39774, 28520, 39810, 28604,
         39842, 28636, 39880, 28674, 39908, 28702, 39934, 28728, 39968, 28762, 40012, 28806, 40058, 28852, 40094, 28888,
@@ -64,7 +65,8 @@ Friend Module StringTable
         35738, 35688, 35786, 35760, 35814, 35760, 35860, 35838, 35884, 35838, 35932, 35904, 35962, 35904, 36024, 35988,
         36062, 35988, 36136, 36096, 36178, 36096, 36506, 36478, 36536, 36478, 36564, 36478, 36590, 36478, 36616, 36478,
         37246, 37196, 37298, 37196, 37350, 37196, 37744, 37688, 37778, 37688, 37810, 37688, 37870, 37688, 37908, 37688,
-        38474, 38434}
+        38474, 38434,
+        27746, 27740}
 
     Public Function GetString(ByVal offset As Integer) As String
         Dim i As Integer = Array.IndexOf(Joins, offset)

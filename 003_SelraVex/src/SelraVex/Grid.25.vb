@@ -242,6 +242,21 @@ Partial Public Class Grid
 		GetPaintSurface().Refresh()
 	End Sub
 
+	' The box ShowTooltip and ShowSizeTooltip size and show draws their text, in the font they
+	' measured it with, wrapped at the width they gave the box.
+	Private Sub PaintSurface_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles PaintSurface.Paint
+		Dim hdc As IntPtr = e.Graphics.GetHdc()
+		Dim spp As NativeMethods.Rect
+		Dim hfont As Integer = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
+		Dim oldfont As Integer = NativeMethods.SelectObject(hdc.ToInt32(), hfont)
+		NativeMethods.SetBkMode(hdc.ToInt32(), 1)                                                   'TRANSPARENT
+		NativeMethods.SetRect(spp, 3, 3, GetPaintSurface().Width - 3, GetPaintSurface().Height - 3)
+		Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), _tooltipText, -1, spp, 2064)           'DT_NOPREFIX Or DT_WORDBREAK
+		NativeMethods.SelectObject(hdc.ToInt32(), oldfont)
+		NativeMethods.DeleteObject(hfont)
+		e.Graphics.ReleaseHdc(hdc)
+	End Sub
+
 	'--------------------------------------------- SORTING ----------------------------------------
 
 	Private Sub SortColumn(ByVal col As Integer)

@@ -383,13 +383,45 @@ Partial Public Class Grid
         RefreshLayout()
     End Sub
 
-    ' A click on a body cell makes it the current cell, after the grid's MouseDown has been raised.
+    ' The cell a drag or Shift+click selects from, the cell the pointer was last over, and where
+    ' the pointer would stand for a size of 0 while a column or row is resized.
+    Private _anchorRow, _anchorCol, _hoverRow, _hoverCol, _resizeOrigin As Integer
+
+    ''' <summary>
+    ''' A left press on a header border starts the engine's resize tracking, as AllowUserResizing
+    ''' allows; a left press on a column's header cell sorts it (SortColumn checks AllowUserSort); a
+    ''' press on a body cell makes it the current cell and a left one starts selecting from it, or
+    ''' with Shift selects from the active cell to it.
+    ''' </summary>
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
         MyBase.OnMouseDown(e)
         RaiseEvent MouseDown(Me, e)
+        HideTooltip()
         Dim hit As Cell = HitTest(e.X, e.Y)
+        Dim isColumn As Boolean
+        Dim border As Integer = ResizeBorderAt(e.X, e.Y, isColumn)
+        If e.Button = MouseButtons.Left AndAlso border >= 0 Then
+            If isColumn Then
+                ColumnSplitIndex = border : _clickedRange = ClickedRangeEnum.ResizeColumn : _resizeOrigin = e.X - GetColumnWidth(border)
+                BeginColumnResize()
+            Else
+                RowSplitIndex = border : _clickedRange = ClickedRangeEnum.ResizeRow : _resizeOrigin = e.Y - GetRowHeight(border)
+                BeginRowResize()
+            End If
+            Return
+        End If
+        If e.Button = MouseButtons.Left AndAlso hit IsNot Nothing AndAlso hit.Row < FixedRows AndAlso hit.Col >= FixedCols Then SortColumn(hit.Col)
         If hit IsNot Nothing AndAlso hit.Row >= FixedRows AndAlso hit.Col >= FixedCols Then
-            TryMoveCell(hit.Row, hit.Col, True)
+            _hoverRow = hit.Row : _hoverCol = hit.Col
+            If e.Button = MouseButtons.Left AndAlso (ModifierKeys And Keys.Shift) <> 0 Then
+                _anchorRow = _currentCell.Row : _anchorCol = _currentCell.Column
+                _layout.IsSelecting = True
+                MoveCell(_anchorRow, _anchorCol, hit.Row, hit.Col, _anchorRow, _anchorCol)
+                _layout.IsSelecting = False
+                Return
+            End If
+            _layout.IsSelecting = TryMoveCell(hit.Row, hit.Col, True) AndAlso e.Button = MouseButtons.Left
+            _anchorRow = _currentCell.Row : _anchorCol = _currentCell.Column
             ' A click on a check box cell toggles it as Space does, through the same checks.
             Dim kind As Integer = hit.CellType
             If kind = 6 Then kind = _columnInfos(hit.Col).Kind2
@@ -405,6 +437,105 @@ Partial Public Class Grid
             Catch ex As System.ComponentModel.Win32Exception
             End Try
         End If
+    End Sub
+
+    ''' <summary>
+    ''' While resizing, the line follows the pointer; while selecting, the selection reaches to the
+    ''' cell under it; else a cell's comment shows while the pointer is over the cell, and the
+    ''' pointer turns into a splitter over a border that can be dragged.
+    ''' </summary>
+    Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
+        MyBase.OnMouseMove(e)
+        RaiseEvent MouseMove(Me, e)
+        Dim row, col As Integer
+        Dim isColumn As Boolean
+        If _clickedRange = ClickedRangeEnum.ResizeColumn OrElse _clickedRange = ClickedRangeEnum.ResizeRow Then
+            TrackResize(If(_clickedRange = ClickedRangeEnum.ResizeColumn, e.X, e.Y) - _resizeOrigin)
+            Return
+        End If
+        Cursor = If(ResizeBorderAt(e.X, e.Y, isColumn) < 0, Cursors.Default, If(isColumn, Cursors.VSplit, Cursors.HSplit))
+        PointToCell(e.X, e.Y, row, col)
+        If row = _hoverRow AndAlso col = _hoverCol Then Return
+        _hoverRow = row : _hoverCol = col
+        If _layout.IsSelecting AndAlso e.Button = MouseButtons.Left Then
+            If row >= _layout.MinColumn AndAlso col >= _layout.MinRow Then MoveCell(_anchorRow, _anchorCol, row, col, _anchorRow, _anchorCol)
+            Return
+        End If
+        HideTooltip()
+        If row >= 0 AndAlso col >= 0 AndAlso e.Button = MouseButtons.None AndAlso ReadCell(row, col).Comment <> "" Then ShowTooltip(ReadCell(row, col).Comment, e.X, e.Y)
+    End Sub
+
+    ''' <summary>Ends a selection, or a resize, which gives the column or row its new size.</summary>
+    Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
+        MyBase.OnMouseUp(e)
+        RaiseEvent MouseUp(Me, e)
+        _layout.IsSelecting = False
+        If _clickedRange = ClickedRangeEnum.ResizeColumn Then
+            _columnInfos(ColumnSplitIndex).CellWidth = TrackResize(e.X - _resizeOrigin)
+            RaiseEvent ColWidthChange(Me, New ColWidthChangeEventArgs(ColumnSplitIndex, ColumnSplitIndex))
+        ElseIf _clickedRange = ClickedRangeEnum.ResizeRow Then
+            _rowInfos(RowSplitIndex).RowHeight = CShort(TrackResize(e.Y - _resizeOrigin))
+            RaiseEvent RowHeightChange(Me, New RowHeightChangeEventArgs(RowSplitIndex, RowSplitIndex))
+        Else
+            Return
+        End If
+        If ColumnSplitIndex >= _layout.MinRow OrElse RowSplitIndex >= _layout.MinColumn Then NativeInterop.NativeMethods.DrawFocusRect(HostHandle, ClipBounds)
+        SetTrackingMode(False)
+        GetPaintSurface().Visible = False
+        ColumnSplitIndex = -1 : RowSplitIndex = -1 : _clickedRange = ClickedRangeEnum.None
+        RefreshLayout()
+    End Sub
+
+    Protected Overrides Sub OnMouseLeave(ByVal e As EventArgs)
+        MyBase.OnMouseLeave(e)
+        HideTooltip()
+        _hoverRow = -1
+    End Sub
+
+    ''' <summary>
+    ''' The column whose right border is within 2 pixels of the point in the header rows, or the row
+    ''' whose bottom border is in the header columns, as AllowUserResizing allows; -1 for none.
+    ''' </summary>
+    Private Function ResizeBorderAt(ByVal x As Integer, ByVal y As Integer, ByRef isColumn As Boolean) As Integer
+        Dim row, col As Integer
+        PointToCell(x, y, row, col)
+        isColumn = row >= 0 AndAlso row < _layout.MinColumn
+        If isColumn AndAlso (_layout.ColumnResizeMode And ResizeEnum.Columns) <> 0 Then
+            For Each p As Point In VisibleColumns()
+                If GetColumnWidth(p.X) > 0 AndAlso Math.Abs(x - p.Y - GetColumnWidth(p.X)) <= 2 Then Return p.X
+            Next
+        ElseIf Not isColumn AndAlso col >= 0 AndAlso col < _layout.MinRow AndAlso (_layout.ColumnResizeMode And ResizeEnum.Rows) <> 0 Then
+            For Each p As Point In VisibleRows()
+                If GetRowHeight(p.X) > 0 AndAlso Math.Abs(y - p.Y - GetRowHeight(p.X)) <= 2 Then Return p.X
+            Next
+        End If
+        Return -1
+    End Function
+
+    ''' <summary>
+    ''' Moves the line BeginColumnResize or BeginRowResize drew to the size given, kept within the
+    ''' room they measured, and shows the size; returns the size.
+    ''' </summary>
+    Private Function TrackResize(ByVal size As Integer) As Integer
+        Dim drawn As Boolean = ColumnSplitIndex >= _layout.MinRow OrElse RowSplitIndex >= _layout.MinColumn
+        size = Math.Max(0, Math.Min(size, SplitterPosition))
+        If drawn Then NativeInterop.NativeMethods.DrawFocusRect(HostHandle, ClipBounds)
+        If _clickedRange = ClickedRangeEnum.ResizeColumn Then
+            ClipBounds.Right = ClipBounds.Left + 1 + size
+            ShowSizeTooltip(size, False, Cursor.Position.X, Cursor.Position.Y - 30)
+        Else
+            ClipBounds.Bottom = ClipBounds.Top + 1 + size
+            ShowSizeTooltip(size, True, Cursor.Position.X, Cursor.Position.Y - 30)
+        End If
+        If drawn Then NativeInterop.NativeMethods.DrawFocusRect(HostHandle, ClipBounds) : ShowBuffer()
+        Return size
+    End Function
+
+    ''' <summary>Hides the comment ShowTooltip shows.</summary>
+    Private Sub HideTooltip()
+        If Not _tooltipVisible Then Return
+        _tooltipVisible = False
+        GetPaintSurface().Visible = False
     End Sub
 
     Protected Overrides Sub OnClick(ByVal e As EventArgs)

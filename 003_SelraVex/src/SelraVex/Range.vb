@@ -145,7 +145,7 @@ Namespace SelraVex
             _grid.MoveCell(_row1, _col1, _row2, _col2, _row1, _col1)
         End Sub
 
-        ''' <summary>Puts the texts on the clipboard, a tab between cells and a line break between rows.</summary>
+        ''' <summary>Puts the texts on the clipboard, joined by the cell and row separators that the grid's paste splits them on.</summary>
         Public Sub CopyData()
             Dim lines As New List(Of String)
             For r As Integer = _row1 To _row2
@@ -153,9 +153,9 @@ Namespace SelraVex
                 For c As Integer = _col1 To _col2
                     fields.Add(_grid.ReadCell(r, c).Formula)
                 Next
-                lines.Add(String.Join(vbTab, fields))
+                lines.Add(String.Join(StringTable.GetString(27740), fields))
             Next
-            Clipboard.SetDataObject(String.Join(vbCrLf, lines), True)
+            Clipboard.SetDataObject(String.Join(StringTable.GetString(27732), lines), True)
         End Sub
 
         Public Sub CutData()
