@@ -125,7 +125,11 @@ namespace CSDemo.Tests
             Grid g = GridOf(f);
             int rows = g.Rows;
             g.Cell(1, 1).Text = "a";
-            g.Range(1, 1, 2, 2).SelectCells();
+            // The rows are selected by dragging over them, as a user does.
+            Press(g, 1, 1, MouseButtons.Left);
+            Point end = CellPoint(g, 2, 2);
+            Raise(g, "OnMouseMove", new MouseEventArgs(MouseButtons.Left, 0, end.X, end.Y, 0));
+            Raise(g, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, end.X, end.Y, 0));
             Call(f, "mnuInsertRow_Click");
             Assert.Equal(rows + 2, g.Rows);
             Assert.Equal("a", g.Cell(3, 1).Text);
@@ -199,6 +203,21 @@ namespace CSDemo.Tests
             float amount = 100 * g.Cell(2, 4).SingleValue;
             Assert.Equal(amount, g.Cell(2, 5).SingleValue);
             Assert.Equal(total - old + amount, g.Cell(g.Rows - 1, 5).SingleValue);
+            Close(f);
+        }
+
+        [Fact]
+        public void Demo07_ClickOnThePriceHeaderSortsTheRowsAboveTheTotal()
+        {
+            frmDemo7 f = Open<frmDemo7>();
+            Grid g = GridOf(f);
+            int last = g.Rows - 1;
+            Press(g, 1, 3, MouseButtons.Left);
+            var rows = Enumerable.Range(g.FixedRows, last - g.FixedRows);
+            var prices = rows.Select(r => g.Cell(r, 3).SingleValue).ToArray();
+            Assert.Equal(prices.OrderBy(p => p), prices);
+            Assert.All(rows, r => Assert.Equal(g.Cell(r, 3).SingleValue * g.Cell(r, 4).SingleValue, g.Cell(r, 5).SingleValue));
+            Assert.Equal("合计：", g.Cell(last, 3).Text);
             Close(f);
         }
 

@@ -44,6 +44,19 @@ Public Class DemoTests
         End Using
     End Sub
 
+    <Fact> Sub Demo02_TypeMenu_ActsOnTheCellsDraggedOver()
+        Using f = Open(Of frmDemo2)()
+            Dim g = Grid1(f), p As New Point(2 * g.Column(0).Width + g.Column(1).Width \ 2, 5 * g.DefaultRowHeight \ 2)
+            ClickCell(g, 1, 1)
+            Input(g, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, p.X, p.Y, 0))
+            Input(g, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
+            Click(f, "mnuType_CheckBox")
+            Assert.Equal(CellTypeEnum.CheckBox, g.Cell(2, 2).CellType)
+            Assert.NotEqual(CellTypeEnum.CheckBox, g.Cell(3, 3).CellType)
+            Click(f, "mnuQuit")
+        End Using
+    End Sub
+
     <Fact> Sub Demo03_ClickGroupPicture_CollapsesGroup()
         Using f = Open(Of frmDemo3)()
             Dim g = Grid1(f)
@@ -91,6 +104,18 @@ Public Class DemoTests
             g.Cell(2, 4).Text = "3"
             Assert.Equal("30", g.Cell(2, 5).Text)
             Assert.Equal(Enumerable.Range(2, last - 2).Sum(Function(r) g.Cell(r, 5).SingleValue), g.Cell(last, 5).SingleValue)
+            Click(f, "mnuQuit")
+        End Using
+    End Sub
+
+    <Fact> Sub Demo07_ClickNameHeader_SortsRowsAboveTotals()
+        Using f = Open(Of frmDemo7)()
+            Dim g = Grid1(f), last = g.Rows - 1, p As New Point(g.Column(0).Width + g.Column(1).Width \ 2, g.DefaultRowHeight \ 2)
+            Input(g, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
+            Input(g, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
+            Dim names = Enumerable.Range(2, last - 2).Select(Function(r) g.Cell(r, 1).Text).ToArray()
+            Assert.Equal(names.OrderBy(Function(n) n, StringComparer.OrdinalIgnoreCase), names)
+            Assert.Equal("合计：", g.Cell(last, 3).Text)
             Click(f, "mnuQuit")
         End Using
     End Sub
