@@ -170,12 +170,18 @@ namespace CSDemo.Tests
         }
 
         [Fact]
-        public void Demo05_ChartsSitUnderTheTable()
+        public void Demo05_AFigureTypedIntoTheTableReachesTheCharts()
         {
             frmDemo5 f = Open<frmDemo5>();
             Grid g = GridOf(f);
-            g.Cell(3, 2).Text = "123";
-            Assert.Equal(SelraVex.Chart.ChartTypeEnum.Line, g.Chart(6, 1).ChartType);
+            Press(g, 3, 2, MouseButtons.Left);
+            TextBox editor = g.Controls.Cast<Control>().Where(c => c.Visible).SelectMany(c => c.Controls.OfType<TextBox>()).First();
+            foreach (char c in "123") editor.GetType().GetMethod("WndProc", Any).Invoke(editor, new object[] { Message.Create(editor.Handle, 0x102, (IntPtr)c, IntPtr.Zero) });
+            Raise(editor, "OnKeyDown", new KeyEventArgs(Keys.Enter));
+            Application.DoEvents();
+            // The charts on screen redraw from rows 2-4, columns 1-7: the edited cell (3, 2) is their item (1, 1).
+            foreach (int row in new[] { 6, 17 })
+                Assert.Equal("123", ((string[,])Field(g.Chart(row, 1), "_data"))?[1, 1]);
             Close(f);
         }
 

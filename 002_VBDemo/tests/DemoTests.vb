@@ -65,12 +65,20 @@ Public Class DemoTests
         End Using
     End Sub
 
-    <Fact> Sub Demo05_EditedFigure_RedrawsCharts()
+    <Fact> Sub Demo05_TypedFigure_ReachesTheCharts()
         Using f = Open(Of frmDemo5)()
-            Dim g = Grid1(f), painted = 0
-            AddHandler g.Paint, Sub() painted += 1
-            g.Cell(3, 2).Text = "99"
-            Assert.True(painted > 0)
+            Dim g = Grid1(f)
+            ClickCell(g, 3, 2)
+            Dim editor = g.Controls.Cast(Of Control).Where(Function(c) c.Visible).SelectMany(Function(c) c.Controls.OfType(Of TextBox)).First()
+            For Each c In "123"
+                editor.GetType().GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(editor, {Message.Create(editor.Handle, &H102, New IntPtr(AscW(c)), IntPtr.Zero)})
+            Next
+            Input(editor, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+            ' The charts on screen redraw from rows 2-4, columns 1-7: the edited cell (3, 2) is their item (1, 1).
+            For Each row In {6, 17}
+                Dim data As String(,) = Member(g.Chart(row, 1), "_data")
+                Assert.Equal("123", data(1, 1))
+            Next
             Click(f, "mnuQuit")
         End Using
     End Sub

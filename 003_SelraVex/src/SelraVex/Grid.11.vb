@@ -246,10 +246,10 @@ Partial Public Class Grid
       l(4) = CShort(1 + UBound(TagBytes))
     End If
 
-    ' A cell with no style, font, text, comment, tag or barcode type, with flag &H80 clear and low nibble 6,
-    ' needs no block. The block is freed and the method returns before DisplayText or HasValue are
-    ' set.
-    If (l(0) = 0 AndAlso l(1) = 0 AndAlso l(2) = 0 AndAlso l(3) = 0 AndAlso l(4) = 0 AndAlso pGrid.BarcodeType = 0 AndAlso (pGrid.Flags And &H80) = 0 AndAlso (pGrid.Flags And &HF) = 6) Then
+    ' A cell with no style, font, text, comment, tag, barcode type or chart, with flag &H80 clear and
+    ' low nibble 6, needs no block. The block is freed and the method returns before DisplayText or
+    ' HasValue are set.
+    If (l(0) = 0 AndAlso l(1) = 0 AndAlso l(2) = 0 AndAlso l(3) = 0 AndAlso l(4) = 0 AndAlso pGrid.BarcodeType = 0 AndAlso (pGrid.Flags And &HA0) = 0 AndAlso (pGrid.Flags And &HF) = 6) Then
       If _cellHandles(pGrid.Column, pGrid.Row).ToInt64() > 0 Then
         _cellHandles(pGrid.Column, pGrid.Row) = MessageTable.FreeBlock(_cellHandle, _cellHandles(pGrid.Column, pGrid.Row))
         Exit Sub
