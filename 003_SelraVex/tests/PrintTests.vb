@@ -59,4 +59,90 @@ Public Class PrintTests
         File.Delete(path)
     End Sub
 
+    ' Logs each FillRect as "dc colour left top right bottom", then hands it to the stand-in.
+    Private Const TraceSource As String = "#define _GNU_SOURCE" & vbLf & "#include <dlfcn.h>" & vbLf & "#include <stdio.h>" & vbLf & "#include <stdlib.h>" & vbLf &
+        "static int brush, color;" & vbLf &
+        "int CreateSolidBrush(int c) { int (*f)(int) = dlsym(RTLD_NEXT, ""CreateSolidBrush""); color = c; return brush = f(c); }" & vbLf &
+        "int FillRect(int dc, int *r, int b) { int (*f)(int, int *, int) = dlsym(RTLD_NEXT, ""FillRect""); FILE *o = fopen(getenv(""WIN32_TRACE""), ""a"");" & vbLf &
+        "  fprintf(o, ""%d %d %d %d %d %d\n"", dc, b == brush ? color : -1, r[0], r[1], r[2], r[3]); fclose(o); return f(dc, r, b); }" & vbLf
+
+    ''' <summary>
+    ''' Runs the test of that name in a child process whose libwin32.so is a wrapper over the stand-in
+    ''' that logs each fill (a process loads the stand-in once); returns the log.
+    ''' </summary>
+    Private Shared Function FillsDrawnBy(ByVal test As String) As String()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
+        For Each item As String In Directory.GetFiles(Path.GetDirectoryName(GetType(PrintTests).Assembly.Location))
+            File.Copy(item, Path.Combine(folder, Path.GetFileName(item)))
+        Next
+        File.Move(Path.Combine(folder, "libwin32.so"), Path.Combine(folder, "libwin32real.so"))
+        File.WriteAllText(Path.Combine(folder, "trace.c"), TraceSource)
+        Dim run = Sub(program As String, arguments As String)
+                      Dim start As New Diagnostics.ProcessStartInfo(program, arguments) With {.WorkingDirectory = folder, .UseShellExecute = False, .RedirectStandardOutput = True}
+                      start.EnvironmentVariables("WIN32_TRACE") = Path.Combine(folder, "fills.txt")
+                      Diagnostics.Process.Start(start).StandardOutput.ReadToEnd()
+                  End Sub
+        run("gcc", "-shared -fPIC -o libwin32.so trace.c -Wl,--no-as-needed,-rpath,$ORIGIN libwin32real.so -ldl")
+        run("mono", """" & Reflection.Assembly.GetEntryAssembly().Location & """ SelraVex.Tests.dll -noshadow -noappdomain -method " & GetType(PrintTests).FullName & "." & test)
+        FillsDrawnBy = File.ReadAllLines(Path.Combine(folder, "fills.txt"))
+        Directory.Delete(folder, True)
+    End Function
+
+    ''' <summary>The black bars of each barcode in the log, top to bottom, as "bar,gap,bar,...,bar" widths.</summary>
+    Private Shared Function Bars(ByVal lines As IEnumerable(Of String)) As String()
+        Dim rows As New SortedDictionary(Of Integer, SortedDictionary(Of Integer, Integer))
+        For Each line As String In lines
+            Dim f As Integer() = Array.ConvertAll(line.Split(" "c), AddressOf Integer.Parse)
+            If f(1) <> 0 Then Continue For
+            If Not rows.ContainsKey(f(3)) Then rows(f(3)) = New SortedDictionary(Of Integer, Integer)
+            rows(f(3))(f(2)) = f(4)
+        Next
+        Dim result As New List(Of String)
+        For Each row As SortedDictionary(Of Integer, Integer) In rows.Values
+            Dim widths As New List(Of Integer), edge As Integer = row.Keys.First()
+            For Each bar As KeyValuePair(Of Integer, Integer) In row
+                If bar.Key > edge Then widths.Add(bar.Key - edge)
+                widths.Add(bar.Value - bar.Key)
+                edge = bar.Value
+            Next
+            result.Add(String.Join(",", widths))
+        Next
+        Return result.ToArray()
+    End Function
+
+    ' Demo 12's seven barcodes, one a row: the printed page draws each with the symbology the grid draws.
+    <Fact>
+    Public Sub PrintedPageDrawsEachBarcodeAsTheGridDoes()
+        Dim log As String = Environment.GetEnvironmentVariable("WIN32_TRACE")
+        If log Is Nothing Then
+            Dim fills As String() = FillsDrawnBy(NameOf(PrintedPageDrawsEachBarcodeAsTheGridDoes))
+            Dim page As Integer = Array.IndexOf(fills, "page"), onGrid As Integer = Array.IndexOf(fills, "grid")
+            Dim onScreen As String() = Bars(fills.Skip(onGrid + 1).Take(page - onGrid - 1))
+            Assert.Equal(7, onScreen.Length)
+            Assert.Equal(onScreen, Bars(fills.Skip(page + 1)))
+            Return
+        End If
+        Using form As New System.Windows.Forms.Form With {.Width = 800, .Height = 600}
+            Dim grid As New SelraVex.Grid With {.Dock = System.Windows.Forms.DockStyle.Fill, .Rows = 8, .Cols = 3, .DefaultRowHeight = 50}
+            form.Controls.Add(grid)
+            grid.Column(2).Width = 300
+            Dim values As String() = {"1234567890128", "202201010888", "123-456-7890", "FLEX-20220101", "20220101001010020001", "0199310095000358\F3008", "20220101001010020001"}
+            Dim types As BarcodeTypeEnum() = {BarcodeTypeEnum.EAN13, BarcodeTypeEnum.CODE39, BarcodeTypeEnum.CODE128A, BarcodeTypeEnum.CODE128B, BarcodeTypeEnum.CODE128C, BarcodeTypeEnum.EAN128, BarcodeTypeEnum.Interleaved2of5}
+            For r As Integer = 1 To 7
+                grid.Cell(r, 2).Text = values(r - 1)
+                grid.Cell(r, 2).CellType = CellTypeEnum.BarCode
+                grid.Cell(r, 2).BarcodeType = types(r - 1)
+            Next
+            form.Show()
+            System.Windows.Forms.Application.DoEvents()
+            File.AppendAllText(log, "grid" & vbLf)
+            grid.Refresh()
+            File.AppendAllText(log, "page" & vbLf)
+            Using preview As New SelraVex.frmPrintPreview(grid)
+                preview.PrintPreview(1, True)
+            End Using
+        End Using
+    End Sub
+
 End Class

@@ -11,10 +11,5 @@ Namespace SelraVex
     EAN128 = 5
     EAN13 = 6
     Interleaved2of5 = 7
-    Extended39 = 8
-    CODE93 = 9
-    EAN8 = 10
-    UPCA = 11
-    Codabar = 12
   End Enum
 End Namespace

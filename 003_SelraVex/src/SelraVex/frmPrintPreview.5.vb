@@ -482,22 +482,28 @@ Partial Public Class frmPrintPreview
                     lForeColor = ToPrintColor(_grid.Cell(tRow, tCol).ForeColor, ColorMode.ForeColor)
 
                     Select Case iCellBarcodeType
-                        Case BarcodeTypeEnum.CODE39, BarcodeTypeEnum.Extended39
+                        Case BarcodeTypeEnum.DefaultType, BarcodeTypeEnum.CODE39
                             ' Every barcode is drawn inside an inset of 2 scaled units on each
                             ' side, so the width and height are reduced by 4 scaled units.
                             bCheckRet = BarcodeRenderer.DrawCode39(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
-                        Case BarcodeTypeEnum.CODE93
+                        Case BarcodeTypeEnum.CODE128A
                             bCheckRet = BarcodeRenderer.DrawCode128(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 1, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
                         Case BarcodeTypeEnum.CODE128B
                             bCheckRet = BarcodeRenderer.DrawCode128(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 2, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
-                        Case BarcodeTypeEnum.EAN13
+                        Case BarcodeTypeEnum.CODE128C
                             bCheckRet = BarcodeRenderer.DrawCode128(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 3, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
-                        Case BarcodeTypeEnum.EAN8
+                        Case BarcodeTypeEnum.EAN128
                             bCheckRet = BarcodeRenderer.DrawCode128(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), 4, strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
+
+                        Case BarcodeTypeEnum.EAN13
+                            bCheckRet = BarcodeRenderer.DrawEan13(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
+
+                        Case BarcodeTypeEnum.Interleaved2of5
+                            bCheckRet = BarcodeRenderer.DrawInterleaved2of5(lDC, CInt(tCellRect.Left + 2.0F * Me._scaleX), CInt(tCellRect.Top + 2.0F * Me._scaleY), CInt(tCellRect.Right - tCellRect.Left - 4.0F * Me._scaleX), CInt(tCellRect.Bottom - tCellRect.Top - 4.0F * Me._scaleY), strTempValue, _grid.DisplayBarcodeText, _grid.StretchBarcode, lForeColor, lBarcodeAlign, Me._scaleX, Me._scaleY)
 
                     End Select
 
