@@ -59,6 +59,25 @@ Public Class PrintTests
         File.Delete(path)
     End Sub
 
+    <Fact>
+    Public Sub PageSetupFromThePreviewRecountsThePageBox()
+        Using preview As New SelraVex.frmPrintPreview(NewGrid())
+            preview.PrintPreview(1, True)
+            preview.Show()
+            ' The dialog is modal: the user halves the zoom and presses OK. Columns 1-5 by rows 1-13 | 14-25.
+            Using user As New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
+                AddHandler user.Tick, Sub()
+                                          For Each dialog As SelraVex.frmPageSetup In System.Windows.Forms.Application.OpenForms.OfType(Of SelraVex.frmPageSetup).ToArray()
+                                              CType(GetType(SelraVex.frmPageSetup).GetField("_numbers", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(dialog), System.Windows.Forms.NumericUpDown())(0).Value = 50
+                                              dialog.AcceptButton.PerformClick()
+                                          Next
+                                      End Sub
+                GetType(System.Windows.Forms.Control).GetMethod("OnMouseUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(preview.PageSetupButton, {New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, 1, 1, 0)})
+            End Using
+            Assert.Equal("1" & StringTable.GetString(8048) & "2", preview.PageTextBox.Text)
+        End Using
+    End Sub
+
     ' Logs each FillRect as "dc colour left top right bottom", then hands it to the stand-in.
     Private Const TraceSource As String = "#define _GNU_SOURCE" & vbLf & "#include <dlfcn.h>" & vbLf & "#include <stdio.h>" & vbLf & "#include <stdlib.h>" & vbLf &
         "static int brush, color;" & vbLf &

@@ -428,6 +428,7 @@ Partial Public Class frmPrintPreview
             ' the current one again.
             DisposePages()
             Initialize()
+            UpdatePageInfo()
             PrintPreview(_zoom, True)
         End If
     End Sub
