@@ -33,6 +33,22 @@ Public Class FileExportTests
     End Sub
 
     <Fact>
+    Public Sub OpenRefusesAFileOfAnotherKindAndKeepsTheSheet()
+        Dim other As String = Path.GetTempFileName()
+        File.WriteAllText(other, "a,b" & vbCrLf & "c,d" & vbCrLf)
+        Using g As Grid = SmallSheet(), answer As New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
+            ' The grid says so in a message box, which the user closes.
+            AddHandler answer.Tick, Sub()
+                                        For Each box As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).Where(Function(f) f.Modal).ToArray()
+                                            box.Close()
+                                        Next
+                                    End Sub
+            Assert.False(g.OpenFile(other))
+            Assert.Equal("a,b", g.Cell(1, 1).Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ExportedXmlLoadsBack()
         Dim first As String = Path.GetTempFileName(), second As String = Path.GetTempFileName()
         Using g As Grid = SmallSheet()

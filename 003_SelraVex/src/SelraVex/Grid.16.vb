@@ -70,6 +70,8 @@ Partial Public Class Grid
             Return False
         End If
 
+        ' The file is one of the grid's own: the sheet is emptied before it is read in.
+        NewFile()
         FileGet(FileDescriptor, _layout)
 
         If VersionNum >= GW2_2 Then

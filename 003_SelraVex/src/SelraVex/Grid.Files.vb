@@ -38,7 +38,6 @@ Partial Public Class Grid
     Public Function OpenFile(ByVal path As String) As Boolean
         path = AskFileName(path, False, 82, "flx")
         If Len(path) = 0 Then Return False
-        NewFile()
         OpenFile = LoadFromFile(path)
         RefreshLayout()
     End Function
