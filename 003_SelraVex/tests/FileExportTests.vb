@@ -80,17 +80,24 @@ Public Class FileExportTests
     End Sub
 
     <Fact>
-    Public Sub ExcelFileIsACompoundFileWithAWorkbookStream()
+    Public Sub ExcelFileHoldsTheCellsInTheWorkbookStreamOfACompoundFile()
         Dim xls As String = Path.ChangeExtension(Path.GetTempFileName(), ".xls")
         Using g As Grid = SmallSheet()
             Assert.True(g.ExportToExcel(xls, False, False))
         End Using
-        Using root As OpenMcdf.RootStorage = OpenMcdf.RootStorage.OpenRead(xls)
-            Using book As Stream = root.OpenStream("Workbook")
-                ' The stream starts with a BIFF8 BOF record.
-                Assert.Equal(&H809, book.ReadByte() Or (book.ReadByte() << 8))
-            End Using
+        ' The BIFF8 NUMBER and LABEL (UTF-16, shown quoted) records as "row,col:value", from sheet cell (0, 0).
+        Dim cells As New List(Of String)
+        Using root As OpenMcdf.RootStorage = OpenMcdf.RootStorage.OpenRead(xls), book As New BinaryReader(root.OpenStream("Workbook"))
+            Assert.Equal(&H809, CInt(book.ReadUInt16()))
+            book.BaseStream.Position = 0
+            Do While book.BaseStream.Position < book.BaseStream.Length
+                Dim id As Integer = book.ReadUInt16()
+                Dim data As Byte() = book.ReadBytes(book.ReadUInt16())
+                If id = &H203 OrElse id = &H204 Then cells.Add(BitConverter.ToUInt16(data, 0) & "," & BitConverter.ToUInt16(data, 2) & ":" &
+                    If(id = &H203, CStr(BitConverter.ToDouble(data, 6)), "'" & Encoding.Unicode.GetString(data, 9, BitConverter.ToUInt16(data, 6) * 2) & "'"))
+            Loop
         End Using
+        Assert.Equal({"0,0:'a,b'", "0,1:42", "1,0:'say ""<hi>""'"}, cells)
     End Sub
 
 End Class
