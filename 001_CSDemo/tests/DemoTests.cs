@@ -267,12 +267,23 @@ namespace CSDemo.Tests
         }
 
         [Fact]
-        public void Demo12_ShowTextTogglesTheBarcodeText()
+        public void Demo12_EachRowEncodesItsValueAndTheMenusSwitchTextAndStretch()
         {
             frmDemo12 f = Open<frmDemo12>();
             Grid g = GridOf(f);
+            Type module = typeof(Grid).Assembly.GetType("BarcodeRendering.BarcodeRenderer");
+            Func<string, object[], string> encode = (name, args) => (string)module.GetMethod(name, BindingFlags.Static | BindingFlags.NonPublic).Invoke(null, args);
+            // The modules each barcode takes: Code 39 gives dark and light modules; Code 128 (types 2-5 are
+            // sets 1-4, the last EAN-128) and Interleaved 2 of 5 give bar and space widths.
+            var modules = new List<int> { encode("Code39Pattern", new object[] { g.Cell(2, 2).Text }).Length };
+            for (int row = 3; row <= 6; row++)
+                modules.Add(encode("Code128Pattern", new object[] { (int)g.Cell(row, 2).BarcodeType - 1, g.Cell(row, 2).Text }).Sum(c => c - '0'));
+            modules.Add(encode("Interleaved2of5Pattern", new object[] { g.Cell(7, 2).Text }).Sum(c => c - '0'));
+            Assert.Equal(new[] { 182, 167, 178, 145, 167, 189 }, modules);
             Call(f, "mnuDisplayBarcodeText_Click");
+            Call(f, "mnuStretchBarcode_Click");
             Assert.False(g.DisplayBarcodeText);
+            Assert.True(g.StretchBarcode);
             Close(f);
         }
 

@@ -143,10 +143,23 @@ Public Class DemoTests
         End Using
     End Sub
 
-    <Fact> Sub Demo12_ShowText_TogglesBarcodeText()
+    <Fact> Sub Demo12_RowsEncodeTheirValues_MenusSwitchTextAndStretch()
         Using f = Open(Of frmDemo12)()
+            Dim g = Grid1(f), barcodes = GetType(Grid).Assembly.GetType("BarcodeRendering.BarcodeRenderer")
+            Dim encode = Function(name As String, args As Object()) CStr(barcodes.GetMethod(name, BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, args))
+            Dim widths = Function(pattern As String) pattern.Sum(Function(c) AscW(c) - 48)
+            ' The modules each barcode takes: Code 39 gives dark and light modules; Code 128 (types 2-5 are
+            ' sets 1-4, the last EAN-128) and Interleaved 2 of 5 give bar and space widths.
+            Dim modules As New List(Of Integer) From {encode("Code39Pattern", {g.Cell(2, 2).Text}).Length}
+            For row = 3 To 6
+                modules.Add(widths(encode("Code128Pattern", {CInt(g.Cell(row, 2).BarcodeType) - 1, g.Cell(row, 2).Text})))
+            Next
+            modules.Add(widths(encode("Interleaved2of5Pattern", {g.Cell(7, 2).Text})))
+            Assert.Equal({182, 167, 178, 145, 167, 189}, modules)
             Click(f, "mnuDisplayBarcodeText")
-            Assert.False(Grid1(f).DisplayBarcodeText)
+            Click(f, "mnuStretchBarcode")
+            Assert.False(g.DisplayBarcodeText)
+            Assert.True(g.StretchBarcode)
             Click(f, "mnuQuit")
         End Using
     End Sub
