@@ -316,13 +316,29 @@ namespace CSDemo.Tests
         }
 
         [Fact]
-        public void Demo15_PreviewsTheSheetInFivePages()
+        public void Demo15_PreviewShowsFivePagesOfTwentyRows()
         {
             frmDemo15 f = Open<frmDemo15>();
-            Grid g = GridOf(f);
-            Call(f, "mnuPrintPreview_Click");
-            Assert.Equal(new[] { 21, 41, 61, 81 }, Enumerable.Range(1, g.HPageBreaks.Count).Select(i => g.HPageBreaks.Item(i).Location));
-            Assert.Contains(modals, t => t.Length > 0);
+            closer.Stop();
+            string pageBox = null;
+            int[] starts = null, ends = null;
+            // The preview is modal: its pages are read while it is open, then the user closes it.
+            using (var user = new Timer { Interval = 100, Enabled = true })
+            {
+                user.Tick += (s, e) =>
+                {
+                    Form preview = Application.OpenForms.Cast<Form>().FirstOrDefault(p => p.Modal);
+                    if (preview == null) return;
+                    pageBox = ((Control)Field(preview, "_PageTextBox")).Text;
+                    starts = (int[])Field(preview, "_pageRowStarts");
+                    ends = (int[])Field(preview, "_pageRowEnds");
+                    preview.Close();
+                };
+                Call(f, "mnuPrintPreview_Click");
+            }
+            Assert.EndsWith("5", pageBox);
+            Assert.Equal(new[] { 1, 21, 41, 61, 81 }, starts);
+            Assert.Equal(new[] { 20, 40, 60, 80, 100 }, ends);
             Close(f);
         }
 

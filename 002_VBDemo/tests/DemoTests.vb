@@ -187,10 +187,24 @@ Public Class DemoTests
         End Using
     End Sub
 
-    <Fact> Sub Demo15_PrintPreview_OpensOnPagedSheet()
+    <Fact> Sub Demo15_PrintPreview_ShowsFivePagesOfTwentyRows()
         Using f = Open(Of frmDemo15)()
-            Assert.Equal(4, Grid1(f).HPageBreaks.Count)
-            Assert.NotEmpty(Answering(Sub() Click(f, "mnuPrintPreview")))
+            Dim pageBox As String = Nothing, starts As Integer() = Nothing, ends As Integer() = Nothing
+            ' The preview is modal: its pages are read while it is open, then the user closes it.
+            Using user As New Timer With {.Interval = 100, .Enabled = True}
+                AddHandler user.Tick, Sub()
+                                          Dim preview = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(d) d.Modal)
+                                          If preview Is Nothing Then Return
+                                          pageBox = Member(preview, "PageTextBox").Text
+                                          starts = Member(preview, "_pageRowStarts")
+                                          ends = Member(preview, "_pageRowEnds")
+                                          preview.Close()
+                                      End Sub
+                Click(f, "mnuPrintPreview")
+            End Using
+            Assert.EndsWith("5", pageBox)
+            Assert.Equal({1, 21, 41, 61, 81}, starts)
+            Assert.Equal({20, 40, 60, 80, 100}, ends)
             Click(f, "mnuQuit")
         End Using
     End Sub
