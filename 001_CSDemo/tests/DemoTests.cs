@@ -174,12 +174,18 @@ namespace CSDemo.Tests
         }
 
         [Fact]
-        public void Demo05_ChartsSitUnderTheTable()
+        public void Demo05_AFigureTypedIntoTheTableReachesTheCharts()
         {
             frmDemo5 f = Open<frmDemo5>();
             Grid g = GridOf(f);
-            g.Cell(3, 2).Text = "123";
-            Assert.Equal(SelraVex.Chart.ChartTypeEnum.Line, g.Chart(6, 1).ChartType);
+            Press(g, 3, 2, MouseButtons.Left);
+            TextBox editor = g.Controls.Cast<Control>().Where(c => c.Visible).SelectMany(c => c.Controls.OfType<TextBox>()).First();
+            foreach (char c in "123") editor.GetType().GetMethod("WndProc", Any).Invoke(editor, new object[] { Message.Create(editor.Handle, 0x102, (IntPtr)c, IntPtr.Zero) });
+            Raise(editor, "OnKeyDown", new KeyEventArgs(Keys.Enter));
+            Application.DoEvents();
+            // The charts on screen redraw from rows 2-4, columns 1-7: the edited cell (3, 2) is their item (1, 1).
+            foreach (int row in new[] { 6, 17 })
+                Assert.Equal("123", ((string[,])Field(g.Chart(row, 1), "_data"))?[1, 1]);
             Close(f);
         }
 
@@ -280,12 +286,23 @@ namespace CSDemo.Tests
         }
 
         [Fact]
-        public void Demo12_ShowTextTogglesTheBarcodeText()
+        public void Demo12_EachRowEncodesItsValueAndTheMenusSwitchTextAndStretch()
         {
             frmDemo12 f = Open<frmDemo12>();
             Grid g = GridOf(f);
+            Type module = typeof(Grid).Assembly.GetType("BarcodeRendering.BarcodeRenderer");
+            Func<string, object[], string> encode = (name, args) => (string)module.GetMethod(name, BindingFlags.Static | BindingFlags.NonPublic).Invoke(null, args);
+            // The modules each barcode takes: Code 39 gives dark and light modules; Code 128 (types 2-5 are
+            // sets 1-4, the last EAN-128) and Interleaved 2 of 5 give bar and space widths.
+            var modules = new List<int> { encode("Code39Pattern", new object[] { g.Cell(2, 2).Text }).Length };
+            for (int row = 3; row <= 6; row++)
+                modules.Add(encode("Code128Pattern", new object[] { (int)g.Cell(row, 2).BarcodeType - 1, g.Cell(row, 2).Text }).Sum(c => c - '0'));
+            modules.Add(encode("Interleaved2of5Pattern", new object[] { g.Cell(7, 2).Text }).Sum(c => c - '0'));
+            Assert.Equal(new[] { 182, 167, 178, 145, 167, 189 }, modules);
             Call(f, "mnuDisplayBarcodeText_Click");
+            Call(f, "mnuStretchBarcode_Click");
             Assert.False(g.DisplayBarcodeText);
+            Assert.True(g.StretchBarcode);
             Close(f);
         }
 
@@ -318,13 +335,29 @@ namespace CSDemo.Tests
         }
 
         [Fact]
-        public void Demo15_PreviewsTheSheetInFivePages()
+        public void Demo15_PreviewShowsFivePagesOfTwentyRows()
         {
             frmDemo15 f = Open<frmDemo15>();
-            Grid g = GridOf(f);
-            Call(f, "mnuPrintPreview_Click");
-            Assert.Equal(new[] { 21, 41, 61, 81 }, Enumerable.Range(1, g.HPageBreaks.Count).Select(i => g.HPageBreaks.Item(i).Location));
-            Assert.Contains(modals, t => t.Length > 0);
+            closer.Stop();
+            string pageBox = null;
+            int[] starts = null, ends = null;
+            // The preview is modal: its pages are read while it is open, then the user closes it.
+            using (var user = new Timer { Interval = 100, Enabled = true })
+            {
+                user.Tick += (s, e) =>
+                {
+                    Form preview = Application.OpenForms.Cast<Form>().FirstOrDefault(p => p.Modal);
+                    if (preview == null) return;
+                    pageBox = ((Control)Field(preview, "_PageTextBox")).Text;
+                    starts = (int[])Field(preview, "_pageRowStarts");
+                    ends = (int[])Field(preview, "_pageRowEnds");
+                    preview.Close();
+                };
+                Call(f, "mnuPrintPreview_Click");
+            }
+            Assert.EndsWith("5", pageBox);
+            Assert.Equal(new[] { 1, 21, 41, 61, 81 }, starts);
+            Assert.Equal(new[] { 20, 40, 60, 80, 100 }, ends);
             Close(f);
         }
 

@@ -78,12 +78,20 @@ Public Class DemoTests
         End Using
     End Sub
 
-    <Fact> Sub Demo05_EditedFigure_RedrawsCharts()
+    <Fact> Sub Demo05_TypedFigure_ReachesTheCharts()
         Using f = Open(Of frmDemo5)()
-            Dim g = Grid1(f), painted = 0
-            AddHandler g.Paint, Sub() painted += 1
-            g.Cell(3, 2).Text = "99"
-            Assert.True(painted > 0)
+            Dim g = Grid1(f)
+            ClickCell(g, 3, 2)
+            Dim editor = g.Controls.Cast(Of Control).Where(Function(c) c.Visible).SelectMany(Function(c) c.Controls.OfType(Of TextBox)).First()
+            For Each c In "123"
+                editor.GetType().GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(editor, {Message.Create(editor.Handle, &H102, New IntPtr(AscW(c)), IntPtr.Zero)})
+            Next
+            Input(editor, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+            ' The charts on screen redraw from rows 2-4, columns 1-7: the edited cell (3, 2) is their item (1, 1).
+            For Each row In {6, 17}
+                Dim data As String(,) = Member(g.Chart(row, 1), "_data")
+                Assert.Equal("123", data(1, 1))
+            Next
             Click(f, "mnuQuit")
         End Using
     End Sub
@@ -160,10 +168,23 @@ Public Class DemoTests
         End Using
     End Sub
 
-    <Fact> Sub Demo12_ShowText_TogglesBarcodeText()
+    <Fact> Sub Demo12_RowsEncodeTheirValues_MenusSwitchTextAndStretch()
         Using f = Open(Of frmDemo12)()
+            Dim g = Grid1(f), barcodes = GetType(Grid).Assembly.GetType("BarcodeRendering.BarcodeRenderer")
+            Dim encode = Function(name As String, args As Object()) CStr(barcodes.GetMethod(name, BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, args))
+            Dim widths = Function(pattern As String) pattern.Sum(Function(c) AscW(c) - 48)
+            ' The modules each barcode takes: Code 39 gives dark and light modules; Code 128 (types 2-5 are
+            ' sets 1-4, the last EAN-128) and Interleaved 2 of 5 give bar and space widths.
+            Dim modules As New List(Of Integer) From {encode("Code39Pattern", {g.Cell(2, 2).Text}).Length}
+            For row = 3 To 6
+                modules.Add(widths(encode("Code128Pattern", {CInt(g.Cell(row, 2).BarcodeType) - 1, g.Cell(row, 2).Text})))
+            Next
+            modules.Add(widths(encode("Interleaved2of5Pattern", {g.Cell(7, 2).Text})))
+            Assert.Equal({182, 167, 178, 145, 167, 189}, modules)
             Click(f, "mnuDisplayBarcodeText")
-            Assert.False(Grid1(f).DisplayBarcodeText)
+            Click(f, "mnuStretchBarcode")
+            Assert.False(g.DisplayBarcodeText)
+            Assert.True(g.StretchBarcode)
             Click(f, "mnuQuit")
         End Using
     End Sub
@@ -191,10 +212,24 @@ Public Class DemoTests
         End Using
     End Sub
 
-    <Fact> Sub Demo15_PrintPreview_OpensOnPagedSheet()
+    <Fact> Sub Demo15_PrintPreview_ShowsFivePagesOfTwentyRows()
         Using f = Open(Of frmDemo15)()
-            Assert.Equal(4, Grid1(f).HPageBreaks.Count)
-            Assert.NotEmpty(Answering(Sub() Click(f, "mnuPrintPreview")))
+            Dim pageBox As String = Nothing, starts As Integer() = Nothing, ends As Integer() = Nothing
+            ' The preview is modal: its pages are read while it is open, then the user closes it.
+            Using user As New Timer With {.Interval = 100, .Enabled = True}
+                AddHandler user.Tick, Sub()
+                                          Dim preview = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(d) d.Modal)
+                                          If preview Is Nothing Then Return
+                                          pageBox = Member(preview, "PageTextBox").Text
+                                          starts = Member(preview, "_pageRowStarts")
+                                          ends = Member(preview, "_pageRowEnds")
+                                          preview.Close()
+                                      End Sub
+                Click(f, "mnuPrintPreview")
+            End Using
+            Assert.EndsWith("5", pageBox)
+            Assert.Equal({1, 21, 41, 61, 81}, starts)
+            Assert.Equal({20, 40, 60, 80, 100}, ends)
             Click(f, "mnuQuit")
         End Using
     End Sub

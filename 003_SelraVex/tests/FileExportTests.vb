@@ -33,6 +33,22 @@ Public Class FileExportTests
     End Sub
 
     <Fact>
+    Public Sub OpenRefusesAFileOfAnotherKindAndKeepsTheSheet()
+        Dim other As String = Path.GetTempFileName()
+        File.WriteAllText(other, "a,b" & vbCrLf & "c,d" & vbCrLf)
+        Using g As Grid = SmallSheet(), answer As New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
+            ' The grid says so in a message box, which the user closes.
+            AddHandler answer.Tick, Sub()
+                                        For Each box As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).Where(Function(f) f.Modal).ToArray()
+                                            box.Close()
+                                        Next
+                                    End Sub
+            Assert.False(g.OpenFile(other))
+            Assert.Equal("a,b", g.Cell(1, 1).Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ExportedXmlLoadsBack()
         Dim first As String = Path.GetTempFileName(), second As String = Path.GetTempFileName()
         Using g As Grid = SmallSheet()
@@ -64,17 +80,24 @@ Public Class FileExportTests
     End Sub
 
     <Fact>
-    Public Sub ExcelFileIsACompoundFileWithAWorkbookStream()
+    Public Sub ExcelFileHoldsTheCellsInTheWorkbookStreamOfACompoundFile()
         Dim xls As String = Path.ChangeExtension(Path.GetTempFileName(), ".xls")
         Using g As Grid = SmallSheet()
             Assert.True(g.ExportToExcel(xls, False, False))
         End Using
-        Using root As OpenMcdf.RootStorage = OpenMcdf.RootStorage.OpenRead(xls)
-            Using book As Stream = root.OpenStream("Workbook")
-                ' The stream starts with a BIFF8 BOF record.
-                Assert.Equal(&H809, book.ReadByte() Or (book.ReadByte() << 8))
-            End Using
+        ' The BIFF8 NUMBER and LABEL (UTF-16, shown quoted) records as "row,col:value", from sheet cell (0, 0).
+        Dim cells As New List(Of String)
+        Using root As OpenMcdf.RootStorage = OpenMcdf.RootStorage.OpenRead(xls), book As New BinaryReader(root.OpenStream("Workbook"))
+            Assert.Equal(&H809, CInt(book.ReadUInt16()))
+            book.BaseStream.Position = 0
+            Do While book.BaseStream.Position < book.BaseStream.Length
+                Dim id As Integer = book.ReadUInt16()
+                Dim data As Byte() = book.ReadBytes(book.ReadUInt16())
+                If id = &H203 OrElse id = &H204 Then cells.Add(BitConverter.ToUInt16(data, 0) & "," & BitConverter.ToUInt16(data, 2) & ":" &
+                    If(id = &H203, CStr(BitConverter.ToDouble(data, 6)), "'" & Encoding.Unicode.GetString(data, 9, BitConverter.ToUInt16(data, 6) * 2) & "'"))
+            Loop
         End Using
+        Assert.Equal({"0,0:'a,b'", "0,1:42", "1,0:'say ""<hi>""'"}, cells)
     End Sub
 
 End Class
