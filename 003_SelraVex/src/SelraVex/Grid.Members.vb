@@ -65,6 +65,8 @@ Partial Public Class Grid
         HostHandle = NativeInterop.NativeMethods.CreateCompatibleDC(screenDc)
         _selectedObject = NativeInterop.NativeMethods.CreateCompatibleBitmap(screenDc, Screen.PrimaryScreen.Bounds.Width, Screen.PrimaryScreen.Bounds.Height)
         _savedValueOne = NativeInterop.NativeMethods.SelectObject(HostHandle, _selectedObject)
+        ' The cells are drawn on this DC; OwnerDrawCell hands it to the handlers as hDC.
+        _nullHandle = New IntPtr(HostHandle)
         NativeInterop.NativeMethods.ReleaseDC(0, screenDc)
         ' GDI+ draws on the back buffer only where the DC is a real one; elsewhere on a 1-pixel bitmap.
         _bufferGraphics = If(Rendering.GridHelpers.IsWindows, Graphics.FromHdc(New IntPtr(HostHandle)), Graphics.FromImage(New Bitmap(1, 1)))
