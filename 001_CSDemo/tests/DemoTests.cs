@@ -214,14 +214,26 @@ namespace CSDemo.Tests
             Close(f);
         }
 
-        [Fact]
-        public void Demo09_LightGreenColoursTheHeaders()
+        // Runs in DrawLog's own domain. The demo shows the vertical scroll bar only; with both bars shown (the form
+        // narrowed) the corner between them shows the scroll bar colour.
+        static void Demo09LightGreen()
         {
             frmDemo9 f = Open<frmDemo9>();
-            Grid g = GridOf(f);
-            Call(f, "mnuColor2_Click");
-            Assert.Equal(Color.FromArgb(230, 240, 242).ToArgb(), g.BackColorFixed.ToArgb());
-            Close(f);
+            GridOf(f).ScrollBars = ScrollBarsEnum.Both;
+            f.Width = 300;
+            System.IO.File.AppendAllText(Environment.GetEnvironmentVariable("DRAWLOG"), "mnuColor2\n");
+            ((ToolStripMenuItem)Field(f, "mnuColor2")).PerformClick();
+            f.Close();
+        }
+
+        [Fact]
+        public void Demo09_LightGreenColoursTheFrameHeadersAndScrollBar()
+        {
+            // Rectangle dc left top right bottom pen brush, after the click
+            string[][] drawn = SelraVex.Tests.DrawLog.Drawn(Demo09LightGreen).SkipWhile(c => c != "mnuColor2")
+                .Where(c => c.StartsWith("Rectangle ")).Select(c => c.Split(' ')).ToArray();
+            Assert.Contains(drawn, c => c[2] == "0" && c[3] == "0" && c[6] == "5699a5");
+            Assert.Equal(new[] { "e6f0f2", "eef5f7" }, drawn.Select(c => c[7]).Where(c => c != "ffffffff").Distinct().OrderBy(c => c));
         }
 
         [Fact]

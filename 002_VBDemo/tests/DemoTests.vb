@@ -113,6 +113,25 @@ Public Class DemoTests
         End Using
     End Sub
 
+    ' Runs in DrawLog's own domain. The demo shows the vertical scroll bar only; with both bars shown (the form
+    ' narrowed) the corner between them shows the scroll bar colour.
+    Private Shared Sub Demo09LightGreen()
+        Dim f = Open(Of frmDemo9)()
+        Grid1(f).ScrollBars = ScrollBarsEnum.Both
+        f.Width = 300
+        IO.File.AppendAllText(Environment.GetEnvironmentVariable("DRAWLOG"), "mnuColor2" & vbLf)
+        Click(f, "mnuColor2")
+        f.Close()
+    End Sub
+
+    <Fact> Sub Demo09_LightGreen_ColoursFrameHeadersAndScrollBar()
+        ' Rectangle dc left top right bottom pen brush, after the click
+        Dim drawn = Global.SelraVex.Tests.DrawLog.Drawn(AddressOf Demo09LightGreen).SkipWhile(Function(c) c <> "mnuColor2") _
+            .Where(Function(c) c.StartsWith("Rectangle ")).Select(Function(c) c.Split(" "c)).ToArray()
+        Assert.Contains(drawn, Function(c) c(2) = "0" AndAlso c(3) = "0" AndAlso c(6) = "5699a5")
+        Assert.Equal({"e6f0f2", "eef5f7"}, drawn.Select(Function(c) c(7)).Where(Function(c) c <> "ffffffff").Distinct().OrderBy(Function(c) c))
+    End Sub
+
     <Fact> Sub Demo10_ChosenCategory_StoresIdInTable()
         Using f = Open(Of frmDemo10)()
             Dim g = Grid1(f), table As DataTable = Member(f, "productTable")

@@ -424,16 +424,16 @@ Namespace SelraVex
             End If
 
             If Not bCustomDraw Then
-                ' The fill is skipped when the selection colour equals the back colour. Unselected
-                ' empty cells (handle 0) get no fill at all.
-                If bCellBackground AndAlso Not _appearance.BackColor.Equals(_appearance.SelectionBackColor) Then
-                    Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.SelectionBackColor))
+                ' The fill is skipped when the fixed selection colour equals the fixed back colour.
+                ' Unselected empty cells (handle 0) get no fill at all.
+                If bCellBackground AndAlso Not _appearance.FixedBackColor.Equals(_appearance.FixedSelectionBackColor) Then
+                    Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.FixedSelectionBackColor))
                 ElseIf _isDragging AndAlso _cellHandles(r, c) <> CType(0, IntPtr) Then
                     ' When bit 32 of BoxLeft is set, BoxForeColor is used as the cell fill.
                     If (ColumnHeaders(atmCellStyle.StyleIndex).BoxLeft And 32) <> 0 Then
                         Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(ColumnHeaders(atmCellStyle.StyleIndex).BoxForeColor))
                     Else
-                        Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.BackColor))
+                        Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.FixedBackColor))
                     End If
                 End If
             End If

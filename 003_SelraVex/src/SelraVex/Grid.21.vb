@@ -176,15 +176,28 @@ Partial Public Class Grid
 	End Sub
 
 	''' <summary>
-	''' Fills the square where the two scroll bars meet with the system control colour. This happens
-	''' only when both bars are shown and a host DC exists.
+	''' Draws the frame that BorderStyle sets (_layout.BorderMode) in the _borderWidth pixels the
+	''' layout leaves at the edges: a line in the border colour, or a sunken 3D edge. Then fills the
+	''' square where the two scroll bars meet with the scroll bar colour, when both bars are shown.
+	''' Nothing is drawn without a host DC.
 	''' </summary>
 	Private Sub PaintFrame()
+		Dim frame As NativeInterop.NativeMethods.Rect
 		If HostHandle = 0 Then
 			Return
 		End If
+		NativeInterop.NativeMethods.SetRect(frame, 0, 0, Me.ClientSize.Width, Me.ClientSize.Height)
+		Select Case _layout.BorderMode
+			Case BorderStyleEnum.FixedSingle
+				Call Rendering.GridHelpers.FillRegion(HostHandle, 0, 0, Me.ClientSize.Width, Me.ClientSize.Height, System.Drawing.ColorTranslator.ToWin32(_appearance.BorderColor), 0, True, 1)
+			Case BorderStyleEnum.Fixed3D
+				' EDGE_SUNKEN (10) on all four sides (BF_RECT, 15); Light3D takes its outer half only.
+				Call NativeInterop.NativeMethods.DrawEdge(HostHandle, frame, 10, 15)
+			Case BorderStyleEnum.Light3D
+				Call NativeInterop.NativeMethods.DrawEdge(HostHandle, frame, 2, 15)
+		End Select
 		If HasHorizontalScroll AndAlso HasVerticalScroll Then
-			Call Rendering.GridHelpers.FillRegion(HostHandle, GetVerticalScrollBar().Left, GetHorizontalScrollBar().Top, GetVerticalScrollBar().Width, GetHorizontalScrollBar().Height, System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), False, 1)
+			Call Rendering.GridHelpers.FillRegion(HostHandle, GetVerticalScrollBar().Left, GetHorizontalScrollBar().Top, GetVerticalScrollBar().Width, GetHorizontalScrollBar().Height, System.Drawing.ColorTranslator.ToWin32(_appearance.ScrollBarColor), System.Drawing.ColorTranslator.ToWin32(_appearance.ScrollBarColor), False, 1)
 		End If
 	End Sub
 

@@ -53,7 +53,7 @@ Partial Public Class Grid
         With _appearance
             .BackColor = Color.White : .BackColorAlternate = Color.White : .EditorBackColor = Color.White : .EvenRowBackColor = Color.White : .OddRowBackColor = Color.White : .ActiveCellBackColor = Color.White
             .BackColorBkg = SystemColors.AppWorkspace : .CommentColor = Color.FromArgb(255, 255, 200) : .FixedBackColor = SystemColors.Control : .ScrollBarColor = SystemColors.Control
-            .SelectionBorderColor = SystemColors.Highlight : .SelectionBackColor = SystemColors.Highlight : .ForeColor = Color.Black : .FixedForeColor = Color.Black : .GridColor = SystemColors.ControlDark
+            .SelectionBorderColor = SystemColors.Highlight : .SelectionBackColor = SystemColors.Highlight : .FixedSelectionBackColor = SystemColors.Highlight : .ForeColor = Color.Black : .FixedForeColor = Color.Black : .GridColor = SystemColors.ControlDark
             .CommentIndicatorColor = Color.Red : .BorderColor = Color.Black : .CellBorderColor = Color.FromArgb(192, 192, 192) : .EditorForeColor = Color.Black : .DisabledForeColor = Color.Gray
         End With
         _cellHandles = New IntPtr(_layout.MaxRow, _layout.MaxColumn) {}

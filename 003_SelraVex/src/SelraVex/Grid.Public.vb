@@ -240,7 +240,6 @@ Partial Public Class Grid
     Public Property LineSpacing As Integer
     Public Property CellPadding As Integer
     Public Property CellBorderColorFixed As Color
-    Public Property BackColorFixedSel As Color
     Public Property MouseWheelSpeed As Short
     Public Property TabKeyMoveTo As TabKeyMoveToEnum
     Public Property NullText As String = "(Null)"
@@ -293,6 +292,14 @@ Partial Public Class Grid
         End Get
         Set(ByVal value As Color)
             _appearance.FixedBackColor = value
+            RefreshLayout()
+        End Set
+    End Property
+
+    ''' <summary>Fill of the fixed cells in the selected rows and columns.</summary>
+    Public WriteOnly Property BackColorFixedSel As Color
+        Set(ByVal value As Color)
+            _appearance.FixedSelectionBackColor = value
             RefreshLayout()
         End Set
     End Property

@@ -74,7 +74,7 @@ Namespace SelraVex
 
     Friend Structure CellAppearance
         Public BackColor, BackColorAlternate, EditorBackColor, BackColorBkg, CommentColor, FixedBackColor, ScrollBarColor, SelectionBorderColor, ForeColor, FixedForeColor, GridColor, CommentIndicatorColor, BorderColor, CellBorderColor, EditorForeColor, DisabledForeColor, Color17 As Color
-        Public SelectionBackColor, ActiveCellBackColor, ArrowColor, EvenRowBackColor, OddRowBackColor As Color
+        Public SelectionBackColor, FixedSelectionBackColor, ActiveCellBackColor, ArrowColor, EvenRowBackColor, OddRowBackColor As Color
     End Structure
 
     ' The clipboard records below are copied from native memory; their sizes are the strides
