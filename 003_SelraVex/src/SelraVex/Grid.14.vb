@@ -83,6 +83,7 @@ Partial Public Class Grid
         Dim textFont As Font
         Dim textStyle As FontStyle
         Dim handled As Boolean = False
+        Dim nodeIndent As Integer
 
         ' Owner drawing is offered only while _isDragging is set and _ownerDrawMode is 1. The
         ' delegate is copied to a local first, so it cannot become Nothing between the check and
@@ -251,7 +252,11 @@ Partial Public Class Grid
 
             Else
 
-                ' Text, glyphs and barcodes
+                ' Text, glyphs and barcodes. In the tree column a node's outline and image come first,
+                ' and its text starts after them.
+                If _tree IsNot Nothing AndAlso cell.Column = _tree.Col Then
+                    nodeIndent = _tree.DrawNode(HostHandle, cell.Row, cellRect)
+                End If
                 If (cell.Flags And 16) <> 0 Then
                     ' Flag 16 replaces the cell's formula with the shared override text.
                     cellText = NullText
@@ -459,8 +464,9 @@ Partial Public Class Grid
                     Catch ex As Exception
                     End Try
 
-                    ' Text is inset by 2 px horizontally and 1 px vertically from the cell edges.
-                    NativeInterop.NativeMethods.SetRect(textRect, cellRect.Left + 2, cellRect.Top + 1, cellRect.Right - 2, cellRect.Bottom - 1)
+                    ' Text is inset by 2 px horizontally and 1 px vertically from the cell edges, and a
+                    ' tree node's text by its indent as well.
+                    NativeInterop.NativeMethods.SetRect(textRect, cellRect.Left + 2 + nodeIndent, cellRect.Top + 1, cellRect.Right - 2, cellRect.Bottom - 1)
 
                     If wordBreak Then
                         drawFlags = 75792

@@ -58,6 +58,13 @@ Namespace SelraVex
             End Get
         End Property
 
+        ''' <summary>Whether a later sibling follows this node.</summary>
+        Friend ReadOnly Property HasNextSibling As Boolean
+            Get
+                Return Index < _parent.Nodes.Count - 1
+            End Get
+        End Property
+
         ''' <summary>The grid row of this node: its parent's row, plus one, plus the rows of the earlier siblings' subtrees.</summary>
         Friend ReadOnly Property RowIndex As Integer
             Get
