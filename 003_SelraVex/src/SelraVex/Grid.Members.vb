@@ -53,7 +53,7 @@ Partial Public Class Grid
         With _appearance
             .BackColor = Color.White : .BackColorAlternate = Color.White : .EditorBackColor = Color.White : .EvenRowBackColor = Color.White : .OddRowBackColor = Color.White : .ActiveCellBackColor = Color.White
             .BackColorBkg = SystemColors.AppWorkspace : .CommentColor = Color.FromArgb(255, 255, 200) : .FixedBackColor = SystemColors.Control : .ScrollBarColor = SystemColors.Control
-            .SelectionBorderColor = SystemColors.Highlight : .SelectionBackColor = SystemColors.Highlight : .ForeColor = Color.Black : .FixedForeColor = Color.Black : .GridColor = SystemColors.ControlDark
+            .SelectionBorderColor = SystemColors.Highlight : .SelectionBackColor = SystemColors.Highlight : .FixedSelectionBackColor = SystemColors.Highlight : .ForeColor = Color.Black : .FixedForeColor = Color.Black : .GridColor = SystemColors.ControlDark
             .CommentIndicatorColor = Color.Red : .BorderColor = Color.Black : .CellBorderColor = Color.FromArgb(192, 192, 192) : .EditorForeColor = Color.Black : .DisabledForeColor = Color.Gray
         End With
         _cellHandles = New IntPtr(_layout.MaxRow, _layout.MaxColumn) {}
@@ -65,6 +65,8 @@ Partial Public Class Grid
         HostHandle = NativeInterop.NativeMethods.CreateCompatibleDC(screenDc)
         _selectedObject = NativeInterop.NativeMethods.CreateCompatibleBitmap(screenDc, Screen.PrimaryScreen.Bounds.Width, Screen.PrimaryScreen.Bounds.Height)
         _savedValueOne = NativeInterop.NativeMethods.SelectObject(HostHandle, _selectedObject)
+        ' The cells are drawn on this DC; OwnerDrawCell hands it to the handlers as hDC.
+        _nullHandle = New IntPtr(HostHandle)
         NativeInterop.NativeMethods.ReleaseDC(0, screenDc)
         ' GDI+ draws on the back buffer only where the DC is a real one; elsewhere on a 1-pixel bitmap.
         _bufferGraphics = If(Rendering.GridHelpers.IsWindows, Graphics.FromHdc(New IntPtr(HostHandle)), Graphics.FromImage(New Bitmap(1, 1)))
