@@ -78,44 +78,15 @@ Public Class PrintTests
         End Using
     End Sub
 
-    ' Logs each FillRect as "dc colour left top right bottom", then hands it to the stand-in.
-    Private Const TraceSource As String = "#define _GNU_SOURCE" & vbLf & "#include <dlfcn.h>" & vbLf & "#include <stdio.h>" & vbLf & "#include <stdlib.h>" & vbLf &
-        "static int brush, color;" & vbLf &
-        "int CreateSolidBrush(int c) { int (*f)(int) = dlsym(RTLD_NEXT, ""CreateSolidBrush""); color = c; return brush = f(c); }" & vbLf &
-        "int FillRect(int dc, int *r, int b) { int (*f)(int, int *, int) = dlsym(RTLD_NEXT, ""FillRect""); FILE *o = fopen(getenv(""WIN32_TRACE""), ""a"");" & vbLf &
-        "  fprintf(o, ""%d %d %d %d %d %d\n"", dc, b == brush ? color : -1, r[0], r[1], r[2], r[3]); fclose(o); return f(dc, r, b); }" & vbLf
-
-    ''' <summary>
-    ''' Runs the test of that name in a child process whose libwin32.so is a wrapper over the stand-in
-    ''' that logs each fill (a process loads the stand-in once); returns the log.
-    ''' </summary>
-    Private Shared Function FillsDrawnBy(ByVal test As String) As String()
-        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(folder)
-        For Each item As String In Directory.GetFiles(Path.GetDirectoryName(GetType(PrintTests).Assembly.Location))
-            File.Copy(item, Path.Combine(folder, Path.GetFileName(item)))
-        Next
-        File.Move(Path.Combine(folder, "libwin32.so"), Path.Combine(folder, "libwin32real.so"))
-        File.WriteAllText(Path.Combine(folder, "trace.c"), TraceSource)
-        Dim run = Sub(program As String, arguments As String)
-                      Dim start As New Diagnostics.ProcessStartInfo(program, arguments) With {.WorkingDirectory = folder, .UseShellExecute = False, .RedirectStandardOutput = True}
-                      start.EnvironmentVariables("WIN32_TRACE") = Path.Combine(folder, "fills.txt")
-                      Diagnostics.Process.Start(start).StandardOutput.ReadToEnd()
-                  End Sub
-        run("gcc", "-shared -fPIC -o libwin32.so trace.c -Wl,--no-as-needed,-rpath,$ORIGIN libwin32real.so -ldl")
-        run("mono", """" & Reflection.Assembly.GetEntryAssembly().Location & """ SelraVex.Tests.dll -noshadow -noappdomain -method " & GetType(PrintTests).FullName & "." & test)
-        FillsDrawnBy = File.ReadAllLines(Path.Combine(folder, "fills.txt"))
-        Directory.Delete(folder, True)
-    End Function
-
     ''' <summary>The black bars of each barcode in the log, top to bottom, as "bar,gap,bar,...,bar" widths.</summary>
     Private Shared Function Bars(ByVal lines As IEnumerable(Of String)) As String()
         Dim rows As New SortedDictionary(Of Integer, SortedDictionary(Of Integer, Integer))
         For Each line As String In lines
-            Dim f As Integer() = Array.ConvertAll(line.Split(" "c), AddressOf Integer.Parse)
-            If f(1) <> 0 Then Continue For
-            If Not rows.ContainsKey(f(3)) Then rows(f(3)) = New SortedDictionary(Of Integer, Integer)
-            rows(f(3))(f(2)) = f(4)
+            ' FillRect dc left top right bottom colour
+            Dim f As String() = line.Split(" "c)
+            If f(0) <> "FillRect" OrElse f(6) <> "000000" Then Continue For
+            If Not rows.ContainsKey(CInt(f(3))) Then rows(CInt(f(3))) = New SortedDictionary(Of Integer, Integer)
+            rows(CInt(f(3)))(CInt(f(2))) = CInt(f(4))
         Next
         Dim result As New List(Of String)
         For Each row As SortedDictionary(Of Integer, Integer) In rows.Values
@@ -130,18 +101,9 @@ Public Class PrintTests
         Return result.ToArray()
     End Function
 
-    ' Demo 12's seven barcodes, one a row: the printed page draws each with the symbology the grid draws.
-    <Fact>
-    Public Sub PrintedPageDrawsEachBarcodeAsTheGridDoes()
-        Dim log As String = Environment.GetEnvironmentVariable("WIN32_TRACE")
-        If log Is Nothing Then
-            Dim fills As String() = FillsDrawnBy(NameOf(PrintedPageDrawsEachBarcodeAsTheGridDoes))
-            Dim page As Integer = Array.IndexOf(fills, "page"), onGrid As Integer = Array.IndexOf(fills, "grid")
-            Dim onScreen As String() = Bars(fills.Skip(onGrid + 1).Take(page - onGrid - 1))
-            Assert.Equal(7, onScreen.Length)
-            Assert.Equal(onScreen, Bars(fills.Skip(page + 1)))
-            Return
-        End If
+    ' Demo 12's seven barcodes, one a row, drawn on the grid and then on the previewed page.
+    Private Shared Sub DrawBarcodesAndPreview()
+        Dim log As String = Environment.GetEnvironmentVariable("DRAWLOG")
         Using form As New System.Windows.Forms.Form With {.Width = 800, .Height = 600}
             Dim grid As New SelraVex.Grid With {.Dock = System.Windows.Forms.DockStyle.Fill, .Rows = 8, .Cols = 3, .DefaultRowHeight = 50}
             form.Controls.Add(grid)
@@ -162,6 +124,16 @@ Public Class PrintTests
                 preview.PrintPreview(1, True)
             End Using
         End Using
+    End Sub
+
+    ' The printed page draws each barcode with the symbology the grid draws.
+    <Fact>
+    Public Sub PrintedPageDrawsEachBarcodeAsTheGridDoes()
+        Dim fills As String() = Drawn(AddressOf DrawBarcodesAndPreview)
+        Dim page As Integer = Array.IndexOf(fills, "page"), onGrid As Integer = Array.IndexOf(fills, "grid")
+        Dim onScreen As String() = Bars(fills.Skip(onGrid + 1).Take(page - onGrid - 1))
+        Assert.Equal(7, onScreen.Length)
+        Assert.Equal(onScreen, Bars(fills.Skip(page + 1)))
     End Sub
 
 End Class
