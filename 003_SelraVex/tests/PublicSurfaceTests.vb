@@ -1,7 +1,7 @@
 ''' <summary>Each public object reads and writes a shown grid through the engine.</summary>
 Public Class PublicSurfaceTests
 
-    Private Shared Function ShowGrid(ByVal form As System.Windows.Forms.Form, ByVal rows As Integer, ByVal cols As Integer, Optional ByVal g As Grid = Nothing) As Grid
+    Friend Shared Function ShowGrid(ByVal form As System.Windows.Forms.Form, ByVal rows As Integer, ByVal cols As Integer, Optional ByVal g As Grid = Nothing) As Grid
         If g Is Nothing Then g = New Grid
         g.Dock = System.Windows.Forms.DockStyle.Fill
         form.Controls.Add(g)
@@ -146,7 +146,7 @@ Public Class PublicSurfaceTests
         End Using
     End Sub
 
-    Private Class ClickedGrid
+    Friend Class ClickedGrid
         Inherits Grid
         Public Sub Press(ByVal key As System.Windows.Forms.Keys)
             OnKeyDown(New System.Windows.Forms.KeyEventArgs(key))
@@ -182,34 +182,6 @@ Public Class PublicSurfaceTests
             g.ClickCell(1, 2)
             g.ClickCell(1, 1)
             Assert.Equal(New String() {"link"}, seen.ToArray())
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ArrowKeysMoveTheActiveCell()
-        Using form As New System.Windows.Forms.Form
-            Dim g As New ClickedGrid
-            ShowGrid(form, 4, 4, g)
-            g.Column(1).CellType = CellTypeEnum.CheckBox
-            g.ClickCell(1, 1)
-            g.Press(System.Windows.Forms.Keys.Down)
-            g.Press(System.Windows.Forms.Keys.Right)
-            Assert.Equal(2, g.ActiveCell.Row)
-            Assert.Equal(2, g.ActiveCell.Col)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ClickOnCheckBoxCellTogglesIt()
-        Using form As New System.Windows.Forms.Form
-            Dim g As New ClickedGrid
-            ShowGrid(form, 4, 4, g)
-            g.Column(1).CellType = CellTypeEnum.CheckBox
-            g.ClickCell(1, 1)
-            Dim checkedText As String = g.Cell(1, 1).Text
-            g.ClickCell(1, 1)
-            Assert.NotEqual("", checkedText)
-            Assert.Equal("", g.Cell(1, 1).Text)
         End Using
     End Sub
 

@@ -78,10 +78,10 @@ Namespace SelraVex
             End Get
         End Property
 
-        ''' <summary>True for "1" or "TRUE" (any case), as a check box stores it.</summary>
+        ''' <summary>True for a ticked check box text (Grid.IsTicked).</summary>
         Public ReadOnly Property BooleanValue As Boolean
             Get
-                Return Text = "1" OrElse UCase(Text) = "TRUE"
+                Return Grid.IsTicked(Text)
             End Get
         End Property
 

@@ -9,8 +9,8 @@ Partial Public Class Grid
     ''' Turns a navigation key into a target position. The target is split into two values. m takes
     ''' a value from the _layout column bounds, checked with GetRowHeight. o takes a value from the
     ''' row bounds, checked with IsColumnSelectable, which is passed u. True means m and o carry the
-    ''' target. False means a Shift extension of a multi-cell selection was applied here, or the
-    ''' selection could not move.
+    ''' target. False means a Shift extension of a multi-cell selection was applied here, the
+    ''' selection could not move, or the key is no navigation key.
     ''' </summary>
     Private Function ProcessNavigationKey(ByVal e As System.Windows.Forms.KeyEventArgs, ByRef m As Integer, ByRef o As Integer, ByVal u As Boolean) As Boolean
         ' Many branches read i after a loop. A For that ends without Exit For leaves i one step
@@ -894,7 +894,14 @@ Partial Public Class Grid
                         Exit For
                     End If
                 Next
-
+            Case Keys.Tab
+                ' Tab moves on as Right does, wrapping within the current row, or with
+                ' TabKeyMoveTo NextRow as Enter does, on to the next row; Shift+Tab moves back.
+                If TabKeyMoveTo = TabKeyMoveToEnum.NextRow Then Return ProcessNavigationKey(New KeyEventArgs(Keys.Enter Or (e.KeyData And Keys.Shift)), m, o, u)
+                Return ProcessNavigationKey(New KeyEventArgs(If(e.Shift, Keys.Left, Keys.Right)), m, o, u)
+            Case Else
+                ' No navigation key: the key is left to the editing routines.
+                Return False
         End Select
         ' True: m and o carry the target.
         Return True

@@ -12,7 +12,8 @@ Namespace SelraVex
         Public Event CellChange As CellChangeEventHandler
         Public Event CellChanging As CellChangingEventHandler
 
-        Private _useTypedAlignment As Boolean
+        ' Bound number columns take the mask and decimals of their type (ConfigureColumn).
+        Private _useTypedAlignment As Boolean = True
 
         ' Columns properties
 

@@ -299,7 +299,7 @@ Namespace SelraVex
                     End If
                     oEditBox.UpdateEditorLayout()
                     oEditBox.Visible = True
-                    oEditBox.Focus()
+                    oEditBox.txtEditor.Focus()
                     oEditBox.Refresh()
                     oEditBox = Nothing
                     ' _isEditing is set only after an editor has been shown. Paths that exit

@@ -456,6 +456,8 @@ Namespace SelraVex
             Dim targetCol As Integer
             Dim targetRow As Integer = newRow
             targetCol = newCol
+            ' What was typed in the open editor is stored first, so LeaveCell sees it in the cell.
+            CommitEditor()
             If raiseEvents Then
                 If newRow <> _currentCell.Row OrElse newCol <> _currentCell.Column Then
                     ' LeaveCell can cancel the move or send it to another cell through NewRow and
@@ -518,6 +520,10 @@ Namespace SelraVex
             ' moving inside a merged area lands on its first cell.
             SetCurrentCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
             Redraw()
+            ' As in MoveCell: EnterRow, then RowColChange and the data source position; they come
+            ' before the editor here, as a bound list moves the grid again when it ends its edit.
+            SetEnteredRow(_layout.ActiveRange.MinCol)
+            SetActiveCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
             If raiseEvents Then
                 ' The editor opens only for moves that raised events. This function returns False
                 ' only when a handler cancels.
@@ -547,6 +553,7 @@ Namespace SelraVex
             endCol = col2
             targetRow = activeRange.MinCol
             targetCol = activeRange.MinRow
+            CommitEditor()
             If targetRow <> _currentCell.Row OrElse targetCol <> _currentCell.Column Then
                 If LeaveCellEvent IsNot Nothing Then
                     Dim leaveCellArgs As New LeaveCellEventArgs(_currentCell.Row, _currentCell.Column, _currentCell.Formula, targetRow, targetCol, False)

@@ -167,9 +167,13 @@ Partial Public Class Grid
         Capture = value
     End Sub
 
-    ''' <summary>Hides every cell editor; with refocus the grid takes back the focus one of them had.</summary>
+    ''' <summary>
+    ''' Hides every cell editor, dropping what was typed in it; with refocus the grid takes back the
+    ''' focus one of them had.
+    ''' </summary>
     Private Sub HideEditors(ByVal refocus As Boolean)
         Dim hadFocus As Boolean
+        _isEditing2 = False
         For Each editor As Control In Me.Controls
             If editor Is TextEditor OrElse editor Is CalendarEditor OrElse editor Is RowModel OrElse TypeOf editor Is Global.SelraVex.Controls.ComboEditor Then
                 hadFocus = hadFocus OrElse editor.ContainsFocus
@@ -179,27 +183,53 @@ Partial Public Class Grid
         If refocus AndAlso hadFocus Then Focus()
     End Sub
 
-    ''' <summary>Stores the text of the open editor in the current cell and closes the editor.</summary>
-    Private Sub EndEditing()
-        Dim text As String = Nothing
-        If Not _isEditing Then Return
-        _isEditing = False
-        For Each editor As Control In Me.Controls
-            If editor.Visible AndAlso (editor Is TextEditor OrElse editor Is CalendarEditor OrElse editor Is RowModel OrElse TypeOf editor Is Global.SelraVex.Controls.ComboEditor) Then text = If(TypeOf editor Is Global.SelraVex.Controls.ComboEditor, CType(editor, Global.SelraVex.Controls.ComboEditor).MapItem(editor.Text, False), editor.Text)
-        Next
-        HideEditors(True)
-        If text IsNot Nothing Then SetCellText2(_currentCell.Row, _currentCell.Column, text)
+    ''' <summary>
+    ''' A change the user makes in the open editor: the current cell reads the typed text (a list
+    ''' editor's item as its value) until it is stored, and the row's first change raises EditRow.
+    ''' </summary>
+    Private Sub Editor_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TextEditor.MaskedTextChanged, CalendarEditor.DateCommitted, RowModel.TextChanged, ColumnModel.TextChanged
+        If Not _isEditing OrElse Not CType(sender, Control).Visible Then Return
+        Dim combo As Global.SelraVex.Controls.ComboEditor = TryCast(sender, Global.SelraVex.Controls.ComboEditor)
+        _currentCell.Formula = If(combo Is Nothing, CType(sender, Control).Text, combo.MapItem(combo.Text, False))
+        _isEditing2 = True
+        BeginEdit()
     End Sub
 
-    ''' <summary>Space on a check box cell: the cell switches between checked and empty.</summary>
+    ''' <summary>Stores what was typed in the open editor in the current cell; the editor stays open.</summary>
+    Private Sub CommitEditor()
+        If Not _isEditing2 Then Return
+        _isEditing2 = False
+        SetCellText2(_currentCell.Row, _currentCell.Column, _currentCell.Formula)
+    End Sub
+
+    ''' <summary>Stores what was typed in the open editor in the current cell and closes the editor.</summary>
+    Private Sub EndEditing()
+        If Not _isEditing Then Return
+        CommitEditor()
+        _isEditing = False
+        HideEditors(True)
+    End Sub
+
+    ''' <summary>
+    ''' A check box cell is ticked by "1" or "True" (any case), as callers set it, or by the texts the
+    ''' engine's paint takes for ticked.
+    ''' </summary>
+    Friend Shared Function IsTicked(ByVal text As String) As Boolean
+        Return text = "1" OrElse UCase(text) = "TRUE" OrElse text = StringTable.GetString(38800) OrElse LCase(text) = StringTable.GetString(38806)
+    End Function
+
+    ''' <summary>Space on a check box cell: the cell switches between ticked and empty.</summary>
     Private Sub ShowComboList(ByVal refocus As Boolean)
-        Dim checked As Boolean = _currentCell.Formula = StringTable.GetString(38800) OrElse LCase(_currentCell.Formula) = StringTable.GetString(38806)
-        SetCellText2(_currentCell.Row, _currentCell.Column, If(checked, "", StringTable.GetString(38800)))
+        SetCellText2(_currentCell.Row, _currentCell.Column, If(IsTicked(_currentCell.Formula), "", StringTable.GetString(38800)))
         If refocus Then Focus()
     End Sub
 
     Private Sub EnsureComboEditor(ByVal col As Integer)
-        If FindColumnHeader(col) Is Nothing Then Me.Controls.Add(New Global.SelraVex.Controls.ComboEditor With {.Col = col, .Visible = False})
+        If FindColumnHeader(col) IsNot Nothing Then Return
+        Dim editor As New Global.SelraVex.Controls.ComboEditor With {.Col = col, .Visible = False}
+        AddHandler editor.TextChanged, AddressOf Editor_TextChanged
+        AddHandler editor.KeyDown, AddressOf Editor_KeyDown
+        Me.Controls.Add(editor)
     End Sub
 
     Private Sub RemoveCellControl(ByVal editor As Global.SelraVex.Controls.ComboEditor, ByVal keep As Boolean)
@@ -390,6 +420,8 @@ Partial Public Class Grid
         Dim hit As Cell = HitTest(e.X, e.Y)
         If hit IsNot Nothing AndAlso hit.Row >= FixedRows AndAlso hit.Col >= FixedCols Then
             TryMoveCell(hit.Row, hit.Col, True)
+            ' Only a left click edits: another button leaves the cell current with no editor open.
+            If e.Button <> MouseButtons.Left Then EndEditing()
             ' A click on a check box cell toggles it as Space does, through the same checks.
             Dim kind As Integer = hit.CellType
             If kind = 6 Then kind = _columnInfos(hit.Col).Kind2
@@ -426,7 +458,7 @@ Partial Public Class Grid
 
     Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
         Select Case keyData And Keys.KeyCode
-            Case Keys.Up, Keys.Down, Keys.Left, Keys.Right
+            Case Keys.Up, Keys.Down, Keys.Left, Keys.Right, Keys.Tab
                 Return True
         End Select
         Return MyBase.IsInputKey(keyData)
@@ -438,10 +470,19 @@ Partial Public Class Grid
         MyBase.OnLeave(e)
     End Sub
 
-    ' Enter in the text editor stores its text and moves on as ProcessNavigationKey directs.
-    Private Sub TextEditor_EditorKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles TextEditor.EditorKeyDown
+    ' Enter and Tab in a cell editor store its text and move on as ProcessNavigationKey directs; Esc
+    ' closes the editor and drops what was typed.
+    Private Sub Editor_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles TextEditor.EditorKeyDown, CalendarEditor.KeyRouted, RowModel.KeyDown, ColumnModel.KeyDown
         Dim row As Integer = _currentCell.Row, col As Integer = _currentCell.Column
-        If e.KeyCode = Keys.Enter AndAlso ProcessNavigationKey(e, row, col, False) Then TryMoveCell(row, col, True)
+        Select Case e.KeyCode
+            Case Keys.Enter, Keys.Tab
+                If ProcessNavigationKey(e, row, col, False) Then TryMoveCell(row, col, True)
+            Case Keys.Escape
+                _isEditing = False
+                HideEditors(True)
+                SetCurrentCell(row, col)
+                e.Handled = True
+        End Select
     End Sub
 
     Private Sub VScrollBar_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles VScrollBar.ValueChanged

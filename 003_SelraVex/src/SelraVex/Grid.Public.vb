@@ -784,6 +784,8 @@ Partial Public Class Grid
 
     ''' <summary>Inserts count empty rows at row; the rows, merges and charts below move down.</summary>
     Friend Sub InsertRows(ByVal row As Integer, ByVal count As Integer)
+        ' The open editor is stored and closed first, as DeleteRows does, before rows move under it.
+        EndEditing()
         ResizeRows(Rows + count)
         For r As Integer = _layout.MaxColumn To row Step -1
             _rowInfos(r) = If(r >= row + count, _rowInfos(r - count), New RowInfo With {.RowHeight = -1, .Visible = True})
@@ -805,6 +807,7 @@ Partial Public Class Grid
 
     ''' <summary>Inserts count empty columns at col; the columns, merges and charts to the right move over.</summary>
     Friend Sub InsertCols(ByVal col As Integer, ByVal count As Integer)
+        EndEditing()
         SetColumnCount(Cols + count)
         For c As Integer = _layout.MaxRow To col Step -1
             _columnInfos(c) = If(c >= col + count, _columnInfos(c - count), New ColumnInfo With {.CellWidth = CInt(_defaultColumnTag), .Visible = True, .IsBindable = True})

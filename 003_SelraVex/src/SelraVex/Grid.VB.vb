@@ -85,6 +85,11 @@ Partial Public Class Grid
 		Return ch.ToString
 	End Function
 
+	' A character the open editor's mask refuses raises MaskError for the current cell.
+	Private Sub Editor_InvalidInput(ByVal sender As Object, ByVal e As EventArgs) Handles TextEditor.InvalidInput, RowModel.InvalidCharacter
+		RaiseEvent MaskError(Me, New MaskErrorEventArgs(_currentCell.Row, _currentCell.Column))
+	End Sub
+
 	Private Function IsColumnSelectable(ByVal col As Integer, ByVal checkLocked As Boolean) As Boolean
 		' Selectable means visible with a positive width. When checkLocked is set, option bit 32
 		' must also be clear.

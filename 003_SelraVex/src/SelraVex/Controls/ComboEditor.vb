@@ -219,14 +219,21 @@ Namespace SelraVex.Controls
             ChooseItem()
         End Sub
 
+        ''' <summary>Enter chooses the item and goes on to the host as the editor's KeyDown, so the cell takes it.</summary>
         Private Sub List_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles _list.KeyDown
-            If e.KeyCode = Keys.Enter Then ChooseItem()
+            If e.KeyCode = Keys.Enter Then
+                ChooseItem()
+                OnKeyDown(e)
+            End If
         End Sub
 
+        ''' <summary>Any other key goes on to the host as the editor's KeyDown.</summary>
         Private Sub Text_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles _text.KeyDown
             If e.KeyCode = Keys.F4 OrElse (e.Alt AndAlso e.KeyCode = Keys.Down) Then
                 ShowList()
                 e.Handled = True
+            Else
+                OnKeyDown(e)
             End If
         End Sub
 
@@ -234,8 +241,9 @@ Namespace SelraVex.Controls
             _typed = Not Char.IsControl(e.KeyChar)
         End Sub
 
-        ''' <summary>With AutoComplete, typed text is completed to the first item that starts with it; the added part stays selected.</summary>
+        ''' <summary>The editor's TextChanged follows the text box. With AutoComplete, typed text is completed to the first item that starts with it; the added part stays selected.</summary>
         Private Sub Text_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles _text.TextChanged
+            OnTextChanged(e)
             Dim typedNow As Boolean = _typed
             _typed = False
             If Not typedNow OrElse Not AutoComplete OrElse _text.TextLength = 0 Then Return
