@@ -75,14 +75,37 @@ namespace CSDemo.Tests
 
         static void Raise(Control c, string method, EventArgs e) => typeof(Control).GetMethod(method, Any).Invoke(c, new object[] { e });
 
-        static int RowHeight(Grid g, int r) => g.Row(r).Height < 0 ? g.DefaultRowHeight : g.Row(r).Height;
-
+        /// <summary>A point of the cell where it shows on the grid, found as the mouse would.</summary>
         static Point CellPoint(Grid g, int row, int col)
         {
-            int x = g.Column(col).Width / 2, y = RowHeight(g, row) / 2;
-            for (int c = 0; c < col; c++) x += g.Column(c).Visible ? g.Column(c).Width : 0;
-            for (int r = 0; r < row; r++) y += g.Row(r).Visible ? RowHeight(g, r) : 0;
-            return new Point(x + 2, y + 2);
+            for (int y = 0; y < g.ClientSize.Height; y += 2)
+                for (int x = 0; x < g.ClientSize.Width; x += 2)
+                {
+                    Cell c = g.HitTest(x, y);
+                    if (c != null && c.Row == row && c.Col == col) return new Point(x + 1, y + 1);
+                }
+            throw new ArgumentException("The cell is not on screen.");
+        }
+
+        /// <summary>The text box of the cell editor open on the grid.</summary>
+        static TextBox Editor(Grid g) => g.Controls.Cast<Control>().Where(c => c.Visible).SelectMany(c => c.Controls.OfType<TextBox>()).First();
+
+        /// <summary>Keys typed into a text box: KeyPress, then the character goes in where the box lets it through.</summary>
+        static void Type(TextBox box, string text)
+        {
+            foreach (char ch in text)
+            {
+                var e = new KeyPressEventArgs(ch);
+                Raise(box, "OnKeyPress", e);
+                if (!e.Handled) box.SelectedText = e.KeyChar.ToString();
+            }
+            Application.DoEvents();
+        }
+
+        static void Key(Control c, Keys key)
+        {
+            Raise(c, "OnKeyDown", new KeyEventArgs(key));
+            Application.DoEvents();
         }
 
         /// <summary>A press on the cell with the mouse pointer over it.</summary>
@@ -149,8 +172,9 @@ namespace CSDemo.Tests
         {
             frmDemo4 f = Open<frmDemo4>();
             Grid g = GridOf(f);
-            g.Cell(10, 2).SetFocus();
-            g.Cell(10, 2).Text = "int";
+            Press(g, 10, 2, MouseButtons.Left);
+            Type(Editor(g), "int");
+            Key(Editor(g), Keys.Enter);
             Assert.Equal("4", g.Cell(10, 3).Text);
             Assert.Equal("1", g.Cell(10, 4).Text);
             Close(f);
@@ -161,11 +185,39 @@ namespace CSDemo.Tests
         {
             frmDemo4 f = Open<frmDemo4>();
             Grid g = GridOf(f);
-            g.Cell(12, 1).SetFocus();
-            g.Cell(12, 1).Text = "address";
-            g.Cell(13, 1).SetFocus();
-            Assert.Equal(12, g.ActiveCell.Row);
+            Press(g, 12, 1, MouseButtons.Left);
+            Type(Editor(g), "address");
+            Key(Editor(g), Keys.Enter);
+            Assert.Equal(new[] { 12, 1 }, new[] { g.ActiveCell.Row, g.ActiveCell.Col });
+            Assert.True(g.EditorVisible);
             Assert.Contains("演示", modals);
+            Close(f);
+        }
+
+        [Fact]
+        public void Demo04_ATypeNotInTheListIsRefused()
+        {
+            frmDemo4 f = Open<frmDemo4>();
+            Grid g = GridOf(f);
+            Press(g, 11, 2, MouseButtons.Left);
+            Type(Editor(g), "zz");
+            Key(Editor(g), Keys.Enter);
+            Assert.Equal(new[] { 11, 2 }, new[] { g.ActiveCell.Row, g.ActiveCell.Col });
+            Assert.Contains("演示", modals);
+            Close(f);
+        }
+
+        [Fact]
+        public void Demo04_EditingTheLastRowAppendsARow()
+        {
+            frmDemo4 f = Open<frmDemo4>();
+            Grid g = GridOf(f);
+            int rows = g.Rows;
+            g.Cell(rows - 1, 1).EnsureVisible();
+            Press(g, rows - 1, 1, MouseButtons.Left);
+            Type(Editor(g), "Memo");
+            Assert.Equal(rows + 1, g.Rows);
+            Assert.Equal("Memo", g.Cell(rows - 1, 1).Text);
             Close(f);
         }
 
@@ -184,8 +236,10 @@ namespace CSDemo.Tests
         {
             frmDemo6 f = Open<frmDemo6>();
             Grid g = GridOf(f);
-            g.Cell(4, 2).Text = "0";
+            Press(g, 4, 2, MouseButtons.Left);
             Assert.Equal(0, g.LineSpacing);
+            Press(g, 4, 2, MouseButtons.Left);
+            Assert.Equal(20, g.LineSpacing);
             Close(f);
         }
 
@@ -225,13 +279,19 @@ namespace CSDemo.Tests
         }
 
         [Fact]
-        public void Demo10_AddNewRowAddsARow()
+        public void Demo10_AddNewRowAndTheNewRowLineAddRowsToTheTable()
         {
             frmDemo10 f = Open<frmDemo10>();
             Grid g = GridOf(f);
-            int rows = g.Rows;
+            var table = (System.Data.DataTable)Field(f, "productTable");
+            int count = table.Rows.Count;
             Call(f, "mnuAddNew_Click");
-            Assert.Equal(rows + 1, g.Rows);
+            Press(g, g.Rows - 2, 2, MouseButtons.Left);
+            Type(Editor(g), "Added");
+            Press(g, g.Rows - 1, 2, MouseButtons.Left);
+            Type(Editor(g), "Typed");
+            Press(g, g.Rows - 5, 2, MouseButtons.Left);
+            Assert.Equal(new[] { "Added", "Typed" }, table.Rows.Cast<System.Data.DataRow>().Skip(count).Select(r => (string)r["Product Name"]));
             Close(f);
         }
 
@@ -295,6 +355,21 @@ namespace CSDemo.Tests
             Assert.False(((ToolStripItem)Field(f, "mnuExpand")).Enabled);
             Call(f, "mnuCollapse_Click");
             Assert.False(g.Row(2).Visible);
+            Close(f);
+        }
+
+        [Fact]
+        public void Demo14_TheMenuOpensAgainAndInsertGivesAnEmptyNode()
+        {
+            frmDemo14 f = Open<frmDemo14>();
+            Grid g = GridOf(f);
+            var menu = (ContextMenuStrip)Field(f, "ContextMenuStrip1");
+            Press(g, 2, 1, MouseButtons.Right);
+            menu.Close();
+            Press(g, 2, 1, MouseButtons.Right);
+            Assert.True(menu.Visible);
+            Call(f, "mnuInsert_Click");
+            Assert.Equal(new[] { "", "Bin" }, new[] { g.Cell(2, 1).Text, g.Cell(3, 1).Text });
             Close(f);
         }
 

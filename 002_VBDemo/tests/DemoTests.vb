@@ -57,10 +57,31 @@ Public Class DemoTests
     <Fact> Sub Demo04_DuplicateColumnName_IsRefused()
         Using f = Open(Of frmDemo4)()
             Dim g = Grid1(f)
-            g.Cell(11, 1).SetFocus()
-            g.Cell(11, 1).Text = "TEL"
-            Assert.Contains("VBDemo: 列 'TEL' 已经存在。", Answering(Sub() g.Cell(11, 2).SetFocus()))
+            ClickCell(g, 11, 1)
+            TypeInto(EditorBox(g), "TEL")
+            Assert.Contains("VBDemo: 列 'TEL' 已经存在。", Answering(Sub() Input(EditorBox(g), "OnKeyDown", New KeyEventArgs(Keys.Enter))))
             Assert.Equal(1, g.ActiveCell.Col)
+            Click(f, "mnuQuit")
+        End Using
+    End Sub
+
+    <Fact> Sub Demo04_NewColumnName_GetsCharTenAndNull()
+        Using f = Open(Of frmDemo4)()
+            Dim g = Grid1(f)
+            ClickCell(g, 11, 1)
+            TypeInto(EditorBox(g), "Remark")
+            Input(EditorBox(g), "OnKeyDown", New KeyEventArgs(Keys.Enter))
+            Assert.Equal({"Remark", "char", "10", "1"}, Enumerable.Range(1, 4).Select(Function(c) g.Cell(11, c).Text))
+            Click(f, "mnuQuit")
+        End Using
+    End Sub
+
+    <Fact> Sub Demo04_SymbolInName_GivesMaskMessage()
+        Using f = Open(Of frmDemo4)()
+            Dim g = Grid1(f)
+            ClickCell(g, 11, 1)
+            Assert.Contains("VBDemo: 列名只能输入字母和数字。", Answering(Sub() TypeInto(EditorBox(g), "a-")))
+            Assert.Equal("a", EditorBox(g).Text)
             Click(f, "mnuQuit")
         End Using
     End Sub
@@ -78,8 +99,11 @@ Public Class DemoTests
     <Fact> Sub Demo06_ClearLineSpacingBox_SetsSpacingZero()
         Using f = Open(Of frmDemo6)()
             Dim g = Grid1(f)
-            g.Cell(4, 2).Text = ""
+            g.Cell(4, 2).SetFocus()
+            Input(g, "OnKeyDown", New KeyEventArgs(Keys.Space))
             Assert.Equal(0, g.LineSpacing)
+            ClickCell(g, 4, 2)
+            Assert.Equal(23, g.LineSpacing)
             Click(f, "mnuQuit")
         End Using
     End Sub
@@ -113,14 +137,24 @@ Public Class DemoTests
         End Using
     End Sub
 
-    <Fact> Sub Demo10_ChosenCategory_StoresIdInTable()
+    <Fact> Sub Demo10_EnterOnChosenCategory_StoresIdInTable()
         Using f = Open(Of frmDemo10)()
             Dim g = Grid1(f), table As DataTable = Member(f, "productTable")
-            g.Cell(1, 3).SetFocus()
-            g.ComboBox(3).Value = CByte(2)
-            g.Cell(1, 2).SetFocus()
+            ClickCell(g, 1, 3)
+            Dim list As ListBox = Member(g.Controls.OfType(Of SelraVex.Controls.ComboEditor)().First(Function(c) c.Visible), "_list")
+            list.SelectedIndex = 2
+            Input(list, "OnKeyDown", New KeyEventArgs(Keys.Enter))
             Assert.Equal(CByte(2), table.Rows(0)("Category"))
             Assert.Equal("Confections", g.Cell(1, 3).DisplayText)
+            Click(f, "mnuQuit")
+        End Using
+    End Sub
+
+    <Fact> Sub Demo10_LetterInProductId_GivesMaskMessage()
+        Using f = Open(Of frmDemo10)()
+            Dim g = Grid1(f)
+            ClickCell(g, 1, 1)
+            Assert.Contains("VBDemo: [产品编号] 列只能输入数字。", Answering(Sub() TypeInto(EditorBox(g), "x")))
             Click(f, "mnuQuit")
         End Using
     End Sub

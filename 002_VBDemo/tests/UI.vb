@@ -44,6 +44,20 @@ Module UI
         If button = MouseButtons.Left Then Input(g, "OnClick", EventArgs.Empty)
     End Sub
 
+    ''' <summary>The text box of the cell editor open on the grid.</summary>
+    Function EditorBox(g As SelraVex.Grid) As TextBox
+        Return g.Controls.Cast(Of Control).Where(Function(c) c.Visible).SelectMany(Function(c) c.Controls.OfType(Of TextBox)()).First()
+    End Function
+
+    ''' <summary>Keys typed into a text box: KeyPress, then the character goes in where the box lets it through.</summary>
+    Sub TypeInto(box As TextBox, text As String)
+        For Each ch In text
+            Dim e As New KeyPressEventArgs(ch)
+            Input(box, "OnKeyPress", e)
+            If Not e.Handled Then box.SelectedText = e.KeyChar
+        Next
+    End Sub
+
     Sub Click(f As Form, item As String)
         CType(Member(f, item), ToolStripItem).PerformClick()
         Application.DoEvents()
