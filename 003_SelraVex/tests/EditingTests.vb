@@ -92,6 +92,8 @@ Public Class EditingTests
             Raise(g.TextEditor.txtEditor, "OnKeyDown", New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Escape))
             Assert.False(g.EditorVisible)
             Assert.Equal("", g.Cell(1, 1).Text)
+            ' The keys that follow go to the grid, not to the hidden editor.
+            Assert.True(g.Focused)
         End Using
     End Sub
 

@@ -174,15 +174,21 @@ Partial Public Class Grid
     ''' focus one of them had.
     ''' </summary>
     Private Sub HideEditors(ByVal refocus As Boolean)
-        Dim hadFocus As Boolean
+        Dim focused As Control = Nothing
         _isEditing2 = False
         For Each editor As Control In Me.Controls
             If editor Is TextEditor OrElse editor Is CalendarEditor OrElse editor Is RowModel OrElse TypeOf editor Is Global.SelraVex.Controls.ComboEditor Then
-                hadFocus = hadFocus OrElse editor.ContainsFocus
+                If editor.ContainsFocus Then focused = editor
                 editor.Visible = False
             End If
         Next
-        If refocus AndAlso hadFocus Then Focus()
+        If refocus AndAlso focused IsNot Nothing Then
+            ' Mono hands the grid's focus on to the control it last activated, hidden or not; taking
+            ' the editor out and back in clears that, so the grid itself gets the keys.
+            Dim index As Integer = Controls.GetChildIndex(focused)
+            Controls.Remove(focused) : Controls.Add(focused) : Controls.SetChildIndex(focused, index)
+            Focus()
+        End If
     End Sub
 
     ''' <summary>
