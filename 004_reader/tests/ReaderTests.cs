@@ -1,12 +1,14 @@
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
 using System.Windows.Forms;
+using Mono.Data.Sqlite;
 using PRIVALIO;
 using Xunit;
 
@@ -55,6 +57,21 @@ namespace reader.Tests
         public ReaderTests(Server s) { server = s; }
 
         static Button Btn(Form f, string name) { return (Button)f.Controls[name]; }
+
+        // Runs a statement with its values as parameters @p0, @p1... straight on the stand-in's database file;
+        // returns the first value of the first row, null when there is no row.
+        object Db(string sql, params object[] values)
+        {
+            using (var c = new SqliteConnection("Data Source=" + Path.Combine(server.Dir, "reader.db")))
+            using (var cmd = new SqliteCommand(sql, c))
+            {
+                c.Open();
+                for (int i = 0; i < values.Length; i++)
+                    cmd.Parameters.AddWithValue("@p" + i, values[i]);
+                return cmd.ExecuteScalar();
+            }
+        }
+
         static frmadd Dialog() { return Application.OpenForms.OfType<frmadd>().Single(); }
 
         // The main form as Program.Main shows it, with its records loaded.
@@ -106,22 +123,27 @@ namespace reader.Tests
 
         static Control Focused(Control c) { return c.Focused ? c : c.Controls.Cast<Control>().Select(Focused).FirstOrDefault(f => f != null); }
 
-        // Types into the dialog's focused control (the grid's cell editor), then presses Enter if asked.
-        static void Keys(string text, bool enter)
+        // Types into the focused control of the form (the dialog by default), then presses Enter if asked.
+        static void Keys(string text, bool enter, Form f = null)
         {
-            Control c = Focused(Dialog());
+            Control c = Focused(f ?? Dialog());
             foreach (char ch in text)
                 Send(c, 0x102, ch, 0);                     // WM_CHAR
             if (enter)
                 Send(c, 0x100, 13, 0);                     // WM_KEYDOWN Enter
         }
 
-        // A left click on the grid's given row.
-        static void Click(SelraVex.Grid g, int row)
+        // A left click inside the grid's given cell, sent as Windows sends it to the control under the pointer,
+        // which is an open cell editor where one lies over that point.
+        static void Click(SelraVex.Grid g, int row, int col)
         {
-            int y = Enumerable.Range(0, g.Height).First(i => g.HitTest(g.Width / 2, i) != null && g.HitTest(g.Width / 2, i).Row == row);
-            Send(g, 0x201, 1, (y << 16) | (g.Width / 2));  // WM_LBUTTONDOWN
-            Send(g, 0x202, 0, (y << 16) | (g.Width / 2));
+            Point p = (from y in Enumerable.Range(0, g.Height) from x in Enumerable.Range(0, g.Width)
+                       let hit = g.HitTest(x, y) where hit != null && hit.Row == row && hit.Col == col
+                       select new Point(x + 5, y + 5)).First();
+            Control c = g.GetChildAtPoint(p, GetChildAtPointSkip.Invisible) ?? g;
+            p.Offset(-c.Left, -c.Top);
+            Send(c, 0x201, 1, (p.Y << 16) | p.X);          // WM_LBUTTONDOWN
+            Send(c, 0x202, 0, (p.Y << 16) | p.X);
         }
 
         // Save as a click does it: the button takes the focus first.
@@ -143,7 +165,7 @@ namespace reader.Tests
         [Fact]
         public void ListShowsTheRecords()
         {
-            Assert.True(CDBCLS.ExecuteSQL("insert into use_datatabel(student_name,ID_number) values('List1','L1')"));
+            Db("insert into use_datatabel(student_name,ID_number) values(@p0,@p1)", "List1", "L1");
             frmdatain main = Main();
             int row = main.grid1.Rows - 1;
             Assert.Equal("student_name", main.grid1.Cell(0, 1).Text);
@@ -160,7 +182,7 @@ namespace reader.Tests
             Assert.False(saveOn);                          // the dialog stays open, cleared, for the next record
             int row = main.grid1.Rows - 1;
             Assert.Equal(new[] { "Add1", "A1" }, new[] { main.grid1.Cell(row, 1).Text, main.grid1.Cell(row, 2).Text });
-            Assert.True(CDBCLS.Sqlquery("select * from use_datatabel where [autoid]=" + main.grid1.Cell(row, 0).Text + " and [student_name]='Add1'"));
+            Assert.NotNull(Db("select 1 from use_datatabel where autoid=@p0 and student_name=@p1", main.grid1.Cell(row, 0).Text, "Add1"));
             main.Close();
         }
 
@@ -172,32 +194,70 @@ namespace reader.Tests
             Add(main, () => Type("", "E1"), Save, Close, Cancel);
             Assert.Equal(new[] { "please enter student_name   " }, boxes);
             Assert.Equal(rows, main.grid1.Rows);
-            Assert.False(CDBCLS.Sqlquery("select * from use_datatabel where [ID_number]='E1'"));
+            Assert.Null(Db("select 1 from use_datatabel where ID_number=@p0", "E1"));
             main.Close();
         }
 
         [Fact]
         public void DuplicateNameOrIdIsRefused()
         {
-            Assert.True(CDBCLS.ExecuteSQL("insert into use_datatabel(student_name,ID_number) values('Dup','D1')"));
+            Db("insert into use_datatabel(student_name,ID_number) values(@p0,@p1)", "Dup", "D1");
             frmdatain main = Main();
             Add(main, () => Type("Dup", "D2"), Save, Close, () => Type("Dup2", "D1"), Save, Close, Cancel);
             Assert.Equal(new[] { "student_name:Dup  exist ", "ID_number:D1  exist " }, boxes);
-            Assert.False(CDBCLS.Sqlquery("select * from use_datatabel where [ID_number]='D2' or [student_name]='Dup2'"));
+            Assert.Null(Db("select 1 from use_datatabel where ID_number=@p0 or student_name=@p1", "D2", "Dup2"));
             main.Close();
         }
 
         [Fact]
         public void EditChangesTheSelectedRecord()
         {
-            Assert.True(CDBCLS.ExecuteSQL("insert into use_datatabel(student_name,ID_number) values('Ed','E9')"));
+            Db("insert into use_datatabel(student_name,ID_number) values(@p0,@p1)", "Ed", "E9");
             frmdatain main = Main();
             int row = main.grid1.Rows - 1;
-            Click(main.grid1, row);
+            Click(main.grid1, row, 1);
             WhileModal(Btn(main, "edit").PerformClick, () => Assert.Equal("Ed", Dialog().grid1.Cell(1, 1).Text),
-                () => Keys("Ed2", false), Save);
+                () => Keys("Ed2", true), Save);
             Assert.Equal("Ed2", main.grid1.Cell(row, 1).Text);
-            Assert.True(CDBCLS.Sqlquery("select * from use_datatabel where [student_name]='Ed2' and [ID_number]='E9'"));
+            Assert.NotNull(Db("select 1 from use_datatabel where student_name=@p0 and ID_number=@p1", "Ed2", "E9"));
+            main.Close();
+        }
+
+        [Fact]
+        public void SaveIsOffUntilTheFirstEdit()
+        {
+            Db("insert into use_datatabel(student_name,ID_number) values(@p0,@p1)", "Off", "O1");
+            frmdatain main = Main();
+            Click(main.grid1, main.grid1.Rows - 1, 1);
+            var saveOn = new List<bool>();
+            Action look = () => saveOn.Add(Btn(Dialog(), "OK").Enabled);
+            Add(main, look, () => Keys("N", true), look, Cancel);
+            WhileModal(Btn(main, "edit").PerformClick, look, () => Keys("2", true), look, Cancel);
+            Assert.Equal(new[] { false, true, false, true }, saveOn);
+            main.Close();
+        }
+
+        [Fact]
+        public void TypingAfterAClickGoesIntoTheClickedRow()
+        {
+            frmdatain main = Main();
+            string[] texts = null;
+            Add(main, () => Click(Dialog().grid1, 2, 1), () => Keys("K7", true),
+                () => texts = new[] { Dialog().grid1.Cell(1, 1).Text, Dialog().grid1.Cell(2, 1).Text }, Cancel);
+            Assert.Equal(new[] { "", "K7" }, texts);
+            main.Close();
+        }
+
+        [Fact]
+        public void ListIsReadOnlyAndEditShowsTheStoredRecord()
+        {
+            Db("insert into use_datatabel(student_name,ID_number) values(@p0,@p1)", "Ro", "R1");
+            frmdatain main = Main();
+            Click(main.grid1, main.grid1.Rows - 1, 1);
+            Keys("typed", true, main);
+            string name = null;
+            WhileModal(Btn(main, "edit").PerformClick, () => name = Dialog().grid1.Cell(1, 1).Text, Cancel);
+            Assert.Equal("Ro", name);
             main.Close();
         }
 
@@ -240,7 +300,7 @@ namespace reader.Tests
         public void FailedStatementIsReportedAndReturnsFalse()
         {
             bool ok = true;
-            WhileModal(() => ok = CDBCLS.ExecuteSQL("insert into use_datatabel(no_such) values('x')"), Close);
+            WhileModal(() => ok = CDBCLS.ExecuteSQL("update use_datatabel set no_such = student_name"), Close);
             Assert.False(ok);
             Assert.True(CDBCLS.DataErr);
             Assert.Single(boxes);

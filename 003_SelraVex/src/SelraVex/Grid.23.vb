@@ -10,7 +10,7 @@ Namespace SelraVex
 
         '   hash for cell references
 
-        Private Sub ActivateEditor()
+        Friend Sub ActivateEditor()
             Dim newline As Boolean
 
             Dim bottom As Integer

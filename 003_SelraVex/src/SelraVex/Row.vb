@@ -16,6 +16,8 @@ Namespace SelraVex
             Set(ByVal value As Boolean)
                 _grid.RowInfos(_index).Visible = value
                 _grid.RefreshLayout()
+                ' The rows below move: an open editor is placed again over its cell.
+                If _grid.EditorVisible Then _grid.ActivateEditor()
             End Set
         End Property
 

@@ -5,7 +5,7 @@ using System.Windows.Forms;
 namespace reader
 {
     /// <summary>
-    /// The records list: column 0 holds autoid, column i the field that frmadd shows in its row i.
+    /// The records list, read-only: column 0 holds autoid, column i the field that frmadd shows in its row i.
     /// </summary>
     public class frmdatain : System.Windows.Forms.Form
     {
@@ -37,18 +37,27 @@ namespace reader
             rs.Close();
         }
 
-        private frmadd NewDialog()
+        // The dialog for a new record (row 0) or for the record in the given row of the list.
+        private frmadd NewDialog(int row)
         {
             frmadd frm = new frmadd(this);
             frm.grid1.Rows = grid1.Cols;
             for (int i = 1; i < grid1.Cols; i++)
+            {
                 frm.grid1.Cell(i, 0).Text = grid1.Cell(0, i).Text;
+                if (row > 0)
+                    frm.grid1.Cell(i, 1).Text = grid1.Cell(row, i).Text;
+            }
+            if (row > 0)
+                frm.id.Text = grid1.Cell(row, 0).Text;
+            // Each write above raised the dialog's CellChanging, which turns Save on: Save waits for the user's first edit.
+            frm.Controls["OK"].Enabled = false;
             return frm;
         }
 
         private void add_Click(object sender, System.EventArgs e)
         {
-            using (frmadd frm = NewDialog())
+            using (frmadd frm = NewDialog(0))
                 frm.ShowDialog(this);
         }
 
@@ -57,13 +66,8 @@ namespace reader
             int row = grid1.ActiveCell.Row;
             if (row < 1)
                 return;
-            using (frmadd frm = NewDialog())
-            {
-                frm.id.Text = grid1.Cell(row, 0).Text;
-                for (int i = 1; i < grid1.Cols; i++)
-                    frm.grid1.Cell(i, 1).Text = grid1.Cell(row, i).Text;
+            using (frmadd frm = NewDialog(row))
                 frm.ShowDialog(this);
-            }
         }
 
         #region Windows Form Designer generated code
@@ -81,6 +85,7 @@ namespace reader
                         | System.Windows.Forms.AnchorStyles.Right)));
             this.grid1.Cols = 1;
             this.grid1.Location = new System.Drawing.Point(1, 1);
+            this.grid1.Locked = true;
             this.grid1.Name = "grid1";
             this.grid1.Rows = 1;
             this.grid1.Size = new System.Drawing.Size(630, 400);
