@@ -17,16 +17,10 @@ Public Class EditingTests
         Next
     End Sub
 
-    Private Shared Function Shown(ByVal form As Windows.Forms.Form, ByVal rows As Integer, ByVal cols As Integer) As PublicSurfaceTests.ClickedGrid
-        Dim g As New PublicSurfaceTests.ClickedGrid
-        PublicSurfaceTests.ShowGrid(form, rows, cols, g)
-        Return g
-    End Function
-
     <Fact>
     Public Sub LeaveCellIsRaisedAfterTheTypedTextIsStored()
         Using form As New Windows.Forms.Form
-            Dim g = Shown(form, 3, 3)
+            Dim g = PublicSurfaceTests.ShowClickedGrid(form, 3, 3)
             Dim stored As String = "", seen As String = Nothing
             AddHandler g.CellChange, Sub(sender, e) stored = g.Cell(e.Row, e.Col).Text
             AddHandler g.LeaveCell, Sub(sender, e) seen = stored
@@ -41,7 +35,7 @@ Public Class EditingTests
     <Fact>
     Public Sub LeavingACellTheUserDidNotChangeWritesNothingBack()
         Using form As New Windows.Forms.Form
-            Dim g = Shown(form, 3, 3)
+            Dim g = PublicSurfaceTests.ShowClickedGrid(form, 3, 3)
             g.Column(1).CellType = CellTypeEnum.Calendar
             g.Cell(1, 1).Text = "2024-05-06"
             Dim changes As Integer
@@ -56,7 +50,7 @@ Public Class EditingTests
     <Fact>
     Public Sub TheFirstTypedChangeInARowRaisesEditRow()
         Using form As New Windows.Forms.Form
-            Dim g = Shown(form, 3, 3)
+            Dim g = PublicSurfaceTests.ShowClickedGrid(form, 3, 3)
             Dim rows As New List(Of Integer)
             AddHandler g.EditRow, Sub(sender, e) rows.Add(e.Row)
             g.ClickCell(1, 1)
@@ -72,7 +66,7 @@ Public Class EditingTests
     <Fact>
     Public Sub ACharacterTheMaskRefusesRaisesMaskErrorForTheCell()
         Using form As New Windows.Forms.Form
-            Dim g = Shown(form, 3, 3)
+            Dim g = PublicSurfaceTests.ShowClickedGrid(form, 3, 3)
             g.Column(2).Mask = MaskEnum.Digital
             Dim errors As New List(Of String)
             AddHandler g.MaskError, Sub(sender, e) errors.Add(e.Row & "," & e.Col)
@@ -86,7 +80,7 @@ Public Class EditingTests
     <Fact>
     Public Sub EscClosesTheOpenEditorAndDropsWhatWasTyped()
         Using form As New Windows.Forms.Form
-            Dim g = Shown(form, 3, 3)
+            Dim g = PublicSurfaceTests.ShowClickedGrid(form, 3, 3)
             g.ClickCell(1, 1)
             Type(g.TextEditor.txtEditor, "x")
             Raise(g.TextEditor.txtEditor, "OnKeyDown", New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Escape))
@@ -100,7 +94,7 @@ Public Class EditingTests
     <Fact>
     Public Sub ArrowSpaceAndTabKeysOnTheGrid()
         Using form As New Windows.Forms.Form
-            Dim g = Shown(form, 4, 4)
+            Dim g = PublicSurfaceTests.ShowClickedGrid(form, 4, 4)
             g.Column(1).CellType = CellTypeEnum.CheckBox
             g.Cell(1, 1).SetFocus()
             g.Press(Windows.Forms.Keys.Space)
@@ -122,7 +116,7 @@ Public Class EditingTests
     <Fact>
     Public Sub ACheckBoxClickWritesWhatBooleanValueReadsAsTicked()
         Using form As New Windows.Forms.Form
-            Dim g = Shown(form, 4, 4)
+            Dim g = PublicSurfaceTests.ShowClickedGrid(form, 4, 4)
             g.Column(1).CellType = CellTypeEnum.CheckBox
             g.ClickCell(1, 1)
             Assert.True(g.Cell(1, 1).BooleanValue)
@@ -135,7 +129,7 @@ Public Class EditingTests
     <Fact>
     Public Sub InsertingRowsOrColumnsStoresTheOpenEditorFirst()
         Using form As New Windows.Forms.Form
-            Dim g = Shown(form, 4, 4)
+            Dim g = PublicSurfaceTests.ShowClickedGrid(form, 4, 4)
             g.ClickCell(2, 2)
             Type(g.TextEditor.txtEditor, "typed")
             g.Range(2, 2, 2, 2).InsertRows()

@@ -1,49 +1,5 @@
-Imports System.Windows.Forms
-
 ''' <summary>The grid's mouse jobs, driven through its own input handlers as Windows Forms calls them.</summary>
 Public Class MouseTests
-
-    Private Class InputGrid
-        Inherits Grid
-
-        ''' <summary>A point inside the cell, found as the mouse would find it.</summary>
-        Public Function PointOf(ByVal row As Integer, ByVal col As Integer) As Drawing.Point
-            For y As Integer = 0 To Height
-                For x As Integer = 0 To Width
-                    Dim hit As Cell = HitTest(x, y)
-                    If hit IsNot Nothing AndAlso hit.Row = row AndAlso hit.Col = col Then Return New Drawing.Point(x + 3, y + 3)
-                Next
-            Next
-            Throw New ArgumentException("cell not on screen")
-        End Function
-
-        ''' <summary>Presses the left button at the first point, moves through the others and lets go at the last.</summary>
-        Public Sub Drag(ByVal ParamArray points() As Drawing.Point)
-            OnMouseDown(New MouseEventArgs(MouseButtons.Left, 1, points(0).X, points(0).Y, 0))
-            For Each p As Drawing.Point In points
-                OnMouseMove(New MouseEventArgs(MouseButtons.Left, 0, p.X, p.Y, 0))
-            Next
-            OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, points(points.Length - 1).X, points(points.Length - 1).Y, 0))
-        End Sub
-
-        Public Sub Hover(ByVal row As Integer, ByVal col As Integer)
-            OnMouseMove(New MouseEventArgs(MouseButtons.None, 0, PointOf(row, col).X, PointOf(row, col).Y, 0))
-        End Sub
-
-        Public Sub Press(ByVal key As Keys)
-            OnKeyDown(New KeyEventArgs(key))
-        End Sub
-    End Class
-
-    Private Shared Function ShowGrid(ByVal form As Form, ByVal rows As Integer, ByVal cols As Integer) As InputGrid
-        Dim g As New InputGrid With {.Dock = DockStyle.Fill}
-        form.Controls.Add(g)
-        form.Show()
-        g.AutoRedraw = True
-        g.Rows = rows
-        g.Cols = cols
-        Return g
-    End Function
 
     Private Shared Function Bounds(ByVal range As Range) As Integer()
         Return {range.FirstRow, range.FirstCol, range.LastRow, range.LastCol}
@@ -52,7 +8,7 @@ Public Class MouseTests
     <Fact>
     Public Sub DraggingOverCellsAndShiftArrowsSelectARangeFromTheActiveCell()
         Using form As New Form
-            Dim g As InputGrid = ShowGrid(form, 6, 6)
+            Dim g As PublicSurfaceTests.ClickedGrid = PublicSurfaceTests.ShowClickedGrid(form, 6, 6)
             g.Drag(g.PointOf(3, 2), g.PointOf(2, 2), g.PointOf(1, 1))
             Assert.Equal({1, 1, 3, 2}, Bounds(g.Selection))
             Assert.Equal({3, 2}, {g.ActiveCell.Row, g.ActiveCell.Col})
@@ -66,7 +22,7 @@ Public Class MouseTests
     <Fact>
     Public Sub DraggingAHeaderBorderResizesTheColumnOrRowAsAllowUserResizingAllows()
         Using form As New Form
-            Dim g As InputGrid = ShowGrid(form, 6, 6)
+            Dim g As PublicSurfaceTests.ClickedGrid = PublicSurfaceTests.ShowClickedGrid(form, 6, 6)
             Dim edge As New Drawing.Point(g.PointOf(0, 2).X - 3, g.PointOf(0, 2).Y)
             g.Drag(edge, edge + New Drawing.Size(30, 0))
             Assert.Equal(110, g.Column(1).Width)
@@ -83,7 +39,7 @@ Public Class MouseTests
     <Fact>
     Public Sub HoveringACellWithACommentShowsIt()
         Using form As New Form
-            Dim g As InputGrid = ShowGrid(form, 4, 4)
+            Dim g As PublicSurfaceTests.ClickedGrid = PublicSurfaceTests.ShowClickedGrid(form, 4, 4)
             g.Cell(2, 2).Comment = "note"
             g.Hover(2, 2)
             Assert.True(g.PaintSurface.Visible)
@@ -95,7 +51,7 @@ Public Class MouseTests
     <Fact>
     Public Sub ACopiedRangePastesBackAsARange()
         Using form As New Form
-            Dim g As InputGrid = ShowGrid(form, 6, 6)
+            Dim g As PublicSurfaceTests.ClickedGrid = PublicSurfaceTests.ShowClickedGrid(form, 6, 6)
             g.PutTexts(1, 1, "a" & vbTab & "b")
             g.PutTexts(2, 1, "c" & vbTab & "d")
             g.Drag(g.PointOf(1, 1), g.PointOf(2, 2))

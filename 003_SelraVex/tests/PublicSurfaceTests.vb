@@ -146,31 +146,51 @@ Public Class PublicSurfaceTests
         End Using
     End Sub
 
+    ''' <summary>A grid driven through its own input handlers, as Windows Forms calls them.</summary>
     Friend Class ClickedGrid
         Inherits Grid
         Public Sub Press(ByVal key As System.Windows.Forms.Keys)
             OnKeyDown(New System.Windows.Forms.KeyEventArgs(key))
         End Sub
 
-        ''' <summary>A left click at the first point of the cell, as the mouse would give it.</summary>
-        Public Sub ClickCell(ByVal row As Integer, ByVal col As Integer)
+        ''' <summary>A point inside the cell, found as the mouse would find it.</summary>
+        Public Function PointOf(ByVal row As Integer, ByVal col As Integer) As System.Drawing.Point
             For y As Integer = 0 To Height
                 For x As Integer = 0 To Width
                     Dim hit As Cell = HitTest(x, y)
-                    If hit IsNot Nothing AndAlso hit.Row = row AndAlso hit.Col = col Then
-                        OnMouseDown(New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, x, y, 0))
-                        Return
-                    End If
+                    If hit IsNot Nothing AndAlso hit.Row = row AndAlso hit.Col = col Then Return New System.Drawing.Point(x + 3, y + 3)
                 Next
             Next
+            Throw New ArgumentException("cell not on screen")
+        End Function
+
+        ''' <summary>A left click in the cell.</summary>
+        Public Sub ClickCell(ByVal row As Integer, ByVal col As Integer)
+            OnMouseDown(New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, PointOf(row, col).X, PointOf(row, col).Y, 0))
+        End Sub
+
+        ''' <summary>Presses the left button at the first point, moves through the others and lets go at the last.</summary>
+        Public Sub Drag(ByVal ParamArray points() As System.Drawing.Point)
+            OnMouseDown(New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, points(0).X, points(0).Y, 0))
+            For Each p As System.Drawing.Point In points
+                OnMouseMove(New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 0, p.X, p.Y, 0))
+            Next
+            OnMouseUp(New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, points(points.Length - 1).X, points(points.Length - 1).Y, 0))
+        End Sub
+
+        Public Sub Hover(ByVal row As Integer, ByVal col As Integer)
+            OnMouseMove(New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.None, 0, PointOf(row, col).X, PointOf(row, col).Y, 0))
         End Sub
     End Class
+
+    Friend Shared Function ShowClickedGrid(ByVal form As System.Windows.Forms.Form, ByVal rows As Integer, ByVal cols As Integer) As ClickedGrid
+        Return CType(ShowGrid(form, rows, cols, New ClickedGrid), ClickedGrid)
+    End Function
 
     <Fact>
     Public Sub ClickOnHyperLinkCellHandsItsTextToHyperLinkClick()
         Using form As New System.Windows.Forms.Form
-            Dim g As New ClickedGrid
-            ShowGrid(form, 4, 4, g)
+            Dim g As ClickedGrid = ShowClickedGrid(form, 4, 4)
             g.Column(1).CellType = CellTypeEnum.HyperLink
             g.Cell(1, 1).Text = "link"
             g.Cell(1, 2).Text = "plain"
