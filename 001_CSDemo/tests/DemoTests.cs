@@ -407,14 +407,17 @@ namespace CSDemo.Tests
         }
 
         [Fact]
-        public void Demo14_TheMenuOpensAgainAndInsertGivesAnEmptyNode()
+        public void Demo14_TheMenuOpensAgainOverTheEditedNodeAndInsertGivesAnEmptyNode()
         {
             frmDemo14 f = Open<frmDemo14>();
             Grid g = GridOf(f);
             var menu = (ContextMenuStrip)Field(f, "ContextMenuStrip1");
             Press(g, 2, 1, MouseButtons.Right);
             menu.Close();
-            Press(g, 2, 1, MouseButtons.Right);
+            // A left click opens the cell editor over the node, so the right click falls on its text box.
+            Press(g, 2, 1, MouseButtons.Left);
+            Raise(Editor(g), "OnMouseDown", new MouseEventArgs(MouseButtons.Right, 1, 3, 3, 0));
+            Application.DoEvents();
             Assert.True(menu.Visible);
             Call(f, "mnuInsert_Click");
             Assert.Equal(new[] { "", "Bin" }, new[] { g.Cell(2, 1).Text, g.Cell(3, 1).Text });

@@ -254,10 +254,13 @@ Public Class DemoTests
         End Using
     End Sub
 
-    <Fact> Sub Demo14_RightClickNodeThenCollapse_HidesChildren()
+    <Fact> Sub Demo14_RightClickEditedNodeThenCollapse_HidesChildren()
         Using f = Open(Of frmDemo14)()
             Dim g = Grid1(f)
-            ClickCell(g, 2, g.Tree.Col, MouseButtons.Right)
+            ' The left click opens the cell editor over the node, so the right click falls on its text box.
+            ClickCell(g, 2, g.Tree.Col)
+            Input(EditorBox(g), "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 3, 3, 0))
+            Assert.True(CType(Member(f, "ContextMenuStrip1"), ContextMenuStrip).Visible)
             Click(f, "mnuCollapse")
             Assert.False(g.Tree.SelectedNode.Expanded)
             Assert.False(g.Row(3).Visible)

@@ -9,7 +9,7 @@ Public Class EditingTests
     End Sub
 
     ''' <summary>Keys typed into a text box: KeyPress, then the character goes in where the text box lets it through.</summary>
-    Private Shared Sub Type(ByVal box As Windows.Forms.TextBox, ByVal text As String)
+    Friend Shared Sub Type(ByVal box As Windows.Forms.TextBox, ByVal text As String)
         For Each ch As Char In text
             Dim e As New Windows.Forms.KeyPressEventArgs(ch)
             Raise(box, "OnKeyPress", e)
@@ -110,6 +110,26 @@ Public Class EditingTests
             g.Cell(2, 3).SetFocus()
             g.Press(Windows.Forms.Keys.Tab)
             Assert.Equal({3, 1}, {g.ActiveCell.Row, g.ActiveCell.Col})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ArrowKeysInAnOpenEditorStoreItAndMoveOrExtendTheSelectionAsOnTheGrid()
+        Using form As New Windows.Forms.Form
+            Dim g = PublicSurfaceTests.ShowClickedGrid(form, 5, 4)
+            g.ClickCell(1, 1)
+            Type(g.TextEditor.txtEditor, "ab")
+            ' Left inside the text stays with the text; Right at its end stores it and moves on.
+            Raise(g.TextEditor.txtEditor, "OnKeyDown", New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Left))
+            Assert.Equal({1, 1}, {g.ActiveCell.Row, g.ActiveCell.Col})
+            Raise(g.TextEditor.txtEditor, "OnKeyDown", New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Right))
+            Assert.Equal("ab", g.Cell(1, 1).Text)
+            Assert.Equal({1, 2}, {g.ActiveCell.Row, g.ActiveCell.Col})
+            Raise(g.TextEditor.txtEditor, "OnKeyDown", New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Down))
+            Assert.Equal({2, 2}, {g.ActiveCell.Row, g.ActiveCell.Col})
+            Raise(g.TextEditor.txtEditor, "OnKeyDown", New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Shift Or Windows.Forms.Keys.Down))
+            Assert.Equal({2, 2, 3, 2}, {g.Selection.FirstRow, g.Selection.FirstCol, g.Selection.LastRow, g.Selection.LastCol})
+            Assert.False(g.EditorVisible)
         End Using
     End Sub
 

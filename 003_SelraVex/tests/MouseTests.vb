@@ -49,6 +49,33 @@ Public Class MouseTests
     End Sub
 
     <Fact>
+    Public Sub AWheelNotchScrollsMouseWheelSpeedRowsAndTheOpenEditorFollowsItsCell()
+        Using form As New Form
+            Dim g As PublicSurfaceTests.ClickedGrid = PublicSurfaceTests.ShowClickedGrid(form, 40, 3)
+            Dim top As Drawing.Point = g.PointOf(1, 1)
+            g.ClickCell(3, 1)
+            EditingTests.Type(g.TextEditor.txtEditor, "ab")
+            g.Wheel(1)
+            Assert.Equal(2, g.HitTest(top.X, top.Y).Row)
+            ' The editor stands over its cell again and goes on with what was typed.
+            Assert.Equal(3, g.HitTest(g.TextEditor.Left + 2, g.TextEditor.Top + 2).Row)
+            EditingTests.Type(g.TextEditor.txtEditor, "c")
+            Assert.Equal("abc", g.TextEditor.Text)
+            g.MouseWheelSpeed = 3
+            g.Wheel(1)
+            Assert.Equal(5, g.HitTest(top.X, top.Y).Row)
+            Assert.False(g.EditorVisible)
+            ' The scroll stays within the scroll bar's range at either end.
+            g.Wheel(-10)
+            Assert.Equal(1, g.HitTest(top.X, top.Y).Row)
+            Assert.Equal("abc", g.TextEditor.Text)
+            Assert.True(g.EditorVisible)
+            g.Wheel(20)
+            g.PointOf(39, 1)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ACopiedRangePastesBackAsARange()
         Using form As New Form
             Dim g As PublicSurfaceTests.ClickedGrid = PublicSurfaceTests.ShowClickedGrid(form, 6, 6)

@@ -178,6 +178,11 @@ Public Class PublicSurfaceTests
             OnMouseUp(New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, points(points.Length - 1).X, points(points.Length - 1).Y, 0))
         End Sub
 
+        ''' <summary>Turns the mouse wheel by notches towards the user (down the grid).</summary>
+        Public Sub Wheel(ByVal notches As Integer)
+            OnMouseWheel(New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.None, 0, 10, 10, -120 * notches))
+        End Sub
+
         Public Sub Hover(ByVal row As Integer, ByVal col As Integer)
             OnMouseMove(New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.None, 0, PointOf(row, col).X, PointOf(row, col).Y, 0))
         End Sub

@@ -433,6 +433,8 @@ Partial Public Class Grid
     ''' </summary>
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
         MyBase.OnMouseDown(e)
+        ' Only a left click edits: another button closes the open editor before the MouseDown handlers.
+        If e.Button <> MouseButtons.Left Then EndEditing()
         RaiseEvent MouseDown(Me, e)
         HideTooltip()
         Dim hit As Cell = HitTest(e.X, e.Y)
@@ -460,7 +462,7 @@ Partial Public Class Grid
             End If
             _layout.IsSelecting = TryMoveCell(hit.Row, hit.Col, True) AndAlso e.Button = MouseButtons.Left
             _anchorRow = _currentCell.Row : _anchorCol = _currentCell.Column
-            ' Only a left click edits: another button leaves the cell current with no editor open.
+            ' Another button leaves the cell current with no editor open.
             If e.Button <> MouseButtons.Left Then EndEditing()
             ' A click on a check box cell toggles it as Space does, through the same checks.
             Dim kind As Integer = hit.CellType
@@ -609,13 +611,17 @@ Partial Public Class Grid
         MyBase.OnLeave(e)
     End Sub
 
-    ' Enter and Tab in a cell editor store its text and move on as ProcessNavigationKey directs; Esc
-    ' closes the editor and drops what was typed.
+    ' Enter, Tab, the up and down keys, and Left and Right at the start and the end of the text, in a
+    ' cell editor store its text and move on or extend the selection as ProcessNavigationKey directs,
+    ' as the same keys do on the grid; Esc closes the editor and drops what was typed.
     Private Sub Editor_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles TextEditor.EditorKeyDown, CalendarEditor.KeyRouted, RowModel.KeyDown, ColumnModel.KeyDown
         Dim row As Integer = _currentCell.Row, col As Integer = _currentCell.Column
         Select Case e.KeyCode
-            Case Keys.Enter, Keys.Tab
-                If ProcessNavigationKey(e, row, col, False) Then TryMoveCell(row, col, True)
+            Case Keys.Enter, Keys.Tab, Keys.Up, Keys.Down, Keys.PageUp, Keys.PageDown, Keys.Left, Keys.Right
+                Dim box As TextBoxBase = EditorTextBox(CType(sender, Control))
+                If box IsNot Nothing AndAlso ((e.KeyCode = Keys.Left AndAlso box.SelectionStart > 0) OrElse (e.KeyCode = Keys.Right AndAlso box.SelectionStart + box.SelectionLength < box.TextLength)) Then Return
+                If ProcessNavigationKey(e, row, col, False) Then TryMoveCell(row, col, True) Else EndEditing()
+                e.Handled = True
             Case Keys.Escape
                 _isEditing = False
                 HideEditors(True)
@@ -624,16 +630,59 @@ Partial Public Class Grid
         End Select
     End Sub
 
+    ' A click of another button than the left one on the open text editor is the grid's, where it fell.
+    ' The text box would open its own menu as the button comes up: with no menu of the grid's to show
+    ' there, it gets an empty one.
+    Private Sub Editor_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles TextEditor.TextBoxMouseDown
+        If e.Button = MouseButtons.Left Then Return
+        If ContextMenuStrip Is Nothing Then CType(sender, Control).ContextMenu = New ContextMenu()
+        Dim p As Point = PointToClient(CType(sender, Control).PointToScreen(e.Location))
+        OnMouseDown(New MouseEventArgs(e.Button, e.Clicks, p.X, p.Y, e.Delta))
+    End Sub
+
+    ''' <summary>The text box a cell editor types into.</summary>
+    Private Shared Function EditorTextBox(ByVal editor As Control) As TextBoxBase
+        For Each box As Control In editor.Controls
+            If TypeOf box Is TextBoxBase Then Return CType(box, TextBoxBase)
+        Next
+        Return Nothing
+    End Function
+
     Private Sub VScrollBar_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles VScrollBar.ValueChanged
         If _isUpdating Then Return
         _scrollRowStart = _layout.MinColumn + FrozenRowCount + VScrollBar.Value
         RefreshLayout()
+        FollowEditor()
     End Sub
 
     Private Sub HScrollBar_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles HScrollBar.ValueChanged
         If _isUpdating Then Return
         FirstScrollableColumn = _layout.MinRow + FrozenColumnCount + HScrollBar.Value
         RefreshLayout()
+        FollowEditor()
+    End Sub
+
+    ''' <summary>
+    ''' After a scroll the open editor stores what was typed and stands over its cell again, with the
+    ''' caret where it was; ActivateEditor leaves it hidden while the cell is out of view.
+    ''' </summary>
+    Private Sub FollowEditor()
+        If Not _isEditing Then Return
+        Dim box As TextBoxBase = Nothing
+        For Each editor As Control In Controls
+            If editor.Visible AndAlso box Is Nothing Then box = EditorTextBox(editor)
+        Next
+        Dim start As Integer = If(box Is Nothing, 0, box.SelectionStart), length As Integer = If(box Is Nothing, 0, box.SelectionLength)
+        CommitEditor()
+        ActivateEditor()
+        If box IsNot Nothing AndAlso box.Parent.Visible Then box.Select(start, length)
+    End Sub
+
+    ' A wheel notch scrolls MouseWheelSpeed rows, within the vertical scroll bar's range.
+    Protected Overrides Sub OnMouseWheel(ByVal e As MouseEventArgs)
+        MyBase.OnMouseWheel(e)
+        If Not HasVerticalScroll Then Return
+        VScrollBar.Value = Math.Max(VScrollBar.Minimum, Math.Min(VScrollBar.Maximum - VScrollBar.LargeChange + 1, VScrollBar.Value - e.Delta * MouseWheelSpeed \ 120))
     End Sub
 
     ''' <summary>The comment marker: a small triangle in the cell's top right corner; style 1 adds a dark edge.</summary>

@@ -240,9 +240,11 @@ Partial Public Class Grid
     Public Property LineSpacing As Integer
     Public Property CellPadding As Integer
     Public Property CellBorderColorFixed As Color
-    Public Property MouseWheelSpeed As Short
+
     Public Property TabKeyMoveTo As TabKeyMoveToEnum
     Public Property NullText As String = "(Null)"
+    ''' <summary>The rows a notch of the mouse wheel scrolls.</summary>
+    Public Property MouseWheelSpeed As Short = 1
 
 #End Region
 
