@@ -169,6 +169,11 @@ Partial Public Class Grid
         Capture = value
     End Sub
 
+    ''' <summary>One of the cell editors: text, calendar, row model or a drop-down list.</summary>
+    Private Function IsCellEditor(ByVal c As Control) As Boolean
+        Return c Is TextEditor OrElse c Is CalendarEditor OrElse c Is RowModel OrElse TypeOf c Is Global.SelraVex.Controls.ComboEditor
+    End Function
+
     ''' <summary>
     ''' Hides every cell editor, dropping what was typed in it; with refocus the grid takes back the
     ''' focus one of them had.
@@ -177,7 +182,7 @@ Partial Public Class Grid
         Dim focused As Control = Nothing
         _isEditing2 = False
         For Each editor As Control In Me.Controls
-            If editor Is TextEditor OrElse editor Is CalendarEditor OrElse editor Is RowModel OrElse TypeOf editor Is Global.SelraVex.Controls.ComboEditor Then
+            If IsCellEditor(editor) Then
                 If editor.ContainsFocus Then focused = editor
                 editor.Visible = False
             End If
@@ -668,10 +673,8 @@ Partial Public Class Grid
     ''' </summary>
     Private Sub FollowEditor()
         If Not _isEditing Then Return
-        Dim box As TextBoxBase = Nothing
-        For Each editor As Control In Controls
-            If editor.Visible AndAlso box Is Nothing Then box = EditorTextBox(editor)
-        Next
+        Dim editor As Control = VisibleEditor()
+        Dim box As TextBoxBase = If(editor Is Nothing, Nothing, EditorTextBox(editor))
         Dim start As Integer = If(box Is Nothing, 0, box.SelectionStart), length As Integer = If(box Is Nothing, 0, box.SelectionLength)
         CommitEditor()
         ActivateEditor()

@@ -438,12 +438,17 @@ Partial Public Class Grid
 
     Public ReadOnly Property EditorVisible As Boolean
         Get
-            For Each editor As Control In Controls
-                If editor.Visible AndAlso (editor Is GetTextEditor() OrElse editor Is GetCalendarEditor() OrElse editor Is GetRowModel() OrElse TypeOf editor Is Global.SelraVex.Controls.ComboEditor) Then Return True
-            Next
-            Return False
+            Return VisibleEditor() IsNot Nothing
         End Get
     End Property
+
+    ''' <summary>The cell editor on show, or Nothing.</summary>
+    Private Function VisibleEditor() As Control
+        For Each editor As Control In Controls
+            If editor.Visible AndAlso IsCellEditor(editor) Then Return editor
+        Next
+        Return Nothing
+    End Function
 
 #End Region
 
