@@ -176,15 +176,15 @@ namespace CSDemo
 				string NewText,NewTag;
 				Node NewNode;
 							
-				for(int i=0; i<SourceNode.Nodes.Count(); i++)
+				for(Node Child = SourceNode.Nodes.FirstNode; Child != null; Child = Child.NextNode)
 				{
-					NewText = SourceNode.Nodes.GetByIndex(i).Text;
-					NewTag = SourceNode.Nodes.GetByIndex(i).Tag;
+					NewText = Child.Text;
+					NewTag = Child.Tag;
 					NewNode = TargetNode.Nodes.Add(NewText, NewTag);
-					if (!SourceNode.Nodes.GetByIndex(i).Expanded)
+					if (!Child.Expanded)
 						NewNode.Collapse();
 
-					CopyNode(SourceNode.Nodes.GetByIndex(i), NewNode);
+					CopyNode(Child, NewNode);
 				}
 			}		
 		}
@@ -335,7 +335,7 @@ namespace CSDemo
 
 		public void LevelUp()
 		{
-			if (mobjParent.Level == 1) return;
+			if (mobjParent.Parent == null) return;
 
 			// Moving changes keys: a copy is inserted after the parent, then the original is
 			// removed.
