@@ -16,7 +16,7 @@ namespace CSDemo
         private void frmDemo6_Load(object sender, EventArgs e)
         {
             // Redraw stays off while the grid is built, so it is not repainted after each setting;
-            // line 152 turns it back on, and without that the grid stops repainting.
+            // the end of this method turns it back on, and without that the grid stops repainting.
             grid1.AutoRedraw = false;
             // Columns 0 to 4; column 1 is left empty as a narrow margin.
             grid1.Cols = 5;
