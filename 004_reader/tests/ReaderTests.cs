@@ -220,6 +220,11 @@ namespace reader.Tests
                 () => Keys("Ed2", true), Save);
             Assert.Equal("Ed2", main.grid1.Cell(row, 1).Text);
             Assert.NotNull(Db("select 1 from use_datatabel where student_name=@p0 and ID_number=@p1", "Ed2", "E9"));
+            // A field cleared in the dialog is cleared in the database too, as the list shows it.
+            WhileModal(Btn(main, "edit").PerformClick, () => Click(Dialog().grid1, 2, 1),
+                () => Keys("\b\b", true), Save);
+            Assert.Equal("", main.grid1.Cell(row, 2).Text);
+            Assert.NotNull(Db("select 1 from use_datatabel where student_name=@p0 and ID_number is null", "Ed2"));
             main.Close();
         }
 

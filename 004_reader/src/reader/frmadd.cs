@@ -151,11 +151,12 @@ namespace reader
             sql = "UPDATE use_datatabel SET ";
             for (int i = 1; i < grid1.Rows; i++)
             {
-                if (grid1.Cell(i, 1).Text.Trim() == "")
-                    continue;
                 if (flag)
                     sql += ",";
-                sql += grid1.Cell(i, 0).Text.Trim() + "='" + SqlText(grid1.Cell(i, 1).Text.Trim()) + "'";
+                if (grid1.Cell(i, 1).Text.Trim() == "")
+                    sql += grid1.Cell(i, 0).Text.Trim() + "=NULL";
+                else
+                    sql += grid1.Cell(i, 0).Text.Trim() + "='" + SqlText(grid1.Cell(i, 1).Text.Trim()) + "'";
                 flag = true;;
             }
             sql = sql + " where [autoid]=" + id.Text;
