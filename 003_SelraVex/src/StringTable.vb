@@ -4,7 +4,7 @@
 ''' consistent with itself.
 ''' </summary>
 Friend Module StringTable
-    ' The layout XML is written (Grid.12) and read (Grid.17) through separate entries that hold the same
+    ' The layout XML is written (Grid.XmlWrite) and read (Grid.XmlRead) through separate entries that hold the same
     ' names and values. Each pair joins an offset to the writer's offset for the same element, attribute
     ' or value (entries of equal length): the reader's offsets first, then the writer's repeats of one
     ' element name across the cases of a Select; last, the field separator of the paste's writing pass

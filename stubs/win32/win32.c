@@ -15,7 +15,7 @@
  * in bits 24-29, so they are never 0 where the callers check for failure. They do not point at
  * anything: Graphics.FromHdc must never see one, because libgdiplus reads them as its own
  * structures and crashes. A memory DC here has no surface, so CreateCompatibleDC of a memory DC
- * gives 0; that sends Grid.21's selection overlay down its failure path (a plain copy) instead
+ * gives 0; that sends Grid.PaintRange's selection overlay down its failure path (a plain copy) instead
  * of into Graphics.FromHdc.
  */
 #define _GNU_SOURCE

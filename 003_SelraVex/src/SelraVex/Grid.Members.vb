@@ -22,12 +22,12 @@ Partial Public Class Grid
     ' Format strings of the columns; ColumnInfo.FormatIndex points in here and 0 is "no format".
     Private ReadOnly _formatStrings As New List(Of String) From {""}
 
-    ' Sheet options the XML layout keeps (Grid.12 writes them, Grid.17 reads them).
+    ' Sheet options the XML layout keeps (Grid.XmlWrite writes them, Grid.XmlRead reads them).
     Private _readOnly, _allowUserSort, _extendLastColumn, _allowUserResizing, _hideSelection, _allowUserPaste, _showFocusRect, _showScrollTips As Boolean
     Private _cellBorderStyle, _dragMode, _scrollMode, _maxUndoSteps, _errorMode As Integer
     Private _selectionMode As Short
     Private _gridLineMode As Byte
-    ' Sheet options the binary file keeps (Grid.16 reads them, SaveFile writes them).
+    ' Sheet options the binary file keeps (Grid.LoadFromFile reads them, SaveFile writes them).
     Private _drawOption, _selectionOption, _scrollOption, _displayOption, _gridOption, _gridOption2, _editOption, _extraOption, _sheetOption, _headerOption1, _headerOption2, _boolOption, _newOption1, _newOption2 As Boolean
 
     ''' <summary>
@@ -46,7 +46,7 @@ Partial Public Class Grid
         _defaultColumnTag = 80 : _fixedColumnWidth = 80 : _defaultRowHeight = 20
         _rowNumberOffset = 1 : _maxUndoSteps = 200 : _errorMode = 3 : _selectionMode = 3 : _maxTooltipWidth = 200 : _gridLineMode = 1
         _landscapeMode = True : _isMultiSelect = True : _allowUserResizing = True : _showFocusRect = True : _showScrollTips = True
-        ' The layout is laid out only while the flags add up to more than 0 (Grid.15).
+        ' The layout is laid out only while the flags add up to more than 0 (Grid.Styles).
         _hiddenRowFlags = New Byte() {1, 0} : _hiddenRowCount = 1
         ' No column or row is being resized.
         ColumnSplitIndex = -1 : RowSplitIndex = -1
@@ -1076,7 +1076,7 @@ Partial Public Class Grid
         printSettings.PaperSize = paper
     End Sub
 
-    ''' <summary>The paper element of the older layout: name, kind, width and height, as Grid.12 writes them.</summary>
+    ''' <summary>The paper element of the older layout: name, kind, width and height, as Grid.XmlWrite writes them.</summary>
     Private Sub ReadLegacyPageSetup(ByVal element As Xml.XmlElement)
         ApplyPageSetup(CInt(Val(element.Attributes(1).Value)), CSng(Val(element.Attributes(2).Value)), CSng(Val(element.Attributes(3).Value)))
         If printSettings.PaperSize IsNot Nothing Then printSettings.PaperSize.PaperName = element.Attributes(0).Value
