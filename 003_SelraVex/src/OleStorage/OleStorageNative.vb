@@ -1,7 +1,7 @@
 Imports System.Runtime.InteropServices
 Imports SelraVex
 
-Namespace NativeInterop2
+Namespace OleStorage
     Friend Class OleStorageNative
         ''' <summary>
         ''' Failing HRESULTs throw; the created storage arrives as the return value.

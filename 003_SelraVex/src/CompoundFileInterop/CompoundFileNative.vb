@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 
-Namespace zAdjFPEesx8nuKCURD
+Namespace CompoundFileInterop
     Friend Class CompoundFileNative
         ''' <summary>
         ''' A failing HRESULT is thrown as an exception, and the created storage comes back as the

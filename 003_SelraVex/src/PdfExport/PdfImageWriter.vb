@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Text
 
-Namespace kjBOLJTD3h2rRkwJnj
+Namespace PdfExport
 Friend Class PdfImageWriter
 
     Private m_Width As Single

@@ -1,4 +1,4 @@
-Namespace jtOss2LKTlZFonDQvn6
+Namespace DelegateBinding
     Class ProxyDelegates
         Friend Shared ManifestModule As System.Reflection.Module = GetType(ProxyDelegates).Assembly.ManifestModule
 
