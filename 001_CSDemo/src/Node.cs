@@ -173,14 +173,11 @@ namespace CSDemo
 			
 			if (SourceNode.ChildrenCount > 0)
 			{
-				string NewText,NewTag;
 				Node NewNode;
 							
 				for(Node Child = SourceNode.Nodes.FirstNode; Child != null; Child = Child.NextNode)
 				{
-					NewText = Child.Text;
-					NewTag = Child.Tag;
-					NewNode = TargetNode.Nodes.Add(NewText, NewTag);
+					NewNode = TargetNode.Nodes.Add(Child.Text, Child.Tag);
 					if (!Child.Expanded)
 						NewNode.Collapse();
 

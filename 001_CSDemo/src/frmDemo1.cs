@@ -328,11 +328,11 @@ namespace CSDemo
 					if(e.Col == 1)
 					{
 						// The icon is centred vertically, so a row 20 high puts it at Top+2.
-						DrawIconEx(e.hDC, X, e.Bounds.Top + ((e.Bounds.Height - 16 * 1) / 2), (IntPtr)m_IconNote.Handle, 16 * 1, 16 * 1, 0, 0, DI_NORMAL);
+						DrawIconEx(e.hDC, X, e.Bounds.Top + ((e.Bounds.Height - 16 * 1) / 2), m_IconNote.Handle, 16 * 1, 16 * 1, 0, 0, DI_NORMAL);
 					}
 					else
 					{
-						DrawIconEx(e.hDC, X, e.Bounds.Top + ((e.Bounds.Height - 16 * 1) / 2), (IntPtr)m_IconEarth.Handle, 16 * 1, 16 * 1, 0, 0, DI_NORMAL);
+						DrawIconEx(e.hDC, X, e.Bounds.Top + ((e.Bounds.Height - 16 * 1) / 2), m_IconEarth.Handle, 16 * 1, 16 * 1, 0, 0, DI_NORMAL);
 					}
 					//绘制文本
 					DrawText(e.hDC, grid1.Cell(e.Row, e.Col).Text.Clone().ToString(), -1, ref Rect, DT_VCENTER | DT_SINGLELINE);

@@ -124,7 +124,7 @@ namespace CSDemo {
                     }
                 case 3: {
                         // 绘制星星。
-                        int top = e.Bounds.Top + System.Convert.ToInt32((e.Bounds.Height - 13) / 2);
+                        int top = e.Bounds.Top + (e.Bounds.Height - 13) / 2;
                         int left = e.Bounds.Left + 2;
                         // Caps the drawing at five stars. Each star sits 12 px right of the
                         // previous one.

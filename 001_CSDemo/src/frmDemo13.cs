@@ -84,8 +84,8 @@ public partial class frmDemo13 : Form
 
     // Widths are set for 96 dpi and scaled to the screen, e.g. 200 * 144 / 96 = 300. Multiplying
     // before dividing keeps the integer result exact.
-    listView1.Columns.Add("Type", Convert.ToInt16(200 * lPixelsX / 96));
-    listView1.Columns.Add("Value", Convert.ToInt16(300 * lPixelsX / 96));
+    listView1.Columns.Add("Type", 200 * lPixelsX / 96);
+    listView1.Columns.Add("Value", 300 * lPixelsX / 96);
 
     for (int i = 1; i <= 5; i += 1)
     {

@@ -23,8 +23,7 @@ public partial class frmDemo14 : Form
   private void frmDemo14_Load(object sender, EventArgs e)
   {
     const int cnItems = 16;
-    // The array length must match cnItems. The load loop reads cnItems entries.
-    NodeData[] lNodeData = new NodeData[16];
+    NodeData[] lNodeData = new NodeData[cnItems];
 
     // Entries are in top-to-bottom order, and Level gives the depth under the nearest earlier
     // entry with a lower level. For example, Release (2) sits under Bin (1), and the two files at

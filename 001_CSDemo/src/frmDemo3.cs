@@ -44,8 +44,8 @@ namespace CSDemo
             SelraVex.Range Range = grid1.Range(1, 1, grid1.Rows - 1, 1);
             Range.Alignment = SelraVex.AlignmentEnum.LeftCenter;
             Range.BackColor = SystemColors.Control;
-            grid1.Images.Add((Image)CSDemo.Properties.Resources.Image1, "Image1");
-            grid1.Images.Add((Image)CSDemo.Properties.Resources.Image2, "Image2");
+            grid1.Images.Add(CSDemo.Properties.Resources.Image1, "Image1");
+            grid1.Images.Add(CSDemo.Properties.Resources.Image2, "Image2");
             grid1.Cell(1, 1).SetImage("Image2");
             grid1.Cell(1, 2).Text = "Appearance";
             grid1.Cell(1, 2).FontBold = true;

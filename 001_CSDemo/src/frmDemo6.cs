@@ -37,7 +37,7 @@ namespace CSDemo
             grid1.DefaultRowHeight = 19;
             grid1.CellPadding = 3;
             grid1.LineSpacing = 20;
-            grid1.AdditionalSettings = 1;
+            grid1.AdditionalSettings = (int)AdditionalSettingEnum.FontLineSpacing;
 
             //  添加图片
             grid1.Images.Add(Resources.sample, "Sample");

@@ -47,7 +47,7 @@ namespace CSDemo
             grid1.FixedRowColStyle = SelraVex.FixedRowColStyleEnum.Light3D;
             grid1.SortIndicatorColor = System.Drawing.Color.White;
             grid1.BoldFixedCell = false;
-            grid1.CommentWindowWidth = System.Convert.ToInt16(250); 
+            grid1.CommentWindowWidth = 250; 
             //Let's make it a small grid.
             grid1.Rows = 11;
             grid1.Cols = 6;
@@ -77,12 +77,12 @@ namespace CSDemo
             grid1.Range(grid1.Rows-1,1,grid1.Rows-1,5).Locked=true;
             grid1.Range(grid1.Rows-1,1,grid1.Rows-1,5).FontBold=true;
             //Set the columns width of the grid.
-            grid1.Column(0).Width = System.Convert.ToInt16(18); 
-            grid1.Column(1).Width = System.Convert.ToInt16(190); 
-            grid1.Column(2).Width = System.Convert.ToInt16(180); 
-            grid1.Column(3).Width = System.Convert.ToInt16(80); 
-            grid1.Column(4).Width = System.Convert.ToInt16(80); 
-            grid1.Column(5).Width = System.Convert.ToInt16(80); 
+            grid1.Column(0).Width = 18; 
+            grid1.Column(1).Width = 190; 
+            grid1.Column(2).Width = 180; 
+            grid1.Column(3).Width = 80; 
+            grid1.Column(4).Width = 80; 
+            grid1.Column(5).Width = 80; 
             grid1.Column(3).Alignment = SelraVex.AlignmentEnum.RightCenter;
             grid1.Column(4).Alignment = SelraVex.AlignmentEnum.RightCenter;
             grid1.Column(5).Alignment = SelraVex.AlignmentEnum.RightCenter;
