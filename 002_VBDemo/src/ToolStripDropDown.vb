@@ -11,9 +11,9 @@ Public Class ToolStripDropDown
     Private Const WS_EX_COMPOSITED As Int32 = &H2000000
     Protected Overrides ReadOnly Property CreateParams() As CreateParams
         Get
-            Dim I As CreateParams = MyBase.CreateParams
-            I.ExStyle = I.ExStyle Or WS_EX_COMPOSITED
-            Return I
+            Dim cp As CreateParams = MyBase.CreateParams
+            cp.ExStyle = cp.ExStyle Or WS_EX_COMPOSITED
+            Return cp
         End Get
     End Property
 End Class

@@ -105,7 +105,7 @@ Partial Public Class frmDemo1
         dropdownGrid.Column("演示程序").Width = 100
 
         ' 设置内边框虚线
-        dropdownGrid.Range(1, 2, dropdownGrid.Rows - 1, 2).Borders(EdgeEnum.Left) = 3
+        dropdownGrid.Range(1, 2, dropdownGrid.Rows - 1, 2).Borders(EdgeEnum.Left) = LineStyleEnum.Dot
 
         dropdownGrid.AutoRedraw = True
         dropdownGrid.Refresh()

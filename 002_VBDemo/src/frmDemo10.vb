@@ -169,7 +169,7 @@ Public Class frmDemo10
     Grid1.AllowUserSort = False
     Grid1.AllowFilter = True
 
-    Grid1.AdditionalSettings = 32
+    Grid1.AdditionalSettings = OptionSettingsEnum.NoVerticalSizing
 
     Grid1.DefaultFont = New System.Drawing.Font("Tahoma", 8)
 
@@ -192,8 +192,8 @@ Public Class frmDemo10
 
 
     'Set Cell property.. 
-    Grid1.Column(1).Alignment = CType(10, SelraVex.AlignmentEnum)
-    Grid1.Column(3).Alignment = CType(6, SelraVex.AlignmentEnum)
+    Grid1.Column(1).Alignment = SelraVex.AlignmentEnum.CenterCenter
+    Grid1.Column(3).Alignment = SelraVex.AlignmentEnum.LeftCenter
     Grid1.Column(3).CellType = CellTypeEnum.ComboBox
 
     'Set column(3) as masked edit with Digit only masking ..

@@ -7,7 +7,7 @@ Public Class frmDemo12
         MsgBox("本例程演示如何使用条形码。", MsgBoxStyle.Exclamation, "演示")
     End Sub
 
-    Private Sub frmDemo11_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmDemo12_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Redraw stays off while cells are filled and is turned back on, with a refresh, at the
         ' end of this handler.
         Grid1.AutoRedraw = False

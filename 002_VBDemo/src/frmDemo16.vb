@@ -91,7 +91,7 @@ Public Class frmDemo16
 
     Private Sub Grid1_OwnerDrawCell(ByVal Sender As Object, ByVal e As SelraVex.Grid.OwnerDrawCellEventArgs) Handles Grid1.OwnerDrawCell
         Dim rc As API.RECT
-        Dim ColWidth, Y As Integer
+        Dim ColWidth, DigitCount As Integer
         Dim s As String
 
         If e.Col = 4 Or e.Col = 5 Then
@@ -129,15 +129,15 @@ Public Class frmDemo16
                     ' Scaling by 100 gives whole cents, and "000" keeps at least three digits. So
                     ' 0 shows in 元角分 as 0 0 0, and 2000 becomes "200000".
                     s = Format((Grid1.Cell(e.Row, e.Col).DoubleValue) * 100, "000")
-                    Y = Len(s)
+                    DigitCount = Len(s)
 
                     rc.Top = e.Bounds.Top
                     rc.Bottom = e.Bounds.Bottom
 
                     For i = 0 To Len(s) - 1
                         ' The digits are right-aligned so the last one lands in box 11 (分). For
-                        ' "200000", Y = 6 and drawing starts at box 6.
-                        rc.Left = e.Bounds.Left + (12 - Y + i) * ColWidth
+                        ' "200000", DigitCount = 6 and drawing starts at box 6.
+                        rc.Left = e.Bounds.Left + (12 - DigitCount + i) * ColWidth
                         rc.Right = rc.Left + ColWidth
                         API.DrawText(e.hDC, s.Substring(i, 1), -1, rc, DT_CENTER Or DT_VCENTER Or DT_SINGLELINE)
                     Next

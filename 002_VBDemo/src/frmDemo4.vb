@@ -201,10 +201,10 @@ Public Class frmDemo4
             ' (20 - 16) / 2 = Left + 2.
             If e.Row = Grid1.ActiveCell.Row Then
                 '画表格中显示编辑标记的图标
-                API.DrawIconEx(e.hDC, e.Bounds.Left + (e.Bounds.Width - 16) / 2, e.Bounds.Top + (e.Bounds.Height - 16) / 2, m_IconEdit.Handle, 16, 16, 0, 0, 3)
+                API.DrawIconEx(e.hDC, e.Bounds.Left + (e.Bounds.Width - 16) / 2, e.Bounds.Top + (e.Bounds.Height - 16) / 2, m_IconEdit.Handle, 16, 16, 0, 0, API.DI_NORMAL)
             ElseIf e.Row = 1 Then
                 '画表格中显示主键/外键的图标
-                API.DrawIconEx(e.hDC, e.Bounds.Left + (e.Bounds.Width - 16) / 2, e.Bounds.Top + (e.Bounds.Height - 16) / 2, m_IconKey.Handle, 16, 16, 0, 0, 3)
+                API.DrawIconEx(e.hDC, e.Bounds.Left + (e.Bounds.Width - 16) / 2, e.Bounds.Top + (e.Bounds.Height - 16) / 2, m_IconKey.Handle, 16, 16, 0, 0, API.DI_NORMAL)
             End If
         End If
     End Sub
