@@ -11,11 +11,11 @@ Namespace SelraVex
         '   hash for cell references
 
         Friend Sub ActivateEditor()
-            Dim newline As Boolean
+            Dim noTrailingRows As Boolean
 
             Dim bottom As Integer
-            Dim c1 As Integer
-            Dim hit As NativeInterop.NativeMethods.Rect
+            Dim mergeIndex As Integer
+            Dim cellRect As NativeInterop.NativeMethods.Rect
 
             ' Any runtime error in this method is skipped and execution goes on with the next
             ' statement. Err is cleared at the end, so a failure here leaves a partly set editor
@@ -96,75 +96,75 @@ Namespace SelraVex
             Else
                 Exit Sub
             End If
-            ' newline is True when the bottom margin equals the horizontal scroll bar height, or 0
+            ' noTrailingRows is True when the bottom margin equals the horizontal scroll bar height, or 0
             ' when there is no bar. It adds one pixel to the client-area bottom limit below.
             If _bottomMargin = Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0) Then
-                newline = True
+                noTrailingRows = True
             End If
             If (_currentCell.Flags And 128) <> 0 Then
-                ' c1 is set only for flag-128 cells. Every later _mergedRanges(c1) read sits under
+                ' mergeIndex is set only for flag-128 cells. Every later _mergedRanges(mergeIndex) read sits under
                 ' the same flag test.
-                c1 = BinarySearchMerge(_currentCell.Row, _currentCell.Column)
+                mergeIndex = BinarySearchMerge(_currentCell.Row, _currentCell.Column)
             End If
             ' GetCellRect gets region codes by band: 1 and 2 for frozen rows, 3 and 4 for
             ' scrolling rows, 5 and 6 for trailing rows. Each band has a frozen-column and a
-            ' scrollable-column code. A cell in neither column band leaves hit unset.
+            ' scrollable-column code. A cell in neither column band leaves cellRect unset.
             If _currentCell.Row >= _layout.MinColumn AndAlso _currentCell.Row < _layout.MinColumn + FrozenRowCount Then
                 If _currentCell.Column >= _layout.MinRow AndAlso _currentCell.Column < _layout.MinRow + FrozenColumnCount Then
-                    hit = GetCellRect(_currentCell.Row, _currentCell.Column, 1)
+                    cellRect = GetCellRect(_currentCell.Row, _currentCell.Column, 1)
                 ElseIf _currentCell.Column >= FirstScrollableColumn AndAlso _currentCell.Column < FirstScrollableColumn + ScrollableColumnCount Then
-                    hit = GetCellRect(_currentCell.Row, _currentCell.Column, 2)
+                    cellRect = GetCellRect(_currentCell.Row, _currentCell.Column, 2)
                 End If
             ElseIf _currentCell.Row >= _scrollRowStart AndAlso _currentCell.Row < _scrollRowStart + _scrollRowCount Then
                 If _currentCell.Column >= _layout.MinRow AndAlso _currentCell.Column < _layout.MinRow + FrozenColumnCount Then
-                    hit = GetCellRect(_currentCell.Row, _currentCell.Column, 3)
+                    cellRect = GetCellRect(_currentCell.Row, _currentCell.Column, 3)
                 ElseIf _currentCell.Column >= FirstScrollableColumn AndAlso _currentCell.Column < FirstScrollableColumn + ScrollableColumnCount Then
-                    hit = GetCellRect(_currentCell.Row, _currentCell.Column, 4)
+                    cellRect = GetCellRect(_currentCell.Row, _currentCell.Column, 4)
                 End If
             ElseIf _currentCell.Row > _layout.MaxColumn - FrozenTailCount Then
                 If _currentCell.Column >= _layout.MinRow AndAlso _currentCell.Column < _layout.MinRow + FrozenColumnCount Then
-                    hit = GetCellRect(_currentCell.Row, _currentCell.Column, 5)
+                    cellRect = GetCellRect(_currentCell.Row, _currentCell.Column, 5)
                 ElseIf _currentCell.Column >= FirstScrollableColumn AndAlso _currentCell.Column < FirstScrollableColumn + ScrollableColumnCount Then
-                    hit = GetCellRect(_currentCell.Row, _currentCell.Column, 6)
+                    cellRect = GetCellRect(_currentCell.Row, _currentCell.Column, 6)
                 End If
             End If
             ' Right and Bottom grow by one pixel to cover the grid line. SetBounds later takes
             ' back 1 or 3 pixels, so the editor fits inside the cell.
-            hit.Right = hit.Right + 1
-            hit.Bottom = hit.Bottom + 1
+            cellRect.Right = cellRect.Right + 1
+            cellRect.Bottom = cellRect.Bottom + 1
 
             ' A flag-128 cell in the frozen top rows may reach past that band. Its bottom then
             ' follows the row EndColumn into the trailing rows or the scrolling rows, clamped to
             ' the client area. A cell without that flag stops at TrailingWidth plus the border.
             If _currentCell.Row >= _layout.MinColumn AndAlso _currentCell.Row < _layout.MinColumn + FrozenRowCount Then
                 If (_currentCell.Flags And 128) <> 0 Then
-                    If _mergedRanges(c1).EndColumn > _layout.MaxColumn - FrozenTailCount Then
-                        bottom = TrailingRowPositions(_mergedRanges(c1).EndColumn - (_layout.MaxColumn - FrozenTailCount + 1)) + GetRowHeight(_mergedRanges(c1).EndColumn)
-                    ElseIf _mergedRanges(c1).EndColumn > _scrollRowStart + _scrollRowCount - 1 Then
-                        bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(newline, 1, 0)
-                    ElseIf _mergedRanges(c1).EndColumn >= _scrollRowStart Then
-                        bottom = ScrollableRowOffsets(_mergedRanges(c1).EndColumn - _scrollRowStart + 1) + GetRowHeight(_mergedRanges(c1).EndColumn)
-                        If bottom > Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(newline, 1, 0) Then
-                            bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(newline, 1, 0)
+                    If _mergedRanges(mergeIndex).EndColumn > _layout.MaxColumn - FrozenTailCount Then
+                        bottom = TrailingRowPositions(_mergedRanges(mergeIndex).EndColumn - (_layout.MaxColumn - FrozenTailCount + 1)) + GetRowHeight(_mergedRanges(mergeIndex).EndColumn)
+                    ElseIf _mergedRanges(mergeIndex).EndColumn > _scrollRowStart + _scrollRowCount - 1 Then
+                        bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(noTrailingRows, 1, 0)
+                    ElseIf _mergedRanges(mergeIndex).EndColumn >= _scrollRowStart Then
+                        bottom = ScrollableRowOffsets(_mergedRanges(mergeIndex).EndColumn - _scrollRowStart + 1) + GetRowHeight(_mergedRanges(mergeIndex).EndColumn)
+                        If bottom > Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(noTrailingRows, 1, 0) Then
+                            bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(noTrailingRows, 1, 0)
                         End If
                     Else
                         bottom = TrailingWidth + _borderWidth
                     End If
                 Else
-                    bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(newline, 1, 0)
+                    bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(noTrailingRows, 1, 0)
                     If bottom > TrailingWidth + _borderWidth Then
                         bottom = TrailingWidth + _borderWidth
                     End If
                 End If
             ElseIf _currentCell.Row >= _scrollRowStart AndAlso _currentCell.Row < _scrollRowStart + _scrollRowCount Then
                 If (_currentCell.Flags And 128) <> 0 Then
-                    If _mergedRanges(c1).EndColumn > _layout.MaxColumn - FrozenTailCount Then
-                        bottom = TrailingRowPositions(_mergedRanges(c1).EndColumn - (_layout.MaxColumn - FrozenTailCount + 1)) + GetRowHeight(_mergedRanges(c1).EndColumn)
+                    If _mergedRanges(mergeIndex).EndColumn > _layout.MaxColumn - FrozenTailCount Then
+                        bottom = TrailingRowPositions(_mergedRanges(mergeIndex).EndColumn - (_layout.MaxColumn - FrozenTailCount + 1)) + GetRowHeight(_mergedRanges(mergeIndex).EndColumn)
                     Else
-                        bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(newline, 1, 0)
+                        bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(noTrailingRows, 1, 0)
                     End If
                 Else
-                    bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(newline, 1, 0)
+                    bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(noTrailingRows, 1, 0)
                 End If
                 ' Scrolling-row cells never extend below _lastVisibleRowPos.
                 If bottom > _lastVisibleRowPos Then
@@ -175,18 +175,18 @@ Namespace SelraVex
                 ' horizontal scroll bar, plus one pixel.
                 bottom = Me.ClientSize.Height - _borderWidth - Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0) + 1
             End If
-            If hit.Bottom > bottom Then
-                hit.Bottom = bottom
+            If cellRect.Bottom > bottom Then
+                cellRect.Bottom = bottom
             End If
             ' The variable bottom is reused here as the right-hand clip limit. A frozen-column
             ' cell stops at the end of the frozen band unless it is a flag-128 cell whose
             ' EndRow reaches into the visible scrollable columns.
             If _currentCell.Column >= _layout.MinRow AndAlso _currentCell.Column < _layout.MinRow + FrozenColumnCount Then
                 If (_currentCell.Flags And 128) <> 0 Then
-                    If _mergedRanges(c1).EndRow > FirstScrollableColumn + ScrollableColumnCount - 1 Then
+                    If _mergedRanges(mergeIndex).EndRow > FirstScrollableColumn + ScrollableColumnCount - 1 Then
                         bottom = Me.ClientSize.Width - _borderWidth - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1
-                    ElseIf _mergedRanges(c1).EndRow >= FirstScrollableColumn Then
-                        bottom = ScrollableColumnOffsets(_mergedRanges(c1).EndRow - FirstScrollableColumn + 1) + GetColumnWidth(_mergedRanges(c1).EndRow)
+                    ElseIf _mergedRanges(mergeIndex).EndRow >= FirstScrollableColumn Then
+                        bottom = ScrollableColumnOffsets(_mergedRanges(mergeIndex).EndRow - FirstScrollableColumn + 1) + GetColumnWidth(_mergedRanges(mergeIndex).EndRow)
                         If bottom > Me.ClientSize.Width - _borderWidth - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1 Then
                             bottom = Me.ClientSize.Width - _borderWidth - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1
                         End If
@@ -202,39 +202,39 @@ Namespace SelraVex
             ElseIf _currentCell.Column >= FirstScrollableColumn AndAlso _currentCell.Column < FirstScrollableColumn + ScrollableColumnCount Then
                 bottom = Me.ClientSize.Width - _borderWidth - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0) + 1
             End If
-            If hit.Right > bottom Then
-                hit.Right = bottom
+            If cellRect.Right > bottom Then
+                cellRect.Right = bottom
             End If
             ' The span must be at least 3 pixels in each direction. At a span of exactly 3, the
             ' editor is 0 pixels wide with borders and 2 pixels wide without. This also catches a
-            ' hit that no region branch filled, which stays zero and becomes 1 by 1 after the
+            ' cellRect that no region branch filled, which stays zero and becomes 1 by 1 after the
             ' widening.
-            If hit.Right <= hit.Left + 2 OrElse hit.Bottom <= hit.Top + 2 Then Exit Sub
+            If cellRect.Right <= cellRect.Left + 2 OrElse cellRect.Bottom <= cellRect.Top + 2 Then Exit Sub
 
-            Dim CellStyle As Byte
-            Dim BorderStyle As Byte
+            Dim editorKind As Byte
+            Dim editorMask As Byte
 
             ' The low four bits of Flags pick the editor kind. A value of 6 defers to the column's
             ' Kind2, so the Select below sees the column's kind.
-            CellStyle = CByte(_currentCell.Flags And 15)
-            If CellStyle = 6 Then
-                CellStyle = _columnInfos(_currentCell.Column).Kind2
+            editorKind = CByte(_currentCell.Flags And 15)
+            If editorKind = 6 Then
+                editorKind = _columnInfos(_currentCell.Column).Kind2
             End If
 
-            ' A BoxBorder value of 0 in the low three bits falls back to the column's
-            ' DefaultBorder. The result is passed to the editors as Mask.
-            BorderStyle = CByte(ColumnHeaders(_currentCell.StyleIndex).BoxBottom And 7)
-            If BorderStyle = 0 Then
-                BorderStyle = _columnInfos(_currentCell.Column).FormatKind
+            ' A BoxBottom value of 0 in the low three bits falls back to the column's
+            ' FormatKind. The result is passed to the editors as Mask.
+            editorMask = CByte(ColumnHeaders(_currentCell.StyleIndex).BoxBottom And 7)
+            If editorMask = 0 Then
+                editorMask = _columnInfos(_currentCell.Column).FormatKind
             End If
 
             ' From here on, every exit path must call ResumeLayout(False) to balance this call.
             Me.SuspendLayout()
 
-            Select Case CellStyle
+            Select Case editorKind
                 Case 0, 5, 6, 9, 10
-                    If CellStyle = 5 Then
-                        ' Style 5 with a non-blank Formula opens no editor unless
+                    If editorKind = 5 Then
+                        ' Kind 5 with a non-blank Formula opens no editor unless
                         ' IsSuppressingRedraw is set.
                         If Len(Trim(_currentCell.Formula)) > 0 AndAlso Not IsSuppressingRedraw Then
                             Me.ResumeLayout(False)
@@ -276,17 +276,17 @@ Namespace SelraVex
 
                     oEditBox.SetEditorFont(GetCellFont(_currentCell.Row, _currentCell.Column))
 
-                    oEditBox.Mask = BorderStyle
+                    oEditBox.Mask = editorMask
 
                     oEditBox.Text = ""
 
                     ' With borders, the editor sits one pixel inside the cell and is 3 pixels
-                    ' smaller. For a hit from 10 to 110, that gives left 11 and width 97. Without
+                    ' smaller. For a cellRect from 10 to 110, that gives left 11 and width 97. Without
                     ' borders it gives left 10 and width 99.
                     If _layout.HasCellBorder OrElse _hasInnerBorder Then
-                        oEditBox.SetBounds(hit.Left + 1, hit.Top + 1, hit.Right - hit.Left - 3, hit.Bottom - hit.Top - 3)
+                        oEditBox.SetBounds(cellRect.Left + 1, cellRect.Top + 1, cellRect.Right - cellRect.Left - 3, cellRect.Bottom - cellRect.Top - 3)
                     Else
-                        oEditBox.SetBounds(hit.Left, hit.Top, hit.Right - hit.Left - 1, hit.Bottom - hit.Top - 1)
+                        oEditBox.SetBounds(cellRect.Left, cellRect.Top, cellRect.Right - cellRect.Left - 1, cellRect.Bottom - cellRect.Top - 1)
                     End If
                     oEditBox.Text = _currentCell.Formula
                     ' With borders, the caret goes to the end of the text. Without them, the whole
@@ -306,15 +306,15 @@ Namespace SelraVex
                     ' earlier leave it unchanged.
                     _isEditing = True
                 Case 1
-                    Dim oCellDef As SelraVex.Controls.ComboEditor
+                    Dim combo As SelraVex.Controls.ComboEditor
                     ' A kind of 1 taken from the cell itself uses GetColumnModel. A 1 taken from
                     ' the column's Kind2 looks up the column's own editor and opens nothing when
                     ' none exists.
                     If (_currentCell.Flags And 15) = 1 Then
-                        oCellDef = GetColumnModel()
+                        combo = GetColumnModel()
                     Else
-                        oCellDef = FindColumnHeader(_currentCell.Column)
-                        If oCellDef Is Nothing Then
+                        combo = FindColumnHeader(_currentCell.Column)
+                        If combo Is Nothing Then
                             Me.ResumeLayout(False)
                             Exit Sub
                         End If
@@ -322,24 +322,24 @@ Namespace SelraVex
                     ' A ComboDropDown handler fills the list as the cell's editor opens; the shared
                     ' list starts empty for it.
                     If ComboDropDownEvent IsNot Nothing Then
-                        If oCellDef Is GetColumnModel() Then oCellDef.GetItems().Clear()
+                        If combo Is GetColumnModel() Then combo.GetItems().Clear()
                         RaiseEvent ComboDropDown(Me, New ComboDropDownEventArgs(_currentCell.Row))
                     End If
-                    With oCellDef
+                    With combo
                         .ForeColor = ColumnHeaders(_currentCell.StyleIndex).BoxBackColor
                         .SetEditorBackColor(GetCellBackColor(_currentCell))
                         .SetEditorFont(GetCellFont(_currentCell.Row, _currentCell.Column))
-                        .Mask = BorderStyle
+                        .Mask = editorMask
                         .SetMaxLength(_columnInfos(_currentCell.Column).MaxLength)
                         .DecimalLength = _columnInfos(_currentCell.Column).DecimalPlaces
                         .Text = ""
                         If _layout.HasCellBorder OrElse _hasInnerBorder Then
-                            .SetBounds(hit.Left + 1, hit.Top + 1, hit.Right - hit.Left - 3, hit.Bottom - hit.Top - 3)
+                            .SetBounds(cellRect.Left + 1, cellRect.Top + 1, cellRect.Right - cellRect.Left - 3, cellRect.Bottom - cellRect.Top - 3)
                         Else
-                            .SetBounds(hit.Left, hit.Top, hit.Right - hit.Left - 1, hit.Bottom - hit.Top - 1)
+                            .SetBounds(cellRect.Left, cellRect.Top, cellRect.Right - cellRect.Left - 1, cellRect.Bottom - cellRect.Top - 1)
                         End If
                         ' A drop-down with Col above 0 shows DisplayText instead of Formula.
-                        If oCellDef.Col > 0 Then
+                        If combo.Col > 0 Then
                             .Text = _currentCell.DisplayText
                         Else
                             .Text = _currentCell.Formula
@@ -359,7 +359,7 @@ Namespace SelraVex
                 Case 3, 7, 8
                     Dim dtPicker As DatePickerControls.DatePicker
                     dtPicker = GetCalendarEditor()
-                    Select Case CellStyle
+                    Select Case editorKind
                         Case 3
                             dtPicker.SetValueKind(0)
                         Case 7
@@ -380,9 +380,9 @@ Namespace SelraVex
                     dtPicker.SetEditorFont(GetCellFont(_currentCell.Row, _currentCell.Column))
 
                     If _layout.HasCellBorder OrElse _hasInnerBorder Then
-                        dtPicker.SetBounds(hit.Left + 1, hit.Top + 1, hit.Right - hit.Left - 3, hit.Bottom - hit.Top - 3)
+                        dtPicker.SetBounds(cellRect.Left + 1, cellRect.Top + 1, cellRect.Right - cellRect.Left - 3, cellRect.Bottom - cellRect.Top - 3)
                     Else
-                        dtPicker.SetBounds(hit.Left, hit.Top, hit.Right - hit.Left - 1, hit.Bottom - hit.Top - 1)
+                        dtPicker.SetBounds(cellRect.Left, cellRect.Top, cellRect.Right - cellRect.Left - 1, cellRect.Bottom - cellRect.Top - 1)
                     End If
 
                     dtPicker.Text = _currentCell.Formula
@@ -421,16 +421,16 @@ Namespace SelraVex
 
                         .SetFont(GetCellFont(_currentCell.Row, _currentCell.Column))
 
-                        .Mask = BorderStyle
+                        .Mask = editorMask
                         .SetMaxLength(_columnInfos(_currentCell.Column).MaxLength)
                         .DecimalLength = _columnInfos(_currentCell.Column).DecimalPlaces
 
                         .Text = ""
 
                         If _layout.HasCellBorder OrElse _hasInnerBorder Then
-                            .SetBounds(hit.Left + 1, hit.Top + 1, hit.Right - hit.Left - 3, hit.Bottom - hit.Top - 3)
+                            .SetBounds(cellRect.Left + 1, cellRect.Top + 1, cellRect.Right - cellRect.Left - 3, cellRect.Bottom - cellRect.Top - 3)
                         Else
-                            .SetBounds(hit.Left, hit.Top, hit.Right - hit.Left - 1, hit.Bottom - hit.Top - 1)
+                            .SetBounds(cellRect.Left, cellRect.Top, cellRect.Right - cellRect.Left - 1, cellRect.Bottom - cellRect.Top - 1)
                         End If
 
                         .Text = _currentCell.Formula

@@ -15,7 +15,7 @@ Partial Public Class Grid
     ''' 2, 4, 8 for A–D and 16, 32, 64, 128 for E–H; FirstFlags 1–16 for the First values. A
     ''' property name that matches no case changes nothing.
     ''' </summary>
-    Private Sub ApplyCellProperty(ByRef nColumn As CellFormat, ByVal PropertyName As String, ByVal Value As String)
+    Private Sub ApplyCellProperty(ByRef format As CellFormat, ByVal PropertyName As String, ByVal Value As String)
 
         Select Case PropertyName
             Case StringTable.GetString(50168)
@@ -32,15 +32,15 @@ Partial Public Class Grid
                         sHex = Strings.Left(sHex & StringTable.GetString(50196), 6) 'sometimes MS Excel uses only 3 characters for RGB
                         ' Characters 0–1, 2–3 and 4–5 give red, green and blue, in FromArgb's
                         ' argument order.
-                        nColumn.SecondValueA = System.Drawing.Color.FromArgb(Val(StringTable.GetString(50212) & sHex.Substring(0, 2)), Val(StringTable.GetString(50220) & sHex.Substring(2, 2)), Val(StringTable.GetString(50228) & sHex.Substring(4, 2)))
-                        nColumn.SecondFlags = nColumn.SecondFlags Or 1
+                        format.SecondValueA = System.Drawing.Color.FromArgb(Val(StringTable.GetString(50212) & sHex.Substring(0, 2)), Val(StringTable.GetString(50220) & sHex.Substring(2, 2)), Val(StringTable.GetString(50228) & sHex.Substring(4, 2)))
+                        format.SecondFlags = format.SecondFlags Or 1
                     End If
                 Else
                     Try
                         ' FromName does not throw for an unknown name. It returns a colour whose
                         ' ARGB is zero, and the flag is still set.
-                        nColumn.SecondValueA = System.Drawing.Color.FromName(Value)
-                        nColumn.SecondFlags = nColumn.SecondFlags Or 1
+                        format.SecondValueA = System.Drawing.Color.FromName(Value)
+                        format.SecondFlags = format.SecondFlags Or 1
                     Catch ex As Exception
 
                     End Try
@@ -53,13 +53,13 @@ Partial Public Class Grid
                     sHex = Value.Substring(1)
                     If IsNumeric(StringTable.GetString(50266) & sHex) Then
                         sHex = Strings.Left(sHex & StringTable.GetString(50274), 6) 'sometimes MS Excel uses only 3 characters for RGB
-                        nColumn.SecondValueB = System.Drawing.Color.FromArgb(Val(StringTable.GetString(50290) & sHex.Substring(0, 2)), Val(StringTable.GetString(50298) & sHex.Substring(2, 2)), Val(StringTable.GetString(50306) & sHex.Substring(4, 2)))
-                        nColumn.SecondFlags = nColumn.SecondFlags Or 2
+                        format.SecondValueB = System.Drawing.Color.FromArgb(Val(StringTable.GetString(50290) & sHex.Substring(0, 2)), Val(StringTable.GetString(50298) & sHex.Substring(2, 2)), Val(StringTable.GetString(50306) & sHex.Substring(4, 2)))
+                        format.SecondFlags = format.SecondFlags Or 2
                     End If
                 Else
                     Try
-                        nColumn.SecondValueB = System.Drawing.Color.FromName(Value)
-                        nColumn.SecondFlags = nColumn.SecondFlags Or 2
+                        format.SecondValueB = System.Drawing.Color.FromName(Value)
+                        format.SecondFlags = format.SecondFlags Or 2
                     Catch ex As Exception
                     End Try
                 End If
@@ -68,37 +68,37 @@ Partial Public Class Grid
                 ' Any unmatched text becomes 1. The flag is set whatever Value holds.
                 Select Case Value
                     Case StringTable.GetString(50338)
-                        nColumn.SecondValueC = 0
+                        format.SecondValueC = 0
                     Case StringTable.GetString(50356)
-                        nColumn.SecondValueC = 2
+                        format.SecondValueC = 2
                     Case StringTable.GetString(50372)
-                        nColumn.SecondValueC = 3
+                        format.SecondValueC = 3
                     Case Else
-                        nColumn.SecondValueC = 1
+                        format.SecondValueC = 1
                 End Select
-                nColumn.SecondFlags = nColumn.SecondFlags Or 4 ' HorizontalAlignment
+                format.SecondFlags = format.SecondFlags Or 4 ' HorizontalAlignment
             Case StringTable.GetString(50386)
                 ' Any unmatched text becomes 8. The flag is set whatever Value holds.
                 Select Case Value
                     Case StringTable.GetString(50418)
-                        nColumn.SecondValueD = 0
+                        format.SecondValueD = 0
                     Case StringTable.GetString(50436)
-                        nColumn.SecondValueD = 4
+                        format.SecondValueD = 4
                     Case StringTable.GetString(50446)
-                        nColumn.SecondValueD = 12
+                        format.SecondValueD = 12
                     Case Else
-                        nColumn.SecondValueD = 8
+                        format.SecondValueD = 8
                 End Select
-                nColumn.SecondFlags = nColumn.SecondFlags Or 8 ' VerticalAlignment
+                format.SecondFlags = format.SecondFlags Or 8 ' VerticalAlignment
             ' This combined border case writes all four of E–H and sets bits 16+32+64+128 = 240.
             ' The per-side cases below write one value and one bit each.
             Case StringTable.GetString(50462)
                 If (Value = StringTable.GetString(50478)) Then
-                    nColumn.SecondValueE = 0
-                    nColumn.SecondValueF = 0
-                    nColumn.SecondValueG = 0
-                    nColumn.SecondValueH = 0
-                    nColumn.SecondFlags = nColumn.SecondFlags Or 240
+                    format.SecondValueE = 0
+                    format.SecondValueF = 0
+                    format.SecondValueG = 0
+                    format.SecondValueH = 0
+                    format.SecondFlags = format.SecondFlags Or 240
                 Else
                     Dim bHasTop As Boolean
                     Dim sBorders() As String
@@ -110,37 +110,37 @@ Partial Public Class Grid
                         If sBorders(0) = StringTable.GetString(50496) Then bHasTop = True
                         Select Case sBorders(1)
                             Case StringTable.GetString(50508), StringTable.GetString(50520)
-                                nColumn.SecondValueE = 0
-                                nColumn.SecondValueF = 0
-                                nColumn.SecondValueG = 0
-                                nColumn.SecondValueH = 0
+                                format.SecondValueE = 0
+                                format.SecondValueF = 0
+                                format.SecondValueG = 0
+                                format.SecondValueH = 0
                             Case StringTable.GetString(50536), StringTable.GetString(50552), StringTable.GetString(50568)
-                                nColumn.SecondValueE = 3
-                                nColumn.SecondValueF = 3
-                                nColumn.SecondValueG = 3
-                                nColumn.SecondValueH = 3
+                                format.SecondValueE = 3
+                                format.SecondValueF = 3
+                                format.SecondValueG = 3
+                                format.SecondValueH = 3
                             Case Else
                                 ' Any other style text maps to 1 or 2, depending only on the first
                                 ' part.
                                 If (bHasTop) Then
-                                    nColumn.SecondValueE = 1
-                                    nColumn.SecondValueF = 1
-                                    nColumn.SecondValueG = 1
-                                    nColumn.SecondValueH = 1
+                                    format.SecondValueE = 1
+                                    format.SecondValueF = 1
+                                    format.SecondValueG = 1
+                                    format.SecondValueH = 1
                                 Else
-                                    nColumn.SecondValueE = 2
-                                    nColumn.SecondValueF = 2
-                                    nColumn.SecondValueG = 2
-                                    nColumn.SecondValueH = 2
+                                    format.SecondValueE = 2
+                                    format.SecondValueF = 2
+                                    format.SecondValueG = 2
+                                    format.SecondValueH = 2
                                 End If
                         End Select
-                        nColumn.SecondFlags = nColumn.SecondFlags Or 240
+                        format.SecondFlags = format.SecondFlags Or 240
                     End If
                 End If
             Case StringTable.GetString(50588)
                 If (Value = StringTable.GetString(50614)) Then
-                    nColumn.SecondValueE = 0
-                    nColumn.SecondFlags = nColumn.SecondFlags Or 16
+                    format.SecondValueE = 0
+                    format.SecondFlags = format.SecondFlags Or 16
                 Else
                     Dim bHasTop As Boolean
                     Dim sBorders() As String
@@ -149,23 +149,23 @@ Partial Public Class Grid
                         If sBorders(0) = StringTable.GetString(50632) Then bHasTop = True
                         Select Case sBorders(1)
                             Case StringTable.GetString(50644), StringTable.GetString(50656)
-                                nColumn.SecondValueE = 0
+                                format.SecondValueE = 0
                             Case StringTable.GetString(50672), StringTable.GetString(50688), StringTable.GetString(50704)
-                                nColumn.SecondValueE = 3
+                                format.SecondValueE = 3
                             Case Else
                                 If (bHasTop) Then
-                                    nColumn.SecondValueE = 1
+                                    format.SecondValueE = 1
                                 Else
-                                    nColumn.SecondValueE = 2
+                                    format.SecondValueE = 2
                                 End If
                         End Select
-                        nColumn.SecondFlags = nColumn.SecondFlags Or 16
+                        format.SecondFlags = format.SecondFlags Or 16
                     End If
                 End If
             Case StringTable.GetString(50724)
                 If (Value = StringTable.GetString(50748)) Then
-                    nColumn.SecondValueF = 0
-                    nColumn.SecondFlags = nColumn.SecondFlags Or 32
+                    format.SecondValueF = 0
+                    format.SecondFlags = format.SecondFlags Or 32
                 Else
                     Dim bHasTop As Boolean
                     Dim sBorders() As String
@@ -174,23 +174,23 @@ Partial Public Class Grid
                         If sBorders(0) = StringTable.GetString(50766) Then bHasTop = True
                         Select Case sBorders(1)
                             Case StringTable.GetString(50778), StringTable.GetString(50790)
-                                nColumn.SecondValueF = 0
+                                format.SecondValueF = 0
                             Case StringTable.GetString(50806), StringTable.GetString(50822), StringTable.GetString(50838)
-                                nColumn.SecondValueF = 3
+                                format.SecondValueF = 3
                             Case Else
                                 If (bHasTop) Then
-                                    nColumn.SecondValueF = 1
+                                    format.SecondValueF = 1
                                 Else
-                                    nColumn.SecondValueF = 2
+                                    format.SecondValueF = 2
                                 End If
                         End Select
-                        nColumn.SecondFlags = nColumn.SecondFlags Or 32
+                        format.SecondFlags = format.SecondFlags Or 32
                     End If
                 End If
             Case StringTable.GetString(50858)
                 If (Value = StringTable.GetString(50886)) Then
-                    nColumn.SecondValueG = 0
-                    nColumn.SecondFlags = nColumn.SecondFlags Or 64
+                    format.SecondValueG = 0
+                    format.SecondFlags = format.SecondFlags Or 64
                 Else
                     Dim bHasTop As Boolean
                     Dim sBorders() As String
@@ -199,23 +199,23 @@ Partial Public Class Grid
                         If sBorders(0) = StringTable.GetString(50904) Then bHasTop = True
                         Select Case sBorders(1)
                             Case StringTable.GetString(50916), StringTable.GetString(50928)
-                                nColumn.SecondValueG = 0
+                                format.SecondValueG = 0
                             Case StringTable.GetString(50944), StringTable.GetString(50960), StringTable.GetString(50976)
-                                nColumn.SecondValueG = 3
+                                format.SecondValueG = 3
                             Case Else
                                 If (bHasTop) Then
-                                    nColumn.SecondValueG = 1
+                                    format.SecondValueG = 1
                                 Else
-                                    nColumn.SecondValueG = 2
+                                    format.SecondValueG = 2
                                 End If
                         End Select
-                        nColumn.SecondFlags = nColumn.SecondFlags Or 64
+                        format.SecondFlags = format.SecondFlags Or 64
                     End If
                 End If
             Case StringTable.GetString(50996)
                 If (Value = StringTable.GetString(51026)) Then
-                    nColumn.SecondValueH = 0
-                    nColumn.SecondFlags = nColumn.SecondFlags Or 128
+                    format.SecondValueH = 0
+                    format.SecondFlags = format.SecondFlags Or 128
                 Else
                     Dim bHasTop As Boolean
                     Dim sBorders() As String
@@ -224,17 +224,17 @@ Partial Public Class Grid
                         If sBorders(0) = StringTable.GetString(51044) Then bHasTop = True
                         Select Case sBorders(1)
                             Case StringTable.GetString(51056), StringTable.GetString(51068)
-                                nColumn.SecondValueH = 0
+                                format.SecondValueH = 0
                             Case StringTable.GetString(51084), StringTable.GetString(51100), StringTable.GetString(51116)
-                                nColumn.SecondValueH = 3
+                                format.SecondValueH = 3
                             Case Else
                                 If (bHasTop) Then
-                                    nColumn.SecondValueH = 1
+                                    format.SecondValueH = 1
                                 Else
-                                    nColumn.SecondValueH = 2
+                                    format.SecondValueH = 2
                                 End If
                         End Select
-                        nColumn.SecondFlags = nColumn.SecondFlags Or 128
+                        format.SecondFlags = format.SecondFlags Or 128
                     End If
                 End If
 
@@ -243,56 +243,56 @@ Partial Public Class Grid
                 ' must be at least 2 characters long, or Substring throws.
                 Dim sSize As String = Value.Substring(0, Value.Length - 2)
                 If IsNumeric(sSize) Then
-                    nColumn.FirstValueC = CSng(Val(sSize))
-                    nColumn.FirstFlags = nColumn.FirstFlags Or 1
+                    format.FirstValueC = CSng(Val(sSize))
+                    format.FirstFlags = format.FirstFlags Or 1
                 End If
             Case StringTable.GetString(51158)
                 Select Case Value
                     Case StringTable.GetString(51184)
-                        nColumn.FirstValueA = False
+                        format.FirstValueA = False
                     Case StringTable.GetString(51200)
-                        nColumn.FirstValueA = True
+                        format.FirstValueA = True
                     Case Else
                         If IsNumeric(Value) Then
                             ' Exactly 400 counts as False. Non-numeric text that matches neither
                             ' case leaves FirstValueA unchanged, yet flag 2 is still set.
                             If (Val(Value) > 400) Then
-                                nColumn.FirstValueA = True
+                                format.FirstValueA = True
                             Else
-                                nColumn.FirstValueA = False
+                                format.FirstValueA = False
                             End If
                         End If
                 End Select
-                nColumn.FirstFlags = nColumn.FirstFlags Or 2
+                format.FirstFlags = format.FirstFlags Or 2
             Case StringTable.GetString(51212)
                 ' Unmatched text leaves FirstValueB unchanged, but flag 4 is still set.
                 Select Case Value
                     Case StringTable.GetString(51236), StringTable.GetString(51252)
-                        nColumn.FirstValueB = False
+                        format.FirstValueB = False
                     Case StringTable.GetString(51270), StringTable.GetString(51286)
-                        nColumn.FirstValueB = True
+                        format.FirstValueB = True
                 End Select
-                nColumn.FirstFlags = nColumn.FirstFlags Or 4
+                format.FirstFlags = format.FirstFlags Or 4
             Case StringTable.GetString(51304)
                 ' Keeps only the text before the first separator. If the separator is absent (-1)
                 ' or is the first character (0), the whole Value is kept.
                 Dim i As Integer = Value.IndexOf(StringTable.GetString(51330))
                 If i > 0 Then
-                    nColumn.FirstValueD = Value.Substring(0, i)
+                    format.FirstValueD = Value.Substring(0, i)
                 Else
-                    nColumn.FirstValueD = Value
+                    format.FirstValueD = Value
                 End If
-                nColumn.FirstFlags = nColumn.FirstFlags Or 8
+                format.FirstFlags = format.FirstFlags Or 8
 
             Case StringTable.GetString(51336)
                 ' Any value other than this one string yields False.
                 Select Case Value
                     Case StringTable.GetString(51370)
-                        nColumn.FirstValueE = True
+                        format.FirstValueE = True
                     Case Else
-                        nColumn.FirstValueE = False
+                        format.FirstValueE = False
                 End Select
-                nColumn.FirstFlags = nColumn.FirstFlags Or 16
+                format.FirstFlags = format.FirstFlags Or 16
         End Select
     End Sub
 

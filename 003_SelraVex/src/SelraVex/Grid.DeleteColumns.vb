@@ -17,182 +17,182 @@ Partial Public Class Grid
 	Private _charts As Collection
 	
 	
-	Friend Sub DeleteColumnsCore(ByVal e As Integer, ByVal m As Integer)
-		Dim o() As CellRange = New CellRange(-1) {}
+	Friend Sub DeleteColumnsCore(ByVal firstCol As Integer, ByVal lastCol As Integer)
+		Dim keptRanges() As CellRange = New CellRange(-1) {}
 		
-		Dim u As Integer
-		Dim v As Integer
-		Dim w As Integer
-		Dim x As Integer
-		Dim y As Integer
-		Dim z As Integer
-		Dim aa As Integer
-		Dim ab As Integer
-		Dim ac As Integer
-		Dim ad(,) As IntPtr
-		Dim ae As Integer
-		Dim af As Chart
-		Dim ag As Integer
-		Dim ah As CellInfo
+		Dim lowCol As Integer
+		Dim highCol As Integer
+		Dim colIndex As Integer
+		Dim oldColCount As Integer
+		Dim index As Integer
+		Dim availableWidth As Integer
+		Dim deleteCount As Integer
+		Dim scrollValue As Integer
+		Dim counter As Integer
+		Dim savedHandles(,) As IntPtr
+		Dim rowIndex As Integer
+		Dim gridChart As Chart
+		Dim newEndCol As Integer
+		Dim cell As CellInfo
 		
-		If e > _layout.MaxRow Or e < 1 Then Exit Sub
-		If m > _layout.MaxRow Or m < 1 Then Exit Sub
+		If firstCol > _layout.MaxRow Or firstCol < 1 Then Exit Sub
+		If lastCol > _layout.MaxRow Or lastCol < 1 Then Exit Sub
 		
 		Call EndEditing()
-		' The two bounds may come in either order; u is always the lower and v the upper. For
-		' example, e=5 and m=3 give u=3, v=5 and aa=3.
-		If e < m Then
-			u = e
-			v = m
+		' The two bounds may come in either order; lowCol is always the lower and highCol the upper. For
+		' example, firstCol=5 and lastCol=3 give lowCol=3, highCol=5 and deleteCount=3.
+		If firstCol < lastCol Then
+			lowCol = firstCol
+			highCol = lastCol
 		Else
-			u = m
-			v = e
+			lowCol = lastCol
+			highCol = firstCol
 		End If
 		
-		x = _layout.MaxRow
-		aa = v - u + 1
-		_layout.MaxRow = _layout.MaxRow - aa
+		oldColCount = _layout.MaxRow
+		deleteCount = highCol - lowCol + 1
+		_layout.MaxRow = _layout.MaxRow - deleteCount
 		
 		' From here on, any statement that raises an error is skipped and execution resumes with
 		' the next one, so a failure never leaves the grid half-updated by an exit.
 		On Error GoTo L1
 		' The loop walks backwards because removing a control shifts the indexes of the ones after
 		' it.
-		For y = Me.Controls.Count - 1 To 0 Step -1
-			If Me.Controls(y).GetType Is GetColumnModel.GetType Then
+		For index = Me.Controls.Count - 1 To 0 Step -1
+			If Me.Controls(index).GetType Is GetColumnModel.GetType Then
 				'delete controls
-				ac = CType(Me.Controls(y), Global.SelraVex.Controls.ComboEditor).Col
-				If ac >= u And ac <= v Then
-					Call RemoveCellControl(CType(Me.Controls(y), Global.SelraVex.Controls.ComboEditor), False)
+				counter = CType(Me.Controls(index), Global.SelraVex.Controls.ComboEditor).Col
+				If counter >= lowCol And counter <= highCol Then
+					Call RemoveCellControl(CType(Me.Controls(index), Global.SelraVex.Controls.ComboEditor), False)
 				Else
-					If ac > v Then CType(Me.Controls(y), Global.SelraVex.Controls.ComboEditor).Col = ac - aa
+					If counter > highCol Then CType(Me.Controls(index), Global.SelraVex.Controls.ComboEditor).Col = counter - deleteCount
 				End If
 			End If
 		Next 
 		
 		'delete breaks
-		For y = _pageBreaks2.Count() To 1 Step -1
-			If _pageBreaks2.Item(y).Location > v Then
-				_pageBreaks2.Item(y).Location = _pageBreaks2.Item(y).Location - (v - u + 1)
-			ElseIf (_pageBreaks2.Item(y).Location >= u And _pageBreaks2.Item(y).Location <= v) Then 
-				_pageBreaks2.Remove(y)
+		For index = _pageBreaks2.Count() To 1 Step -1
+			If _pageBreaks2.Item(index).Location > highCol Then
+				_pageBreaks2.Item(index).Location = _pageBreaks2.Item(index).Location - (highCol - lowCol + 1)
+			ElseIf (_pageBreaks2.Item(index).Location >= lowCol And _pageBreaks2.Item(index).Location <= highCol) Then 
+				_pageBreaks2.Remove(index)
 			End If
 		Next 
 		
 		' Delete charts
-		For y = _charts.Count() To 1 Step -1
-			af = CType(_charts.Item(y), Chart)
-			If af.Col >= u And af.Col <= v Then
-				_charts.Remove(y)
-			ElseIf af.Col > v Then 
-				af.Col = af.Col - (v - u + 1)
+		For index = _charts.Count() To 1 Step -1
+			gridChart = CType(_charts.Item(index), Chart)
+			If gridChart.Col >= lowCol And gridChart.Col <= highCol Then
+				_charts.Remove(index)
+			ElseIf gridChart.Col > highCol Then 
+				gridChart.Col = gridChart.Col - (highCol - lowCol + 1)
 			End If
 		Next 
 		
-		ac = 0
+		counter = 0
 		' Merges starting inside the block are dropped and their handles cleared. Merges after the
-		' block move up by aa. Merges overlapping the block are cut at the block.
-		For y = 0 To UBound(_mergedRanges)
-			If _mergedRanges(y).MinRow >= u And _mergedRanges(y).MinRow <= v Then
-				_cellHandles(_mergedRanges(y).MinRow, _mergedRanges(y).MinCol) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(_mergedRanges(y).MinRow, _mergedRanges(y).MinCol))
-				For ae = _mergedRanges(y).MinCol To _mergedRanges(y).EndColumn
-					For w = _mergedRanges(y).MinRow To _mergedRanges(y).EndRow
-						_cellHandles(w, ae) = IntPtr.Zero
-					Next w
-				Next ae
+		' block move up by deleteCount. Merges overlapping the block are cut at the block.
+		For index = 0 To UBound(_mergedRanges)
+			If _mergedRanges(index).MinRow >= lowCol And _mergedRanges(index).MinRow <= highCol Then
+				_cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol))
+				For rowIndex = _mergedRanges(index).MinCol To _mergedRanges(index).EndColumn
+					For colIndex = _mergedRanges(index).MinRow To _mergedRanges(index).EndRow
+						_cellHandles(colIndex, rowIndex) = IntPtr.Zero
+					Next colIndex
+				Next rowIndex
 				
 			Else
-				If _mergedRanges(y).EndRow < u Then
-					ReDim Preserve o(ac)
-					o(ac) = _mergedRanges(y)
-					ac = ac + 1
+				If _mergedRanges(index).EndRow < lowCol Then
+					ReDim Preserve keptRanges(counter)
+					keptRanges(counter) = _mergedRanges(index)
+					counter = counter + 1
 				Else
-					If _mergedRanges(y).MinRow > v Then
-						ReDim Preserve o(ac)
-						With o(ac)
-							.MinCol = _mergedRanges(y).MinCol
-							.EndColumn = _mergedRanges(y).EndColumn
-							.MinRow = _mergedRanges(y).MinRow - aa
-							.EndRow = _mergedRanges(y).EndRow - aa
+					If _mergedRanges(index).MinRow > highCol Then
+						ReDim Preserve keptRanges(counter)
+						With keptRanges(counter)
+							.MinCol = _mergedRanges(index).MinCol
+							.EndColumn = _mergedRanges(index).EndColumn
+							.MinRow = _mergedRanges(index).MinRow - deleteCount
+							.EndRow = _mergedRanges(index).EndRow - deleteCount
 						End With
-						ac = ac + 1
+						counter = counter + 1
 					Else
-						' For example, MinRow=2, MaxRow=6, u=4 and v=8 give ag=1, which is clamped
+						' For example, MinRow=2, MaxRow=6, lowCol=4 and highCol=8 give newEndCol=1, which is clamped
 						' to 3, so the range is kept as 2..3.
-						ag = _mergedRanges(y).EndRow - aa
-						If ag < u - 1 Then ag = u - 1
-						If ag > _mergedRanges(y).MinRow Or (ag = _mergedRanges(y).MinRow And _mergedRanges(y).EndColumn > _mergedRanges(y).MinCol) Then
-							ReDim Preserve o(ac)
-							With o(ac)
-								.MinCol = _mergedRanges(y).MinCol
-								.EndColumn = _mergedRanges(y).EndColumn
-								.MinRow = _mergedRanges(y).MinRow
-								.EndRow = ag
+						newEndCol = _mergedRanges(index).EndRow - deleteCount
+						If newEndCol < lowCol - 1 Then newEndCol = lowCol - 1
+						If newEndCol > _mergedRanges(index).MinRow Or (newEndCol = _mergedRanges(index).MinRow And _mergedRanges(index).EndColumn > _mergedRanges(index).MinCol) Then
+							ReDim Preserve keptRanges(counter)
+							With keptRanges(counter)
+								.MinCol = _mergedRanges(index).MinCol
+								.EndColumn = _mergedRanges(index).EndColumn
+								.MinRow = _mergedRanges(index).MinRow
+								.EndRow = newEndCol
 							End With
-							ac = ac + 1
+							counter = counter + 1
 						Else
 							' A merge cut down to a single cell is not kept; its anchor cell is
 							' stored again with bit &H80 cleared.
-							Call LoadCellData(_mergedRanges(y).MinCol, _mergedRanges(y).MinRow, ah, False, True)
-							ah.Flags = ah.Flags And Not (&H80)
-							Call StoreCell(ah, False)
+							Call LoadCellData(_mergedRanges(index).MinCol, _mergedRanges(index).MinRow, cell, False, True)
+							cell.Flags = cell.Flags And Not (&H80)
+							Call StoreCell(cell, False)
 						End If
 					End If
 				End If
 			End If
 		Next 
 		
-		If ac > 0 Then
-			ReDim _mergedRanges(ac - 1)
-			_mergedRanges = CType(o.Clone(), CellRange())
-			o = Nothing
+		If counter > 0 Then
+			ReDim _mergedRanges(counter - 1)
+			_mergedRanges = CType(keptRanges.Clone(), CellRange())
+			keptRanges = Nothing
 		Else
 			ReDim _mergedRanges(0)
 		End If
 		
 		'move column properties
-		If v < x Then
-			For y = u To _layout.MaxRow
-				_columnInfos(y) = _columnInfos(y + aa)
-			Next y
+		If highCol < oldColCount Then
+			For index = lowCol To _layout.MaxRow
+				_columnInfos(index) = _columnInfos(index + deleteCount)
+			Next index
 		End If
 		
 		ReDim Preserve _columnInfos(_layout.MaxRow)
 		
 		'clear handles
-		For y = u To v
-			For ac = 0 To _layout.MaxColumn
-				If _cellHandles(y, ac).ToInt64 > 0 Then
-					_cellHandles(y, ac) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(y, ac))
+		For index = lowCol To highCol
+			For counter = 0 To _layout.MaxColumn
+				If _cellHandles(index, counter).ToInt64 > 0 Then
+					_cellHandles(index, counter) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(index, counter))
 				End If
-			Next ac
-		Next y
+			Next counter
+		Next index
 		
-		' Lines before u keep their index; lines after v move up by aa.
-		ad = CType(_cellHandles.Clone(), IntPtr(,))
+		' Lines before lowCol keep their index; lines after highCol move up by deleteCount.
+		savedHandles = CType(_cellHandles.Clone(), IntPtr(,))
 		ReDim _cellHandles(_layout.MaxRow, UBound(_cellHandles, 2))
-		For y = 0 To u - 1
-			For ac = 0 To _layout.MaxColumn
-				_cellHandles(y, ac) = ad(y, ac)
-			Next ac
-		Next y
+		For index = 0 To lowCol - 1
+			For counter = 0 To _layout.MaxColumn
+				_cellHandles(index, counter) = savedHandles(index, counter)
+			Next counter
+		Next index
 		
-		For y = u To _layout.MaxRow
-			For ac = 0 To _layout.MaxColumn
-				_cellHandles(y, ac) = ad(y + aa, ac)
-			Next ac
-		Next y
-		ad = Nothing
+		For index = lowCol To _layout.MaxRow
+			For counter = 0 To _layout.MaxColumn
+				_cellHandles(index, counter) = savedHandles(index + deleteCount, counter)
+			Next counter
+		Next index
+		savedHandles = Nothing
 		
 		
 		Call SetRange(_selection, -1, -1, -1, -1)
-		' An active cell inside the block moves to u, one after it moves up by aa, and the result
+		' An active cell inside the block moves to lowCol, one after it moves up by deleteCount, and the result
 		' is clamped to MaxRow.
-		If _layout.ActiveRange.MinRow >= u Then
-			If _layout.ActiveRange.MinRow >= u And _layout.ActiveRange.MinRow <= v Then
-				_layout.ActiveRange.MinRow = u
+		If _layout.ActiveRange.MinRow >= lowCol Then
+			If _layout.ActiveRange.MinRow >= lowCol And _layout.ActiveRange.MinRow <= highCol Then
+				_layout.ActiveRange.MinRow = lowCol
 			Else
-				_layout.ActiveRange.MinRow = _layout.ActiveRange.MinRow - aa
+				_layout.ActiveRange.MinRow = _layout.ActiveRange.MinRow - deleteCount
 			End If
 		End If
 		If _layout.ActiveRange.MinRow > _layout.MaxRow Then _layout.ActiveRange.MinRow = _layout.MaxRow
@@ -211,34 +211,34 @@ Partial Public Class Grid
 		Call SetCurrentCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
 		If _layout.MinRow > _layout.MaxRow + 1 Then _layout.MinRow = _layout.MaxRow + 1
 		If FrozenColumnCount > _layout.MaxRow + 1 - _layout.MinRow Then FrozenColumnCount = _layout.MaxRow + 1 - _layout.MinRow
-		z = Me.ClientSize.Width - _borderWidth * 2 - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar.Width, 0)
-		For y = 0 To _layout.MinRow + FrozenColumnCount - 1
-			z = z - GetColumnWidth(y)
-		Next y
-		ac = 0
-		' Adds line extents from the end until they exceed z; y+1 is then the first line from
+		availableWidth = Me.ClientSize.Width - _borderWidth * 2 - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar.Width, 0)
+		For index = 0 To _layout.MinRow + FrozenColumnCount - 1
+			availableWidth = availableWidth - GetColumnWidth(index)
+		Next index
+		counter = 0
+		' Adds line extents from the end until they exceed availableWidth; index+1 is then the first line from
 		' which the tail fits. FirstScrollableColumn is only ever lowered here.
-		For y = _layout.MaxRow To _layout.MinRow + FrozenColumnCount Step -1
-			ac = ac + GetColumnWidth(y)
-			If ac > z Then
-				y = y + 1
+		For index = _layout.MaxRow To _layout.MinRow + FrozenColumnCount Step -1
+			counter = counter + GetColumnWidth(index)
+			If counter > availableWidth Then
+				index = index + 1
 				Exit For
 			End If
-		Next y
+		Next index
 		If _layout.MaxRow = _layout.MinRow - 1 Then
 			FirstScrollableColumn = _layout.MinRow
-		ElseIf y = _layout.MinRow + FrozenColumnCount - 1 Then 
+		ElseIf index = _layout.MinRow + FrozenColumnCount - 1 Then 
 			FirstScrollableColumn = _layout.MinRow + FrozenColumnCount
 		Else
-			If y > _layout.MaxRow Then
+			If index > _layout.MaxRow Then
 				FirstScrollableColumn = _layout.MaxRow
-			ElseIf y < FirstScrollableColumn Then 
-				FirstScrollableColumn = y
+			ElseIf index < FirstScrollableColumn Then 
+				FirstScrollableColumn = index
 			End If
 		End If
 		
-		ab = FirstScrollableColumn - _layout.MinRow - FrozenColumnCount
-		If ab >= GetHorizontalScrollBar.Minimum And ab <= GetHorizontalScrollBar.Maximum Then GetHorizontalScrollBar.Value = ab
+		scrollValue = FirstScrollableColumn - _layout.MinRow - FrozenColumnCount
+		If scrollValue >= GetHorizontalScrollBar.Minimum And scrollValue <= GetHorizontalScrollBar.Maximum Then GetHorizontalScrollBar.Value = scrollValue
 		Call RefreshLayout()
 		Call SetEnteredRow(_layout.ActiveRange.MinCol)
 		Call SetActiveCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
@@ -249,8 +249,8 @@ L1:
 		Resume Next
 	End Sub
 	
-	Friend Sub DeleteColumns(ByVal e As Integer, ByVal m As Integer)
-		Call DeleteRows(e, m, True)
+	Friend Sub DeleteColumns(ByVal firstRow As Integer, ByVal lastRow As Integer)
+		Call DeleteRows(firstRow, lastRow, True)
 	End Sub
 End Class
 End Namespace

@@ -10,7 +10,7 @@ Namespace SelraVex
         ''' skipSides is a bit mask of sides left undrawn: 1 left, 2 right, 4 top, 8 bottom.
         ''' Diagonals ignore it.
         ''' </summary>
-        Private Sub DrawCellBorders(ByVal cell As CellInfo, ByVal drawBorders As Boolean, ByVal skipSides As Byte, ByVal excludeRegion As Integer, ByVal area As Integer)
+        Private Sub DrawCellBorders(ByVal cell As CellInfo, ByVal drawBorders As Boolean, ByVal skipSides As Byte, ByVal limitRegion As Integer, ByVal area As Integer)
             Dim clipRegion As Integer
             Dim pos As NativeMethods.Point2
             Dim oldPen As Integer
@@ -23,8 +23,8 @@ Namespace SelraVex
             ' reset at the end still runs, and so does an old pen's restore after a failed line.
             On Error GoTo ErrorHandler
             cellData = cell
-            ' _cellHandles is indexed (column, row), but FindMergeIndex takes (row, column) and
-            ' LoadCellData takes (column, row). Keep each argument order as it is.
+            ' _cellHandles is indexed (column, row), but FindMergeIndex and LoadCellData take (row,
+            ' column). Keep each argument order as it is.
             If _cellHandles(cellData.Column, cellData.Row).ToInt64() < 0L Then
                 ' A negative handle marks a cell covered by a merge. Its borders then come from
                 ' the merge's top-left cell (MinCol, MinRow). If no merge is found, the cell's own
@@ -66,10 +66,10 @@ Namespace SelraVex
                 Case 6
                     clipRegion = NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt((FrozenColumnCount > 0), 1, 0), bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(TotalHeight, bounds.Bottom + 1))
             End Select
-            If excludeRegion <> 0 Then
+            If limitRegion <> 0 Then
                 ' Mode 1 is RGN_AND, so the clip keeps only the part that also lies inside
-                ' excludeRegion. Zero means no extra limit.
-                NativeMethods.CombineRgn(clipRegion, clipRegion, excludeRegion, 1)
+                ' limitRegion. Zero means no extra limit.
+                NativeMethods.CombineRgn(clipRegion, clipRegion, limitRegion, 1)
             End If
             NativeMethods.SelectClipRgn(HostHandle, clipRegion)
             ' SelectClipRgn keeps its own copy of the region, so the handle can be freed at once.
@@ -80,7 +80,7 @@ Namespace SelraVex
                     ' bottom. The codes are 0 none, 1 solid, 2 double and 3 dotted (pen style 2 is
                     ' PS_DOT). For example, BoxTop 150 (binary 10010110) gives left double, right
                     ' solid, top solid and bottom double.
-                    lineStyle = CByte(ColumnHeaders(CInt(cellData.StyleIndex)).BoxTop And 3)
+                    lineStyle = CByte(ColumnHeaders(cellData.StyleIndex).BoxTop And 3)
                     Select Case lineStyle
                         Case 1
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
@@ -116,7 +116,7 @@ Namespace SelraVex
                     End Select
                 End If
                 If (skipSides And 2) = 0 Then
-                    lineStyle = CByte((ColumnHeaders(CInt(cellData.StyleIndex)).BoxTop And 12) \ 4)
+                    lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxTop And 12) \ 4)
                     Select Case lineStyle
                         Case 1
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
@@ -144,7 +144,7 @@ Namespace SelraVex
                     End Select
                 End If
                 If (skipSides And 4) = 0 Then
-                    lineStyle = CByte((ColumnHeaders(CInt(cellData.StyleIndex)).BoxTop And 48) \ 16)
+                    lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxTop And 48) \ 16)
                     Select Case lineStyle
                         Case 1
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
@@ -172,7 +172,7 @@ Namespace SelraVex
                     End Select
                 End If
                 If (skipSides And 8) = 0 Then
-                    lineStyle = CByte((ColumnHeaders(CInt(cellData.StyleIndex)).BoxTop And 192) \ 64)
+                    lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxTop And 192) \ 64)
                     Select Case lineStyle
                         Case 1
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
@@ -201,7 +201,7 @@ Namespace SelraVex
                 End If
                 ' BoxRight bits 0-1 hold the bottom-left to top-right diagonal, and bits 2-3 hold
                 ' the top-left to bottom-right one. They use the same style codes as the sides.
-                lineStyle = CByte(ColumnHeaders(CInt(cellData.StyleIndex)).BoxRight And 3)
+                lineStyle = CByte(ColumnHeaders(cellData.StyleIndex).BoxRight And 3)
                 Select Case lineStyle
                     Case 1
                         pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
@@ -227,7 +227,7 @@ Namespace SelraVex
                         NativeMethods.SelectObject(HostHandle, oldPen)
                         NativeMethods.DeleteObject(pen)
                 End Select
-                lineStyle = CByte((ColumnHeaders(CInt(cellData.StyleIndex)).BoxRight And 12) \ 4)
+                lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxRight And 12) \ 4)
                 Select Case lineStyle
                     Case 1
                         pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
@@ -257,28 +257,28 @@ Namespace SelraVex
                 ' Without custom borders, a light line in BoxForeColor is drawn on a side only
                 ' when three things hold: that side has no custom style (code 0), it is not
                 ' skipped, and BoxLeft bit 32 is set.
-                lineStyle = CByte(ColumnHeaders(CInt(cellData.StyleIndex)).BoxTop And 3)
+                lineStyle = CByte(ColumnHeaders(cellData.StyleIndex).BoxTop And 3)
                 If lineStyle = 0 AndAlso (skipSides And 1) = 0 Then
-                    If (ColumnHeaders(CInt(cellData.StyleIndex)).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left, bounds.Top, bounds.Left, bounds.Bottom, ColorTranslator.ToWin32(ColumnHeaders(CInt(cellData.StyleIndex)).BoxForeColor), 1, 0, True)
+                    If (ColumnHeaders(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left, bounds.Top, bounds.Left, bounds.Bottom, ColorTranslator.ToWin32(ColumnHeaders(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
-                lineStyle = CByte((ColumnHeaders(CInt(cellData.StyleIndex)).BoxTop And 12) \ 4)
+                lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxTop And 12) \ 4)
                 If lineStyle = 0 AndAlso (skipSides And 2) = 0 Then
-                    If (ColumnHeaders(CInt(cellData.StyleIndex)).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Right, bounds.Top, bounds.Right, bounds.Bottom + 1, ColorTranslator.ToWin32(ColumnHeaders(CInt(cellData.StyleIndex)).BoxForeColor), 1, 0, True)
+                    If (ColumnHeaders(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Right, bounds.Top, bounds.Right, bounds.Bottom + 1, ColorTranslator.ToWin32(ColumnHeaders(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
-                lineStyle = CByte((ColumnHeaders(CInt(cellData.StyleIndex)).BoxTop And 48) \ 16)
+                lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxTop And 48) \ 16)
                 If lineStyle = 0 AndAlso (skipSides And 4) = 0 Then
-                    If (ColumnHeaders(CInt(cellData.StyleIndex)).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left + 1, bounds.Top, bounds.Right, bounds.Top, ColorTranslator.ToWin32(ColumnHeaders(CInt(cellData.StyleIndex)).BoxForeColor), 1, 0, True)
+                    If (ColumnHeaders(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left + 1, bounds.Top, bounds.Right, bounds.Top, ColorTranslator.ToWin32(ColumnHeaders(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
-                lineStyle = CByte((ColumnHeaders(CInt(cellData.StyleIndex)).BoxTop And 192) \ 64)
+                lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxTop And 192) \ 64)
                 If lineStyle = 0 AndAlso (skipSides And 8) = 0 Then
-                    If (ColumnHeaders(CInt(cellData.StyleIndex)).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left, bounds.Bottom, bounds.Right + 1, bounds.Bottom, ColorTranslator.ToWin32(ColumnHeaders(CInt(cellData.StyleIndex)).BoxForeColor), 1, 0, True)
+                    If (ColumnHeaders(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left, bounds.Bottom, bounds.Right + 1, bounds.Bottom, ColorTranslator.ToWin32(ColumnHeaders(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
             End If

@@ -299,10 +299,9 @@ Partial Public Class Grid
                     End If
                     drawn = True
 
-                ElseIf cellKind = GripHeight Then
+                ElseIf cellKind = CellTypeEnum.QRCode Then
 
-                    ' This branch compares the resolved kind with GripHeight, so it is chosen
-                    ' whenever those values are equal.
+                    ' Kind 10 draws the text as a QR code.
                     If Len(cellText) > 0 Then
                         Try
                             barcode = BarcodeEncoding.BarcodeEncoder.Encode(cellText, CorrectionLevel)
@@ -438,7 +437,7 @@ Partial Public Class Grid
                                         ' The pattern is a fixed prefix followed by one "0" per
                                         ' decimal place. For example, 2 decimal places appends
                                         ' "00".
-                                        cellText = Format(CDbl(cellText.Replace(Rendering.GridHelpers.ThousandsSeparator, "")), StringTable.GetString(38818) & New String("0"c, CInt(_columnInfos(cell.Column).DecimalPlaces)))
+                                        cellText = Format(CDbl(cellText.Replace(Rendering.GridHelpers.ThousandsSeparator, "")), StringTable.GetString(38818) & New String("0"c, _columnInfos(cell.Column).DecimalPlaces))
                                     End If
                                 ElseIf cellText <> StringTable.GetString(38836) AndAlso IsNumeric(cellText) Then
                                     cellText = Format(CDbl(cellText.Replace(Rendering.GridHelpers.ThousandsSeparator, "")), StringTable.GetString(38842))

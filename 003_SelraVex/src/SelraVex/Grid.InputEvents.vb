@@ -5,11 +5,11 @@ Namespace SelraVex
 Partial Public Class Grid
     Inherits System.Windows.Forms.UserControl
     ''' <summary>
-    ''' Despite its name, this field holds the date picker editor. Because it is WithEvents,
+    ''' Holds the date picker editor. Because it is WithEvents,
     ''' assigning a new instance moves any Handles-bound handlers to that instance and detaches them
     ''' from the old one.
     ''' </summary>
-    Friend WithEvents SelectionModel As DatePickerControls.DatePicker
+    Friend WithEvents DatePickerEditor As DatePickerControls.DatePicker
     ''' <summary>
     ''' Holds the masked text box editor. Being Friend, it can be reached from anywhere in this
     ''' assembly, not only from this class.

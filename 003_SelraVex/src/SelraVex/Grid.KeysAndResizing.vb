@@ -11,7 +11,7 @@ Partial Public Class Grid
 	Private RowScrollHeight As Integer
 	Private ColumnScrollWidth As Integer
 	Private SplitterPosition As Integer
-	Private ResizeColumnIndex As Integer
+	Private MoveTargetColumn As Integer
 	
 	''' <summary>
 	''' Editing starts only when every check below passes; any failing check leaves the key
@@ -38,15 +38,15 @@ Partial Public Class Grid
 		If _currentCell.Row < _layout.MinColumn Then Exit Sub
 		If _currentCell.Column < _layout.MinRow Then Exit Sub
 		
-		Dim cell_type As Byte
+		Dim cellKind As Byte
 		' The low four bits of Flags hold the cell type; type 6 takes its type from the column
 		' instead.
-		cell_type = CByte(_currentCell.Flags And &HF) 'CELLTYPEMASK
-		If cell_type = 6 Then
-			cell_type = _columnInfos(_currentCell.Column).Kind2 'use the column cell's format, not of the row (which is always 0)
+		cellKind = CByte(_currentCell.Flags And &HF) 'CELLTYPEMASK
+		If cellKind = 6 Then
+			cellKind = _columnInfos(_currentCell.Column).Kind2 'use the column cell's format, not of the row (which is always 0)
 		End If
-		' ### bug 329: support Ctrl+Space to close combobox
-		If cell_type = 2 AndAlso _layout.ActiveRange.MinCol >= _layout.MinColumn Then
+		' Ctrl+Space closes the combo box
+		If cellKind = 2 AndAlso _layout.ActiveRange.MinCol >= _layout.MinColumn Then
 			ScrollToCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
 			' For type 2 only Space is acted on; any other key just scrolls the cell into view.
 			If e.KeyCode = System.Windows.Forms.Keys.Space Then
@@ -63,7 +63,7 @@ Partial Public Class Grid
 				ActivateEditor()
 				IsSuppressingRedraw = False
 			Else
-				Select Case cell_type
+				Select Case cellKind
 					Case 1
 						Dim cbo As SelraVex.Controls.ComboEditor
 						' A cell flagged as type 1 uses the shared editor 0; a type-6 cell whose
@@ -110,29 +110,29 @@ Partial Public Class Grid
 	' This method handles the display of the horizontal arrow of 
 	' the active grid when dragging the column with the mouse. This method
 	' moves the arrow to a new position, or show it.
-	' The parameter e is the screen current x coordinate for mouse.
-	Private Sub PositionEditorPopup(ByVal e As Integer)
+	' The parameter x is the screen current x coordinate for mouse.
+	Private Sub ShowColumnMoveArrow(ByVal x As Integer)
 		Dim I As Integer
 		Dim arrowPoint As System.Drawing.Point
 		
-		If e < FixedColumnsWidth + _borderWidth Then
+		If x < FixedColumnsWidth + _borderWidth Then
 			' In the frozen column area (in the left).
 			If FrozenColumnCount > 0 Then
 				arrowPoint.X = FixedColumnsWidth + _borderWidth
-				ResizeColumnIndex = _layout.MinRow
+				MoveTargetColumn = _layout.MinRow
 			Else
 				arrowPoint.X = ScrollableColumnOffsets(1)
-				ResizeColumnIndex = FirstScrollableColumn
+				MoveTargetColumn = FirstScrollableColumn
 			End If
-		ElseIf e < ScrollAreaStart + _borderWidth Then
+		ElseIf x < ScrollAreaStart + _borderWidth Then
 			' Locate among the columns which is the column to which the cursor belong.
 			For I = _layout.MinRow To _layout.MinRow + FrozenColumnCount - 1
 				' Midpoint rule: for a column at x = 100 with width 60, a cursor below 130 puts
 				' the marker at 100, before that column; from 130 on, it goes to the next column.
-				If e < FrozenColumnPositions(I) + GetColumnWidth(I) / 2 Then
+				If x < FrozenColumnPositions(I) + GetColumnWidth(I) / 2 Then
 					' The cursor is located between col I-1 and I.
 					arrowPoint.X = FrozenColumnPositions(I)
-					ResizeColumnIndex = I
+					MoveTargetColumn = I
 					Exit For
 				End If
 			Next 
@@ -141,19 +141,19 @@ Partial Public Class Grid
 			If I = _layout.MinRow + FrozenColumnCount Then
 				' The cursor is located in the frozen columns area but at the right.
 				arrowPoint.X = ScrollAreaStart + _borderWidth
-				ResizeColumnIndex = FirstScrollableColumn
+				MoveTargetColumn = FirstScrollableColumn
 			End If
-		ElseIf e >= TotalWidth - GetColumnWidth(FirstScrollableColumn + ScrollableColumnCount - 1) / 2 Then
+		ElseIf x >= TotalWidth - GetColumnWidth(FirstScrollableColumn + ScrollableColumnCount - 1) / 2 Then
 			' Behind the last column of the center pane.
 			arrowPoint.X = ScrollableColumnOffsets(ScrollableColumnCount) + GetColumnWidth(FirstScrollableColumn + ScrollableColumnCount - 1)
-			ResizeColumnIndex = FirstScrollableColumn + ScrollableColumnCount
+			MoveTargetColumn = FirstScrollableColumn + ScrollableColumnCount
 		Else
 			' Locate among the columns which is the column to which the cursor belong.
 			For I = FirstScrollableColumn To FirstScrollableColumn + ScrollableColumnCount - 1
-				If e < ScrollableColumnOffsets(I - FirstScrollableColumn + 1) + GetColumnWidth(I) / 2 Then
+				If x < ScrollableColumnOffsets(I - FirstScrollableColumn + 1) + GetColumnWidth(I) / 2 Then
 					' The cursor is located after col I-1.
 					arrowPoint.X = ScrollableColumnOffsets(I - FirstScrollableColumn + 1)
-					ResizeColumnIndex = I
+					MoveTargetColumn = I
 					Exit For
 				End If
 			Next
@@ -174,7 +174,7 @@ Partial Public Class Grid
 		NativeInterop.NativeMethods.SetWindowLongA(GetHeaderPictureBox().Handle.ToInt32(), -20, &H88)
 		NativeInterop.NativeMethods.SetParent(GetHeaderPictureBox().Handle.ToInt32(), 0)
 		
-		InitializeNativeTable()
+		ShapeColumnMoveArrow()
 		SuspendLayout()
 		' The 11 x GripHeight image is offset by 6 and 8, so the arrow tip sits on arrowPoint.
 		GetHeaderPictureBox().SetBounds(arrowPoint.X - 6, arrowPoint.Y - 8, 11, GripHeight)
@@ -273,30 +273,30 @@ Partial Public Class Grid
 	End Sub
 	'=========================================================
 	' This method exchanges two integers.
-	' The parameter e and m are exchanged.
-	Private Sub SwapInts(ByRef e As Integer, ByRef m As Integer)
-		Dim I As Integer
-		I = e
-		e = m
-		m = I
+	' The parameter a and b are exchanged.
+	Private Sub SwapInts(ByRef a As Integer, ByRef b As Integer)
+		Dim temp As Integer
+		temp = a
+		a = b
+		b = temp
 	End Sub
 	'=========================================================
 	' This method exchanges two short integers.
-	' The parameter e and m are exchanged.
-	Private Sub SwapShorts(ByRef e As Short, ByRef m As Short)
-		Dim I As Short
-		I = e
-		e = m
-		m = I
+	' The parameter a and b are exchanged.
+	Private Sub SwapShorts(ByRef a As Short, ByRef b As Short)
+		Dim temp As Short
+		temp = a
+		a = b
+		b = temp
 	End Sub
 	'=========================================================
 	' This method exchanges two rows.
-	' The parameter e and m are exchanged.
-	Private Sub SwapRows(ByRef e As RowInfo, ByRef m As RowInfo)
-		Dim I As RowInfo
-		I = e
-		e = m
-		m = I
+	' The parameter a and b are exchanged.
+	Private Sub SwapRows(ByRef a As RowInfo, ByRef b As RowInfo)
+		Dim temp As RowInfo
+		temp = a
+		a = b
+		b = temp
 	End Sub
 	'=========================================================
 	' Updates the flags telling whether rows may be added, removed

@@ -80,101 +80,101 @@ Namespace SelraVex
 		''' each cell's stored indices stay valid. Entry 0 is always kept.
 		''' </summary>
 		Private Sub RemoveHiddenCells()
-			Dim i, x, StartColumn As Integer
-			Dim lpPtr As IntPtr
-			Dim UsedColumn(), UsedRow() As Boolean
-			Dim ColumnSwitch(1) As Int16
-			Dim NewColumnIndex() As Int16
-			Dim NewRowIndex() As Int16
-			Dim celli As New CellInfo
+			Dim i, keptIndex, col As Integer
+			Dim blockPtr As IntPtr
+			Dim fontUsed(), styleUsed() As Boolean
+			Dim blockIndices(1) As Int16
+			Dim newFontIndex() As Int16
+			Dim newStyleIndex() As Int16
+			Dim cell As New CellInfo
 
 			' One flag and one new index per existing entry, so any index a cell holds is in range
 			' here.
-			ReDim UsedColumn(UBound(_fontTable))
-			ReDim NewColumnIndex(UBound(_fontTable))
-			ReDim UsedRow(UBound(ColumnHeaders))
-			ReDim NewRowIndex(UBound(ColumnHeaders))
+			ReDim fontUsed(UBound(_fontTable))
+			ReDim newFontIndex(UBound(_fontTable))
+			ReDim styleUsed(UBound(ColumnHeaders))
+			ReDim newStyleIndex(UBound(ColumnHeaders))
 
 			'mark all used style entries
 			For i = 0 To _layout.MaxColumn
-				For StartColumn = 0 To _layout.MaxRow
+				For col = 0 To _layout.MaxRow
 					' Only cells with a positive handle own native data; the others have no
 					' indices to count or rewrite.
-					If _cellHandles(StartColumn, i).ToInt64 > 0 Then
-						LoadCellData(i, StartColumn, celli, True, True)
-						UsedColumn(celli.FontIndex) = True
-						UsedRow(celli.StyleIndex) = True
+					If _cellHandles(col, i).ToInt64 > 0 Then
+						LoadCellData(i, col, cell, True, True)
+						fontUsed(cell.FontIndex) = True
+						styleUsed(cell.StyleIndex) = True
 					End If
 				Next
 			Next
 
 			' Entry 0 is always kept and stays 0, so cells pointing at it keep the same index.
-			UsedColumn(0) = True
+			fontUsed(0) = True
 			_layout.ComboCount = 0
 			' Used entries are numbered densely from 1. Example: with entries 1 to 4 and only 1, 3
 			' and 4 used, they map 1→1, 3→2, 4→3. Unused entries map to 0.
 			For i = 1 To UBound(_fontTable)
-				If UsedColumn(i) Then
+				If fontUsed(i) Then
 					_layout.ComboCount += 1
-					NewColumnIndex(i) = _layout.ComboCount
+					newFontIndex(i) = _layout.ComboCount
 				End If
 			Next
-			UsedRow(0) = True
+			styleUsed(0) = True
 			_layout.TextBlockCount = 0
 			For i = 1 To UBound(ColumnHeaders)
-				If UsedRow(i) Then
+				If styleUsed(i) Then
 					_layout.TextBlockCount += 1
-					NewRowIndex(i) = _layout.TextBlockCount
+					newStyleIndex(i) = _layout.TextBlockCount
 				End If
 			Next
 
 			For i = 0 To _layout.MaxColumn
-				For StartColumn = 0 To _layout.MaxRow
-					If _cellHandles(StartColumn, i).ToInt64 > 0 Then
-						lpPtr = _cellHandles(StartColumn, i)
+				For col = 0 To _layout.MaxRow
+					If _cellHandles(col, i).ToInt64 > 0 Then
+						blockPtr = _cellHandles(col, i)
 						' The first 4 bytes of each cell's block are two Int16 values: the
 						' style index, then the font index. The 4 is a byte count.
-						RtlMoveMemory(ColumnSwitch, lpPtr, 4)
-						ColumnSwitch(0) = NewRowIndex(ColumnSwitch(0))
-						ColumnSwitch(1) = NewColumnIndex(ColumnSwitch(1))
-						RtlMoveMemory(lpPtr, ColumnSwitch, 4)
+						RtlMoveMemory(blockIndices, blockPtr, 4)
+						blockIndices(0) = newStyleIndex(blockIndices(0))
+						blockIndices(1) = newFontIndex(blockIndices(1))
+						RtlMoveMemory(blockPtr, blockIndices, 4)
 					End If
 				Next
 			Next
 
-			' Compaction in place works because x never exceeds i, so each source entry is read
+			' Compaction in place works because keptIndex never exceeds i, so each source entry is read
 			' before it can be overwritten.
 			If _layout.ComboCount <> UBound(_fontTable) Then
-				x = 0
+				keptIndex = 0
 				For i = 1 To UBound(_fontTable)
-					If UsedColumn(i) = True Then
-						x += 1
+					If fontUsed(i) = True Then
+						keptIndex += 1
 						' Only these three fields move into the lower slot; other fields of
-						' _fontTable(x) are left as they were.
-						With _fontTable(x)
+						' _fontTable(keptIndex) are left as they were.
+						With _fontTable(keptIndex)
 							.ComboColumn = _fontTable(i).ComboColumn
 							.ComboRow = _fontTable(i).ComboRow
 							.ComboItemsText = _fontTable(i).ComboItemsText
 						End With
 					End If
 				Next
-				ReDim Preserve _fontTable(x)
+				ReDim Preserve _fontTable(keptIndex)
 			End If
-			UsedColumn = Nothing
-			NewColumnIndex = Nothing
+			fontUsed = Nothing
+			newFontIndex = Nothing
 
 			If _layout.TextBlockCount <> UBound(ColumnHeaders) Then
-				x = 0
+				keptIndex = 0
 				For i = 1 To UBound(ColumnHeaders)
-					If UsedRow(i) = True Then
-						x += 1
-						ColumnHeaders(x) = ColumnHeaders(i)
+					If styleUsed(i) = True Then
+						keptIndex += 1
+						ColumnHeaders(keptIndex) = ColumnHeaders(i)
 					End If
 				Next
-				ReDim Preserve ColumnHeaders(x)
+				ReDim Preserve ColumnHeaders(keptIndex)
 			End If
-			UsedRow = Nothing
-			NewRowIndex = Nothing
+			styleUsed = Nothing
+			newStyleIndex = Nothing
 
 			' The current cell's cached indices changed above, so it is loaded again from its
 			' native data.
@@ -186,7 +186,7 @@ Namespace SelraVex
 		''' means nothing is shown. Edges start one pixel early to take in the cell border line.
 		''' </summary>
 		Private Sub ComputeSelectionRange()
-			Dim Col1, Col2, Row1, Row2, TopRow, BottomRow, LeftCol, RightCol As Integer
+			Dim rectLeft, rectRight, rectTop, rectBottom, leftCol, rightCol, topRow, bottomRow As Integer
 
 			If Not _isDragging Then Exit Sub
 
@@ -205,18 +205,18 @@ Namespace SelraVex
 			End If
 
 			If _layout.SelectionRange.MinCol < _layout.SelectionRange.EndColumn Then
-				LeftCol = _layout.SelectionRange.MinCol : RightCol = _layout.SelectionRange.EndColumn
+				topRow = _layout.SelectionRange.MinCol : bottomRow = _layout.SelectionRange.EndColumn
 			Else
-				LeftCol = _layout.SelectionRange.EndColumn : RightCol = _layout.SelectionRange.MinCol
+				topRow = _layout.SelectionRange.EndColumn : bottomRow = _layout.SelectionRange.MinCol
 			End If
 
 			If _layout.SelectionRange.MinRow < _layout.SelectionRange.EndRow Then
-				TopRow = _layout.SelectionRange.MinRow : BottomRow = _layout.SelectionRange.EndRow
+				leftCol = _layout.SelectionRange.MinRow : rightCol = _layout.SelectionRange.EndRow
 			Else
-				TopRow = _layout.SelectionRange.EndRow : BottomRow = _layout.SelectionRange.MinRow
+				leftCol = _layout.SelectionRange.EndRow : rightCol = _layout.SelectionRange.MinRow
 			End If
 
-			If RightCol < _layout.MinColumn OrElse BottomRow < _layout.MinRow Then
+			If bottomRow < _layout.MinColumn OrElse rightCol < _layout.MinRow Then
 				NativeMethods.SetRect(_highlightRange, -2, -2, -2, -2)
 				Exit Sub
 			End If
@@ -233,84 +233,84 @@ Namespace SelraVex
 				BuildLayoutOffsets()
 			End If
 
-			If TopRow < _layout.MinRow + FrozenColumnCount Then
-				Col1 = FrozenColumnPositions(TopRow) - 1
-			ElseIf TopRow < FirstScrollableColumn Then
+			If leftCol < _layout.MinRow + FrozenColumnCount Then
+				rectLeft = FrozenColumnPositions(leftCol) - 1
+			ElseIf leftCol < FirstScrollableColumn Then
 				' If the selection lies entirely in the part scrolled out of view, nothing is
 				' drawn. If it only starts there, it is cut at the scroll area edge and loses its
 				' leading border.
-				If BottomRow < FirstScrollableColumn Then
+				If rightCol < FirstScrollableColumn Then
 					NativeMethods.SetRect(_highlightRange, -2, -2, -2, -2)
 					Exit Sub
 				End If
 
-				Col1 = ScrollAreaStart + _borderWidth - 1
+				rectLeft = ScrollAreaStart + _borderWidth - 1
 				_hasLeftBorder = False
 			Else
-				If TopRow > FirstScrollableColumn + ScrollableColumnCount - 1 Then
+				If leftCol > FirstScrollableColumn + ScrollableColumnCount - 1 Then
 					NativeMethods.SetRect(_highlightRange, -2, -2, -2, -2)
 					Exit Sub
 				End If
 
-				Col1 = ScrollableColumnOffsets(TopRow - FirstScrollableColumn + 1) - 1
+				rectLeft = ScrollableColumnOffsets(leftCol - FirstScrollableColumn + 1) - 1
 			End If
 
-			If BottomRow < _layout.MinRow + FrozenColumnCount Then
-				Col2 = FrozenColumnPositions(BottomRow) + GetColumnWidth(BottomRow) - 1
-			ElseIf BottomRow < FirstScrollableColumn Then
-				Col2 = ScrollAreaStart + _borderWidth - 1
+			If rightCol < _layout.MinRow + FrozenColumnCount Then
+				rectRight = FrozenColumnPositions(rightCol) + GetColumnWidth(rightCol) - 1
+			ElseIf rightCol < FirstScrollableColumn Then
+				rectRight = ScrollAreaStart + _borderWidth - 1
 				_hasRightBorder = False
-			ElseIf BottomRow > FirstScrollableColumn + ScrollableColumnCount - 1 Then
+			ElseIf rightCol > FirstScrollableColumn + ScrollableColumnCount - 1 Then
 				' A selection that runs past the last on-screen scrollable column is clipped to
 				' that column's right edge.
-				Col2 = ScrollableColumnOffsets(ScrollableColumnCount) + GetColumnWidth(ScrollableColumnCount + FirstScrollableColumn - 1)
+				rectRight = ScrollableColumnOffsets(ScrollableColumnCount) + GetColumnWidth(ScrollableColumnCount + FirstScrollableColumn - 1)
 			Else
-				Col2 = ScrollableColumnOffsets(BottomRow - FirstScrollableColumn + 1) + GetColumnWidth(BottomRow) - 1
+				rectRight = ScrollableColumnOffsets(rightCol - FirstScrollableColumn + 1) + GetColumnWidth(rightCol) - 1
 			End If
 
-			If LeftCol < _layout.MinColumn + FrozenRowCount Then
-				Row1 = FrozenRowPositions(LeftCol) - 1
-			ElseIf LeftCol < _scrollRowStart Then
-				If RightCol < _scrollRowStart Then
+			If topRow < _layout.MinColumn + FrozenRowCount Then
+				rectTop = FrozenRowPositions(topRow) - 1
+			ElseIf topRow < _scrollRowStart Then
+				If bottomRow < _scrollRowStart Then
 					NativeMethods.SetRect(_highlightRange, -2, -2, -2, -2)
 					Exit Sub
 				End If
 
-				Row1 = TrailingWidth + _borderWidth - 1
+				rectTop = TrailingWidth + _borderWidth - 1
 				_hasTopBorder = False
-			ElseIf LeftCol <= _scrollRowStart + _scrollRowCount - 1 Then
-				Row1 = ScrollableRowOffsets(LeftCol - _scrollRowStart + 1) - 1
-			ElseIf LeftCol > _layout.MaxColumn - FrozenTailCount Then
-				Row1 = TrailingRowPositions(LeftCol - (_layout.MaxColumn - FrozenTailCount + 1)) - 1
+			ElseIf topRow <= _scrollRowStart + _scrollRowCount - 1 Then
+				rectTop = ScrollableRowOffsets(topRow - _scrollRowStart + 1) - 1
+			ElseIf topRow > _layout.MaxColumn - FrozenTailCount Then
+				rectTop = TrailingRowPositions(topRow - (_layout.MaxColumn - FrozenTailCount + 1)) - 1
 			Else
-				If RightCol <= _layout.MaxColumn - FrozenTailCount Then
+				If bottomRow <= _layout.MaxColumn - FrozenTailCount Then
 					NativeMethods.SetRect(_highlightRange, -2, -2, -2, -2)
 					Exit Sub
 				End If
 
-				Row1 = Me.ClientSize.Height - _borderWidth - _bottomMargin - 1
+				rectTop = Me.ClientSize.Height - _borderWidth - _bottomMargin - 1
 			End If
 
-			If (RightCol < _layout.MinColumn + FrozenRowCount) Then
-				Row2 = FrozenRowPositions(RightCol) + GetRowHeight(RightCol) - 1
-			ElseIf RightCol < _scrollRowStart Then
-				Row2 = TrailingWidth + _borderWidth - 1
+			If (bottomRow < _layout.MinColumn + FrozenRowCount) Then
+				rectBottom = FrozenRowPositions(bottomRow) + GetRowHeight(bottomRow) - 1
+			ElseIf bottomRow < _scrollRowStart Then
+				rectBottom = TrailingWidth + _borderWidth - 1
 				_hasBottomBorder = False
-			ElseIf RightCol <= _scrollRowStart + _scrollRowCount - 1 Then
-				Row2 = ScrollableRowOffsets(RightCol - _scrollRowStart + 1) + GetRowHeight(RightCol) - 1
+			ElseIf bottomRow <= _scrollRowStart + _scrollRowCount - 1 Then
+				rectBottom = ScrollableRowOffsets(bottomRow - _scrollRowStart + 1) + GetRowHeight(bottomRow) - 1
 				' The bottom edge is clamped so it never overlaps the trailing rows and scrollbar
 				' held in _bottomMargin.
-				If (Row2 > Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1) Then
-					Row2 = Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1
+				If (rectBottom > Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1) Then
+					rectBottom = Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1
 				End If
-			ElseIf RightCol > _layout.MaxColumn - FrozenTailCount Then
-				Row2 = TrailingRowPositions(RightCol - (_layout.MaxColumn - FrozenTailCount + 1)) + GetRowHeight(RightCol) - 1
+			ElseIf bottomRow > _layout.MaxColumn - FrozenTailCount Then
+				rectBottom = TrailingRowPositions(bottomRow - (_layout.MaxColumn - FrozenTailCount + 1)) + GetRowHeight(bottomRow) - 1
 			Else
-				Row2 = Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1
+				rectBottom = Me.ClientSize.Height - _borderWidth - GridHelpers.ChooseInt(FrozenTailCount = 0, -1, _bottomMargin) - 1
 				_hasBottomBorder = False
 			End If
 
-			NativeMethods.SetRect(_highlightRange, Col1, Row1, Col2, Row2)
+			NativeMethods.SetRect(_highlightRange, rectLeft, rectTop, rectRight, rectBottom)
 		End Sub
 
 		Private Sub SaveLayoutEdges()

@@ -215,8 +215,8 @@ Partial Public Class Grid
 	''' Shapes the header picture box as a 7-point arrow. The stem is 3 to 8 wide, the head 0 to 11,
 	''' and the tip is at (5, GripHeight).
 	''' </summary>
-	Private Sub InitializeNativeTable()
-		Dim r As Integer
+	Private Sub ShapeColumnMoveArrow()
+		Dim hRgn As Integer
 		Dim PointList(6) As NativeMethods.Point2
 
 		PointList(0).X = 3
@@ -241,21 +241,21 @@ Partial Public Class Grid
 		PointList(6).Y = 0
 
 		' A fill mode of 1 is ALTERNATE.
-		r = NativeMethods.CreatePolygonRgn(PointList, 7, 1)
+		hRgn = NativeMethods.CreatePolygonRgn(PointList, 7, 1)
 
-		NativeMethods.SetWindowRgn(GetHeaderPictureBox().Handle.ToInt32(), r, True)
-		NativeMethods.DeleteObject(r)
+		NativeMethods.SetWindowRgn(GetHeaderPictureBox().Handle.ToInt32(), hRgn, True)
+		NativeMethods.DeleteObject(hRgn)
 
 	End Sub
 
 	''' <summary>
 	''' Fills xCellData for one cell and returns False, leaving it untouched, when the coordinates
-	''' are out of range. lCol is stored as Row and indexes the second dimension of _cellHandles.
+	''' are out of range. row is stored as Row and indexes the second dimension of _cellHandles.
 	''' </summary>
-	Private Function LoadCellData(ByVal lCol As Integer, ByVal lRow As Integer, ByRef xCellData As CellInfo, Optional ByVal fDontUseProperty As Boolean = False, Optional ByVal FillFormattedValue As Boolean = True) As Boolean
+	Private Function LoadCellData(ByVal row As Integer, ByVal col As Integer, ByRef xCellData As CellInfo, Optional ByVal fDontUseProperty As Boolean = False, Optional ByVal FillFormattedValue As Boolean = True) As Boolean
 		Dim cellTextArgs As Grid.GetCellTextEventArgs
-		Dim ByteArrayFormat() As Byte
-		Dim ByteArrayDescr() As Byte
+		Dim tagBytes() As Byte
+		Dim commentBytes() As Byte
 		Dim ByteArray() As Byte
 		Dim DataPtr As IntPtr
 
@@ -264,19 +264,19 @@ Partial Public Class Grid
 
 		LoadCellData = False
 
-		If lCol < 0 Then Exit Function
-		If lRow < 0 Then Exit Function
-		If lCol > _layout.MaxColumn Then Exit Function
-		If lRow > _layout.MaxRow Then Exit Function
+		If row < 0 Then Exit Function
+		If col < 0 Then Exit Function
+		If row > _layout.MaxColumn Then Exit Function
+		If col > _layout.MaxRow Then Exit Function
 
-		xCellData.Row = lCol
-		xCellData.Column = lRow
+		xCellData.Row = row
+		xCellData.Column = col
 
 		xCellData.DisplayText = ""
 
 		' There is no native block, so defaults are used. Flags = 6 makes the kind follow the
 		' column.
-		If _cellHandles(lRow, lCol).ToInt64() <= 0 Then
+		If _cellHandles(col, row).ToInt64() <= 0 Then
 			xCellData.Formula = ""
 			xCellData.Comment = ""
 			xCellData.Tag = ""
@@ -291,7 +291,7 @@ Partial Public Class Grid
 				' Only data rows (at or after _layout.MinColumn) in columns other than 0 come from
 				' the bound source.
 				If HasNoDataSource OrElse xCellData.Row < _layout.MinColumn OrElse xCellData.Column = 0 Then
-					If (_currentCell.Row = lCol AndAlso _currentCell.Column = lRow) AndAlso _isEditing2 Then
+					If (_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _isEditing2 Then
 						xCellData.Formula = _currentCell.Formula
 						xCellData.HasValue = True
 					Else
@@ -311,13 +311,13 @@ Partial Public Class Grid
 					If xCellData.Row > _currencyManager.Count + _layout.MinColumn - 1 Then
 						xCellData.Formula = ""
 						xCellData.HasValue = False
-					ElseIf (_currentCell.Row = lCol AndAlso _currentCell.Column = lRow) AndAlso _isEditing2 Then
+					ElseIf (_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _isEditing2 Then
 						xCellData.Formula = _currentCell.Formula
 						xCellData.HasValue = True
 					Else
 						Dim o As Object = Nothing
 						' The list index is counted from the first data row.
-						o = _currencyManager.GetItemProperties()(CInt(_columnInfos(xCellData.Column).FieldIndex)).GetValue(_currencyManager.List(xCellData.Row - _layout.MinColumn))
+						o = _currencyManager.GetItemProperties()(_columnInfos(xCellData.Column).FieldIndex).GetValue(_currencyManager.List(xCellData.Row - _layout.MinColumn))
 
 						If o Is Nothing Then
 							xCellData.Formula = ""
@@ -332,7 +332,7 @@ Partial Public Class Grid
 								Try
 									'get a type of the property
 									Dim Objtype As Type
-									Objtype = _currencyManager.GetItemProperties()(CInt(_columnInfos(xCellData.Column).FieldIndex)).PropertyType
+									Objtype = _currencyManager.GetItemProperties()(_columnInfos(xCellData.Column).FieldIndex).PropertyType
 
 									If Objtype Is GetType(DateTime) Then
 										If _columnInfos(xCellData.Column).Kind2 = 3 Then
@@ -358,7 +358,7 @@ Partial Public Class Grid
 			' Block layout: StyleIndex (2 bytes), FontIndex (2), three text lengths in bytes (6),
 			' BarcodeType (1), Flags (1). Then, from offset 12, the formula, comment and
 			' tag as UTF-16. For example, "AB" takes 4 bytes.
-			DataPtr = _cellHandles(lRow, lCol)
+			DataPtr = _cellHandles(col, row)
 			MoveMemoryShort(xCellData.StyleIndex, DataPtr, 2)
 
 			DataPtr = OffsetPointer(DataPtr, 2)
@@ -389,7 +389,7 @@ Partial Public Class Grid
 
 			If Not fDontUseProperty Then
 				If HasNoDataSource OrElse xCellData.Row < _layout.MinColumn OrElse xCellData.Column = 0 Then
-					If (_currentCell.Row = lCol AndAlso _currentCell.Column = lRow) AndAlso _isEditing2 Then
+					If (_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _isEditing2 Then
 						xCellData.Formula = _currentCell.Formula
 					ElseIf cellLengths(0) > 0 Then
 						ReDim ByteArray(cellLengths(0) - 1)
@@ -402,11 +402,11 @@ Partial Public Class Grid
 					'retrive value from the collection
 					If xCellData.Row > _currencyManager.Count + _layout.MinColumn - 1 Then
 						xCellData.Formula = ""
-					ElseIf (_currentCell.Row = lCol AndAlso _currentCell.Column = lRow) AndAlso _isEditing2 Then
+					ElseIf (_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _isEditing2 Then
 						xCellData.Formula = _currentCell.Formula
 					Else
 						Dim o As Object = Nothing
-						o = _currencyManager.GetItemProperties()(CInt(_columnInfos(xCellData.Column).FieldIndex)).GetValue(_currencyManager.List(xCellData.Row - _layout.MinColumn))
+						o = _currencyManager.GetItemProperties()(_columnInfos(xCellData.Column).FieldIndex).GetValue(_currencyManager.List(xCellData.Row - _layout.MinColumn))
 
 						If o Is Nothing Then
 							xCellData.Formula = ""
@@ -417,7 +417,7 @@ Partial Public Class Grid
 							Try
 								'get a type of the property
 								Dim Objtype As Type
-								Objtype = _currencyManager.GetItemProperties()(CInt(_columnInfos(xCellData.Column).FieldIndex)).PropertyType
+								Objtype = _currencyManager.GetItemProperties()(_columnInfos(xCellData.Column).FieldIndex).PropertyType
 
 								If Objtype Is GetType(DateTime) Then
 									If _columnInfos(xCellData.Column).Kind2 = 3 Then
@@ -442,10 +442,10 @@ Partial Public Class Grid
 				DataPtr = OffsetPointer(DataPtr, cellLengths(0))
 
 				If cellLengths(1) > 0 Then
-					ReDim ByteArrayDescr(cellLengths(1) - 1)
+					ReDim commentBytes(cellLengths(1) - 1)
 
-					MoveMemoryBytes(ByteArrayDescr, DataPtr, cellLengths(1))
-					xCellData.Comment = myUniCodeEncoding.GetString(ByteArrayDescr)
+					MoveMemoryBytes(commentBytes, DataPtr, cellLengths(1))
+					xCellData.Comment = myUniCodeEncoding.GetString(commentBytes)
 				Else
 					xCellData.Comment = ""
 				End If
@@ -453,16 +453,16 @@ Partial Public Class Grid
 				DataPtr = OffsetPointer(DataPtr, cellLengths(1))
 
 				If cellLengths(2) > 0 Then
-					ReDim ByteArrayFormat(cellLengths(2) - 1)
+					ReDim tagBytes(cellLengths(2) - 1)
 
-					MoveMemoryBytes(ByteArrayFormat, DataPtr, cellLengths(2))
-					xCellData.Tag = myUniCodeEncoding.GetString(ByteArrayFormat)
+					MoveMemoryBytes(tagBytes, DataPtr, cellLengths(2))
+					xCellData.Tag = myUniCodeEncoding.GetString(tagBytes)
 				Else
 					xCellData.Tag = ""
 				End If
 
 				If HasNoDataSource Then
-					If Not ((_currentCell.Row = lCol AndAlso _currentCell.Column = lRow) AndAlso _isEditing2) Then
+					If Not ((_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _isEditing2) Then
 						' The GetCellText event is raised unless bit 32 is set and bit 64 is
 						' clear.
 						If ((xCellData.Flags And 32) = 0) OrElse ((xCellData.Flags And 64) <> 0) Then
@@ -491,19 +491,19 @@ Partial Public Class Grid
 	''' <summary>
 	''' Reads the third text, which starts at 12 plus the first two lengths.
 	''' </summary>
-	Private Sub ReadCellExpression(ByVal lCol As Integer, ByVal lRow As Integer, ByRef sText As String)
+	Private Sub ReadCellTag(ByVal row As Integer, ByVal col As Integer, ByRef sText As String)
 		Dim ByteArray() As Byte
 		Dim myUniCodeEncoding As New System.Text.UnicodeEncoding
 		Dim cellLengths(2) As Short
 
-		If _cellHandles(lRow, lCol).ToInt64() <= 0 Then
+		If _cellHandles(col, row).ToInt64() <= 0 Then
 			sText = ""
 		Else
-			Call RtlMoveMemory(cellLengths, OffsetPointer(_cellHandles(lRow, lCol), 4), 6)
+			Call RtlMoveMemory(cellLengths, OffsetPointer(_cellHandles(col, row), 4), 6)
 
 			If cellLengths(2) > 0 Then
 				ReDim ByteArray(cellLengths(2) - 1)
-				Call MoveMemoryBytes(ByteArray, OffsetPointer(_cellHandles(lRow, lCol), 12 + cellLengths(0) + cellLengths(1)), cellLengths(2))
+				Call MoveMemoryBytes(ByteArray, OffsetPointer(_cellHandles(col, row), 12 + cellLengths(0) + cellLengths(1)), cellLengths(2))
 				sText = myUniCodeEncoding.GetString(ByteArray)
 			Else
 				sText = ""
@@ -514,19 +514,19 @@ Partial Public Class Grid
 	''' <summary>
 	''' Reads the second text, which starts at 12 plus the first length.
 	''' </summary>
-	Private Sub ReadCellNote(ByVal lCol As Integer, ByVal lRow As Integer, ByRef sText As String)
+	Private Sub ReadCellNote(ByVal row As Integer, ByVal col As Integer, ByRef sText As String)
 		Dim ByteArray() As Byte
 		Dim myUniCodeEncoding As New System.Text.UnicodeEncoding
 		Dim cellLengths(1) As Short
 
-		If _cellHandles(lRow, lCol).ToInt64() <= 0 Then
+		If _cellHandles(col, row).ToInt64() <= 0 Then
 			sText = ""
 		Else
-			Call RtlMoveMemory(cellLengths, OffsetPointer(_cellHandles(lRow, lCol), 4), 4)
+			Call RtlMoveMemory(cellLengths, OffsetPointer(_cellHandles(col, row), 4), 4)
 
 			If cellLengths(1) > 0 Then
 				ReDim ByteArray(cellLengths(1) - 1)
-				Call MoveMemoryBytes(ByteArray, OffsetPointer(_cellHandles(lRow, lCol), 12 + cellLengths(0)), cellLengths(1))
+				Call MoveMemoryBytes(ByteArray, OffsetPointer(_cellHandles(col, row), 12 + cellLengths(0)), cellLengths(1))
 				sText = myUniCodeEncoding.GetString(ByteArray)
 			Else
 				sText = ""
@@ -538,26 +538,26 @@ Partial Public Class Grid
 	''' Reads the two 16-bit values at offsets 0 and 2. Out-of-range coordinates leave the arguments
 	''' unchanged.
 	''' </summary>
-	Private Sub ReadCellMetrics(ByVal lCol As Integer, ByVal lRow As Integer, ByRef nCellHeight As Short, ByRef nCellWidth As Short)
+	Private Sub ReadCellMetrics(ByVal row As Integer, ByVal col As Integer, ByRef styleIndex As Short, ByRef fontIndex As Short)
 
-		If lCol < 0 Then Exit Sub
-		If lRow < 0 Then Exit Sub
-		If lCol > _layout.MaxColumn Then Exit Sub
-		If lRow > _layout.MaxRow Then Exit Sub
+		If row < 0 Then Exit Sub
+		If col < 0 Then Exit Sub
+		If row > _layout.MaxColumn Then Exit Sub
+		If col > _layout.MaxRow Then Exit Sub
 
-		If _cellHandles(lRow, lCol).ToInt64() <= 0 Then
-			nCellWidth = 0
-			nCellHeight = 0
+		If _cellHandles(col, row).ToInt64() <= 0 Then
+			fontIndex = 0
+			styleIndex = 0
 		Else
-			Dim DataPtr As IntPtr = _cellHandles(lRow, lCol)
-			Call MoveMemoryShort(nCellHeight, DataPtr, 2)
+			Dim DataPtr As IntPtr = _cellHandles(col, row)
+			Call MoveMemoryShort(styleIndex, DataPtr, 2)
 			DataPtr = OffsetPointer(DataPtr, 2)
-			Call MoveMemoryShort(nCellWidth, DataPtr, 2)
+			Call MoveMemoryShort(fontIndex, DataPtr, 2)
 		End If
 
 	End Sub
 
-	Private Sub GetCellDisplayText(ByVal lCol As Integer, ByVal lRow As Integer, ByRef sText As String)
+	Private Sub GetCellDisplayText(ByVal row As Integer, ByVal col As Integer, ByRef sText As String)
 		Dim cellFlags As Byte
 		Dim textLength As Short
 		Dim ByteArray() As Byte
@@ -565,50 +565,50 @@ Partial Public Class Grid
 
 		' Unbound grids, and header rows that have a block, read the stored text. Everything else
 		' comes from the bound list.
-		If HasNoDataSource OrElse (lCol < _layout.MinColumn AndAlso _cellHandles(lRow, lCol).ToInt64() > 0) Then
-			If lCol = _currentCell.Row AndAlso lRow = _currentCell.Column AndAlso _isEditing2 Then
+		If HasNoDataSource OrElse (row < _layout.MinColumn AndAlso _cellHandles(col, row).ToInt64() > 0) Then
+			If row = _currentCell.Row AndAlso col = _currentCell.Column AndAlso _isEditing2 Then
 				sText = _currentCell.Formula
 				Exit Sub
 			End If
 
-			If _cellHandles(lRow, lCol).ToInt64() <= 0 Then
+			If _cellHandles(col, row).ToInt64() <= 0 Then
 				sText = ""
 				Exit Sub
 			End If
 
 			' The first text length is at offset 4 and Flags at offset 11.
-			Call MoveMemoryShort(textLength, OffsetPointer(_cellHandles(lRow, lCol), 4), 2)
-			Call MoveMemoryByte(cellFlags, OffsetPointer(_cellHandles(lRow, lCol), 11), 1)
+			Call MoveMemoryShort(textLength, OffsetPointer(_cellHandles(col, row), 4), 2)
+			Call MoveMemoryByte(cellFlags, OffsetPointer(_cellHandles(col, row), 11), 1)
 
 			If textLength > 0 Then
 				ReDim ByteArray(textLength - 1)
-				Call MoveMemoryBytes(ByteArray, OffsetPointer(_cellHandles(lRow, lCol), 12), textLength)
+				Call MoveMemoryBytes(ByteArray, OffsetPointer(_cellHandles(col, row), 12), textLength)
 				sText = myUniCodeEncoding.GetString(ByteArray)
 			Else
 				sText = ""
 			End If
 
-			sText = FormatCellText(lCol, lRow, cellFlags, sText)
+			sText = FormatCellText(row, col, cellFlags, sText)
 		Else
 			' Only a negative handle is skipped here, so a zero handle still reads from the
 			' source.
-			If _cellHandles(lRow, lCol).ToInt64() < 0 Then
+			If _cellHandles(col, row).ToInt64() < 0 Then
 				sText = ""
 				Exit Sub
 			End If
 
 			' Row 0 shows the property name as the column header. The corner cell is blank.
-			If lCol = 0 Then
-				If lRow = 0 Then
+			If row = 0 Then
+				If col = 0 Then
 					sText = ""
 				Else
-					sText = _currencyManager.GetItemProperties()(CInt(_columnInfos(lRow).FieldIndex)).Name
+					sText = _currencyManager.GetItemProperties()(_columnInfos(col).FieldIndex).Name
 				End If
-			ElseIf _currentCell.Row = lCol AndAlso _currentCell.Column = lRow AndAlso _isEditing2 Then
+			ElseIf _currentCell.Row = row AndAlso _currentCell.Column = col AndAlso _isEditing2 Then
 				sText = _currentCell.Formula
 			Else
 				'retrive value from the collection
-				Dim o As Object = _currencyManager.GetItemProperties()(CInt(_columnInfos(lRow).FieldIndex)).GetValue(_currencyManager.List(lCol - _layout.MinColumn))
+				Dim o As Object = _currencyManager.GetItemProperties()(_columnInfos(col).FieldIndex).GetValue(_currencyManager.List(row - _layout.MinColumn))
 
 				If o Is Nothing Then
 					sText = ""
@@ -618,10 +618,10 @@ Partial Public Class Grid
 					Try
 						'get a type of the property
 						Dim Objtype As Type
-						Objtype = _currencyManager.GetItemProperties()(CInt(_columnInfos(lRow).FieldIndex)).PropertyType
+						Objtype = _currencyManager.GetItemProperties()(_columnInfos(col).FieldIndex).PropertyType
 
 						If Objtype Is GetType(DateTime) Then
-							If _columnInfos(lRow).Kind2 = 3 Then
+							If _columnInfos(col).Kind2 = 3 Then
 								sText = CStr(o)
 							Else
 								sText = o.ToString
@@ -637,7 +637,7 @@ Partial Public Class Grid
 			End If
 
 			' Bound values are formatted with Flags fixed at 6, not with stored flags.
-			sText = FormatCellText(lCol, lRow, 6, sText)
+			sText = FormatCellText(row, col, 6, sText)
 		End If
 	End Sub
 
@@ -645,15 +645,15 @@ Partial Public Class Grid
 	''' Reads one ColorRecord at the current file position. Known colours are stored as a KnownColor
 	''' value, and any other colour as an ARGB integer.
 	''' </summary>
-	Private Function ReadColorFromFile(ByVal m_FileNumber As Integer) As Color
-		Dim xRecord As ColorRecord
+	Private Function ReadColorFromFile(ByVal fileNumber As Integer) As Color
+		Dim record As ColorRecord
 
-		FileGet(m_FileNumber, xRecord)
+		FileGet(fileNumber, record)
 
-		If xRecord.IsKnownColor Then
-			Return Color.FromKnownColor(CType(xRecord.ColorValue, KnownColor))
+		If record.IsKnownColor Then
+			Return Color.FromKnownColor(CType(record.ColorValue, KnownColor))
 		End If
-		Return Color.FromArgb(xRecord.ColorValue)
+		Return Color.FromArgb(record.ColorValue)
 	End Function
 
 End Class

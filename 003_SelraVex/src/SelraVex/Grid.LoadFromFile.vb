@@ -4,37 +4,37 @@ Partial Public Class Grid
 
 #Region "Private Methods Section"
 
-    Private Function LoadFromFile(ByVal s As String) As Boolean
+    Private Function LoadFromFile(ByVal path As String) As Boolean
         Dim i, ReportTitleNum As Integer
-        Dim ci As LegacyCellV1()
+        Dim legacyColumns As LegacyCellV1()
         Dim tmpString, tmp As String
         Dim chartItem As Chart
-        Dim ChartInfo As ComboSpec
+        Dim comboRecord As ComboSpec
         Dim Objs As Object
         Dim tmpInt, tmpInt2 As Integer
-        Dim ObjData As ChartSpec
+        Dim chartRecord As ChartSpec
         Dim Col, Row, ChNum, Count, tmpLong, VersionNum, j, k, h As Integer
         Dim tmpBool, tmpBool2 As Boolean
         Dim Buffer As Byte()
-        Dim tmpByte3, TmpHorizontalAlignment As Byte
+        Dim displayAxesLabels, TmpHorizontalAlignment As Byte
         Dim fn As Font
         Dim tmpColor As System.Drawing.Color
-        Dim HeaderFont, tmpFont As String
+        Dim HeaderFont, paperName As String
 
-        Dim tmpPrinterFontSize As Double
-        Dim TP As Integer
-        Dim tmpInt32 As IntPtr
-        Dim FileDescriptor, tmpInt3 As Integer
+        Dim yMin As Double
+        Dim tempFileNumber As Integer
+        Dim blockPtr As IntPtr
+        Dim FileDescriptor, seriesKey As Integer
         Dim dataLength As Integer
         Dim zoomx, zoomy As Single
-        Dim tmpByte As Byte
-        Dim ListBoxControl As SelraVex.Controls.ComboEditor
-        Dim tmpInt8, Header, Footer As Int16
-        Dim tmpByte1, tmpByte5, tmpByte6, tmpByte7, tmpByte8 As Int16
-        Dim tmpBool1, tmpBool3, tmpBool4, tmpBool5, tmpBool7, tmpBool10 As Boolean
-        Dim tmpInt6, tmpInt7, FirstPage As Integer
-        Dim STemp As CellInfo
-        Dim tmpInt24 As Integer
+        Dim barcodeType As Byte
+        Dim combo As SelraVex.Controls.ComboEditor
+        Dim alignTo, headerLineStyle, footerLineStyle As Int16
+        Dim fontIndex, styleIndex, commentLength, formulaLength, tagLength As Int16
+        Dim tmpBool1, autoComplete, comboLocked, hideDecimalAxisLabel, listSorted, displayCategoryName As Boolean
+        Dim hideSmallPercentage, tmpInt7, FirstPage As Integer
+        Dim cell As CellInfo
+        Dim mergeCount As Integer
 
         'Early version constants
         Const GW97 As Integer = 100 'Version 1
@@ -50,11 +50,11 @@ Partial Public Class Grid
 
         tmp = ""
 
-        If Len(Dir$(s)) = 0 Then
+        If Len(Dir$(path)) = 0 Then
             Return False
         End If
         FileDescriptor = FreeFile()
-        FileOpen(FileDescriptor, s, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
+        FileOpen(FileDescriptor, path, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
         Seek(FileDescriptor, 1)
         FileGet(FileDescriptor, VersionNum)
 
@@ -161,8 +161,8 @@ Partial Public Class Grid
         End If
 
         If (VersionNum >= 2680 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3240 AndAlso VersionNum < 4000) OrElse VersionNum >= 4150 Then
-            FileGet(FileDescriptor, Header)
-            FileGet(FileDescriptor, Footer)
+            FileGet(FileDescriptor, headerLineStyle)
+            FileGet(FileDescriptor, footerLineStyle)
         End If
 
         If (VersionNum >= 2681 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3241 AndAlso VersionNum < 4000) OrElse VersionNum >= 4151 Then
@@ -217,8 +217,8 @@ Partial Public Class Grid
             .PrintColumns = _layout.PrintColumnsValue
             .ThinBorderLineWidth = _layout.ThinBorderLineWidthValue
             .ThickBorderLineWidth = _layout.ThickBorderLineWidthValue
-            .HeaderLineStyle = Header
-            .FooterLineStyle = Footer
+            .HeaderLineStyle = headerLineStyle
+            .FooterLineStyle = footerLineStyle
         End With
 
         _appearance.BackColor = ReadColorFromFile(FileDescriptor)
@@ -287,32 +287,32 @@ Partial Public Class Grid
                 If _columnInfos(j).CellWidth > 0 Then _columnInfos(j).CellWidth *= zoomx
             Next
         Else
-            ReDim ci(_layout.MaxRow)
-            FileGet(FileDescriptor, ci)
+            ReDim legacyColumns(_layout.MaxRow)
+            FileGet(FileDescriptor, legacyColumns)
             For j = 0 To _layout.MaxRow
                 _columnInfos(j).Option0 = 0
-                _columnInfos(j).Option1 = ci(j).Option1
-                _columnInfos(j).Option2 = ci(j).Option2
-                _columnInfos(j).Option3 = ci(j).Option3
-                _columnInfos(j).Kind2 = ci(j).Kind
-                If ci(j).Width > 0 Then _columnInfos(j).CellWidth = CInt(ci(j).Width * zoomx)
-                _columnInfos(j).Option4 = ci(j).Option4
-                _columnInfos(j).Option5 = ci(j).Option5
-                _columnInfos(j).Option6 = ci(j).Option6
-                _columnInfos(j).Option7 = ci(j).Option7
+                _columnInfos(j).Option1 = legacyColumns(j).Option1
+                _columnInfos(j).Option2 = legacyColumns(j).Option2
+                _columnInfos(j).Option3 = legacyColumns(j).Option3
+                _columnInfos(j).Kind2 = legacyColumns(j).Kind
+                If legacyColumns(j).Width > 0 Then _columnInfos(j).CellWidth = CInt(legacyColumns(j).Width * zoomx)
+                _columnInfos(j).Option4 = legacyColumns(j).Option4
+                _columnInfos(j).Option5 = legacyColumns(j).Option5
+                _columnInfos(j).Option6 = legacyColumns(j).Option6
+                _columnInfos(j).Option7 = legacyColumns(j).Option7
             Next
 
-            ci = Nothing
+            legacyColumns = Nothing
         End If
         Dim ranges As CellRange()
         ReDim ranges(_layout.MergedRangeCount)
         FileGet(FileDescriptor, ranges)
-        tmpInt24 = 0
+        mergeCount = 0
         For j = 0 To _layout.MergedRangeCount
             If ranges(j).MinCol <> ranges(j).EndColumn OrElse ranges(j).MinRow <> ranges(j).EndRow Then
-                ReDim Preserve _mergedRanges(tmpInt24)
-                _mergedRanges(tmpInt24) = ranges(j)
-                tmpInt24 = tmpInt24 + 1
+                ReDim Preserve _mergedRanges(mergeCount)
+                _mergedRanges(mergeCount) = ranges(j)
+                mergeCount = mergeCount + 1
             End If
         Next
 
@@ -339,59 +339,59 @@ Partial Public Class Grid
         _layout.ChartCount = 0
 
         For i = 1 To ChNum
-            FileGet(FileDescriptor, ObjData)
+            FileGet(FileDescriptor, chartRecord)
 
             If VersionNum >= 153 Then
-                FileGet(FileDescriptor, tmpBool5)
+                FileGet(FileDescriptor, hideDecimalAxisLabel)
             End If
 
             If (VersionNum >= 2720 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3280 AndAlso VersionNum < 4000) OrElse VersionNum >= 4003 Then
-                FileGet(FileDescriptor, tmpByte3)
+                FileGet(FileDescriptor, displayAxesLabels)
             Else
-                tmpByte3 = 3
+                displayAxesLabels = 3
             End If
 
             If (VersionNum >= 2630 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3190 AndAlso VersionNum < 4000) OrElse VersionNum >= 4010 Then
-                FileGet(FileDescriptor, tmpInt6)
+                FileGet(FileDescriptor, hideSmallPercentage)
             Else
-                tmpInt6 = -1
+                hideSmallPercentage = -1
             End If
 
             If (VersionNum >= 2720 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3280 AndAlso VersionNum < 4000) OrElse VersionNum >= 4190 Then
-                FileGet(FileDescriptor, tmpPrinterFontSize)
+                FileGet(FileDescriptor, yMin)
             Else
-                tmpPrinterFontSize = 0
+                yMin = 0
             End If
 
             If (VersionNum >= 2800 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3360 AndAlso VersionNum < 4000) OrElse VersionNum >= 4270 Then
-                FileGet(FileDescriptor, tmpBool10)
+                FileGet(FileDescriptor, displayCategoryName)
             Else
-                tmpBool10 = False
+                displayCategoryName = False
             End If
 
-            AddChart(ObjData.ChartRow, ObjData.ChartColumn)
-            chartItem = Chart(ObjData.ChartRow, ObjData.ChartColumn)
-            chartItem.SetDataSource(ObjData.DataFirstRow, ObjData.DataFirstCol, ObjData.DataLastRow, ObjData.DataLastCol)
+            AddChart(chartRecord.ChartRow, chartRecord.ChartColumn)
+            chartItem = Chart(chartRecord.ChartRow, chartRecord.ChartColumn)
+            chartItem.SetDataSource(chartRecord.DataFirstRow, chartRecord.DataFirstCol, chartRecord.DataLastRow, chartRecord.DataLastCol)
             chartItem.AxesColor = ReadColorFromFile(FileDescriptor)
             chartItem.GridLinesColor = ReadColorFromFile(FileDescriptor)
             chartItem.WallColor = ReadColorFromFile(FileDescriptor)
-            chartItem.DisplayAxes = ObjData.DisplayAxes
-            chartItem.DisplayAxesLabels = tmpByte3
-            chartItem.DisplayGridLines = ObjData.DisplayGridLines
-            chartItem.DisplayLegend = ObjData.DisplayLegend
-            chartItem.DisplayDataLabels = ObjData.DisplayDataLabels
-            chartItem.DisplayCategoryName = tmpBool10
-            chartItem.HideDecimalAxisLabel = tmpBool5
-            chartItem.ScaleFont = ObjData.ScaleFont
-            chartItem.ChartType = ObjData.ChartType
-            chartItem.PlotBy = ObjData.PlotBy
-            chartItem.LineWidth = ObjData.LineWidth
-            chartItem.XAxisLabelAngle = ObjData.XAxisLabelAngle
-            chartItem.HideSmallPercentage = tmpInt6
-            chartItem.YMin = tmpPrinterFontSize
-            For j = 0 To ObjData.SeriesColorCount - 1
-                FileGet(FileDescriptor, tmpInt3)
-                chartItem.SetSeriesColor(tmpInt3, ReadColorFromFile(FileDescriptor))
+            chartItem.DisplayAxes = chartRecord.DisplayAxes
+            chartItem.DisplayAxesLabels = displayAxesLabels
+            chartItem.DisplayGridLines = chartRecord.DisplayGridLines
+            chartItem.DisplayLegend = chartRecord.DisplayLegend
+            chartItem.DisplayDataLabels = chartRecord.DisplayDataLabels
+            chartItem.DisplayCategoryName = displayCategoryName
+            chartItem.HideDecimalAxisLabel = hideDecimalAxisLabel
+            chartItem.ScaleFont = chartRecord.ScaleFont
+            chartItem.ChartType = chartRecord.ChartType
+            chartItem.PlotBy = chartRecord.PlotBy
+            chartItem.LineWidth = chartRecord.LineWidth
+            chartItem.XAxisLabelAngle = chartRecord.XAxisLabelAngle
+            chartItem.HideSmallPercentage = hideSmallPercentage
+            chartItem.YMin = yMin
+            For j = 0 To chartRecord.SeriesColorCount - 1
+                FileGet(FileDescriptor, seriesKey)
+                chartItem.SetSeriesColor(seriesKey, ReadColorFromFile(FileDescriptor))
             Next j
             chartItem = Nothing
         Next i
@@ -402,9 +402,9 @@ Partial Public Class Grid
             FileGet(FileDescriptor, dataLength)
             If dataLength > 0 Then
                 tmp = System.IO.Path.GetTempFileName()
-                TP = FreeFile()
+                tempFileNumber = FreeFile()
 
-                FileOpen(TP, tmp, OpenMode.Binary, OpenAccess.Write)
+                FileOpen(tempFileNumber, tmp, OpenMode.Binary, OpenAccess.Write)
 
                 tmpInt = dataLength Mod 10240
                 tmpInt2 = (dataLength - tmpInt) / 10240
@@ -413,7 +413,7 @@ Partial Public Class Grid
                     ReDim Buffer(10240 - 1)
                     For j = 1 To tmpInt2
                         FileGet(FileDescriptor, Buffer)
-                        FilePut(TP, Buffer)
+                        FilePut(tempFileNumber, Buffer)
 
                     Next
                 End If
@@ -421,10 +421,10 @@ Partial Public Class Grid
                 If tmpInt > 0 Then
                     ReDim Buffer(tmpInt - 1)
                     FileGet(FileDescriptor, Buffer)
-                    FilePut(TP, Buffer)
+                    FilePut(tempFileNumber, Buffer)
                 End If
                 Buffer = Nothing
-                FileClose(TP)
+                FileClose(tempFileNumber)
             End If
             _imageList.Add(tmp, tmpString)
             Kill(tmp)
@@ -450,12 +450,12 @@ Partial Public Class Grid
         printSettings.DocumentName = ReadString(FileDescriptor)
         HeaderFont = ReadString(FileDescriptor)
         printSettings.PrinterName = ""
-        tmpFont = ReadString(FileDescriptor)
-        If Len(tmpFont) Then
+        paperName = ReadString(FileDescriptor)
+        If Len(paperName) Then
             If _layout.PaperKind <> 0 AndAlso _layout.PaperWidth <> 0 AndAlso _layout.PaperHeight <> 0 Then
                 Dim ps As System.Drawing.Printing.PaperSize
                 ps = New System.Drawing.Printing.PaperSize
-                ps.PaperName = tmpFont
+                ps.PaperName = paperName
                 ps.RawKind = _layout.PaperKind
                 ps.Width = _layout.PaperWidth
                 ps.Height = _layout.PaperHeight
@@ -489,7 +489,7 @@ Partial Public Class Grid
                 FileGet(FileDescriptor, TmpHorizontalAlignment)
 
                 If (VersionNum >= 2480 AndAlso VersionNum < 3000) OrElse VersionNum >= 3004 Then
-                    FileGet(FileDescriptor, tmpInt8)
+                    FileGet(FileDescriptor, alignTo)
                 End If
 
                 FileGet(FileDescriptor, tmpBool2)
@@ -497,7 +497,7 @@ Partial Public Class Grid
                 fn = ReadFont(FileDescriptor)
                 tmpColor = ReadColorFromFile(FileDescriptor)
                 reportTitles.Add(New ReportTitle(tmp, fn, TmpHorizontalAlignment, tmpColor, tmpBool2, tmpLong * zoomy))
-                reportTitles.Item(i).AlignTo = tmpInt8
+                reportTitles.Item(i).AlignTo = alignTo
 
                 If VersionNum >= 121 Then
                     tmpString = ReadString(FileDescriptor)
@@ -509,26 +509,26 @@ Partial Public Class Grid
         For i = 1 To _layout.MaxRow
             If _columnInfos(i).Kind2 = 1 Then
                 EnsureComboEditor(i)
-                ListBoxControl = FindColumnHeader(i)
+                combo = FindColumnHeader(i)
 
-                FileGet(FileDescriptor, ChartInfo)
+                FileGet(FileDescriptor, comboRecord)
 
                 If (VersionNum >= 2820 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3380 AndAlso VersionNum < 4000) OrElse VersionNum >= 4290 Then
-                    FileGet(FileDescriptor, tmpBool3)
-                    FileGet(FileDescriptor, tmpBool4)
-                    FileGet(FileDescriptor, tmpBool7)
+                    FileGet(FileDescriptor, autoComplete)
+                    FileGet(FileDescriptor, comboLocked)
+                    FileGet(FileDescriptor, listSorted)
                 End If
 
-                With ListBoxControl
+                With combo
                     Me.SuspendLayout()
                     .Visible = False
                     Me.ResumeLayout(False)
 
-                    .ListRows = ChartInfo.ListRows
-                    .DropdownListWidth = ChartInfo.DropdownListWidth
-                    .AutoComplete = tmpBool3
-                    .Locked = tmpBool4
-                    .Sorted = tmpBool7
+                    .ListRows = comboRecord.ListRows
+                    .DropdownListWidth = comboRecord.DropdownListWidth
+                    .AutoComplete = autoComplete
+                    .Locked = comboLocked
+                    .Sorted = listSorted
 
                     .GetItems().Clear()
 
@@ -538,30 +538,30 @@ Partial Public Class Grid
                 If Len(tmpString) > 0 Then
                     Objs = Split(tmpString, Chr(11), -1)
                     For j = LBound(Objs) To UBound(Objs)
-                        ListBoxControl.GetItems().Add(CStr(Objs(j)))
+                        combo.GetItems().Add(CStr(Objs(j)))
                     Next j
                 End If
 
             End If          'Combo Box
         Next i
 
-        tmpByte = 0
+        barcodeType = 0
 
         If _layout.CellRecordCount > 0 Then
             For i = 1 To _layout.CellRecordCount
                 FileGet(FileDescriptor, Col)
                 FileGet(FileDescriptor, Row)
-                FileGet(FileDescriptor, tmpByte5)
-                FileGet(FileDescriptor, tmpByte1)
-                FileGet(FileDescriptor, tmpByte7)
-                FileGet(FileDescriptor, tmpByte6)
+                FileGet(FileDescriptor, styleIndex)
+                FileGet(FileDescriptor, fontIndex)
+                FileGet(FileDescriptor, formulaLength)
+                FileGet(FileDescriptor, commentLength)
                 If (VersionNum >= 2681 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3241 AndAlso VersionNum < 4000) OrElse VersionNum >= 4151 Then
-                    FileGet(FileDescriptor, tmpByte8)
+                    FileGet(FileDescriptor, tagLength)
                 Else
-                    tmpByte8 = 0
+                    tagLength = 0
                 End If
 
-                If tmpByte7 < 0 OrElse tmpByte6 < 0 OrElse tmpByte8 < 0 OrElse _
+                If formulaLength < 0 OrElse commentLength < 0 OrElse tagLength < 0 OrElse _
                    Row < 0 OrElse Row > UBound(_cellHandles, 1) OrElse _
                    Col < 0 OrElse Col > UBound(_cellHandles, 2) Then
                     'Invalid cell record.
@@ -575,31 +575,31 @@ Partial Public Class Grid
                     Return False
                 End If
 
-                _cellHandles(Row, Col) = Messages.MessageTable.AllocBlock(_cellHandle, 12 + tmpByte7 + tmpByte6 + tmpByte8)
+                _cellHandles(Row, Col) = Messages.MessageTable.AllocBlock(_cellHandle, 12 + formulaLength + commentLength + tagLength)
 
-                tmpInt32 = _cellHandles(Row, Col)
-                RtlMoveMemory(tmpInt32, tmpByte5, 2)
-                tmpInt32 = OffsetPointer(tmpInt32, 2)
-                RtlMoveMemory(tmpInt32, tmpByte1, 2)
-                tmpInt32 = OffsetPointer(tmpInt32, 2)
-                RtlMoveMemory(tmpInt32, tmpByte7, 2)
-                tmpInt32 = OffsetPointer(tmpInt32, 2)
-                RtlMoveMemory(tmpInt32, tmpByte6, 2)
-                tmpInt32 = OffsetPointer(tmpInt32, 2)
-                RtlMoveMemory(tmpInt32, tmpByte8, 2)
-                tmpInt32 = OffsetPointer(tmpInt32, 2)
+                blockPtr = _cellHandles(Row, Col)
+                RtlMoveMemory(blockPtr, styleIndex, 2)
+                blockPtr = OffsetPointer(blockPtr, 2)
+                RtlMoveMemory(blockPtr, fontIndex, 2)
+                blockPtr = OffsetPointer(blockPtr, 2)
+                RtlMoveMemory(blockPtr, formulaLength, 2)
+                blockPtr = OffsetPointer(blockPtr, 2)
+                RtlMoveMemory(blockPtr, commentLength, 2)
+                blockPtr = OffsetPointer(blockPtr, 2)
+                RtlMoveMemory(blockPtr, tagLength, 2)
+                blockPtr = OffsetPointer(blockPtr, 2)
 
 
                 If (VersionNum >= 2640 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3200 AndAlso VersionNum < 4000) OrElse VersionNum >= 4110 Then
-                    FileGet(FileDescriptor, tmpByte)
+                    FileGet(FileDescriptor, barcodeType)
                 Else
-                    tmpByte = 0
+                    barcodeType = 0
                 End If
 
-                RtlMoveMemory(tmpInt32, tmpByte, 1)
-                tmpInt32 = OffsetPointer(tmpInt32, 1)
+                RtlMoveMemory(blockPtr, barcodeType, 1)
+                blockPtr = OffsetPointer(blockPtr, 1)
 
-                dataLength = 1 + tmpByte7 + tmpByte6 + tmpByte8
+                dataLength = 1 + formulaLength + commentLength + tagLength
                 ReDim Buffer(dataLength - 1)
                 FileGet(FileDescriptor, Buffer)
                 If (Buffer(0) And 128) Then
@@ -608,16 +608,16 @@ Partial Public Class Grid
                         Buffer(0) = Buffer(0) And &H7F
                     End If
                 End If
-                RtlMoveMemory(tmpInt32, Buffer, dataLength)
+                RtlMoveMemory(blockPtr, Buffer, dataLength)
             Next
         End If
 
         If _layout.ChartCount > 0 Then
             For i = 1 To _layout.ChartCount
                 chartItem = _charts(i)
-                LoadCellData(chartItem.Row, chartItem.Col, STemp, False, True)
-                STemp.Formula = StringTable.GetString(39530) & CStr(i)
-                StoreCell(STemp, False)
+                LoadCellData(chartItem.Row, chartItem.Col, cell, False, True)
+                cell.Formula = StringTable.GetString(39530) & CStr(i)
+                StoreCell(cell, False)
             Next
         End If
         FileClose(FileDescriptor)
