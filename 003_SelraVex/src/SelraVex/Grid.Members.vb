@@ -212,7 +212,7 @@ Partial Public Class Grid
     Private Sub CommitEditor()
         If Not _isEditing2 Then Return
         _isEditing2 = False
-        SetCellText2(_currentCell.Row, _currentCell.Column, _currentCell.Formula)
+        ChangeCellText(_currentCell.Row, _currentCell.Column, _currentCell.Formula)
     End Sub
 
     ''' <summary>Stores what was typed in the open editor in the current cell and closes the editor.</summary>
@@ -233,7 +233,7 @@ Partial Public Class Grid
 
     ''' <summary>Space on a check box cell: the cell switches between ticked and empty.</summary>
     Private Sub ShowComboList(ByVal refocus As Boolean)
-        SetCellText2(_currentCell.Row, _currentCell.Column, If(IsTicked(_currentCell.Formula), "", StringTable.GetString(38800)))
+        ChangeCellText(_currentCell.Row, _currentCell.Column, If(IsTicked(_currentCell.Formula), "", StringTable.GetString(38800)))
         If refocus Then Focus()
     End Sub
 
@@ -727,7 +727,7 @@ Partial Public Class Grid
     Private Sub SetCellFont(ByVal row As Integer, ByVal col As Integer, ByVal value As Font)
         Dim style, font As Short
         ReadCellMetrics(row, col, style, font)
-        SetCellDimensions(row, col, style, GetFontIndex(value))
+        SetCellStyleAndFont(row, col, style, GetFontIndex(value))
     End Sub
 
     ''' <summary>The index of an equal entry of the style table, which gets one added when there is none.</summary>
@@ -965,7 +965,7 @@ Partial Public Class Grid
                     Dim format As CellFormat = ParseCellStyle(System.Text.RegularExpressions.Regex.Match(td.Groups(1).Value, "style=[""']([^""']*)", Options).Groups(1).Value)
                     Dim own As CellFormat
                     If classes.TryGetValue(System.Text.RegularExpressions.Regex.Match(td.Groups(1).Value, "class=[""']?([\w-]+)", Options).Groups(1).Value, own) Then MergeMissingValues(format, own)
-                    SetCellText2(r, c, System.Net.WebUtility.HtmlDecode(System.Text.RegularExpressions.Regex.Replace(System.Text.RegularExpressions.Regex.Replace(td.Groups(2).Value, "<br[^>]*>", vbCrLf, Options), "<[^>]*>", "")))
+                    ChangeCellText(r, c, System.Net.WebUtility.HtmlDecode(System.Text.RegularExpressions.Regex.Replace(System.Text.RegularExpressions.Regex.Replace(td.Groups(2).Value, "<br[^>]*>", vbCrLf, Options), "<[^>]*>", "")))
                     ApplyCellFormat(r, c, format)
                 End If
                 lastCol = Math.Max(lastCol, c)
@@ -1005,7 +1005,7 @@ Partial Public Class Grid
         If (format.FirstFlags And 4) <> 0 Then fontStyle = If(format.FirstValueB, fontStyle Or FontStyle.Italic, fontStyle And Not FontStyle.Italic)
         If (format.FirstFlags And 16) <> 0 Then fontStyle = If(format.FirstValueE, fontStyle Or FontStyle.Underline, fontStyle And Not FontStyle.Underline)
         font = New Font(If((format.FirstFlags And 8) <> 0, format.FirstValueD, font.Name), If((format.FirstFlags And 1) <> 0 AndAlso format.FirstValueC > 0, format.FirstValueC, font.Size), fontStyle)
-        SetCellDimensions(row, col, GetStyleIndex(style), GetFontIndex(font))
+        SetCellStyleAndFont(row, col, GetStyleIndex(style), GetFontIndex(font))
     End Sub
 
 #End Region

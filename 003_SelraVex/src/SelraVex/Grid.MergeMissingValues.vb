@@ -4,81 +4,81 @@ Namespace SelraVex
         Inherits UserControl
 
         ''' <summary>
-        ''' Fills each setting e has not flagged from m, changing e in place and only reading m.
-        ''' Settings e already flags are never overwritten, so when several sources are merged one
-        ''' after another, the first source that has a setting wins.
+        ''' Fills each setting target has not flagged from source, changing target in place and only
+        ''' reading source. Settings target already flags are never overwritten, so when several
+        ''' sources are merged one after another, the first source that has a setting wins.
         ''' </summary>
         <System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)> _
-        Private Sub MergeMissingValues(ByRef e As CellFormat, ByRef m As CellFormat)
+        Private Sub MergeMissingValues(ByRef target As CellFormat, ByRef source As CellFormat)
 
-            ' Each bit marks one value as set. Example: e.FirstFlags = 2 and m.FirstFlags = 6
-            ' copies only FirstValueB, leaving e.FirstFlags = 6 and FirstValueA as e had it.
-            If (e.FirstFlags And 2) = 0 AndAlso (m.FirstFlags And 2) <> 0 Then
+            ' Each bit marks one value as set. Example: target.FirstFlags = 2 and source.FirstFlags = 6
+            ' copies only FirstValueB, leaving target.FirstFlags = 6 and FirstValueA as target had it.
+            If (target.FirstFlags And 2) = 0 AndAlso (source.FirstFlags And 2) <> 0 Then
                 ' The bit is set together with the value so later merges cannot replace it.
-                e.FirstFlags = CByte(e.FirstFlags Or 2)
-                e.FirstValueA = m.FirstValueA
+                target.FirstFlags = CByte(target.FirstFlags Or 2)
+                target.FirstValueA = source.FirstValueA
             End If
 
-            If (e.FirstFlags And 4) = 0 AndAlso (m.FirstFlags And 4) <> 0 Then
-                e.FirstFlags = CByte(e.FirstFlags Or 4)
-                e.FirstValueB = m.FirstValueB
+            If (target.FirstFlags And 4) = 0 AndAlso (source.FirstFlags And 4) <> 0 Then
+                target.FirstFlags = CByte(target.FirstFlags Or 4)
+                target.FirstValueB = source.FirstValueB
             End If
 
-            If (e.FirstFlags And 1) = 0 AndAlso (m.FirstFlags And 1) <> 0 Then
-                e.FirstFlags = CByte(e.FirstFlags Or 1)
-                e.FirstValueC = m.FirstValueC
+            If (target.FirstFlags And 1) = 0 AndAlso (source.FirstFlags And 1) <> 0 Then
+                target.FirstFlags = CByte(target.FirstFlags Or 1)
+                target.FirstValueC = source.FirstValueC
             End If
 
-            If (e.FirstFlags And 8) = 0 AndAlso (m.FirstFlags And 8) <> 0 Then
-                e.FirstFlags = CByte(e.FirstFlags Or 8)
-                e.FirstValueD = m.FirstValueD
+            If (target.FirstFlags And 8) = 0 AndAlso (source.FirstFlags And 8) <> 0 Then
+                target.FirstFlags = CByte(target.FirstFlags Or 8)
+                target.FirstValueD = source.FirstValueD
             End If
 
-            If (e.FirstFlags And 16) = 0 AndAlso (m.FirstFlags And 16) <> 0 Then
-                e.FirstFlags = CByte(e.FirstFlags Or 16)
-                e.FirstValueE = m.FirstValueE
+            If (target.FirstFlags And 16) = 0 AndAlso (source.FirstFlags And 16) <> 0 Then
+                target.FirstFlags = CByte(target.FirstFlags Or 16)
+                target.FirstValueE = source.FirstValueE
             End If
 
-            ' SecondFlags uses all eight bits, one per value A to H. When m.SecondFlags is zero,
-            ' e's second group stays unchanged.
-            If (e.SecondFlags And 1) = 0 AndAlso (m.SecondFlags And 1) <> 0 Then
-                e.SecondFlags = CByte(e.SecondFlags Or 1)
-                e.SecondValueA = m.SecondValueA
+            ' SecondFlags uses all eight bits, one per value A to H. When source.SecondFlags is zero,
+            ' target's second group stays unchanged.
+            If (target.SecondFlags And 1) = 0 AndAlso (source.SecondFlags And 1) <> 0 Then
+                target.SecondFlags = CByte(target.SecondFlags Or 1)
+                target.SecondValueA = source.SecondValueA
             End If
 
-            If (e.SecondFlags And 2) = 0 AndAlso (m.SecondFlags And 2) <> 0 Then
-                e.SecondFlags = CByte(e.SecondFlags Or 2)
-                e.SecondValueB = m.SecondValueB
+            If (target.SecondFlags And 2) = 0 AndAlso (source.SecondFlags And 2) <> 0 Then
+                target.SecondFlags = CByte(target.SecondFlags Or 2)
+                target.SecondValueB = source.SecondValueB
             End If
 
-            If (e.SecondFlags And 4) = 0 AndAlso (m.SecondFlags And 4) <> 0 Then
-                e.SecondFlags = CByte(e.SecondFlags Or 4)
-                e.SecondValueC = m.SecondValueC
+            If (target.SecondFlags And 4) = 0 AndAlso (source.SecondFlags And 4) <> 0 Then
+                target.SecondFlags = CByte(target.SecondFlags Or 4)
+                target.SecondValueC = source.SecondValueC
             End If
 
-            If (e.SecondFlags And 8) = 0 AndAlso (m.SecondFlags And 8) <> 0 Then
-                e.SecondFlags = CByte(e.SecondFlags Or 8)
-                e.SecondValueD = m.SecondValueD
+            If (target.SecondFlags And 8) = 0 AndAlso (source.SecondFlags And 8) <> 0 Then
+                target.SecondFlags = CByte(target.SecondFlags Or 8)
+                target.SecondValueD = source.SecondValueD
             End If
 
-            If (e.SecondFlags And 16) = 0 AndAlso (m.SecondFlags And 16) <> 0 Then
-                e.SecondFlags = CByte(e.SecondFlags Or 16)
-                e.SecondValueE = m.SecondValueE
+            If (target.SecondFlags And 16) = 0 AndAlso (source.SecondFlags And 16) <> 0 Then
+                target.SecondFlags = CByte(target.SecondFlags Or 16)
+                target.SecondValueE = source.SecondValueE
             End If
 
-            If (e.SecondFlags And 32) = 0 AndAlso (m.SecondFlags And 32) <> 0 Then
-                e.SecondFlags = CByte(e.SecondFlags Or 32)
-                e.SecondValueF = m.SecondValueF
+            If (target.SecondFlags And 32) = 0 AndAlso (source.SecondFlags And 32) <> 0 Then
+                target.SecondFlags = CByte(target.SecondFlags Or 32)
+                target.SecondValueF = source.SecondValueF
             End If
 
-            If (e.SecondFlags And 64) = 0 AndAlso (m.SecondFlags And 64) <> 0 Then
-                e.SecondFlags = CByte(e.SecondFlags Or 64)
-                e.SecondValueG = m.SecondValueG
+            If (target.SecondFlags And 64) = 0 AndAlso (source.SecondFlags And 64) <> 0 Then
+                target.SecondFlags = CByte(target.SecondFlags Or 64)
+                target.SecondValueG = source.SecondValueG
             End If
 
-            If (e.SecondFlags And 128) = 0 AndAlso (m.SecondFlags And 128) <> 0 Then
-                e.SecondFlags = CByte(e.SecondFlags Or 128)
-                e.SecondValueH = m.SecondValueH
+            If (target.SecondFlags And 128) = 0 AndAlso (source.SecondFlags And 128) <> 0 Then
+                target.SecondFlags = CByte(target.SecondFlags Or 128)
+                target.SecondValueH = source.SecondValueH
             End If
 
         End Sub

@@ -128,13 +128,13 @@ Namespace SelraVex
             End If
         End Sub
 
-        Friend Function ExtendSelection() As Boolean
-            Dim row As Integer
+        Friend Function PasteAtSelection() As Boolean
+            Dim col As Integer
             ' The paste starts at the smaller end of each selection range, whichever way the
             ' selection was dragged.
-            Dim col As Integer = Rendering.GridHelpers.ChooseInt((_layout.SelectionRange.MinCol < _layout.SelectionRange.EndColumn), _layout.SelectionRange.MinCol, _layout.SelectionRange.EndColumn)
-            row = Rendering.GridHelpers.ChooseInt((_layout.SelectionRange.MinRow < _layout.SelectionRange.EndRow), _layout.SelectionRange.MinRow, _layout.SelectionRange.EndRow)
-            PasteFromClipboard(col, row, True)
+            Dim row As Integer = Rendering.GridHelpers.ChooseInt((_layout.SelectionRange.MinCol < _layout.SelectionRange.EndColumn), _layout.SelectionRange.MinCol, _layout.SelectionRange.EndColumn)
+            col = Rendering.GridHelpers.ChooseInt((_layout.SelectionRange.MinRow < _layout.SelectionRange.EndRow), _layout.SelectionRange.MinRow, _layout.SelectionRange.EndRow)
+            PasteFromClipboard(row, col, True)
         End Function
 
     End Class

@@ -4,7 +4,7 @@ Imports SelraVex
 Namespace SelraVex
 Partial Public Class Grid
     Inherits System.Windows.Forms.UserControl
-#Region "215.12 KeyEventArgs"
+#Region "KeyEventArgs"
     ''' <summary>
     ''' Turns a navigation key into a target position. The target is split into two values. m takes
     ''' a value from the _layout column bounds, checked with GetRowHeight. o takes a value from the

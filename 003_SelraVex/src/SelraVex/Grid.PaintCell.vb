@@ -7,13 +7,12 @@ Namespace SelraVex
 #Region "  P a i n t   E v e n t "
 
         ''' <summary>
-        ''' Paints one cell with its top-left corner at OffsetX, OffsetY. c is measured with
-        ''' GetRowHeight and r with GetColumnWidth. Output goes to the HostHandle device context and
-        ''' to _bufferGraphics. hClipRgn is the caller's clip region; every temporary clip below is
-        ''' intersected with it and then reselected, so the caller's clip is in place again on
-        ''' return.
+        ''' Paints one cell with its top-left corner at OffsetX, OffsetY. Output goes to the
+        ''' HostHandle device context and to _bufferGraphics. hClipRgn is the caller's clip region;
+        ''' every temporary clip below is intersected with it and then reselected, so the caller's
+        ''' clip is in place again on return.
         ''' </summary>
-        Private Sub DrawCell(ByVal c As Integer, ByVal r As Integer, ByVal OffsetX As Integer, ByVal OffsetY As Integer, ByVal hClipRgn As Integer)
+        Private Sub DrawCell(ByVal row As Integer, ByVal col As Integer, ByVal OffsetX As Integer, ByVal OffsetY As Integer, ByVal hClipRgn As Integer)
             ' Style bits tested against ComboColumn of a _fontTable entry.
             Const FS_S_BOLD As Integer = 1
             Const FS_S_ITALIC As Integer = 2
@@ -41,11 +40,11 @@ Namespace SelraVex
             Dim nCurColFrom As Integer
             Dim nCurColTo As Integer
 
-            Dim atmCellStyle As CellInfo = Nothing
+            Dim cell As CellInfo = Nothing
             Dim sDispText As String
             Dim crRect As NativeInterop.NativeMethods.Rect
             Dim crTextRect As NativeInterop.NativeMethods.Rect
-            Dim Region As NativeInterop.NativeMethods.Rect
+            Dim bitmapRect As NativeInterop.NativeMethods.Rect
             Dim rcTheme As NativeInterop.NativeMethods.Rect
             Dim crClipRect As NativeInterop.NativeMethods.Rect
             Dim nCell As Integer
@@ -57,12 +56,12 @@ Namespace SelraVex
             Dim crOldColor As Integer
             Dim bmp As Bitmap
             Dim g As Graphics
-            Dim DrawObj As IntPtr
+            Dim hdcBitmap As IntPtr
             Dim hRgn As Integer
             Dim handler As OwnerDrawCellEventHandler
             Dim args As OwnerDrawCellEventArgs
-            Dim cf As Font
-            Dim fontSt As FontStyle
+            Dim cellFont As Font
+            Dim cellFontStyle As FontStyle
             Dim hRgnIndicator As Integer
             Dim hRgnCheck As Integer
             Dim hRgnComment As Integer
@@ -78,29 +77,29 @@ Namespace SelraVex
             If _isDragging Then
                 ' Placeholder cell for a new row. Its text stays empty and bClipped makes the
                 ' check bitmap draw below.
-                If c = _layout.MaxColumn AndAlso r = 0 AndAlso Not HasNoDataSource AndAlso CanAddRows Then
-                    LoadCellData(c, r, atmCellStyle, False, True)
+                If row = _layout.MaxColumn AndAlso col = 0 AndAlso Not HasNoDataSource AndAlso CanAddRows Then
+                    LoadCellData(row, col, cell, False, True)
                     sDispText = ""
-                    NativeInterop.NativeMethods.SetRect(crRect, OffsetX, OffsetY, OffsetX + GetColumnWidth(r), OffsetY + GetRowHeight(c))
+                    NativeInterop.NativeMethods.SetRect(crRect, OffsetX, OffsetY, OffsetX + GetColumnWidth(col), OffsetY + GetRowHeight(row))
                     bClipped = True
-                    nFromRow = c
-                    nToRow = c
-                    nFromCol = r
-                    nToCol = r
+                    nFromRow = row
+                    nToRow = row
+                    nFromCol = col
+                    nToCol = col
                 Else
                     ' A handle of 0 or more means the cell owns its slot: 0 is empty and a
                     ' positive value holds data. A negative handle means the slot is covered by a
                     ' merged range anchored in another cell.
-                    If _cellHandles(r, c).ToInt64() >= 0 Then
-                        LoadCellData(c, r, atmCellStyle, False, True)
-                        If r = 0 AndAlso _layout.DisplayRowNumber AndAlso c >= _layout.MinColumn Then
-                            sDispText = CStr(c - _layout.MinColumn + _rowNumberOffset)
+                    If _cellHandles(col, row).ToInt64() >= 0 Then
+                        LoadCellData(row, col, cell, False, True)
+                        If col = 0 AndAlso _layout.DisplayRowNumber AndAlso row >= _layout.MinColumn Then
+                            sDispText = CStr(row - _layout.MinColumn + _rowNumberOffset)
                         Else
-                            sDispText = atmCellStyle.Formula
+                            sDispText = cell.Formula
                         End If
                         ' Flag bit 128 marks the anchor cell of a merged range.
-                        If (atmCellStyle.Flags And 128) <> 0 Then
-                            nCell = BinarySearchMerge(c, r)
+                        If (cell.Flags And 128) <> 0 Then
+                            nCell = BinarySearchMerge(row, col)
                             NativeInterop.NativeMethods.SetRect(crRect, OffsetX, OffsetY, OffsetX, OffsetY)
                             ' MinRow..EndRow are summed with GetColumnWidth and MinCol..EndColumn
                             ' with GetRowHeight. The rectangle therefore covers the whole merged
@@ -116,19 +115,19 @@ Namespace SelraVex
                             nFromCol = _mergedRanges(nCell).MinRow
                             nToCol = _mergedRanges(nCell).EndRow
                         Else
-                            NativeInterop.NativeMethods.SetRect(crRect, OffsetX, OffsetY, OffsetX + GetColumnWidth(r), OffsetY + GetRowHeight(c))
-                            nFromRow = c
-                            nToRow = c
-                            nFromCol = r
-                            nToCol = r
+                            NativeInterop.NativeMethods.SetRect(crRect, OffsetX, OffsetY, OffsetX + GetColumnWidth(col), OffsetY + GetRowHeight(row))
+                            nFromRow = row
+                            nToRow = row
+                            nFromCol = col
+                            nToCol = col
                         End If
                     Else 'Overflowing Cell
-                        nCell = FindMergeIndex(c, r)
-                        LoadCellData(_mergedRanges(nCell).MinCol, _mergedRanges(nCell).MinRow, atmCellStyle, False, True)
+                        nCell = FindMergeIndex(row, col)
+                        LoadCellData(_mergedRanges(nCell).MinCol, _mergedRanges(nCell).MinRow, cell, False, True)
                         If _mergedRanges(nCell).MinRow = 0 AndAlso _layout.DisplayRowNumber AndAlso _mergedRanges(nCell).MinCol >= _layout.MinColumn Then
                             sDispText = CStr(_mergedRanges(nCell).MinCol - _layout.MinColumn + _rowNumberOffset)
                         Else
-                            sDispText = atmCellStyle.Formula
+                            sDispText = cell.Formula
                         End If
                         NativeInterop.NativeMethods.SetRect(crRect, OffsetX, OffsetY, OffsetX, OffsetY)
                         ' The covering merge may start before this cell, so the rectangle grows
@@ -136,16 +135,16 @@ Namespace SelraVex
                         ' Example: a merge starting two columns earlier moves Left back by those
                         ' two column widths. Text then draws once across the whole span, clipped
                         ' by the caller.
-                        For i = _mergedRanges(nCell).MinRow To r - 1
+                        For i = _mergedRanges(nCell).MinRow To col - 1
                             crRect.Left = crRect.Left - GetColumnWidth(i)
                         Next
-                        For i = _mergedRanges(nCell).MinCol To c - 1
+                        For i = _mergedRanges(nCell).MinCol To row - 1
                             crRect.Top = crRect.Top - GetRowHeight(i)
                         Next
-                        For i = r To _mergedRanges(nCell).EndRow
+                        For i = col To _mergedRanges(nCell).EndRow
                             crRect.Right = crRect.Right + GetColumnWidth(i)
                         Next
-                        For i = c To _mergedRanges(nCell).EndColumn
+                        For i = row To _mergedRanges(nCell).EndColumn
                             crRect.Bottom = crRect.Bottom + GetRowHeight(i)
                         Next
                         nFromRow = _mergedRanges(nCell).MinCol
@@ -160,7 +159,7 @@ Namespace SelraVex
                         ' Bit 64 of BoxLeft picks the wrapping format instead of the single-line
                         ' one. The low two bits of uFormat carry horizontal alignment (0, 1, 2)
                         ' and bits 4 and 8 carry vertical alignment.
-                        If (ColumnHeaders(atmCellStyle.StyleIndex).BoxLeft And 64) <> 0 Then
+                        If (ColumnHeaders(cell.StyleIndex).BoxLeft And 64) <> 0 Then
                             uFormat = &H12810
                         Else
                             uFormat = &H820
@@ -168,9 +167,9 @@ Namespace SelraVex
                         ' A style value of 0 defers to the column's alignment. There, 0 acts like
                         ' 2 (centre) and 1 and 3 give left and right. Example: style 0 with column
                         ' Alignment 3 ORs in 2.
-                        Select Case ColumnHeaders(atmCellStyle.StyleIndex).BoxLeft And 3
+                        Select Case ColumnHeaders(cell.StyleIndex).BoxLeft And 3
                             Case 0
-                                Select Case _columnInfos(atmCellStyle.Column).Alignment And 3
+                                Select Case _columnInfos(cell.Column).Alignment And 3
                                     Case 1
                                         uFormat = uFormat Or 0
                                     Case 0, 2
@@ -188,9 +187,9 @@ Namespace SelraVex
 
                         ' (x And 12) / 4 only yields 0, 1, 2 or 3, so comparing the Double with =
                         ' is exact.
-                        Dim dTmpValue As Double = (ColumnHeaders(atmCellStyle.StyleIndex).BoxLeft And 12) / 4
+                        Dim dTmpValue As Double = (ColumnHeaders(cell.StyleIndex).BoxLeft And 12) / 4
                         If dTmpValue = 0 Then
-                            Dim dColValue As Double = (_columnInfos(atmCellStyle.Column).Alignment And 12) / 4
+                            Dim dColValue As Double = (_columnInfos(cell.Column).Alignment And 12) / 4
                             If dColValue = 1 Then
                                 uFormat = uFormat Or 0
                             ElseIf dColValue = 0 OrElse dColValue = 2 Then
@@ -216,10 +215,10 @@ Namespace SelraVex
                     End If
                 End If
             Else
-                If r = 0 AndAlso _layout.DisplayRowNumber AndAlso c >= _layout.MinColumn Then
-                    sDispText = CStr(c - _layout.MinColumn + _rowNumberOffset)
+                If col = 0 AndAlso _layout.DisplayRowNumber AndAlso row >= _layout.MinColumn Then
+                    sDispText = CStr(row - _layout.MinColumn + _rowNumberOffset)
                     uFormat = 32
-                    Select Case _columnInfos(r).Alignment And 3
+                    Select Case _columnInfos(col).Alignment And 3
                         Case 1
                             uFormat = uFormat Or 0
                         Case 0, 2
@@ -227,7 +226,7 @@ Namespace SelraVex
                         Case 3
                             uFormat = uFormat Or 2
                     End Select
-                    Dim dHeaderValue As Double = (_columnInfos(r).Alignment And 12) / 4
+                    Dim dHeaderValue As Double = (_columnInfos(col).Alignment And 12) / 4
                     If dHeaderValue = 1 Then
                         uFormat = uFormat Or 0
                     ElseIf dHeaderValue = 0 OrElse dHeaderValue = 2 Then
@@ -241,7 +240,7 @@ Namespace SelraVex
                     ' defaults used for the row-number header above.
                     uFormat = 37
                 End If
-                NativeInterop.NativeMethods.SetRect(crRect, OffsetX, OffsetY, OffsetX + GetColumnWidth(r), OffsetY + GetRowHeight(c))
+                NativeInterop.NativeMethods.SetRect(crRect, OffsetX, OffsetY, OffsetX + GetColumnWidth(col), OffsetY + GetRowHeight(row))
             End If
 
             ' Text keeps a 2-pixel margin on each side: a 40-pixel cell gets 36 pixels for text.
@@ -249,7 +248,7 @@ Namespace SelraVex
 
             If _isDragging Then
                 If _showRowIndicator AndAlso nFromCol = 0 AndAlso (uFormat And 3) = 0 Then
-                    crTextRect.Left = crTextRect.Left + GripHeight
+                    crTextRect.Left = crTextRect.Left + 10
                     If crTextRect.Right < crTextRect.Left Then
                         crTextRect.Right = crTextRect.Left
                     End If
@@ -290,7 +289,7 @@ Namespace SelraVex
                     ' A cell counts as selected when its span overlaps the selection span on this
                     ' axis; the test is the negation of "entirely before or entirely after".
                     bCellBackground = Not (nToCol < nSelColFrom OrElse nFromCol > nSelColTo)
-                    bCellForeground = Not (atmCellStyle.Column < nCurColFrom OrElse atmCellStyle.Column > nCurColTo)
+                    bCellForeground = Not (cell.Column < nCurColFrom OrElse cell.Column > nCurColTo)
                     ' The left edge is clamped so a scrolled cell never paints over the fixed
                     ' columns. The top clamp below does the same for fixed rows.
                     If crRect.Left < FixedColumnsWidth + _borderWidth Then
@@ -298,7 +297,7 @@ Namespace SelraVex
                     End If
                 ElseIf nFromRow >= _layout.MinColumn Then
                     bCellBackground = Not (nToRow < nSelRowFrom OrElse nFromRow > nSelRowTo)
-                    bCellForeground = Not (atmCellStyle.Row < nCurRowFrom OrElse atmCellStyle.Row > nCurRowTo)
+                    bCellForeground = Not (cell.Row < nCurRowFrom OrElse cell.Row > nCurRowTo)
                     If crRect.Top < _scrollOffsetY + _borderWidth Then
                         crRect.Top = _scrollOffsetY + _borderWidth
                     End If
@@ -312,21 +311,21 @@ Namespace SelraVex
                 ' Once scrolled past the frozen rows, frozen cells are cut at the frozen edge. A
                 ' merge anchored in a frozen row but painted below it starts at that edge.
                 If _scrollRowStart > _layout.MinColumn + FrozenRowCount Then
-                    If c < _layout.MinColumn + FrozenRowCount Then
+                    If row < _layout.MinColumn + FrozenRowCount Then
                         If crRect.Bottom > TrailingWidth + _borderWidth Then
                             crRect.Bottom = TrailingWidth + _borderWidth
                         End If
-                    ElseIf atmCellStyle.Row < _layout.MinColumn + FrozenRowCount AndAlso crRect.Top < TrailingWidth + _borderWidth Then
+                    ElseIf cell.Row < _layout.MinColumn + FrozenRowCount AndAlso crRect.Top < TrailingWidth + _borderWidth Then
                         crRect.Top = TrailingWidth + _borderWidth
                     End If
                 End If
 
                 If FirstScrollableColumn > _layout.MinRow + FrozenColumnCount Then
-                    If r < _layout.MinRow + FrozenColumnCount Then
+                    If col < _layout.MinRow + FrozenColumnCount Then
                         If crRect.Right > ScrollAreaStart + _borderWidth Then
                             crRect.Right = ScrollAreaStart + _borderWidth
                         End If
-                    ElseIf atmCellStyle.Column < _layout.MinRow + FrozenColumnCount AndAlso crRect.Left < ScrollAreaStart + _borderWidth Then
+                    ElseIf cell.Column < _layout.MinRow + FrozenColumnCount AndAlso crRect.Left < ScrollAreaStart + _borderWidth Then
                         crRect.Left = ScrollAreaStart + _borderWidth
                     End If
                 End If
@@ -347,7 +346,7 @@ Namespace SelraVex
                     ' -1 marks "not drawn". Only a DrawThemeBackground result of 0 sets
                     ' bCustomDraw.
                     i = -1
-                    If c >= _layout.MinColumn Then
+                    If row >= _layout.MinColumn Then
                         ' The bitmap is made with width and height swapped: a 80x20 cell gets a
                         ' 20x80 bitmap. The theme part is painted into it and
                         ' RotateFlip(Rotate90FlipX) transposes it back to 80x20 before it is
@@ -355,23 +354,23 @@ Namespace SelraVex
                         bmp = New Bitmap(crRect.Bottom - crRect.Top, crRect.Right - crRect.Left)
                         g = Graphics.FromImage(bmp)
                         Try
-                            NativeInterop.NativeMethods.SetRect(Region, 0, 0, crRect.Bottom - crRect.Top, crRect.Right - crRect.Left - 1)
-                            DrawObj = g.GetHdc()
+                            NativeInterop.NativeMethods.SetRect(bitmapRect, 0, 0, crRect.Bottom - crRect.Top, crRect.Right - crRect.Left - 1)
+                            hdcBitmap = g.GetHdc()
                             If bCellBackground Then
                                 If bCellForeground Then
-                                    i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, DrawObj, 1, 3, Region, 0)
+                                    i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, hdcBitmap, 1, 3, bitmapRect, 0)
                                 ElseIf Rendering.GridHelpers.IsWindowsXPOrLater Then
-                                    i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, DrawObj, 1, 4, Region, 0)
+                                    i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, hdcBitmap, 1, 4, bitmapRect, 0)
                                 Else
-                                    i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, DrawObj, 1, 1, Region, 0)
+                                    i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, hdcBitmap, 1, 1, bitmapRect, 0)
                                 End If
                             Else
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, DrawObj, 1, 1, Region, 0)
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, hdcBitmap, 1, 1, bitmapRect, 0)
                             End If
                             ' The HDC has to be released before the Graphics is disposed and
                             ' before the bitmap is flipped or drawn, because GDI+ keeps the bitmap
                             ' locked while the HDC is out.
-                            g.ReleaseHdc(DrawObj)
+                            g.ReleaseHdc(hdcBitmap)
                         Finally
                             If (Not g Is Nothing) Then
                                 g.Dispose()
@@ -380,7 +379,7 @@ Namespace SelraVex
                         bmp.RotateFlip(RotateFlipType.Rotate90FlipX)
                         _bufferGraphics.DrawImage(bmp, crRect.Left, crRect.Top)
                         bmp.Dispose()
-                    ElseIf r >= _layout.MinRow Then
+                    ElseIf col >= _layout.MinRow Then
                         NativeInterop.NativeMethods.SetRect(rcTheme, crRect.Left, crRect.Top, crRect.Right, crRect.Bottom - 1)
                         If bCellBackground Then
                             If bCellForeground Then
@@ -402,7 +401,7 @@ Namespace SelraVex
                         NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hRgn)
                         ' The theme rectangle reaches past the cell on every side, and the clip
                         ' region cuts off the part's outer edges.
-                        NativeInterop.NativeMethods.SetRect(crClipRect, crRect.Left - 15, crRect.Top - 15, crRect.Right + GripHeight, crRect.Bottom + GripHeight)
+                        NativeInterop.NativeMethods.SetRect(crClipRect, crRect.Left - 15, crRect.Top - 15, crRect.Right + 10, crRect.Bottom + 10)
                         If bCellBackground Then
                             If bCellForeground Then
                                 i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 3, crClipRect, 0)
@@ -428,10 +427,10 @@ Namespace SelraVex
                 ' Unselected empty cells (handle 0) get no fill at all.
                 If bCellBackground AndAlso Not _appearance.FixedBackColor.Equals(_appearance.FixedSelectionBackColor) Then
                     Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.FixedSelectionBackColor))
-                ElseIf _isDragging AndAlso _cellHandles(r, c) <> CType(0, IntPtr) Then
+                ElseIf _isDragging AndAlso _cellHandles(col, row) <> CType(0, IntPtr) Then
                     ' When bit 32 of BoxLeft is set, BoxForeColor is used as the cell fill.
-                    If (ColumnHeaders(atmCellStyle.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(ColumnHeaders(atmCellStyle.StyleIndex).BoxForeColor))
+                    If (ColumnHeaders(cell.StyleIndex).BoxLeft And 32) <> 0 Then
+                        Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxForeColor))
                     Else
                         Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.FixedBackColor))
                     End If
@@ -456,31 +455,31 @@ Namespace SelraVex
                 If Len(Trim(sDispText)) > 0 AndAlso crTextRect.Bottom > crTextRect.Top AndAlso crTextRect.Right > crTextRect.Left Then
                     ' Bit 16 of BoxRight draws through GDI+ with a managed Font. Otherwise text
                     ' goes through GDI on HostHandle.
-                    If (ColumnHeaders(atmCellStyle.StyleIndex).BoxRight And 16) <> 0 Then
-                        fontSt = CType(Rendering.GridHelpers.ChooseInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_BOLD) <> 0, FontStyle.Bold, FontStyle.Regular) Or _
-                                        Rendering.GridHelpers.ChooseInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_ITALIC) <> 0, FontStyle.Italic, FontStyle.Regular) Or _
-                                        Rendering.GridHelpers.ChooseInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0, FontStyle.Underline, FontStyle.Regular) Or _
-                                        Rendering.GridHelpers.ChooseInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0, FontStyle.Strikeout, FontStyle.Regular), FontStyle)
-                        cf = New Font(_fontTable(atmCellStyle.FontIndex).ComboItemsText, _fontTable(atmCellStyle.FontIndex).ComboRow, fontSt)
-                        Rendering.GridHelpers.DrawRotatedText(_bufferGraphics, cf, ColumnHeaders(atmCellStyle.StyleIndex).BoxBackColor, sDispText, crRect, uFormat)
-                        cf.Dispose()
+                    If (ColumnHeaders(cell.StyleIndex).BoxRight And 16) <> 0 Then
+                        cellFontStyle = CType(Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_BOLD) <> 0, FontStyle.Bold, FontStyle.Regular) Or _
+                                        Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0, FontStyle.Italic, FontStyle.Regular) Or _
+                                        Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0, FontStyle.Underline, FontStyle.Regular) Or _
+                                        Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0, FontStyle.Strikeout, FontStyle.Regular), FontStyle)
+                        cellFont = New Font(_fontTable(cell.FontIndex).ComboItemsText, _fontTable(cell.FontIndex).ComboRow, cellFontStyle)
+                        Rendering.GridHelpers.DrawRotatedText(_bufferGraphics, cellFont, ColumnHeaders(cell.StyleIndex).BoxBackColor, sDispText, crRect, uFormat)
+                        cellFont.Dispose()
                     Else
-                        If _landscapeMode AndAlso bCellBackground AndAlso (atmCellStyle.Row = 0 OrElse atmCellStyle.Column = 0) Then
+                        If _landscapeMode AndAlso bCellBackground AndAlso (cell.Row = 0 OrElse cell.Column = 0) Then
                             ' A negative height asks for the character height rather than the cell
                             ' height. Weight 700 forces bold for selected header cells in
                             ' landscape mode.
-                            hFont = Rendering.GridHelpers.DrawFormattedText(0 - Rendering.GridHelpers.ScaleValue(_fontTable(atmCellStyle.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
-                                                                     0, 0, 0, 700, CInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
-                                                                     CInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0), CInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(atmCellStyle.FontIndex).ComboItemsText)
+                            hFont = Rendering.GridHelpers.DrawFormattedText(0 - Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
+                                                                     0, 0, 0, 700, CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
+                                                                     CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(HostHandle, hFont)
-                        ElseIf atmCellStyle.FontIndex > 0 Then
-                            hFont = Rendering.GridHelpers.DrawFormattedText(0 - Rendering.GridHelpers.ScaleValue(_fontTable(atmCellStyle.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
-                                                                     0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_BOLD) <> 0, 700, 400), CInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
-                                                                     CInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0), CInt((_fontTable(atmCellStyle.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(atmCellStyle.FontIndex).ComboItemsText)
+                        ElseIf cell.FontIndex > 0 Then
+                            hFont = Rendering.GridHelpers.DrawFormattedText(0 - Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
+                                                                     0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_BOLD) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
+                                                                     CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(HostHandle, hFont)
                         End If
 
-                        crOldColor = NativeInterop.NativeMethods.SetTextColor(HostHandle, ColorTranslator.ToWin32(ColumnHeaders(atmCellStyle.StyleIndex).BoxBackColor))
+                        crOldColor = NativeInterop.NativeMethods.SetTextColor(HostHandle, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor))
                         Rendering.GridHelpers.DrawAlignedText(HostHandle, sDispText, crTextRect, uFormat)
                         NativeInterop.NativeMethods.SetTextColor(HostHandle, crOldColor)
                         If hFont <> 0 Then
@@ -526,7 +525,7 @@ Namespace SelraVex
                 End If
             End If
 
-            If Len(atmCellStyle.Comment) > 0 Then
+            If Len(cell.Comment) > 0 Then
                 hRgnComment = NativeInterop.NativeMethods.CreateRectRgn(crRect.Left, crRect.Top, crRect.Right, crRect.Bottom)
                 NativeInterop.NativeMethods.CombineRgn(hRgnComment, hRgnComment, hClipRgn, 1)
                 NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hRgnComment)
@@ -543,24 +542,24 @@ Namespace SelraVex
                 crGridLine = ColorTranslator.ToWin32(_appearance.GridColor)
                 ' Themed parts draw their own edges, so only the grid line toward the data area is
                 ' added. The corner gets both lines.
-                If c >= _layout.MinColumn Then
+                If row >= _layout.MinColumn Then
                     Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
-                ElseIf r >= _layout.MinRow Then
+                ElseIf col >= _layout.MinRow Then
                     Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
                 Else
                     Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
                     Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
                 End If
             ElseIf crRect.Bottom > crRect.Top AndAlso crRect.Right > crRect.Left Then
-                If _isDragging AndAlso _cellHandles(r, c).ToInt64() > 0 Then
-                    If (ColumnHeaders(atmCellStyle.StyleIndex).BoxRight And 3) > 0 Then
+                If _isDragging AndAlso _cellHandles(col, row).ToInt64() > 0 Then
+                    If (ColumnHeaders(cell.StyleIndex).BoxRight And 3) > 0 Then
                         ' crTextRect is inset by 2, so Left - 2 and Bottom + 1 land on crRect.Left
                         ' and crRect.Bottom - 1. The diagonals run corner to corner of the cell.
                         ' BoxRight bits 1-2 draw bottom-left to top-right and bits 4-8 draw
                         ' top-left to bottom-right.
                         Rendering.GridHelpers.ClipAndDraw(HostHandle, crTextRect.Left - 2, crTextRect.Bottom + 1, crTextRect.Right + 1, crTextRect.Top - 2, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
                     End If
-                    If (ColumnHeaders(atmCellStyle.StyleIndex).BoxRight And 12) \ 4 > 0 Then
+                    If (ColumnHeaders(cell.StyleIndex).BoxRight And 12) \ 4 > 0 Then
                         Rendering.GridHelpers.ClipAndDraw(HostHandle, crTextRect.Left - 2, crTextRect.Top - 2, crTextRect.Right + 1, crTextRect.Bottom + 1, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
                     End If
                 End If
@@ -571,7 +570,7 @@ Namespace SelraVex
                 Else
                     ' The first row of the frozen tail also gets a line just above the bottom
                     ' margin to separate it from the scrolled rows.
-                    If c = _layout.MaxColumn - FrozenTailCount + 1 Then
+                    If row = _layout.MaxColumn - FrozenTailCount + 1 Then
                         Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Left + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, crRect.Right, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, 0, 1, 0, True)
                     End If
                     NativeInterop.NativeMethods.DrawEdge(HostHandle, crRect, 4, 3)
@@ -580,11 +579,11 @@ Namespace SelraVex
                 End If
             End If
 
-            If _isDragging AndAlso atmCellStyle.Column >= _layout.MinRow Then
+            If _isDragging AndAlso cell.Column >= _layout.MinRow Then
                 ' Bits 64 and 128 of the column alignment hold the sort direction: 1 is up, 2 is
                 ' down, and anything else means no arrow. Example: Alignment &H43 gives 1, an up
                 ' arrow.
-                Select Case (_columnInfos(atmCellStyle.Column).Alignment And 192) \ 64
+                Select Case (_columnInfos(cell.Column).Alignment And 192) \ 64
                     Case 1
                     Case 2
                     Case Else
@@ -595,44 +594,44 @@ Namespace SelraVex
                 ' column. A plain cell, a one-column merge or an empty slot (handle 0) above stops
                 ' the arrow, so in stacked headers it lands only on the lowest cell. Covered slots
                 ' (negative handles) are skipped.
-                For i = 0 To atmCellStyle.Row - 1
-                    If _cellHandles(atmCellStyle.Column, i).ToInt64() > 0 Then
+                For i = 0 To cell.Row - 1
+                    If _cellHandles(cell.Column, i).ToInt64() > 0 Then
                         Dim mergeInfo As CellInfo = Nothing
-                        LoadCellData(i, atmCellStyle.Column, mergeInfo, True, True)
+                        LoadCellData(i, cell.Column, mergeInfo, True, True)
                         If (mergeInfo.Flags And 128) = 0 Then
                             Exit Sub
                         End If
-                        nCell = BinarySearchMerge(i, atmCellStyle.Column)
+                        nCell = BinarySearchMerge(i, cell.Column)
                         If _mergedRanges(nCell).MinRow = _mergedRanges(nCell).EndRow Then
                             Exit Sub
                         End If
                     Else
-                        If _cellHandles(atmCellStyle.Column, i) = CType(0, IntPtr) Then
+                        If _cellHandles(cell.Column, i) = CType(0, IntPtr) Then
                             Exit Sub
                         End If
                     End If
                 Next
 
-                If _cellHandles(atmCellStyle.Column, atmCellStyle.Row).ToInt64() > 0 Then
-                    If (atmCellStyle.Flags And 128) <> 0 Then
-                        nCell = BinarySearchMerge(atmCellStyle.Row, atmCellStyle.Column)
+                If _cellHandles(cell.Column, cell.Row).ToInt64() > 0 Then
+                    If (cell.Flags And 128) <> 0 Then
+                        nCell = BinarySearchMerge(cell.Row, cell.Column)
                         If _mergedRanges(nCell).MinRow <> _mergedRanges(nCell).EndRow Then
                             Exit Sub
                         End If
                     End If
                 Else
-                    ' The For loop above always leaves i equal to atmCellStyle.Row, so this reads
+                    ' The For loop above always leaves i equal to cell.Row, so this reads
                     ' the current cell. A negative handle here means the cell is covered by a
                     ' merge anchored elsewhere, and it gets no arrow.
-                    If _cellHandles(atmCellStyle.Column, i) <> CType(0, IntPtr) Then
-                        If _cellHandles(atmCellStyle.Column, i).ToInt64() < 0 Then
+                    If _cellHandles(cell.Column, i) <> CType(0, IntPtr) Then
+                        If _cellHandles(cell.Column, i).ToInt64() < 0 Then
                             Exit Sub
                         End If
                     End If
                 End If
 
                 crArrow = ColorTranslator.ToWin32(_appearance.ArrowColor)
-                Select Case (_columnInfos(atmCellStyle.Column).Alignment And 192) \ 64
+                Select Case (_columnInfos(cell.Column).Alignment And 192) \ 64
                     Case 1
                         hRgnArrowUp = NativeInterop.NativeMethods.CreateRectRgn(crRect.Left, crRect.Top, crRect.Right, crRect.Bottom)
                         NativeInterop.NativeMethods.CombineRgn(hRgnArrowUp, hRgnArrowUp, hClipRgn, 1)
@@ -642,17 +641,17 @@ Namespace SelraVex
                         i = CInt(Int((crRect.Top + crRect.Bottom) / 2) - 1)
                         If _arrowStyle = 0 Then
                             For j = 0 To 3
-                                Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - GripHeight - j, i + j - 2, crRect.Right - 9 + j, i + j - 2, crArrow, 1, 0, True)
+                                Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 10 - j, i + j - 2, crRect.Right - 9 + j, i + j - 2, crArrow, 1, 0, True)
                             Next
                             ' A white arrow gets translucent dark shading so it stays visible on
                             ' light backgrounds. Other colours get a faint white highlight,
                             ' stronger when themed.
                             If crArrow = &HFFFFFF Then
                                 penUpShade = New Pen(Color.FromArgb(60, Color.Black))
-                                _bufferGraphics.DrawLine(penUpShade, crRect.Right - GripHeight, i - 3, crRect.Right - 14, i + 1)
+                                _bufferGraphics.DrawLine(penUpShade, crRect.Right - 10, i - 3, crRect.Right - 14, i + 1)
                                 _bufferGraphics.DrawLine(penUpShade, crRect.Right - 9, i - 2, crRect.Right - 6, i + 1)
                                 penUpShade.Dispose()
-                                penUpShade = New Pen(Color.FromArgb(MaskEditorTop, Color.Black))
+                                penUpShade = New Pen(Color.FromArgb(36, Color.Black))
                                 _bufferGraphics.DrawLine(penUpShade, crRect.Right - 11, i - 3, crRect.Right - 14, i)
                                 _bufferGraphics.DrawLine(penUpShade, crRect.Right - 9, i - 3, crRect.Right - 6, i)
                                 _bufferGraphics.DrawLine(penUpShade, crRect.Right - 14, i + 2, crRect.Right - 6, i + 2)
@@ -667,7 +666,7 @@ Namespace SelraVex
                             Else
                                 penUpLight = New Pen(Color.FromArgb(Rendering.GridHelpers.ChooseInt(bThemed, 50, 20), Color.White))
                                 _bufferGraphics.DrawLine(penUpLight, crRect.Right - 14, i + 2, crRect.Right - 6, i + 2)
-                                _bufferGraphics.DrawLine(penUpLight, crRect.Right - GripHeight, i - 3, crRect.Right - 14, i + 1)
+                                _bufferGraphics.DrawLine(penUpLight, crRect.Right - 10, i - 3, crRect.Right - 14, i + 1)
                                 _bufferGraphics.DrawLine(penUpLight, crRect.Right - 9, i - 2, crRect.Right - 6, i + 1)
                                 penUpLight.Dispose()
                             End If
@@ -694,12 +693,12 @@ Namespace SelraVex
                             If crArrow = &HFFFFFF Then
                                 penDownShade = New Pen(Color.FromArgb(60, Color.Black))
                                 _bufferGraphics.DrawLine(penDownShade, crRect.Right - 14, i - 2, crRect.Right - 11, i + 1)
-                                _bufferGraphics.DrawLine(penDownShade, crRect.Right - 6, i - 1, crRect.Right - GripHeight, i + 3)
+                                _bufferGraphics.DrawLine(penDownShade, crRect.Right - 6, i - 1, crRect.Right - 10, i + 3)
                                 penDownShade.Dispose()
                                 penDownShade = New Pen(Color.FromArgb(90, Color.Black))
-                                _bufferGraphics.DrawLine(penDownShade, crRect.Right - 6, i - 2, crRect.Right - GripHeight, i + 2)
+                                _bufferGraphics.DrawLine(penDownShade, crRect.Right - 6, i - 2, crRect.Right - 10, i + 2)
                                 penDownShade.Dispose()
-                                penDownShade = New Pen(Color.FromArgb(MaskEditorTop, Color.Black))
+                                penDownShade = New Pen(Color.FromArgb(36, Color.Black))
                                 _bufferGraphics.DrawLine(penDownShade, crRect.Right - 14, i - 1, crRect.Right - 11, i + 2)
                                 penDownShade.Dispose()
                                 penDownShade = New Pen(Color.FromArgb(25, Color.Black))
@@ -710,7 +709,7 @@ Namespace SelraVex
                             Else
                                 penDownLight = New Pen(Color.FromArgb(Rendering.GridHelpers.ChooseInt(bThemed, 50, 20), Color.White))
                                 _bufferGraphics.DrawLine(penDownLight, crRect.Right - 14, i - 3, crRect.Right - 6, i - 3)
-                                _bufferGraphics.DrawLine(penDownLight, crRect.Right - 14, i - 2, crRect.Right - GripHeight, i + 2)
+                                _bufferGraphics.DrawLine(penDownLight, crRect.Right - 14, i - 2, crRect.Right - 10, i + 2)
                                 _bufferGraphics.DrawLine(penDownLight, crRect.Right - 6, i - 2, crRect.Right - 9, i + 1)
                                 penDownLight.Dispose()
                             End If

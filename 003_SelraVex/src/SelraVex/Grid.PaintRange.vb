@@ -202,54 +202,54 @@ Partial Public Class Grid
 	End Sub
 
 	''' <summary>
-	''' Copies the back buffer (HostHandle) to hWnd. During a drag it also blends a translucent
+	''' Copies the back buffer (HostHandle) to hdc. During a drag it also blends a translucent
 	''' selection fill and a border or focus frame over the active range. Every early exit still
 	''' does the plain copy, so the window is never left unpainted.
 	''' </summary>
-	Private Sub PaintSelectionOverlay(ByVal hWnd As System.IntPtr, ByVal ScreenOffsetX As Integer, ByVal ScreenOffsetY As Integer, ByVal wndWidth As Integer, ByVal wndHeight As Integer)
-		Dim hdcTempContainer As Integer
-		Dim rcltr As NativeInterop.NativeMethods.Rect
-		Dim src As NativeInterop.NativeMethods.Rect
+	Private Sub PaintSelectionOverlay(ByVal hdc As System.IntPtr, ByVal ScreenOffsetX As Integer, ByVal ScreenOffsetY As Integer, ByVal wndWidth As Integer, ByVal wndHeight As Integer)
+		Dim focusClipRgn As Integer
+		Dim focusRect As NativeInterop.NativeMethods.Rect
+		Dim frameRect As NativeInterop.NativeMethods.Rect
 
 		' Left = -2 marks "no active range". A range starting past the client area, or one with
 		' zero width or height, also gets no overlay.
 		If Not _isDragging OrElse _activeRange.Left = -2 OrElse (_activeRange.Left >= Me.ClientSize.Width - _borderWidth OrElse (_activeRange.Top >= Me.ClientSize.Height - _borderWidth OrElse _activeRange.Left = _activeRange.Right OrElse _activeRange.Top = _activeRange.Bottom)) Then
-			Call NativeInterop.NativeMethods.BitBlt(hWnd.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+			Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
 			Return
 		End If
 
-		Dim SourceGraphic As System.Drawing.Graphics
-		Dim SourceBitmap As System.IntPtr
+		Dim overlayGraphics As System.Drawing.Graphics
+		Dim overlayDcPointer As System.IntPtr
 
-		Dim mask_bmp As Integer
+		Dim overlayBitmap As Integer
 
 		' The bounds are inclusive. For example, Left 10 and Right 50 give 41 pixels.
 		Dim bufferWidth As Integer = _activeRange.Right - _activeRange.Left + 1
 		Dim bufferHeight As Integer = _activeRange.Bottom - _activeRange.Top + 1
 
-		Dim SourceBitmapDc As Integer = NativeInterop.NativeMethods.CreateCompatibleDC(HostHandle)
+		Dim overlayDc As Integer = NativeInterop.NativeMethods.CreateCompatibleDC(HostHandle)
 
-		If SourceBitmapDc = 0 Then
-			Call NativeInterop.NativeMethods.BitBlt(hWnd.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+		If overlayDc = 0 Then
+			Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
 			Return
 		End If
-		mask_bmp = NativeInterop.NativeMethods.CreateCompatibleBitmap(HostHandle, bufferWidth, bufferHeight)
-		If mask_bmp = 0 Then
-			Call NativeInterop.NativeMethods.DeleteObject(SourceBitmapDc)
-			Call NativeInterop.NativeMethods.BitBlt(hWnd.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+		overlayBitmap = NativeInterop.NativeMethods.CreateCompatibleBitmap(HostHandle, bufferWidth, bufferHeight)
+		If overlayBitmap = 0 Then
+			Call NativeInterop.NativeMethods.DeleteObject(overlayDc)
+			Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
 			Return
 		End If
-		BitmapHandle = NativeInterop.NativeMethods.SelectObject(SourceBitmapDc, mask_bmp)
-		Call NativeInterop.NativeMethods.DeleteObject(mask_bmp)
+		BitmapHandle = NativeInterop.NativeMethods.SelectObject(overlayDc, overlayBitmap)
+		Call NativeInterop.NativeMethods.DeleteObject(overlayBitmap)
 		' The current cell pixels are copied in first, so the overlay is blended over what is
 		' actually drawn. &HCC0020 is SRCCOPY.
-		Call NativeInterop.NativeMethods.BitBlt(SourceBitmapDc, 0, 0, bufferWidth, bufferHeight, HostHandle, _activeRange.Left, _activeRange.Top, &HCC0020)
+		Call NativeInterop.NativeMethods.BitBlt(overlayDc, 0, 0, bufferWidth, bufferHeight, HostHandle, _activeRange.Left, _activeRange.Top, &HCC0020)
 
-		SourceBitmap = New System.IntPtr(SourceBitmapDc)
+		overlayDcPointer = New System.IntPtr(overlayDc)
 		Try
-			SourceGraphic = System.Drawing.Graphics.FromHdc(SourceBitmap)
+			overlayGraphics = System.Drawing.Graphics.FromHdc(overlayDcPointer)
 		Catch exc As System.ArgumentNullException
-			Call NativeInterop.NativeMethods.BitBlt(hWnd.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+			Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
 			Return
 		End Try
 
@@ -261,152 +261,152 @@ Partial Public Class Grid
 			' and width 37. Without a left border it starts at 0 and is 2 wider, and without a
 			' right border it is 1 wider.
 			brush = New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(100, _appearance.SelectionBackColor))
-			Call SourceGraphic.FillRectangle(brush, New Rectangle(2 - Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 0, 2), 2 - Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, 2), bufferWidth - 4 + Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 0, 2) + Rendering.GridHelpers.ChooseInt(_hasRightBorder, 0, 1), bufferHeight - 4 + Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, 2) + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, 1)))
+			Call overlayGraphics.FillRectangle(brush, New Rectangle(2 - Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 0, 2), 2 - Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, 2), bufferWidth - 4 + Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 0, 2) + Rendering.GridHelpers.ChooseInt(_hasRightBorder, 0, 1), bufferHeight - 4 + Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, 2) + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, 1)))
 			brush.Dispose()
 		Else
-			Dim GraphicsContainer As System.Drawing.Drawing2D.GraphicsContainer = SourceGraphic.BeginContainer()
+			Dim container As System.Drawing.Drawing2D.GraphicsContainer = overlayGraphics.BeginContainer()
 			' The interior of the highlight range is excluded, so the active cell is not shaded
 			' with the selection colour. Its offsets are relative to the buffer's origin.
-			Call SourceGraphic.SetClip(New Rectangle(_highlightRange.Left - _activeRange.Left + 1, _highlightRange.Top - _activeRange.Top + 1, _highlightRange.Right - _highlightRange.Left - 1, _highlightRange.Bottom - _highlightRange.Top - 1), System.Drawing.Drawing2D.CombineMode.Exclude)
+			Call overlayGraphics.SetClip(New Rectangle(_highlightRange.Left - _activeRange.Left + 1, _highlightRange.Top - _activeRange.Top + 1, _highlightRange.Right - _highlightRange.Left - 1, _highlightRange.Bottom - _highlightRange.Top - 1), System.Drawing.Drawing2D.CombineMode.Exclude)
 			brush = New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(100, _appearance.SelectionBackColor))
-			Call SourceGraphic.FillRectangle(brush, New Rectangle(2 - Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 0, 2), 2 - Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, 2), bufferWidth - 4 + Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 0, 2) + Rendering.GridHelpers.ChooseInt(_hasRightBorder, 0, 1), bufferHeight - 4 + Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, 2) + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, 1)))
+			Call overlayGraphics.FillRectangle(brush, New Rectangle(2 - Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 0, 2), 2 - Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, 2), bufferWidth - 4 + Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 0, 2) + Rendering.GridHelpers.ChooseInt(_hasRightBorder, 0, 1), bufferHeight - 4 + Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, 2) + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, 1)))
 			brush.Dispose()
-			Call SourceGraphic.EndContainer(GraphicsContainer)
+			Call overlayGraphics.EndContainer(container)
 			' The active cell gets its own tint only with an inner border and a non-white
 			' ActiveCellBackColor, clipped to the 2-pixel inset.
 			If _hasInnerBorder AndAlso Not _appearance.ActiveCellBackColor.Equals(System.Drawing.Color.White) Then
-				GraphicsContainer = SourceGraphic.BeginContainer()
+				container = overlayGraphics.BeginContainer()
 
-				Call SourceGraphic.SetClip(New Rectangle(2, 2, bufferWidth - 4, bufferHeight - 4), System.Drawing.Drawing2D.CombineMode.Replace)
+				Call overlayGraphics.SetClip(New Rectangle(2, 2, bufferWidth - 4, bufferHeight - 4), System.Drawing.Drawing2D.CombineMode.Replace)
 				brush = New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(100, _appearance.ActiveCellBackColor))
-				Call SourceGraphic.FillRectangle(brush, New Rectangle(_highlightRange.Left - _activeRange.Left + 1, _highlightRange.Top - _activeRange.Top + 1, _highlightRange.Right - _highlightRange.Left - 1, _highlightRange.Bottom - _highlightRange.Top - 1))
+				Call overlayGraphics.FillRectangle(brush, New Rectangle(_highlightRange.Left - _activeRange.Left + 1, _highlightRange.Top - _activeRange.Top + 1, _highlightRange.Right - _highlightRange.Left - 1, _highlightRange.Bottom - _highlightRange.Top - 1))
 				brush.Dispose()
-				Call SourceGraphic.EndContainer(GraphicsContainer)
+				Call overlayGraphics.EndContainer(container)
 			End If
 
 		End If
 
-		Dim GridColor As Integer
+		Dim borderColor As Integer
 
 		If _drawsOverlay Then
-			GridColor = System.Drawing.ColorTranslator.ToWin32(_appearance.SelectionBorderColor)
+			borderColor = System.Drawing.ColorTranslator.ToWin32(_appearance.SelectionBorderColor)
 			' A white border colour draws a dotted focus rectangle instead of solid lines.
-			If GridColor = &HFFFFFF Then
-				Call NativeInterop.NativeMethods.SetRect(rcltr, 1, 1, _activeRange.Right - _activeRange.Left, _activeRange.Bottom - _activeRange.Top)
+			If borderColor = &HFFFFFF Then
+				Call NativeInterop.NativeMethods.SetRect(focusRect, 1, 1, _activeRange.Right - _activeRange.Left, _activeRange.Bottom - _activeRange.Top)
 				' A side without a border is pushed 2 pixels outside the buffer. The clip region
 				' then hides that edge, so the selection reads as continuing past the view.
-				If Not _hasTopBorder Then rcltr.Top += -2
-				If Not _hasBottomBorder Then rcltr.Bottom += 2
-				If Not _hasLeftBorder Then rcltr.Left += -2
-				If Not _hasRightBorder Then rcltr.Right += 2
+				If Not _hasTopBorder Then focusRect.Top += -2
+				If Not _hasBottomBorder Then focusRect.Bottom += 2
+				If Not _hasLeftBorder Then focusRect.Left += -2
+				If Not _hasRightBorder Then focusRect.Right += 2
 
 				If Not (_hasTopBorder AndAlso _hasBottomBorder AndAlso _hasLeftBorder AndAlso _hasRightBorder) Then
 
-					hdcTempContainer = NativeInterop.NativeMethods.CreateRectRgn(0, 0, _activeRange.Right - _activeRange.Left, _activeRange.Bottom - _activeRange.Top)
+					focusClipRgn = NativeInterop.NativeMethods.CreateRectRgn(0, 0, _activeRange.Right - _activeRange.Left, _activeRange.Bottom - _activeRange.Top)
 
-					Call NativeInterop.NativeMethods.SelectClipRgn(SourceBitmapDc, hdcTempContainer)
+					Call NativeInterop.NativeMethods.SelectClipRgn(overlayDc, focusClipRgn)
 				End If
 
-				Call NativeInterop.NativeMethods.DrawFocusRect(SourceBitmapDc, rcltr)
+				Call NativeInterop.NativeMethods.DrawFocusRect(overlayDc, focusRect)
 
 
 				If Not (_hasTopBorder AndAlso _hasBottomBorder AndAlso _hasLeftBorder AndAlso _hasRightBorder) Then
-					Call NativeInterop.NativeMethods.SelectClipRgn(SourceBitmapDc, 0)
-					Call NativeInterop.NativeMethods.DeleteObject(hdcTempContainer)
+					Call NativeInterop.NativeMethods.SelectClipRgn(overlayDc, 0)
+					Call NativeInterop.NativeMethods.DeleteObject(focusClipRgn)
 				End If
 
 			Else
-				' The previous mix mode is kept and restored after the lines are drawn.
-				Dim hdcOldBitmap As Integer = NativeInterop.NativeMethods.SetROP2(SourceBitmapDc, GripHeight)
+				' The previous mix mode is kept and restored after the lines are drawn. 10 is R2_NOTXORPEN.
+				Dim oldMixMode As Integer = NativeInterop.NativeMethods.SetROP2(overlayDc, 10)
 
 				If (_hasLeftBorder) Then
-					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, 0, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, -1), 0, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, -1), GridColor, 1, 0, True)
-					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, 1, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 1, -1), 1, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, -1, -1), GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, 0, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, -1), 0, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, -1), borderColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, 1, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 1, -1), 1, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, -1, -1), borderColor, 1, 0, True)
 				End If
 
 				If (_hasRightBorder) Then
-					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, bufferWidth - 2, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 1, -1), bufferWidth - 2, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, -1, -1), GridColor, 1, 0, True)
-					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, bufferWidth - 1, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, -1), bufferWidth - 1, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, -1), GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, bufferWidth - 2, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 1, -1), bufferWidth - 2, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, -1, -1), borderColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, bufferWidth - 1, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, -1), bufferWidth - 1, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, -1), borderColor, 1, 0, True)
 				End If
 
 				If _hasTopBorder Then
 					' Top and bottom lines start and end inside the left and right lines, so
 					' corner pixels are not drawn twice.
-					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 1, 0), 0, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -1, -1), 0, GridColor, 1, 0, True)
-					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 2, 0), 1, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -2, -1), 1, GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 1, 0), 0, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -1, -1), 0, borderColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 2, 0), 1, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -2, -1), 1, borderColor, 1, 0, True)
 				End If
 
 				If _hasBottomBorder Then
-					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 1, 0), bufferHeight - 1, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -1, -1), bufferHeight - 1, GridColor, 1, 0, True)
-					Call Rendering.GridHelpers.ClipAndDraw(SourceBitmapDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 2, 0), bufferHeight - 2, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -2, -1), bufferHeight - 2, GridColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 1, 0), bufferHeight - 1, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -1, -1), bufferHeight - 1, borderColor, 1, 0, True)
+					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 2, 0), bufferHeight - 2, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -2, -1), bufferHeight - 2, borderColor, 1, 0, True)
 				End If
 
-				Call NativeInterop.NativeMethods.SetROP2(SourceBitmapDc, hdcOldBitmap)
+				Call NativeInterop.NativeMethods.SetROP2(overlayDc, oldMixMode)
 
 			End If
 		Else
-			Call NativeInterop.NativeMethods.SetRect(src, 0, 0, _activeRange.Right - _activeRange.Left, _activeRange.Bottom - _activeRange.Top)
-			If Not _hasTopBorder Then src.Top += -2
-			If Not _hasBottomBorder Then src.Bottom += 2
-			If Not _hasLeftBorder Then src.Left += -2
-			If Not _hasRightBorder Then src.Right += 2
+			Call NativeInterop.NativeMethods.SetRect(frameRect, 0, 0, _activeRange.Right - _activeRange.Left, _activeRange.Bottom - _activeRange.Top)
+			If Not _hasTopBorder Then frameRect.Top += -2
+			If Not _hasBottomBorder Then frameRect.Bottom += 2
+			If Not _hasLeftBorder Then frameRect.Left += -2
+			If Not _hasRightBorder Then frameRect.Right += 2
 			If Not (_hasTopBorder AndAlso _hasBottomBorder AndAlso _hasLeftBorder AndAlso _hasRightBorder) Then
-				hdcTempContainer = NativeInterop.NativeMethods.CreateRectRgn(0, 0, _activeRange.Right - _activeRange.Left, _activeRange.Bottom - _activeRange.Top)
-				Call NativeInterop.NativeMethods.SelectClipRgn(SourceBitmapDc, hdcTempContainer)
+				focusClipRgn = NativeInterop.NativeMethods.CreateRectRgn(0, 0, _activeRange.Right - _activeRange.Left, _activeRange.Bottom - _activeRange.Top)
+				Call NativeInterop.NativeMethods.SelectClipRgn(overlayDc, focusClipRgn)
 			End If
-			Call NativeInterop.NativeMethods.DrawFocusRect(SourceBitmapDc, src)
+			Call NativeInterop.NativeMethods.DrawFocusRect(overlayDc, frameRect)
 			If Not (_hasTopBorder AndAlso _hasBottomBorder AndAlso _hasLeftBorder AndAlso _hasRightBorder) Then
-				Call NativeInterop.NativeMethods.SelectClipRgn(SourceBitmapDc, 0)
-				Call NativeInterop.NativeMethods.DeleteObject(hdcTempContainer)
+				Call NativeInterop.NativeMethods.SelectClipRgn(overlayDc, 0)
+				Call NativeInterop.NativeMethods.DeleteObject(focusClipRgn)
 			End If
 		End If
 
 		' Trims the blit so it does not cover the border or the scroll bar. For example, with
 		' width 500, border 2, scroll bar 17, Left 450 and buffer 80, the buffer becomes 31.
-		Dim MarginWidth As Integer = Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0)
-		If (_activeRange.Left + bufferWidth > Me.ClientSize.Width - _borderWidth - MarginWidth) Then
-			bufferWidth = Me.ClientSize.Width - _borderWidth - _activeRange.Left - MarginWidth
+		Dim scrollBarSize As Integer = Rendering.GridHelpers.ChooseInt(HasVerticalScroll, GetVerticalScrollBar().Width, 0)
+		If (_activeRange.Left + bufferWidth > Me.ClientSize.Width - _borderWidth - scrollBarSize) Then
+			bufferWidth = Me.ClientSize.Width - _borderWidth - _activeRange.Left - scrollBarSize
 		End If
 
-		MarginWidth = Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
-		If (_activeRange.Top + bufferHeight > Me.ClientSize.Height - _borderWidth - MarginWidth) Then
-			bufferHeight = Me.ClientSize.Height - _borderWidth - _activeRange.Top - MarginWidth
+		scrollBarSize = Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, GetHorizontalScrollBar().Height, 0)
+		If (_activeRange.Top + bufferHeight > Me.ClientSize.Height - _borderWidth - scrollBarSize) Then
+			bufferHeight = Me.ClientSize.Height - _borderWidth - _activeRange.Top - scrollBarSize
 		End If
 
-		Dim MaskDc As Integer = NativeInterop.NativeMethods.CreateRectRgn(ScreenOffsetX, ScreenOffsetY, ScreenOffsetX + wndWidth, ScreenOffsetY + wndHeight)
+		Dim windowRgn As Integer = NativeInterop.NativeMethods.CreateRectRgn(ScreenOffsetX, ScreenOffsetY, ScreenOffsetX + wndWidth, ScreenOffsetY + wndHeight)
 		' The selected area is taken out of the plain copy, leaving those pixels to come only from
 		' the overlay blit. Starting at the fixed columns and the top offset lets the frozen area
 		' be painted normally.
-		Dim hdcBitmapCombined As Integer = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(_activeRange.Left, FixedColumnsWidth + _borderWidth), Math.Max(_activeRange.Top, _scrollOffsetY + _borderWidth), _activeRange.Left + bufferWidth, _activeRange.Top + bufferHeight)
+		Dim blitRgn As Integer = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(_activeRange.Left, FixedColumnsWidth + _borderWidth), Math.Max(_activeRange.Top, _scrollOffsetY + _borderWidth), _activeRange.Left + bufferWidth, _activeRange.Top + bufferHeight)
 
 		' Mode 4 is RGN_DIFF: the whole window minus the selection rectangle.
-		Call NativeInterop.NativeMethods.CombineRgn(hdcBitmapCombined, MaskDc, hdcBitmapCombined, 4)
-		Call NativeInterop.NativeMethods.SelectClipRgn(hWnd.ToInt32(), hdcBitmapCombined)
+		Call NativeInterop.NativeMethods.CombineRgn(blitRgn, windowRgn, blitRgn, 4)
+		Call NativeInterop.NativeMethods.SelectClipRgn(hdc.ToInt32(), blitRgn)
 
-		Call NativeInterop.NativeMethods.BitBlt(hWnd.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+		Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
 
-		Call NativeInterop.NativeMethods.SelectClipRgn(hWnd.ToInt32(), 0)
+		Call NativeInterop.NativeMethods.SelectClipRgn(hdc.ToInt32(), 0)
 
-		Call NativeInterop.NativeMethods.DeleteObject(hdcBitmapCombined)
-		Call NativeInterop.NativeMethods.DeleteObject(MaskDc)
+		Call NativeInterop.NativeMethods.DeleteObject(blitRgn)
+		Call NativeInterop.NativeMethods.DeleteObject(windowRgn)
 
 
 		' Trimming can leave zero or a negative size, and then there is nothing to overlay.
 		If bufferWidth > 0 AndAlso bufferHeight > 0 Then
 			' The clip keeps the overlay off the fixed columns and the area above the scroll
 			' offset.
-			hdcBitmapCombined = NativeInterop.NativeMethods.CreateRectRgn(FixedColumnsWidth + _borderWidth, _scrollOffsetY + _borderWidth, Me.ClientSize.Width, Me.ClientSize.Height)
-			Call NativeInterop.NativeMethods.SelectClipRgn(hWnd.ToInt32(), hdcBitmapCombined)
+			blitRgn = NativeInterop.NativeMethods.CreateRectRgn(FixedColumnsWidth + _borderWidth, _scrollOffsetY + _borderWidth, Me.ClientSize.Width, Me.ClientSize.Height)
+			Call NativeInterop.NativeMethods.SelectClipRgn(hdc.ToInt32(), blitRgn)
 
-			Call NativeInterop.NativeMethods.BitBlt(hWnd.ToInt32(), _activeRange.Left, _activeRange.Top, bufferWidth, bufferHeight, SourceBitmapDc, 0, 0, &HCC0020)
+			Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), _activeRange.Left, _activeRange.Top, bufferWidth, bufferHeight, overlayDc, 0, 0, &HCC0020)
 
-			Call NativeInterop.NativeMethods.SelectClipRgn(hWnd.ToInt32(), 0)
-			Call NativeInterop.NativeMethods.DeleteObject(hdcBitmapCombined)
+			Call NativeInterop.NativeMethods.SelectClipRgn(hdc.ToInt32(), 0)
+			Call NativeInterop.NativeMethods.DeleteObject(blitRgn)
 		End If
 
-		' The Graphics built on SourceBitmapDc is released before the DC is deleted.
-		SourceGraphic.Dispose()
-		Call NativeInterop.NativeMethods.DeleteDC(SourceBitmapDc)
+		' The Graphics built on overlayDc is released before the DC is deleted.
+		overlayGraphics.Dispose()
+		Call NativeInterop.NativeMethods.DeleteDC(overlayDc)
 
 	End Sub
 

@@ -12,7 +12,7 @@ Partial Public Class Grid
 
     Friend Function PasteFromClipboard(ByVal iRow As Integer, ByVal iCol As Integer, ByVal blnSelect As Boolean) As Boolean
 
-        On Error GoTo err_Renamed
+        On Error GoTo ErrorHandler
 
         Dim oldInitialized As Boolean
         Dim blocked As Boolean
@@ -26,7 +26,7 @@ Partial Public Class Grid
         Dim pasteRange As CellRange
         Dim fields As Object
         Dim colWidths() As Integer
-        Dim formats As Object
+        Dim comments As Object
         Dim fontNames As Object
         Dim rowHeights() As Integer
         Dim lines As Object
@@ -39,7 +39,7 @@ Partial Public Class Grid
         Dim chartOffset As Integer
         Dim chartEnd As Long
         Dim r As Integer
-        Dim formatsText As String
+        Dim commentsText As String
         Dim fontsText As String
         Dim clipText As String
         Dim cell As CellInfo
@@ -70,11 +70,11 @@ Partial Public Class Grid
                 If NativeInterop.NativeMethods.OpenClipboard(0) Then
 
                     dataPtr = NativeInterop.NativeMethods.GetClipboardData(_clipboardFormat)
-                    If Not ClipboardBlockHolds(dataPtr, MaskEditorTop) Then
+                    If Not ClipboardBlockHolds(dataPtr, 36) Then
                         NativeInterop.NativeMethods.CloseClipboard()
                         Return False
                     End If
-                    CopyHeader(header, dataPtr, MaskEditorTop)
+                    CopyHeader(header, dataPtr, 36)
 
                     If Not ClipboardBlockHolds(dataPtr, PasteDataLength(header)) Then
                         NativeInterop.NativeMethods.CloseClipboard()
@@ -143,7 +143,7 @@ Partial Public Class Grid
 
                     If header.HasRowHeights Then
                         ReDim rowHeights(header.RowCount - 1)
-                        CopyIntegers(rowHeights, OffsetPointer(dataPtr, MaskEditorTop), header.RowCount * 4)
+                        CopyIntegers(rowHeights, OffsetPointer(dataPtr, 36), header.RowCount * 4)
                         dataPtr = OffsetPointer(dataPtr, header.RowCount * 4)
 
                         If iCol = _layout.MinRow AndAlso lastCol = _layout.MaxRow Then
@@ -158,7 +158,7 @@ Partial Public Class Grid
 
                     If header.HasColWidths Then
                         ReDim colWidths(header.ColCount - 1)
-                        CopyIntegers(colWidths, OffsetPointer(dataPtr, MaskEditorTop), header.ColCount * 4)
+                        CopyIntegers(colWidths, OffsetPointer(dataPtr, 36), header.ColCount * 4)
                         dataPtr = OffsetPointer(dataPtr, header.ColCount * 4)
 
                         If iRow = _layout.MinColumn AndAlso lastRow = _layout.MaxColumn Then
@@ -180,20 +180,20 @@ Partial Public Class Grid
 
                     For index = 0 To header.ColCount * header.RowCount - 1
 
-                        CopyCellRecord(clipCells(index), OffsetPointer(dataPtr, MaskEditorTop + index * 32), 32)
+                        CopyCellRecord(clipCells(index), OffsetPointer(dataPtr, 36 + index * 32), 32)
 
                     Next index
 
                     fontsText = Space(header.FontNamesLength)
-                    CopyText(fontsText, OffsetPointer(dataPtr, MaskEditorTop + header.RowCount * header.ColCount * 32 + header.ChartCount * 104 + header.SeriesColorCount * 12 + header.MergeCount * 16), header.FontNamesLength)
+                    CopyText(fontsText, OffsetPointer(dataPtr, 36 + header.RowCount * header.ColCount * 32 + header.ChartCount * 104 + header.SeriesColorCount * 12 + header.MergeCount * 16), header.FontNamesLength)
 
                     fontNames = Split(fontsText, StringTable.GetString(27672), -1, CompareMethod.Binary)
 
-                    formatsText = Space(header.FormatsLength)
+                    commentsText = Space(header.FormatsLength)
 
-                    CopyText(formatsText, OffsetPointer(dataPtr, MaskEditorTop + header.RowCount * header.ColCount * 32 + header.ChartCount * 104 + header.SeriesColorCount * 12 + header.MergeCount * 16 + header.FontNamesLength), header.FormatsLength)
+                    CopyText(commentsText, OffsetPointer(dataPtr, 36 + header.RowCount * header.ColCount * 32 + header.ChartCount * 104 + header.SeriesColorCount * 12 + header.MergeCount * 16 + header.FontNamesLength), header.FormatsLength)
 
-                    formats = Split(formatsText, StringTable.GetString(27678), -1, CompareMethod.Binary)
+                    comments = Split(commentsText, StringTable.GetString(27678), -1, CompareMethod.Binary)
 
                     SetRange(pasteRange, iRow, iCol, lastRow, lastCol)
 
@@ -259,7 +259,7 @@ Partial Public Class Grid
                             cell.Flags = clipCells(index).Flags
                             cell.BarcodeType = clipCells(index).Alignment
 
-                            cell.Comment = Replace(CStr(formats(index)), StringTable.GetString(27698), StringTable.GetString(27704), 1, -1, CompareMethod.Binary)
+                            cell.Comment = Replace(CStr(comments(index)), StringTable.GetString(27698), StringTable.GetString(27704), 1, -1, CompareMethod.Binary)
                             If UBound(lines) >= 0 Then
                                 If UBound(fields) >= 0 Then
                                     cell.Formula = Replace(CStr(fields(c - iCol)), StringTable.GetString(27710), StringTable.GetString(27716), 1, -1, CompareMethod.Binary)
@@ -303,7 +303,7 @@ Partial Public Class Grid
 
                         For index = 0 To header.MergeCount - 1
 
-                            CopyRange(mergeRange, OffsetPointer(dataPtr, MaskEditorTop + header.RowCount * header.ColCount * 32 + index * 16), 16)
+                            CopyRange(mergeRange, OffsetPointer(dataPtr, 36 + header.RowCount * header.ColCount * 32 + index * 16), 16)
 
                             MergeCells(iRow + mergeRange.MinCol, iCol + mergeRange.MinRow, iRow + mergeRange.EndColumn, iCol + mergeRange.EndRow, True, False, True)
 
@@ -313,7 +313,7 @@ Partial Public Class Grid
 
                     If header.ChartCount > 0 Then
 
-                        chartOffset = MaskEditorTop + header.RowCount * header.ColCount * 32 + header.MergeCount * 16
+                        chartOffset = 36 + header.RowCount * header.ColCount * 32 + header.MergeCount * 16
                         chartEnd = CLng(chartOffset) + CLng(header.ChartCount) * 104 + CLng(header.SeriesColorCount) * 12
 
                         For index = 0 To header.ChartCount - 1
@@ -382,7 +382,7 @@ Partial Public Class Grid
                 lines = Nothing
                 fields = Nothing
                 fontNames = Nothing
-                formats = Nothing
+                comments = Nothing
 
                 If blnSelect Then
                     Range(iRow, iCol, lastRow, lastCol).SelectCells()
@@ -490,15 +490,15 @@ Partial Public Class Grid
                 If UBound(fields) >= 0 Then
                     For c = LBound(fields) To UBound(fields)
                         If c + iCol <= _layout.MaxRow Then
-                            SetCellText2(r + iRow, c + iCol, Replace(CStr(fields(c)), StringTable.GetString(27752), StringTable.GetString(27758), 1, -1, CompareMethod.Binary))
+                            ChangeCellText(r + iRow, c + iCol, Replace(CStr(fields(c)), StringTable.GetString(27752), StringTable.GetString(27758), 1, -1, CompareMethod.Binary))
                         End If
                     Next c
                     For c = iCol + UBound(fields) + 1 To pasteRange.EndRow
-                        SetCellText2(r + iRow, c, "")
+                        ChangeCellText(r + iRow, c, "")
                     Next c
                 Else
                     For c = pasteRange.MinRow To pasteRange.EndRow
-                        SetCellText2(r + iRow, c, "")
+                        ChangeCellText(r + iRow, c, "")
                     Next c
                 End If
                 If r + iRow = _currentCell.Row Then
@@ -523,7 +523,7 @@ Partial Public Class Grid
         PasteFromClipboard = True
         Exit Function
 
-err_Renamed:
+ErrorHandler:
 
         Err.Clear()
         Resume Next
@@ -553,7 +553,7 @@ err_Renamed:
         If header.RowCount < 0 OrElse header.ColCount < 0 OrElse header.ChartCount < 0 OrElse header.SeriesColorCount < 0 OrElse header.MergeCount < 0 OrElse header.FontNamesLength < 0 OrElse header.FormatsLength < 0 Then
             Return -1
         End If
-        Dim length As Long = CLng(MaskEditorTop) + CLng(header.RowCount) * CLng(header.ColCount) * 32 + CLng(header.ChartCount) * 104 + CLng(header.SeriesColorCount) * 12 + CLng(header.MergeCount) * 16 + CLng(header.FontNamesLength) + CLng(header.FormatsLength)
+        Dim length As Long = CLng(36) + CLng(header.RowCount) * CLng(header.ColCount) * 32 + CLng(header.ChartCount) * 104 + CLng(header.SeriesColorCount) * 12 + CLng(header.MergeCount) * 16 + CLng(header.FontNamesLength) + CLng(header.FormatsLength)
         If header.HasRowHeights Then
             length = length + CLng(header.RowCount) * 4
         End If

@@ -714,7 +714,7 @@ Partial Public Class Grid
 
     Friend Sub WriteText(ByVal row As Integer, ByVal col As Integer, ByVal text As String)
         Dim cell As CellInfo = ReadCell(row, col)
-        SetCellText2(cell.Row, cell.Column, text)
+        ChangeCellText(cell.Row, cell.Column, text)
     End Sub
 
     Friend Sub WriteImage(ByVal row As Integer, ByVal col As Integer, ByVal key As String)
@@ -740,7 +740,7 @@ Partial Public Class Grid
                 If LoadCellData(r, c, cell, True, True) AndAlso _cellHandles(c, r).ToInt64() >= 0 Then
                     Dim style As CellStyle2 = ColumnHeaders(cell.StyleIndex)
                     edit(style, r, c)
-                    SetCellDimensions(r, c, GetStyleIndex(style), cell.FontIndex)
+                    SetCellStyleAndFont(r, c, GetStyleIndex(style), cell.FontIndex)
                 End If
             Next
         Next

@@ -16,7 +16,7 @@ Partial Public Class Grid
 	Private _tooltipVisible As Boolean
 	Private _maxTooltipWidth As Short
 
-	Private Sub ResizeRows(ByVal nr As Integer)
+	Private Sub ResizeRows(ByVal rowCount As Integer)
 		'*****************************************************************
 		'*	Purpose: Manage rows add / remove
 		'*	Parameters: new number of rows
@@ -24,53 +24,52 @@ Partial Public Class Grid
 		'*	Notes: 
 		'*****************************************************************
 		Dim i As Integer
-		Dim j As Integer
+		Dim lastRow As Integer
 
-		j = nr - 1
-		' nr is a row count and j is the last row index. Counts above MaxIndex + 1, and counts of
-		' zero or less, are ignored without any change.
-		If j > MaxIndex Then
+		lastRow = rowCount - 1
+		' Counts above MaxIndex + 1, and counts of zero or less, are ignored without any change.
+		If lastRow > MaxIndex Then
 			Exit Sub
-		ElseIf j < 0 Then
+		ElseIf lastRow < 0 Then
 			Return
 		End If
 		'removing rows
-		If j <= _layout.MaxColumn Then
+		If lastRow <= _layout.MaxColumn Then
 			' Shrinking goes through DeleteRows from the first surplus row to the current last
 			' one.
-			DeleteRows(j + 1, _layout.MaxColumn, False)
+			DeleteRows(lastRow + 1, _layout.MaxColumn, False)
 		Else
 			'adding rows
-			Dim oldColCount As Integer = _layout.MaxColumn
-			_layout.MaxColumn = j
+			Dim oldLastRow As Integer = _layout.MaxColumn
+			_layout.MaxColumn = lastRow
 			Try
-				ReDim Preserve _rowInfos(j)
+				ReDim Preserve _rowInfos(lastRow)
 			Catch ex As Exception
 				'something went wrong copying the array
 				'we reinit the number of rows then copy the array to its original size exactly.
-				_layout.MaxColumn = oldColCount
-				ReDim Preserve _rowInfos(oldColCount)
+				_layout.MaxColumn = oldLastRow
+				ReDim Preserve _rowInfos(oldLastRow)
 				Return
 			End Try
-			For i = oldColCount + 1 To _layout.MaxColumn
+			For i = oldLastRow + 1 To _layout.MaxColumn
 				_rowInfos(i).RowHeight = -1
 				_rowInfos(i).Visible = True
 				_rowInfos(i).IsSelected = False
 			Next
-			Dim u As Integer = UBound(_cellHandles, 1)
+			Dim lastCol As Integer = UBound(_cellHandles, 1)
 			Try
 				' ReDim Preserve can only resize the last dimension, so rows must stay the second
 				' index of _cellHandles and columns the first.
-				ReDim Preserve _cellHandles(u, j)
+				ReDim Preserve _cellHandles(lastCol, lastRow)
 			Catch ex As Exception
 				'something went wrong copying the array
 				'we reinit the number of rows then copy the array to its original size exactly.
-				_layout.MaxColumn = oldColCount
+				_layout.MaxColumn = oldLastRow
 				' On failure both arrays are cut back to the old last row, so _rowInfos,
 				' _cellHandles and MaxColumn agree again; the method then returns without a layout
 				' refresh.
-				ReDim Preserve _rowInfos(oldColCount)
-				ReDim Preserve _cellHandles(u, oldColCount)
+				ReDim Preserve _rowInfos(oldLastRow)
+				ReDim Preserve _cellHandles(lastCol, oldLastRow)
 				Return
 			End Try
 			If _scrollRowStart > _layout.MaxColumn Then
@@ -86,7 +85,7 @@ Partial Public Class Grid
 		RefreshLayout()
 	End Sub
 
-	Private Sub ShowTooltip(ByVal s As String, ByVal x As Integer, ByVal y As Integer)
+	Private Sub ShowTooltip(ByVal text As String, ByVal x As Integer, ByVal y As Integer)
 		'*****************************************************************
 		'*	Purpose: Displays a string in the text box
 		'*	Parameters: cellular formatted text, X Y coordinates of text box relative to grid client area
@@ -97,9 +96,9 @@ Partial Public Class Grid
 		Dim h As Integer
 		Dim hdc As IntPtr
 		Dim pt As Point
-		Dim spp As NativeMethods.Rect
+		Dim textRect As NativeMethods.Rect
 
-		_tooltipText = s
+		_tooltipText = text
 		_tooltipVisible = True
 
 
@@ -124,28 +123,28 @@ Partial Public Class Grid
 		hdc = graph.GetHdc()
 		Dim hfont As Integer = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
 		Dim oldfont As Integer = NativeMethods.SelectObject(hdc.ToInt32(), hfont)
-		Dim flg As Integer
+		Dim drawFlags As Integer
 
-		If InStr(1, s, StringTable.GetString(51392)) > 0 Then
-			flg = 10240
-			NativeMethods.SetRect(spp, 0, 0, 0, 0)
-			Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), s, -1, spp, flg Or 1024)                                                   'finds rectangle
+		If InStr(1, text, StringTable.GetString(51392)) > 0 Then
+			drawFlags = 10240
+			NativeMethods.SetRect(textRect, 0, 0, 0, 0)
+			Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), text, -1, textRect, drawFlags Or 1024)                                                   'finds rectangle
 		Else
-			flg = 2080
-			NativeMethods.SetRect(spp, 0, 0, 0, 0)
-			s += StringTable.GetString(51398)
-			Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), s, -1, spp, flg Or 1024)                                                   'finds rectangle
+			drawFlags = 2080
+			NativeMethods.SetRect(textRect, 0, 0, 0, 0)
+			text += StringTable.GetString(51398)
+			Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), text, -1, textRect, drawFlags Or 1024)                                                   'finds rectangle
 		End If
 
-		w = spp.Right + 6
-		h = spp.Bottom + 6
+		w = textRect.Right + 6
+		h = textRect.Bottom + 6
 
 		' Past the width cap, the text is measured again at the capped width to get the wrapped
 		' height. The 6 px padding is kept on both axes.
 		If w > _maxTooltipWidth Then
 			w = _maxTooltipWidth
-			NativeMethods.SetRect(spp, 0, 0, w - 6, 0)
-			h = Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), s, -1, spp, 76816) + 6
+			NativeMethods.SetRect(textRect, 0, 0, w - 6, 0)
+			h = Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), text, -1, textRect, 76816) + 6
 		End If
 		' The previous font is selected back before the new one is deleted, because a font still
 		' selected into a DC must not be deleted.
@@ -167,7 +166,7 @@ Partial Public Class Grid
 		If pt.X + w > scr.Bounds.Right AndAlso pt.X - 30 > w Then
 			pt.X = Math.Max(pt.X - 30 - w, scr.Bounds.Left)
 		End If
-		pt.Y -= GripHeight
+		pt.Y -= 10
 		' The tooltip moves above the point only when its bottom would leave the screen and there
 		' is room above it.
 		If pt.Y + h > scr.Bounds.Bottom AndAlso pt.Y > h Then
@@ -183,7 +182,7 @@ Partial Public Class Grid
 		GetBlinkTimer().Enabled = True
 	End Sub
 
-	Private Sub ShowSizeTooltip(ByVal n As Integer, ByVal isHorz As Boolean, ByVal x As Integer, ByVal y As Integer)
+	Private Sub ShowSizeTooltip(ByVal size As Integer, ByVal isHorz As Boolean, ByVal x As Integer, ByVal y As Integer)
 		If Not _tooltipsEnabled Then
 			Exit Sub
 		End If
@@ -192,10 +191,10 @@ Partial Public Class Grid
 		_tooltipVisible = False
 		' Display a temporary text box showing the size in pixels and cm 
 		If isHorz Then
-			' If PixelsPerInchY is 96, then n = 192 shows as 5.08.
-			toolTipStr = Rendering.GridHelpers.PrintStrings(17) + StringTable.GetString(51404) + CStr(n) + Rendering.GridHelpers.PrintStrings(18) + StringTable.GetString(51410) + Format(CDbl(n) / CDbl(Rendering.GridHelpers.PixelsPerInchY) * 2.54, StringTable.GetString(51418)) + Rendering.GridHelpers.PrintStrings(ListTabIndex) + StringTable.GetString(51430)
+			' If PixelsPerInchY is 96, then size = 192 shows as 5.08.
+			toolTipStr = Rendering.GridHelpers.PrintStrings(17) + StringTable.GetString(51404) + CStr(size) + Rendering.GridHelpers.PrintStrings(18) + StringTable.GetString(51410) + Format(CDbl(size) / CDbl(Rendering.GridHelpers.PixelsPerInchY) * 2.54, StringTable.GetString(51418)) + Rendering.GridHelpers.PrintStrings(19) + StringTable.GetString(51430)
 		Else
-			toolTipStr = Rendering.GridHelpers.PrintStrings(16) + StringTable.GetString(51436) + CStr(n) + Rendering.GridHelpers.PrintStrings(18) + StringTable.GetString(51442) + Format(CDbl(n) / CDbl(Rendering.GridHelpers.PixelsPerInchX) * 2.54, StringTable.GetString(51450)) + Rendering.GridHelpers.PrintStrings(ListTabIndex) + StringTable.GetString(51462)
+			toolTipStr = Rendering.GridHelpers.PrintStrings(16) + StringTable.GetString(51436) + CStr(size) + Rendering.GridHelpers.PrintStrings(18) + StringTable.GetString(51442) + Format(CDbl(size) / CDbl(Rendering.GridHelpers.PixelsPerInchX) * 2.54, StringTable.GetString(51450)) + Rendering.GridHelpers.PrintStrings(19) + StringTable.GetString(51462)
 		End If
 		Me._tooltipText = toolTipStr
 
@@ -216,12 +215,12 @@ Partial Public Class Grid
 		Dim hdc As IntPtr = graph.GetHdc
 		Dim hfont As Integer = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
 		Dim oldfont As Integer = NativeMethods.SelectObject(hdc.ToInt32(), hfont)
-		Dim flg As Integer = 3104
-		Dim spp As NativeMethods.Rect
-		NativeMethods.SetRect(spp, 0, 0, 0, 0)
-		Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), _tooltipText, -1, spp, flg)
-		Dim w As Integer = spp.Right + 8
-		Dim h As Integer = spp.Bottom + 4
+		Dim drawFlags As Integer = 3104
+		Dim textRect As NativeMethods.Rect
+		NativeMethods.SetRect(textRect, 0, 0, 0, 0)
+		Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), _tooltipText, -1, textRect, drawFlags)
+		Dim w As Integer = textRect.Right + 8
+		Dim h As Integer = textRect.Bottom + 4
 		' The width is never below 120, so the box does not shrink to fit short values.
 		GetPaintSurface().Width = Math.Max(120, w)
 		GetPaintSurface().Height = h
@@ -246,12 +245,12 @@ Partial Public Class Grid
 	' measured it with, wrapped at the width they gave the box.
 	Private Sub PaintSurface_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles PaintSurface.Paint
 		Dim hdc As IntPtr = e.Graphics.GetHdc()
-		Dim spp As NativeMethods.Rect
+		Dim textRect As NativeMethods.Rect
 		Dim hfont As Integer = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
 		Dim oldfont As Integer = NativeMethods.SelectObject(hdc.ToInt32(), hfont)
 		NativeMethods.SetBkMode(hdc.ToInt32(), 1)                                                   'TRANSPARENT
-		NativeMethods.SetRect(spp, 3, 3, GetPaintSurface().Width - 3, GetPaintSurface().Height - 3)
-		Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), _tooltipText, -1, spp, 2064)           'DT_NOPREFIX Or DT_WORDBREAK
+		NativeMethods.SetRect(textRect, 3, 3, GetPaintSurface().Width - 3, GetPaintSurface().Height - 3)
+		Rendering.GridHelpers.DrawTextNative(hdc.ToInt32(), _tooltipText, -1, textRect, 2064)           'DT_NOPREFIX Or DT_WORDBREAK
 		NativeMethods.SelectObject(hdc.ToInt32(), oldfont)
 		NativeMethods.DeleteObject(hfont)
 		e.Graphics.ReleaseHdc(hdc)
@@ -305,19 +304,19 @@ Partial Public Class Grid
 		End If
 	End Sub
 
-	Private Sub SortRows(ByVal curCol As Integer, ByVal sortType As Short, ByVal rowFrom As Integer, ByVal rowTo As Integer, ByVal asc As Boolean)
+	Private Sub SortRows(ByVal col As Integer, ByVal sortType As Short, ByVal rowFrom As Integer, ByVal rowTo As Integer, ByVal asc As Boolean)
 		'*****************************************************************
 		'*	Purpose: Actually sorts a column  between rowFrom and rowTo
-		'*	Parameters: Column to be sorted (curCol), type of sort (sortType), first row (rowFrom) last row (rowTo), and sort order (asc)
+		'*	Parameters: Column to be sorted (col), type of sort (sortType), first row (rowFrom) last row (rowTo), and sort order (asc)
 		'*	Returns: 
 		'*	Notes: 
 		'*****************************************************************
 		Dim k As Integer
-		Dim sData As String
-		Dim d As SortedList()
-		Dim cellIdx As Integer
-		Dim tempAr As IntPtr(,)
-		Dim tempPRows As RowInfo()
+		Dim text As String
+		Dim lists As SortedList()
+		Dim sourceRow As Integer
+		Dim oldHandles As IntPtr(,)
+		Dim oldRowInfos As RowInfo()
 		Dim i As Integer
 		Dim oldKey, newKey As String
 		Dim targetRow As Integer
@@ -331,67 +330,67 @@ Partial Public Class Grid
 			If TypeOf _currencyManager.List Is IBindingList AndAlso CType(_currencyManager.List, IBindingList).SupportsSorting Then
 				' Direction 0 is ListSortDirection.Ascending and 1 is Descending. A bound list
 				' that does not support sorting is left unchanged.
-				CType(_currencyManager.List, IBindingList).ApplySort(_currencyManager.GetItemProperties()(_columnInfos(curCol).FieldIndex), CType(Rendering.GridHelpers.ChooseInt(asc, 0, 1), ListSortDirection))
+				CType(_currencyManager.List, IBindingList).ApplySort(_currencyManager.GetItemProperties()(_columnInfos(col).FieldIndex), CType(Rendering.GridHelpers.ChooseInt(asc, 0, 1), ListSortDirection))
 				Return
 			End If
 		Else
 			'sort using current sort column
-			sData = ""
+			text = ""
 
-			ReDim d(1)
+			ReDim lists(1)
 
 			' Copies are taken before any row is overwritten, so every target row reads from the
 			' original positions, not from rows already moved.
-			tempAr = CType(_cellHandles.Clone, IntPtr(,))
-			tempPRows = CType(_rowInfos.Clone, RowInfo())
+			oldHandles = CType(_cellHandles.Clone, IntPtr(,))
+			oldRowInfos = CType(_rowInfos.Clone, RowInfo())
 			'setup sort 
 			Select Case sortType
 				Case 0
-					d(0) = New SortedList(New VisualBasicComparer(0))
+					lists(0) = New SortedList(New VisualBasicComparer(0))
 				Case 1
-					d(0) = New SortedList(New VisualBasicComparer(1))
-					d(1) = New SortedList(New VisualBasicComparer(0))
+					lists(0) = New SortedList(New VisualBasicComparer(1))
+					lists(1) = New SortedList(New VisualBasicComparer(0))
 				Case 2
-					d(0) = New SortedList(New VisualBasicComparer(2))
-					d(1) = New SortedList(New VisualBasicComparer(0))
+					lists(0) = New SortedList(New VisualBasicComparer(2))
+					lists(1) = New SortedList(New VisualBasicComparer(0))
 			End Select
 
 			For i = rowFrom To rowTo
-				GetCellDisplayText(i, curCol, sData)
+				GetCellDisplayText(i, col, text)
 				Select Case sortType
 					Case 0
-						d(0).Add(sData, i)
+						lists(0).Add(text, i)
 					Case 1
-						If Not IsDate(sData) Then
-							d(1).Add(sData, i)
+						If Not IsDate(text) Then
+							lists(1).Add(text, i)
 						Else
-							d(0).Add(CDate(sData), i)
+							lists(0).Add(CDate(text), i)
 						End If
 					Case 2
-						If Not IsNumeric(sData) Then
-							d(1).Add(sData, i)
+						If Not IsNumeric(text) Then
+							lists(1).Add(text, i)
 						Else
 							' IsNumeric is tested on the raw text, but the key is parsed after
 							' thousands separators are stripped.
-							d(0).Add(CDbl(Replace(sData, Rendering.GridHelpers.ThousandsSeparator, "")), i)
+							lists(0).Add(CDbl(Replace(text, Rendering.GridHelpers.ThousandsSeparator, "")), i)
 						End If
 				End Select
 			Next i
 			'sort procedure will manage duplicates
 
 			For i = 0 To 1
-				If d(i) IsNot Nothing AndAlso d(i).Count > 1 Then    'skip null keys and keys with one single item 
+				If lists(i) IsNot Nothing AndAlso lists(i).Count > 1 Then    'skip null keys and keys with one single item 
 					Dim nDuplicates As Integer = 0
 					Dim j As Integer = 0
-					oldKey = CStr(d(i).GetKey(j))
-					For j = 1 To d(i).Count - 1       'look for identical key values 
-						newKey = CStr(d(i).GetKey(j))
+					oldKey = CStr(lists(i).GetKey(j))
+					For j = 1 To lists(i).Count - 1       'look for identical key values 
+						newKey = CStr(lists(i).GetKey(j))
 						If newKey <> oldKey Then
 							' Positions nDuplicates to j - 1 hold one run of equal keys. For
 							' example, keys a, a, b give the run 0 to 1.
 							If j > nDuplicates + 1 Then
 								'sort duplicates
-								ReverseSortedRange(d(i), nDuplicates, j - 1, asc)
+								ReverseSortedRange(lists(i), nDuplicates, j - 1, asc)
 							End If
 							nDuplicates = j
 							oldKey = newKey
@@ -399,68 +398,68 @@ Partial Public Class Grid
 					Next j
 					'sort last duplicate sequence
 					If j > nDuplicates + 1 Then
-						ReverseSortedRange(d(i), nDuplicates, j - 1, asc)
+						ReverseSortedRange(lists(i), nDuplicates, j - 1, asc)
 					End If
 				End If
 			Next i
 
-			' Ascending puts the rows whose text failed date or number conversion (d(1)) first,
+			' Ascending puts the rows whose text failed date or number conversion (lists(1)) first,
 			' then the converted ones; descending walks both lists backwards, so those rows end up
 			' last.
 			If asc Then
 				targetRow = rowFrom
-				If d(1) IsNot Nothing Then
-					For i = 0 To d(1).Count - 1
-						cellIdx = CInt(d(1).GetByIndex(i))
+				If lists(1) IsNot Nothing Then
+					For i = 0 To lists(1).Count - 1
+						sourceRow = CInt(lists(1).GetByIndex(i))
 						For k = 0 To _layout.MaxRow
 							' All columns 0 to LastColumn move together with the RowInfo, so a
 							' row's cells, height, visibility and selection stay with it.
-							_cellHandles(k, targetRow) = tempAr(k, cellIdx)
+							_cellHandles(k, targetRow) = oldHandles(k, sourceRow)
 						Next k
-						_rowInfos(targetRow) = tempPRows(cellIdx)
+						_rowInfos(targetRow) = oldRowInfos(sourceRow)
 						targetRow += 1
 					Next
-					d(1).Clear()
+					lists(1).Clear()
 				End If
-				If d(0) IsNot Nothing Then
-					For i = 0 To d(0).Count - 1
-						cellIdx = CInt(d(0).GetByIndex(i))
+				If lists(0) IsNot Nothing Then
+					For i = 0 To lists(0).Count - 1
+						sourceRow = CInt(lists(0).GetByIndex(i))
 						For k = 0 To _layout.MaxRow
-							_cellHandles(k, targetRow) = tempAr(k, cellIdx)
+							_cellHandles(k, targetRow) = oldHandles(k, sourceRow)
 						Next k
-						_rowInfos(targetRow) = tempPRows(cellIdx)
+						_rowInfos(targetRow) = oldRowInfos(sourceRow)
 						targetRow += 1
 					Next
-					d(0).Clear()
+					lists(0).Clear()
 				End If
 			Else    'descending
 				targetRow = rowFrom
-				If d(0) IsNot Nothing Then
-					For i = d(0).Count - 1 To 0 Step -1
-						cellIdx = CInt(d(0).GetByIndex(i))
+				If lists(0) IsNot Nothing Then
+					For i = lists(0).Count - 1 To 0 Step -1
+						sourceRow = CInt(lists(0).GetByIndex(i))
 						For k = 0 To _layout.MaxRow
-							_cellHandles(k, targetRow) = tempAr(k, cellIdx)
+							_cellHandles(k, targetRow) = oldHandles(k, sourceRow)
 						Next k
-						_rowInfos(targetRow) = tempPRows(cellIdx)
+						_rowInfos(targetRow) = oldRowInfos(sourceRow)
 						targetRow += 1
 					Next
-					d(0).Clear()
+					lists(0).Clear()
 				End If
-				If d(1) IsNot Nothing Then
-					For i = d(1).Count - 1 To 0 Step -1
-						cellIdx = CInt(d(1).GetByIndex(i))
+				If lists(1) IsNot Nothing Then
+					For i = lists(1).Count - 1 To 0 Step -1
+						sourceRow = CInt(lists(1).GetByIndex(i))
 						For k = 0 To _layout.MaxRow
-							_cellHandles(k, targetRow) = tempAr(k, cellIdx)
+							_cellHandles(k, targetRow) = oldHandles(k, sourceRow)
 						Next k
-						_rowInfos(targetRow) = tempPRows(cellIdx)
+						_rowInfos(targetRow) = oldRowInfos(sourceRow)
 						targetRow += 1
 					Next
-					d(1).Clear()
+					lists(1).Clear()
 				End If
 			End If
 
-			tempAr = Nothing
-			tempPRows = Nothing
+			oldHandles = Nothing
+			oldRowInfos = Nothing
 		End If
 
 	End Sub
@@ -472,32 +471,32 @@ Partial Public Class Grid
 		'*	Returns: 
 		'*	Notes: 
 		'*****************************************************************
-		Dim lC As Boolean
+		Dim outOfOrder As Boolean
 		Dim i As Integer
 		Dim j As Integer
-		Dim rTemp As CellRange
-		Dim vUBc As Integer = UBound(_mergedRanges, 1)
+		Dim swap As CellRange
+		Dim last As Integer = UBound(_mergedRanges, 1)
 		' UBound 0 means a single range, so there is nothing to order.
-		If vUBc = 0 Then
+		If last = 0 Then
 			Exit Sub
 		End If
 		' This pre-check skips the quadratic pass when the list is already ordered by MinCol, then
 		' MinRow.
-		For i = 0 To vUBc - 1
+		For i = 0 To last - 1
 			If _mergedRanges(i).MinCol > _mergedRanges(i + 1).MinCol OrElse (_mergedRanges(i).MinCol = _mergedRanges(i + 1).MinCol AndAlso _
 				_mergedRanges(i).MinRow > _mergedRanges(i + 1).MinRow) Then
-				lC = True
+				outOfOrder = True
 				Exit For
 			End If
 		Next
-		If lC Then
-			For i = 0 To vUBc - 1
-				For j = i + 1 To vUBc
+		If outOfOrder Then
+			For i = 0 To last - 1
+				For j = i + 1 To last
 					If _mergedRanges(j).MinCol < _mergedRanges(i).MinCol OrElse (_mergedRanges(j).MinCol = _mergedRanges(i).MinCol AndAlso _
 						_mergedRanges(j).MinRow < _mergedRanges(i).MinRow) Then
-						rTemp = _mergedRanges(i)
+						swap = _mergedRanges(i)
 						_mergedRanges(i) = _mergedRanges(j)
-						_mergedRanges(j) = rTemp
+						_mergedRanges(j) = swap
 					End If
 				Next j
 			Next i

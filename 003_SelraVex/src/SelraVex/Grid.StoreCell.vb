@@ -18,7 +18,7 @@ Partial Public Class Grid
 
   ' Reads a font from the file
   '
-  Private Function ReadFont(ByVal VBXFile As Integer) As Font
+  Private Function ReadFont(ByVal fileNumber As Integer) As Font
     Dim Bold, Italic, Strikeout, Underline As Boolean
     Dim Style As FontStyle
     Dim FontNameLen As Short
@@ -27,16 +27,16 @@ Partial Public Class Grid
 
     ' The field order must match WriteFont: size, four style flags, a Short name length, then the
     ' name characters.
-    FileGet(VBXFile, FontSize)
-    FileGet(VBXFile, Bold)
-    FileGet(VBXFile, Italic)
-    FileGet(VBXFile, Underline)
-    FileGet(VBXFile, Strikeout)
-    FileGet(VBXFile, FontNameLen)
+    FileGet(fileNumber, FontSize)
+    FileGet(fileNumber, Bold)
+    FileGet(fileNumber, Italic)
+    FileGet(fileNumber, Underline)
+    FileGet(fileNumber, Strikeout)
+    FileGet(fileNumber, FontNameLen)
     ' The buffer length decides how many characters FileGet reads, so it is sized from the stored
     ' length first.
     FontName = Space(FontNameLen)
-    FileGet(VBXFile, FontName, , False)
+    FileGet(fileNumber, FontName, , False)
 
     Style = FontStyle.Regular
     If Bold Then Style = Style Or FontStyle.Bold
@@ -50,59 +50,59 @@ Partial Public Class Grid
 
   'String written using 2 bytes for length info
   '
-  Private Function ReadString(ByVal VBXFile As Integer) As String
+  Private Function ReadString(ByVal fileNumber As Integer) As String
     Dim Len As Short
 
-    FileGet(VBXFile, Len)
+    FileGet(fileNumber, Len)
     Dim Buf As String = Space(Len)
     ' A zero length reads nothing further and returns an empty string, so a Nothing written by
     ' WriteString comes back as "".
-    If Len > 0 Then FileGet(VBXFile, Buf, , False)
+    If Len > 0 Then FileGet(fileNumber, Buf, , False)
     Return Buf
 
   End Function
 
   ' Write a color in the file
   '
-  Private Sub WriteColor(ByVal VBXFile As Integer, ByVal C As Color)
+  Private Sub WriteColor(ByVal fileNumber As Integer, ByVal value As Color)
 
-    Dim Gamma As ColorRecord
-    Dim sTypeGamma As Integer
+    Dim record As ColorRecord
+    Dim colorKind As Integer
 
     ' IsKnownColor tells the reader whether ColorValue holds a KnownColor value or a packed ARGB value.
-    If C.IsKnownColor OrElse C.IsNamedColor OrElse C.IsSystemColor Then sTypeGamma = 1 Else sTypeGamma = 0
-    Gamma.IsKnownColor = (sTypeGamma <> 0)
-    If Gamma.IsKnownColor Then
-      Gamma.ColorValue = CInt(C.ToKnownColor)
+    If value.IsKnownColor OrElse value.IsNamedColor OrElse value.IsSystemColor Then colorKind = 1 Else colorKind = 0
+    record.IsKnownColor = (colorKind <> 0)
+    If record.IsKnownColor Then
+      record.ColorValue = CInt(value.ToKnownColor)
     Else
-      Gamma.ColorValue = C.ToArgb
+      record.ColorValue = value.ToArgb
     End If
-    FilePut(VBXFile, Gamma)
+    FilePut(fileNumber, record)
 
   End Sub
 
   ' Writes a font in the file
   '
-  Private Sub WriteFont(ByVal VBXFile As Integer, ByVal FontPref As Font)
-    FilePut(VBXFile, FontPref.Size)
-    FilePut(VBXFile, FontPref.Bold)
-    FilePut(VBXFile, FontPref.Italic)
-    FilePut(VBXFile, FontPref.Underline)
-    FilePut(VBXFile, FontPref.Strikeout)
-    FilePut(VBXFile, CShort(NativeMethods.lstrlenA(FontPref.Name)))
-    FilePut(VBXFile, FontPref.Name, , False)
+  Private Sub WriteFont(ByVal fileNumber As Integer, ByVal font As Font)
+    FilePut(fileNumber, font.Size)
+    FilePut(fileNumber, font.Bold)
+    FilePut(fileNumber, font.Italic)
+    FilePut(fileNumber, font.Underline)
+    FilePut(fileNumber, font.Strikeout)
+    FilePut(fileNumber, CShort(NativeMethods.lstrlenA(font.Name)))
+    FilePut(fileNumber, font.Name, , False)
   End Sub
 
   ' String written using 2 bytes for length info
   '
-  Private Sub WriteString(ByVal VBXFile As Integer, ByVal VBXString As String)
+  Private Sub WriteString(ByVal fileNumber As Integer, ByVal text As String)
 
-    If (VBXString Is Nothing) Then
-      FilePut(VBXFile, CShort(0))
+    If (text Is Nothing) Then
+      FilePut(fileNumber, CShort(0))
     Else
       ' The length prefix is written as a Short to match the Short that ReadString reads first.
-      FilePut(VBXFile, CShort(NativeMethods.lstrlenA(VBXString)))
-      FilePut(VBXFile, VBXString, , False)
+      FilePut(fileNumber, CShort(NativeMethods.lstrlenA(text)))
+      FilePut(fileNumber, text, , False)
     End If
 
   End Sub
@@ -113,15 +113,15 @@ Partial Public Class Grid
 
   ' Writes the data of a single cell into its memory block.
   '
-  Private Sub StoreCell(ByRef pGrid As CellInfo, Optional ByVal raiseTextEvent As Boolean = True)
+  Private Sub StoreCell(ByRef cell As CellInfo, Optional ByVal raiseTextEvent As Boolean = True)
 
     Dim blank As Boolean
     Dim TagBytes() As Byte
     Dim Cancel As Boolean
     Dim CommentBytes(), TextBytes() As Byte
-    Dim TempCell As IntPtr
+    Dim target As IntPtr
     Dim TextEncoder As System.Text.UnicodeEncoding
-    Dim l(4) As Short
+    Dim header(4) As Short
 
     TextBytes = New Byte() {}
     CommentBytes = New Byte() {}
@@ -129,33 +129,33 @@ Partial Public Class Grid
     TextEncoder = New System.Text.UnicodeEncoding
     Cancel = False
 
-    If (pGrid.Row < 0) Then Exit Sub
-    If (pGrid.Column < 0) Then Exit Sub
-    If (pGrid.Row > _layout.MaxColumn) Then Exit Sub
-    If (pGrid.Column > _layout.MaxRow) Then Exit Sub
-    If (_cellHandles(pGrid.Column, pGrid.Row).ToInt64() < 0) Then Exit Sub
+    If (cell.Row < 0) Then Exit Sub
+    If (cell.Column < 0) Then Exit Sub
+    If (cell.Row > _layout.MaxColumn) Then Exit Sub
+    If (cell.Column > _layout.MaxRow) Then Exit Sub
+    If (_cellHandles(cell.Column, cell.Row).ToInt64() < 0) Then Exit Sub
 
     ' Text is kept in the block only when there is no data source, the row lies before MinColumn
-    ' or the column is 0. Other bound cells send their text to the data source, and l(2) stays 0.
-    If HasNoDataSource OrElse (pGrid.Row < _layout.MinColumn) OrElse pGrid.Column = 0 Then
+    ' or the column is 0. Other bound cells send their text to the data source, and header(2) stays 0.
+    If HasNoDataSource OrElse (cell.Row < _layout.MinColumn) OrElse cell.Column = 0 Then
       If raiseTextEvent Then
-        Dim e As New SetCellTextEventArgs(pGrid.Row, pGrid.Column, pGrid.Formula, False)
+        Dim e As New SetCellTextEventArgs(cell.Row, cell.Column, cell.Formula, False)
         RaiseEvent SetCellText(Me, e)
         Cancel = e.Cancel
       End If
 
-      If pGrid.Formula Is Nothing Then
-        l(2) = 0
+      If cell.Formula Is Nothing Then
+        header(2) = 0
       ElseIf Cancel Then
-        l(2) = 0
+        header(2) = 0
       Else
-        TextBytes = TextEncoder.GetBytes(pGrid.Formula)
+        TextBytes = TextEncoder.GetBytes(cell.Formula)
         ' Capping at index 32765 keeps 32766 bytes. That count is even, fits the Short length and
         ' never cuts a UTF-16 code unit in half.
         If UBound(TextBytes) > 32765 Then
           ReDim Preserve TextBytes(32765)
         End If
-        l(2) = CShort(1 + UBound(TextBytes))
+        header(2) = CShort(1 + UBound(TextBytes))
       End If
     ElseIf CanEdit Then
 
@@ -163,56 +163,56 @@ Partial Public Class Grid
       Try
         ' The list index is Row minus MinColumn. Any exception here is swallowed, so a failed
         ' write leaves the source unchanged without notice.
-        Dim typ As Type = _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).PropertyType
+        Dim typ As Type = _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).PropertyType
         If typ Is GetType(Boolean) Then
           ' Only exactly "TRUE" or "1" counts as True. Any other text, including "true", writes
           ' False.
-          If pGrid.Formula = "TRUE" OrElse LCase(pGrid.Formula) = "1" Then
-            _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), True)
+          If cell.Formula = "TRUE" OrElse LCase(cell.Formula) = "1" Then
+            _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), True)
           Else
-            _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), False)
+            _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), False)
           End If
         Else
 
           ' Empty text becomes DBNull when flag &H10 is set or the field is not a String.
           ' Otherwise an empty String field receives "".
-          If (Len(pGrid.Formula) = 0) Then
-            If ((pGrid.Flags And &H10) <> 0) Then blank = True
+          If (Len(cell.Formula) = 0) Then
+            If ((cell.Flags And &H10) <> 0) Then blank = True
             If Not (typ Is GetType(String)) Then blank = True
           End If
 
           If blank Then
-            _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), DBNull.Value)
+            _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), DBNull.Value)
           Else
 
             ' A value that does not parse as the field type is dropped, and the source keeps its
             ' old value.
             If typ Is GetType(Int16) Then
               Dim i As Int16
-              If Int16.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Int16.TryParse(cell.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(Integer) Then
               Dim i As Integer
-              If Integer.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Integer.TryParse(cell.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(Int64) Then
               Dim i As Int64
-              If Int64.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Int64.TryParse(cell.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(Single) Then
               Dim i As Single
-              If Single.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Single.TryParse(cell.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(Double) Then
               Dim i As Double
-              If Double.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Double.TryParse(cell.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(Decimal) Then
               Dim i As Decimal
-              If Decimal.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Decimal.TryParse(cell.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(Byte) Then
               Dim i As Byte
-              If Byte.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If Byte.TryParse(cell.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), i)
             ElseIf typ Is GetType(System.DateTime) Then
               Dim i As System.DateTime
-              If System.DateTime.TryParse(pGrid.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), i)
+              If System.DateTime.TryParse(cell.Formula, i) Then _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), i)
             Else
-              _currencyManager.GetItemProperties()(_columnInfos(pGrid.Column).FieldIndex).SetValue(_currencyManager.List(CInt(pGrid.Row - _layout.MinColumn)), pGrid.Formula)
+              _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), cell.Formula)
             End If
           End If
 
@@ -223,91 +223,91 @@ Partial Public Class Grid
 
     End If
 
-    l(0) = pGrid.StyleIndex
-    l(1) = pGrid.FontIndex
+    header(0) = cell.StyleIndex
+    header(1) = cell.FontIndex
 
-    If pGrid.Comment Is Nothing Then
-      l(3) = 0
+    If cell.Comment Is Nothing Then
+      header(3) = 0
     Else
-      CommentBytes = TextEncoder.GetBytes(pGrid.Comment)
+      CommentBytes = TextEncoder.GetBytes(cell.Comment)
       If UBound(CommentBytes) > 32765 Then
         ReDim Preserve CommentBytes(32765)
       End If
-      l(3) = CShort(1 + UBound(CommentBytes))
+      header(3) = CShort(1 + UBound(CommentBytes))
     End If
 
-    If pGrid.Tag Is Nothing Then
-      l(4) = 0
+    If cell.Tag Is Nothing Then
+      header(4) = 0
     Else
-      TagBytes = TextEncoder.GetBytes(pGrid.Tag)
+      TagBytes = TextEncoder.GetBytes(cell.Tag)
       If UBound(TagBytes) > 32765 Then
         ReDim Preserve TagBytes(32765)
       End If
-      l(4) = CShort(1 + UBound(TagBytes))
+      header(4) = CShort(1 + UBound(TagBytes))
     End If
 
     ' A cell with no style, font, text, comment, tag, barcode type or chart, with flag &H80 clear and
     ' low nibble 6, needs no block. The block is freed and the method returns before DisplayText or
     ' HasValue are set.
-    If (l(0) = 0 AndAlso l(1) = 0 AndAlso l(2) = 0 AndAlso l(3) = 0 AndAlso l(4) = 0 AndAlso pGrid.BarcodeType = 0 AndAlso (pGrid.Flags And &HA0) = 0 AndAlso (pGrid.Flags And &HF) = 6) Then
-      If _cellHandles(pGrid.Column, pGrid.Row).ToInt64() > 0 Then
-        _cellHandles(pGrid.Column, pGrid.Row) = MessageTable.FreeBlock(_cellHandle, _cellHandles(pGrid.Column, pGrid.Row))
+    If (header(0) = 0 AndAlso header(1) = 0 AndAlso header(2) = 0 AndAlso header(3) = 0 AndAlso header(4) = 0 AndAlso cell.BarcodeType = 0 AndAlso (cell.Flags And &HA0) = 0 AndAlso (cell.Flags And &HF) = 6) Then
+      If _cellHandles(cell.Column, cell.Row).ToInt64() > 0 Then
+        _cellHandles(cell.Column, cell.Row) = MessageTable.FreeBlock(_cellHandle, _cellHandles(cell.Column, cell.Row))
         Exit Sub
       End If
     Else
 
-      If _cellHandles(pGrid.Column, pGrid.Row).ToInt64() > 0 Then MessageTable.FreeBlock(_cellHandle, _cellHandles(pGrid.Column, pGrid.Row))
+      If _cellHandles(cell.Column, cell.Row).ToInt64() > 0 Then MessageTable.FreeBlock(_cellHandle, _cellHandles(cell.Column, cell.Row))
 
       ' The block size is the 12-byte header plus the three byte counts. For example, formula "AB"
       ' with no comment or tag needs 12 + 4 = 16 bytes.
-      _cellHandles(pGrid.Column, pGrid.Row) = MessageTable.AllocBlock(_cellHandle, 12 + l(2) + l(3) + l(4))
+      _cellHandles(cell.Column, cell.Row) = MessageTable.AllocBlock(_cellHandle, 12 + header(2) + header(3) + header(4))
 
       ' If allocation fails nothing is copied, yet DisplayText and Stored are still updated below.
-      If _cellHandles(pGrid.Column, pGrid.Row).ToInt64() > 0 Then
+      If _cellHandles(cell.Column, cell.Row).ToInt64() > 0 Then
 
-        TempCell = _cellHandles(pGrid.Column, pGrid.Row)
-        ' The five Shorts (style, font, text, comment, tag) fill the first 10 bytes,
-        ' which equals GripHeight. BarcodeType and Flags follow as one byte each, so the fixed
+        target = _cellHandles(cell.Column, cell.Row)
+        ' The five Shorts (style, font, text, comment, tag) fill the first 10 bytes.
+        ' BarcodeType and Flags follow as one byte each, so the fixed
         ' header is 12 bytes.
-        RtlMoveMemory(TempCell, l, GripHeight)
-        TempCell = OffsetPointer(TempCell, GripHeight)
-        RtlMoveMemory(TempCell, pGrid.BarcodeType, 1)
-        TempCell = OffsetPointer(TempCell, 1)
-        RtlMoveMemory(TempCell, pGrid.Flags, 1)
-        TempCell = OffsetPointer(TempCell, 1)
+        RtlMoveMemory(target, header, 10)
+        target = OffsetPointer(target, 10)
+        RtlMoveMemory(target, cell.BarcodeType, 1)
+        target = OffsetPointer(target, 1)
+        RtlMoveMemory(target, cell.Flags, 1)
+        target = OffsetPointer(target, 1)
 
-        If l(2) > 0 Then
-          RtlMoveMemory(TempCell, TextBytes, l(2))
-          TempCell = OffsetPointer(TempCell, l(2))
+        If header(2) > 0 Then
+          RtlMoveMemory(target, TextBytes, header(2))
+          target = OffsetPointer(target, header(2))
         End If
 
-        If l(3) > 0 Then
-          RtlMoveMemory(TempCell, CommentBytes, l(3))
-          TempCell = OffsetPointer(TempCell, l(3))
+        If header(3) > 0 Then
+          RtlMoveMemory(target, CommentBytes, header(3))
+          target = OffsetPointer(target, header(3))
         End If
 
-        If l(4) > 0 Then RtlMoveMemory(TempCell, TagBytes, l(4))
+        If header(4) > 0 Then RtlMoveMemory(target, TagBytes, header(4))
 
       End If
 
-      pGrid.DisplayText = FormatCellText(pGrid.Row, pGrid.Column, pGrid.Flags, pGrid.Formula)
+      cell.DisplayText = FormatCellText(cell.Row, cell.Column, cell.Flags, cell.Formula)
 
-      If pGrid.Row = _currentCell.Row AndAlso pGrid.Column = _currentCell.Column Then
+      If cell.Row = _currentCell.Row AndAlso cell.Column = _currentCell.Column Then
 
         'Make sure the current cell buffer has all the data.
         '
-        _currentCell.Comment = pGrid.Comment
-        _currentCell.Formula = pGrid.Formula
-        _currentCell.DisplayText = pGrid.DisplayText
-        _currentCell.Tag = pGrid.Tag
-        _currentCell.Flags = pGrid.Flags
-        _currentCell.BarcodeType = pGrid.BarcodeType
-        _currentCell.FontIndex = pGrid.FontIndex
-        _currentCell.StyleIndex = pGrid.StyleIndex
+        _currentCell.Comment = cell.Comment
+        _currentCell.Formula = cell.Formula
+        _currentCell.DisplayText = cell.DisplayText
+        _currentCell.Tag = cell.Tag
+        _currentCell.Flags = cell.Flags
+        _currentCell.BarcodeType = cell.BarcodeType
+        _currentCell.FontIndex = cell.FontIndex
+        _currentCell.StyleIndex = cell.StyleIndex
 
       End If
 
-      pGrid.HasValue = True
+      cell.HasValue = True
 
     End If
 
@@ -315,70 +315,70 @@ Partial Public Class Grid
 
   ' Changes the stored style and font indexes of a single cell.
   '
-  Private Sub SetCellDimensions(ByVal nRow As Integer, ByVal nCol As Integer, ByVal cx As Short, ByVal cy As Short)
+  Private Sub SetCellStyleAndFont(ByVal row As Integer, ByVal col As Integer, ByVal styleIndex As Short, ByVal fontIndex As Short)
 
-    Dim TempCell As IntPtr
+    Dim target As IntPtr
 
-    If (nRow < 0) Then Exit Sub
-    If (nCol < 0) Then Exit Sub
-    If (nRow > _layout.MaxColumn) Then Exit Sub
-    If (nCol > _layout.MaxRow) Then Exit Sub
-    If (_cellHandles(nCol, nRow).ToInt64() < 0) Then Exit Sub
+    If (row < 0) Then Exit Sub
+    If (col < 0) Then Exit Sub
+    If (row > _layout.MaxColumn) Then Exit Sub
+    If (col > _layout.MaxRow) Then Exit Sub
+    If (_cellHandles(col, row).ToInt64() < 0) Then Exit Sub
 
-    If _cellHandles(nCol, nRow) = IntPtr.Zero Then
+    If _cellHandles(col, row) = IntPtr.Zero Then
 
-      If (cx > 0) OrElse (cy > 0) Then
+      If (styleIndex > 0) OrElse (fontIndex > 0) Then
 
-        _cellHandles(nCol, nRow) = MessageTable.AllocBlock(_cellHandle, 12)
+        _cellHandles(col, row) = MessageTable.AllocBlock(_cellHandle, 12)
 
-        TempCell = _cellHandles(nCol, nRow)
-        If TempCell.ToInt64() > 0 Then
+        target = _cellHandles(col, row)
+        If target.ToInt64() > 0 Then
 
-          Dim l(5) As Short
+          Dim header(5) As Short
 
-          l(0) = cx
-          l(1) = cy
+          header(0) = styleIndex
+          header(1) = fontIndex
           ' 1536 is &H0600. Read little-endian as the last two header bytes, it gives BarcodeType 0
           ' and Flags 6, the same default state that StoreCell treats as empty.
-          l(5) = 1536S
+          header(5) = 1536S
 
-          If nRow = _currentCell.Row AndAlso nCol = _currentCell.Column Then _currentCell.Flags = 6
+          If row = _currentCell.Row AndAlso col = _currentCell.Column Then _currentCell.Flags = 6
 
-          RtlMoveMemory(TempCell, l, 12)
+          RtlMoveMemory(target, header, 12)
 
         End If
 
       End If
 
-    ElseIf cx = 0 AndAlso cy = 0 Then
+    ElseIf styleIndex = 0 AndAlso fontIndex = 0 Then
 
       ' Clearing both goes through StoreCell so that an otherwise empty block is freed.
       ' raiseTextEvent is False, so no SetCellText event fires.
-      Dim CellData As New CellInfo
-      LoadCellData(nRow, nCol, CellData, False, True)
-      CellData.StyleIndex = 0S
-      CellData.FontIndex = 0S
+      Dim cell As New CellInfo
+      LoadCellData(row, col, cell, False, True)
+      cell.StyleIndex = 0S
+      cell.FontIndex = 0S
 
-      StoreCell(CellData, False)
+      StoreCell(cell, False)
 
     Else
 
-      TempCell = _cellHandles(nCol, nRow)
+      target = _cellHandles(col, row)
 
       ' An existing block is updated in place, because style and font are the first two Shorts
       ' of the header.
-      RtlMoveMemory(TempCell, cx, 2)
-      TempCell = OffsetPointer(TempCell, 2)
-      RtlMoveMemory(TempCell, cy, 2)
+      RtlMoveMemory(target, styleIndex, 2)
+      target = OffsetPointer(target, 2)
+      RtlMoveMemory(target, fontIndex, 2)
 
     End If
 
     ' This runs even when no block was allocated, so the current cell is marked stored with the
     ' new indexes.
-    If nRow = _currentCell.Row AndAlso nCol = _currentCell.Column Then
+    If row = _currentCell.Row AndAlso col = _currentCell.Column Then
 
-      _currentCell.StyleIndex = cx
-      _currentCell.FontIndex = cy
+      _currentCell.StyleIndex = styleIndex
+      _currentCell.FontIndex = fontIndex
       _currentCell.HasValue = True
 
     End If
@@ -387,62 +387,61 @@ Partial Public Class Grid
 
   'Writes the text of a single cell and refreshes the cell and its editor.
   '
-  Private Sub SetCellText2(ByVal nCol As Integer, ByVal nRow As Integer, ByVal cString As String)
+  Private Sub ChangeCellText(ByVal row As Integer, ByVal col As Integer, ByVal text As String)
 
-    Dim pGrid As New CellInfo
+    Dim cell As New CellInfo
 
-    ' Here nCol carries the row and nRow the column. _cellHandles is indexed (column, row), and
-    ' _currentCell.Row is compared with nCol.
-    If _cellHandles(nRow, nCol).ToInt64() < 0 Then Exit Sub
+    ' _cellHandles is indexed (column, row).
+    If _cellHandles(col, row).ToInt64() < 0 Then Exit Sub
 
-    LoadCellData(nCol, nRow, pGrid, False, True)
+    LoadCellData(row, col, cell, False, True)
 
     ' Flags &H20 or &H40 block the change entirely, and no events are raised.
-    If (pGrid.Flags And &H20) <> 0 Then Exit Sub
-    If (pGrid.Flags And &H40) <> 0 Then Exit Sub
+    If (cell.Flags And &H20) <> 0 Then Exit Sub
+    If (cell.Flags And &H40) <> 0 Then Exit Sub
 
     ' Unchanged text returns early, so CellChanging and CellChange fire only for real edits.
-    If pGrid.Formula = cString Then Exit Sub
-    pGrid.Formula = cString
-    StoreCell(pGrid, True)
+    If cell.Formula = text Then Exit Sub
+    cell.Formula = text
+    StoreCell(cell, True)
 
-    If nCol < _layout.MinColumn OrElse nRow < _layout.MinRow Then
+    If row < _layout.MinColumn OrElse col < _layout.MinRow Then
       Redraw()
     Else
       ' Bound cells are reloaded so the painted value is the one the data source accepted.
-      If Not HasNoDataSource Then LoadCellData(pGrid.Row, pGrid.Column, pGrid, False, True)
-      RefreshCell(pGrid)
+      If Not HasNoDataSource Then LoadCellData(cell.Row, cell.Column, cell, False, True)
+      RefreshCell(cell)
     End If
 
-    If _currentCell.Row = nCol AndAlso _currentCell.Column = nRow Then
+    If _currentCell.Row = row AndAlso _currentCell.Column = col Then
 
-      LoadCellData(nCol, nRow, _currentCell, False, True)
+      LoadCellData(row, col, _currentCell, False, True)
 
-      Dim f As Byte = CByte(_currentCell.Flags And &HF)
+      Dim kind As Byte = CByte(_currentCell.Flags And &HF)
       ' Low nibble 6 means the cell takes its editor kind from the column's Kind2.
-      If f = 6 Then f = _columnInfos(_currentCell.Column).Kind2
+      If kind = 6 Then kind = _columnInfos(_currentCell.Column).Kind2
 
-      Select Case f
+      Select Case kind
 
         Case 0, 5, 6, 9, 10
-          GetTextEditor().Text = cString : GetTextEditor().SetSelectionStart(Len(cString))
+          GetTextEditor().Text = text : GetTextEditor().SetSelectionStart(Len(text))
 
         Case 1
           If (_currentCell.Flags And &HF) = 6 Then
-            Dim Combo As ComboEditor = FindColumnHeader(nRow)
-            If Combo IsNot Nothing Then Combo.Text = cString : Combo.SetSelectionStart(Len(cString))
+            Dim combo As ComboEditor = FindColumnHeader(col)
+            If combo IsNot Nothing Then combo.Text = text : combo.SetSelectionStart(Len(text))
           Else
-            GetColumnModel().Text = cString : GetColumnModel().SetSelectionStart(Len(cString))
+            GetColumnModel().Text = text : GetColumnModel().SetSelectionStart(Len(text))
           End If
 
         Case 3, 7, 8
           ' The caret goes to the end of the editor's own text, which can differ in length from
-          ' cString.
-          GetCalendarEditor().Text = cString : GetCalendarEditor().SetEditorSelectionStart(Len(GetCalendarEditor().GetEditorText()))
+          ' the text given.
+          GetCalendarEditor().Text = text : GetCalendarEditor().SetEditorSelectionStart(Len(GetCalendarEditor().GetEditorText()))
 
         Case 4
-          GetRowModel().Text = cString
-          GetRowModel().SetSelectionStart(Len(cString))
+          GetRowModel().Text = text
+          GetRowModel().SetSelectionStart(Len(text))
 
       End Select
 
@@ -450,8 +449,8 @@ Partial Public Class Grid
 
     End If
 
-    RaiseEvent CellChanging(Me, New CellChangingEventArgs(nCol, nRow))
-    RaiseEvent CellChange(Me, New CellChangeEventArgs(nCol, nRow))
+    RaiseEvent CellChanging(Me, New CellChangingEventArgs(row, col))
+    RaiseEvent CellChange(Me, New CellChangeEventArgs(row, col))
 
   End Sub
 

@@ -368,20 +368,20 @@ Partial Public Class Grid
 	Private Function HasFormulaAt(ByVal x As Integer, ByVal y As Integer) As Boolean
 		Dim kind As Byte
 		Dim mergeIndex As Integer
-		Dim col As Integer
 		Dim row As Integer
+		Dim col As Integer
 		Dim cell As New CellInfo
 
 		' x and y are pixels. Points off the grid or outside the layout's row/column bounds return
 		' False.
 		If x < 0 OrElse x > TotalWidth OrElse y < 0 OrElse y > TotalHeight Then Return False
-		PointToCell(x, y, col, row)
-		If col < _layout.MinColumn OrElse col > _layout.MaxColumn OrElse row < _layout.MinRow OrElse row > _layout.MaxRow Then Exit Function
+		PointToCell(x, y, row, col)
+		If row < _layout.MinColumn OrElse row > _layout.MaxColumn OrElse col < _layout.MinRow OrElse col > _layout.MaxRow Then Exit Function
 
 		' A negative handle marks a cell covered by a merge, so the data is read from the merge's
 		' top-left cell.
-		If _cellHandles(row, col).ToInt64() < 0 Then
-			mergeIndex = FindMergeIndex(col, row)
+		If _cellHandles(col, row).ToInt64() < 0 Then
+			mergeIndex = FindMergeIndex(row, col)
 			If mergeIndex >= 0 Then
 				LoadCellData(_mergedRanges(mergeIndex).MinCol, _mergedRanges(mergeIndex).MinRow, cell, True, True)
 
@@ -401,8 +401,8 @@ Partial Public Class Grid
 				End If
 
 			End If
-		ElseIf _cellHandles(row, col).ToInt64() > 0 OrElse (_cellHandles(row, col).ToInt64() = 0 AndAlso Not HasNoDataSource) Then
-			LoadCellData(col, row, cell, True, True)
+		ElseIf _cellHandles(col, row).ToInt64() > 0 OrElse (_cellHandles(col, row).ToInt64() = 0 AndAlso Not HasNoDataSource) Then
+			LoadCellData(row, col, cell, True, True)
 
 			kind = CByte(cell.Flags And 15)
 			If kind = 6 Then
@@ -410,7 +410,7 @@ Partial Public Class Grid
 			End If
 
 			If kind = 5 Then
-				LoadCellData(col, row, cell, False, True)
+				LoadCellData(row, col, cell, False, True)
 				If Len(Trim(cell.Formula)) > 0 Then
 					Return True
 				End If
@@ -476,41 +476,41 @@ Partial Public Class Grid
 
 	End Function
 
-	Private Function FindMergeIndex(ByVal col As Integer, ByVal row As Integer) As Integer
+	Private Function FindMergeIndex(ByVal row As Integer, ByVal col As Integer) As Integer
 		Dim index As Integer
-		Dim startRow As Integer
 		Dim startCol As Integer
+		Dim startRow As Integer
 
-		' Walks left to the first -3 or positive handle, and up to the first -2 or positive
+		' Walks up to the first -3 or positive handle, and left to the first -2 or positive
 		' handle, to find the merge's top-left cell. The walks stop at 1, so if nothing is found
 		' the start stays 0.
-		For index = col To 1 Step -1
-			If _cellHandles(row, index) = New IntPtr(-3) OrElse _cellHandles(row, index).ToInt64() > 0 Then
-				startCol = index
-				Exit For
-			End If
-		Next index
-
 		For index = row To 1 Step -1
-			If _cellHandles(index, col) = New IntPtr(-2) OrElse _cellHandles(index, col).ToInt64() > 0 Then
+			If _cellHandles(col, index) = New IntPtr(-3) OrElse _cellHandles(col, index).ToInt64() > 0 Then
 				startRow = index
 				Exit For
 			End If
 		Next index
 
-		FindMergeIndex = BinarySearchMerge(startCol, startRow)
+		For index = col To 1 Step -1
+			If _cellHandles(index, row) = New IntPtr(-2) OrElse _cellHandles(index, row).ToInt64() > 0 Then
+				startCol = index
+				Exit For
+			End If
+		Next index
+
+		FindMergeIndex = BinarySearchMerge(startRow, startCol)
 	End Function
 
 	''' <summary>
 	''' Requires at least one entry, sorted by MinCol and then MinRow. Returns the index, or -1 when
-	''' no merge starts at (col, row).
+	''' no merge starts at (row, col).
 	''' </summary>
-	Private Function BinarySearchMerge(ByVal col As Integer, ByVal row As Integer) As Integer
+	Private Function BinarySearchMerge(ByVal row As Integer, ByVal col As Integer) As Integer
 		Dim high As Integer
 		Dim low As Integer
 		Dim middle As Integer
 
-		If _mergedRanges(0).MinCol = col AndAlso _mergedRanges(0).MinRow = row Then Return 0
+		If _mergedRanges(0).MinCol = row AndAlso _mergedRanges(0).MinRow = col Then Return 0
 
 		low = 0
 		high = UBound(_mergedRanges)
@@ -519,11 +519,11 @@ Partial Public Class Grid
 			' CInt rounds halves to even, so middle always stays within low..high. For example, 0
 			' and 3 give 2.
 			middle = CInt((low + high) / 2)
-			If _mergedRanges(middle).MinCol = col AndAlso _mergedRanges(middle).MinRow = row Then
+			If _mergedRanges(middle).MinCol = row AndAlso _mergedRanges(middle).MinRow = col Then
 				Return middle
-			ElseIf col < _mergedRanges(middle).MinCol OrElse (col = _mergedRanges(middle).MinCol AndAlso row < _mergedRanges(middle).MinRow) Then
+			ElseIf row < _mergedRanges(middle).MinCol OrElse (row = _mergedRanges(middle).MinCol AndAlso col < _mergedRanges(middle).MinRow) Then
 				high = middle - 1
-			ElseIf col > _mergedRanges(middle).MinCol OrElse (col = _mergedRanges(middle).MinCol AndAlso row > _mergedRanges(middle).MinRow) Then
+			ElseIf row > _mergedRanges(middle).MinCol OrElse (row = _mergedRanges(middle).MinCol AndAlso col > _mergedRanges(middle).MinRow) Then
 				low = middle + 1
 			End If
 		Loop

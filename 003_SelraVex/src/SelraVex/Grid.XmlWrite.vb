@@ -27,7 +27,7 @@ Partial Public Class Grid
 
 		Dim lIndex As Integer
 		Dim Ex As Exception
-		Dim vRange As CellInfo
+		Dim cell As CellInfo
 		Dim rangeName As String = ""
 
 		RaisePercentComplete(StringTable.GetString(28148), 0)
@@ -39,23 +39,23 @@ Partial Public Class Grid
 		RaisePercentComplete(StringTable.GetString(28174), 2)
 
 		' This is the progress estimate. Each section is weighted as it is counted here: 2 for the
-		' header, GripHeight each for sheet options, print setup, every column header and every
+		' header, 10 each for sheet options, print setup, every column header and every
 		' image, 5 per title and per column, and 1 per row, font, page break and list item. Charts
 		' weigh 16, formulas 8 and merged ranges 4. If a weight here changes, the matching
 		' increment below must change too.
 		lTotalNum = 2
 
-		lTotalNum = lTotalNum + GripHeight
-		lTotalNum = lTotalNum + GripHeight
+		lTotalNum = lTotalNum + 10
+		lTotalNum = lTotalNum + 10
 
 		lTotalNum = lTotalNum + reportTitles.Count * 5 'title rows
 
 		lTotalNum = lTotalNum + (_layout.MaxRow + 1) * 5 'columns
 		lTotalNum = lTotalNum + (_layout.MaxColumn + 1)
 		lTotalNum = lTotalNum + (UBound(_fontTable) + 1) * 1 'fonts
-		lTotalNum = lTotalNum + (UBound(ColumnHeaders) + 1) * GripHeight
+		lTotalNum = lTotalNum + (UBound(ColumnHeaders) + 1) * 10
 		lTotalNum = lTotalNum + _charts.Count * 16 'charts
-		lTotalNum = lTotalNum + _imageList.Count() * GripHeight 'images
+		lTotalNum = lTotalNum + _imageList.Count() * 10 'images
 		lTotalNum = lTotalNum + (UBound(_mergedRanges) + 1) * 4 'merged ranges
 		lTotalNum = lTotalNum + _pageBreaks.Count()
 		lTotalNum = lTotalNum + _pageBreaks2.Count()
@@ -69,9 +69,9 @@ Partial Public Class Grid
 		For i = 0 To _layout.MaxColumn
 			For j = 0 To _layout.MaxRow
 				If _cellHandles(j, i).ToInt64 > 0 Then
-					LoadCellData(i, j, vRange, False, True)
+					LoadCellData(i, j, cell, False, True)
 
-					If vRange.HasValue Then
+					If cell.HasValue Then
 						lTotalNum = lTotalNum + 8
 					End If
 				End If
@@ -82,9 +82,9 @@ Partial Public Class Grid
 		' list plus 1 per item, the same amount added when the list is written.
 		For i = 1 To _layout.MaxRow
 			If _columnInfos(i).Kind2 = 1 Then
-				Dim lbp As Global.SelraVex.Controls.ComboEditor = FindColumnHeader(i)
-				If Not lbp Is Nothing Then
-					lTotalNum = lTotalNum + 1 + lbp.GetItems().Count
+				Dim combo As Global.SelraVex.Controls.ComboEditor = FindColumnHeader(i)
+				If Not combo Is Nothing Then
+					lTotalNum = lTotalNum + 1 + combo.GetItems().Count
 				End If
 			End If
 		Next
@@ -439,7 +439,7 @@ Partial Public Class Grid
 		oSheet.SetAttribute(StringTable.GetString(31808), CType(_layout.ActiveRange.EndColumn, String))
 		oSheet.SetAttribute(StringTable.GetString(31820), CType(_layout.ActiveRange.EndRow, String))
 
-		lNumObjects = lNumObjects + GripHeight
+		lNumObjects = lNumObjects + 10
 		lXMLProgress = CInt(5 + 93 * lNumObjects / lTotalNum)
 		RaisePercentComplete(StringTable.GetString(31832), lXMLProgress)
 
@@ -603,7 +603,7 @@ Partial Public Class Grid
 			AddXmlNode(XmlDoc, oSheets, StringTable.GetString(33512), CType(printSettings.Zoom, String))
 		End If
 
-		lNumObjects = lNumObjects + GripHeight
+		lNumObjects = lNumObjects + 10
 		lXMLProgress = CInt(5 + 93 * lNumObjects / lTotalNum)
 		RaisePercentComplete(StringTable.GetString(33524), lXMLProgress)
 
@@ -1012,7 +1012,7 @@ SKIP_SERIALIZATION:
 				AddXmlColorNode(XmlDoc, oSheet, StringTable.GetString(36714), ColumnHeaders(lIndex).BoxForeColor)
 			End If
 
-			lNumObjects = lNumObjects + GripHeight
+			lNumObjects = lNumObjects + 10
 			lXMLProgress = CInt(5 + 93 * lNumObjects / lTotalNum)
 			RaisePercentComplete(StringTable.GetString(36736), lXMLProgress)
 		Next
@@ -1025,42 +1025,42 @@ SKIP_SERIALIZATION:
 				' Only cells with a formula are written. The element text is the formula, and row
 				' and column go in attributes.
 				If _cellHandles(j, i).ToInt64 >= 0 Then
-					LoadCellData(i, j, vRange, False, True)
-					If vRange.HasValue Then
-						AddXmlNode(XmlDoc, oSheets, StringTable.GetString(36776), vRange.Formula)
+					LoadCellData(i, j, cell, False, True)
+					If cell.HasValue Then
+						AddXmlNode(XmlDoc, oSheets, StringTable.GetString(36776), cell.Formula)
 						oSheet = CType(oSheets.ChildNodes(oSheets.ChildNodes.Count - 1), XmlElement)
 						oSheet.SetAttribute(StringTable.GetString(36788), CType(i, String))
 						oSheet.SetAttribute(StringTable.GetString(36798), CType(j, String))
 
 						' Font and border indexes of 0 are left out. A reader should treat a
 						' missing attribute as 0.
-						If vRange.FontIndex > 0 Then
-							oSheet.SetAttribute(StringTable.GetString(36808), CType(vRange.FontIndex, String))
+						If cell.FontIndex > 0 Then
+							oSheet.SetAttribute(StringTable.GetString(36808), CType(cell.FontIndex, String))
 						End If
 
-						If vRange.StyleIndex > 0 Then
-							oSheet.SetAttribute(StringTable.GetString(36820), CType(vRange.StyleIndex, String))
+						If cell.StyleIndex > 0 Then
+							oSheet.SetAttribute(StringTable.GetString(36820), CType(cell.StyleIndex, String))
 						End If
 
 						' The low four bits of Flags are omitted when they equal 6, so a missing
 						' attribute means 6. Bit 64 is written separately as a flag.
-						If CType(vRange.Flags And 15, Byte) <> 6 Then
-							oSheet.SetAttribute(StringTable.GetString(36834), CType(CType(vRange.Flags And 15, Byte), String))
+						If CType(cell.Flags And 15, Byte) <> 6 Then
+							oSheet.SetAttribute(StringTable.GetString(36834), CType(CType(cell.Flags And 15, Byte), String))
 						End If
 
-						If Len(vRange.Comment) > 0 Then
-							oSheet.SetAttribute(StringTable.GetString(36846), vRange.Comment)
+						If Len(cell.Comment) > 0 Then
+							oSheet.SetAttribute(StringTable.GetString(36846), cell.Comment)
 						End If
 
-						If Len(vRange.Tag) > 0 Then
-							oSheet.SetAttribute(StringTable.GetString(36856), vRange.Tag)
+						If Len(cell.Tag) > 0 Then
+							oSheet.SetAttribute(StringTable.GetString(36856), cell.Tag)
 						End If
 
-						If vRange.BarcodeType > 0 Then
-							oSheet.SetAttribute(StringTable.GetString(36874), CType(vRange.BarcodeType, String))
+						If cell.BarcodeType > 0 Then
+							oSheet.SetAttribute(StringTable.GetString(36874), CType(cell.BarcodeType, String))
 						End If
 
-						If (vRange.Flags And 64) <> 0 Then
+						If (cell.Flags And 64) <> 0 Then
 							oSheet.SetAttribute(StringTable.GetString(36900), StringTable.GetString(36920))
 						End If
 
@@ -1213,7 +1213,7 @@ SKIP_SERIALIZATION:
 				aData = Nothing
 			End If
 
-			lNumObjects = lNumObjects + GripHeight
+			lNumObjects = lNumObjects + 10
 			lXMLProgress = CInt(5 + 93 * lNumObjects / lTotalNum)
 			RaisePercentComplete(StringTable.GetString(38200), lXMLProgress)
 		Next
@@ -1225,53 +1225,53 @@ SKIP_SERIALIZATION:
 		' Kind2 = 1 columns that have a ComboEditor are written.
 		For lIndex = 1 To _layout.MaxRow
 			If _columnInfos(lIndex).Kind2 = 1 Then
-				Dim proplistBox As Global.SelraVex.Controls.ComboEditor
+				Dim combo As Global.SelraVex.Controls.ComboEditor
 
-				proplistBox = FindColumnHeader(lIndex)
-				If Not proplistBox Is Nothing Then
+				combo = FindColumnHeader(lIndex)
+				If Not combo Is Nothing Then
 					AddXmlNode(XmlDoc, oSheets, StringTable.GetString(38250), "")
 					oSheet = CType(oSheets.ChildNodes(oSheets.ChildNodes.Count - 1), XmlElement)
 					oSheet.SetAttribute(StringTable.GetString(38270), CType(lIndex, String))
 
-					oSheet.SetAttribute(StringTable.GetString(38280), CType(proplistBox.DropdownListWidth, String))
-					oSheet.SetAttribute(StringTable.GetString(38318), CType(proplistBox.ListRows, String))
+					oSheet.SetAttribute(StringTable.GetString(38280), CType(combo.DropdownListWidth, String))
+					oSheet.SetAttribute(StringTable.GetString(38318), CType(combo.ListRows, String))
 
-					If proplistBox.AutoComplete Then
+					If combo.AutoComplete Then
 						oSheet.SetAttribute(StringTable.GetString(38338), StringTable.GetString(38366))
 					End If
 
-					If proplistBox.Locked Then
+					If combo.Locked Then
 						oSheet.SetAttribute(StringTable.GetString(38378), StringTable.GetString(38394))
 					End If
 
-					If proplistBox.Sorted Then
+					If combo.Sorted Then
 						oSheet.SetAttribute(StringTable.GetString(38406), StringTable.GetString(38422))
 					End If
 
 					' The search mode is always written. Any mode other than BinarySearch is
 					' stored as the second value.
-					If proplistBox.SearchMode = SearchModeEnum.BinarySearch Then
+					If combo.SearchMode = SearchModeEnum.BinarySearch Then
 						oSheet.SetAttribute(StringTable.GetString(38434), StringTable.GetString(38458))
 					Else
 						oSheet.SetAttribute(StringTable.GetString(38474), StringTable.GetString(38498))
 					End If
 
-					For i = 0 To proplistBox.GetItems().Count - 1
+					For i = 0 To combo.GetItems().Count - 1
 						' The type check is exact, so a subclass of ImageComboBoxItem is written
 						' through GetItemText instead of its Text property.
-						If proplistBox.GetItems().Item(i).GetType() Is GetType(ImageComboBoxItem) Then
-							Dim combobox As ImageComboBoxItem
+						If combo.GetItems().Item(i).GetType() Is GetType(ImageComboBoxItem) Then
+							Dim imageItem As ImageComboBoxItem
 
-							combobox = CType(proplistBox.GetItems().Item(i), ImageComboBoxItem)
-							AddXmlNode(XmlDoc, oSheet, StringTable.GetString(38514), combobox.Text)
+							imageItem = CType(combo.GetItems().Item(i), ImageComboBoxItem)
+							AddXmlNode(XmlDoc, oSheet, StringTable.GetString(38514), imageItem.Text)
 						Else
-							AddXmlNode(XmlDoc, oSheet, StringTable.GetString(38526), proplistBox.GetItemText(i))
+							AddXmlNode(XmlDoc, oSheet, StringTable.GetString(38526), combo.GetItemText(i))
 						End If
 
 						oobj = CType(oSheet.ChildNodes(oSheet.ChildNodes.Count - 1), XmlElement)
 					Next
 
-					lNumObjects = lNumObjects + 1 + proplistBox.GetItems().Count
+					lNumObjects = lNumObjects + 1 + combo.GetItems().Count
 					lXMLProgress = CInt(5 + 93 * lNumObjects / lTotalNum)
 					RaisePercentComplete(StringTable.GetString(38538), lXMLProgress)
 				End If
