@@ -14,33 +14,33 @@ Partial Public Class frmPrintPreview
     Private _savedWidth As Integer
     Private _savedHeight As Integer
     Private _isReady As Boolean
-    Private _leftPanelVisible As Boolean
-    Private _middlePanelVisible As Boolean
-    Private _rightPanelVisible As Boolean
+    Private _printButtonVisible As Boolean
+    Private _pageSetupButtonVisible As Boolean
+    Private _exportButtonVisible As Boolean
     Private _printCollated As Boolean
     Private _printReversed As Boolean
     Private _zoom As Single
 
 #Region "Form Events"
-    Private Sub HandlePageKeys(ByVal e As Object, ByVal m As KeyEventArgs)
+    Private Sub HandlePageKeys(ByVal sender As Object, ByVal e As KeyEventArgs)
 
-        Select Case m.KeyCode
+        Select Case e.KeyCode
             Case System.Windows.Forms.Keys.Escape
                 Me.Close()
             Case System.Windows.Forms.Keys.Prior
-                Dim ScrollerH As Integer = PreviewPanel.Height - PictureBox1.Height - PreviewHScroll.Height
+                Dim viewHeight As Integer = PreviewPanel.Height - PictureBox1.Height - PreviewHScroll.Height
 
-                Dim lowMargin As Integer = PreviewBox.Top - PictureBox1.Height
+                Dim topGap As Integer = PreviewBox.Top - PictureBox1.Height
                 ' Turn to the previous page only when the page top already sits within 20 px below
                 ' the ruler, meaning it is scrolled fully up. If there is no vertical scrolling,
                 ' the key turns the page directly.
-                If (_currentPage > 0 AndAlso lowMargin > 0 AndAlso lowMargin <= 20) OrElse Not (PreviewVScroll.Enabled) Then
+                If (_currentPage > 0 AndAlso topGap > 0 AndAlso topGap <= 20) OrElse Not (PreviewVScroll.Enabled) Then
                     If _currentPage > 0 Then
                         _currentPage = _currentPage - 1
                         UpdatePageInfo()
                         PrintPreview(_zoom, True)
-                        If ScrollerH - 40 >= PreviewBox.Height Then
-                            PreviewBox.Top = (ScrollerH - PreviewBox.Height) / 2 + PictureBox1.Height
+                        If viewHeight - 40 >= PreviewBox.Height Then
+                            PreviewBox.Top = (viewHeight - PreviewBox.Height) / 2 + PictureBox1.Height
                         Else
                             ' The largest value a WinForms scroll bar can reach by scrolling is
                             ' Maximum - LargeChange + 1, so this places the previous page scrolled
@@ -52,73 +52,73 @@ Partial Public Class frmPrintPreview
                         ' Converts the new position back to a scroll value. A centred page gives a
                         ' negative result, which is outside the bar's range, so it is not
                         ' assigned.
-                        Dim valuem As Integer = (PictureBox1.Height + 20 - PreviewBox.Top) / 5
-                        If PreviewVScroll.Enabled AndAlso valuem >= 0 Then PreviewVScroll.Value = valuem
+                        Dim scrollValue As Integer = (PictureBox1.Height + 20 - PreviewBox.Top) / 5
+                        If PreviewVScroll.Enabled AndAlso scrollValue >= 0 Then PreviewVScroll.Value = scrollValue
                     End If
                 Else
                     Dim p As Point = PreviewBox.Location
-                    If ScrollerH - 40 >= PreviewBox.Height Then
-                        p.Y = (ScrollerH - PreviewBox.Height) / 2 + PictureBox1.Height
+                    If viewHeight - 40 >= PreviewBox.Height Then
+                        p.Y = (viewHeight - PreviewBox.Height) / 2 + PictureBox1.Height
                     Else
 
                         ' Scroll up by one visible height, but never past the top position of
                         ' ruler height + 20.
-                        p.Y += ScrollerH
+                        p.Y += viewHeight
                         If p.Y > PictureBox1.Height + 20 Then p.Y = PictureBox1.Height + 20
                     End If
 
                     If Not PreviewBox.Location.Equals(p) Then
                         PreviewBox.Location = p
                         PreviewBox.Invalidate()
-                        Dim valuem As Integer = (PictureBox1.Height + 20 - PreviewBox.Top) / 5
-                        If PreviewVScroll.Enabled AndAlso valuem >= 0 Then PreviewVScroll.Value = valuem
+                        Dim scrollValue As Integer = (PictureBox1.Height + 20 - PreviewBox.Top) / 5
+                        If PreviewVScroll.Enabled AndAlso scrollValue >= 0 Then PreviewVScroll.Value = scrollValue
                     End If
                 End If
 
             Case System.Windows.Forms.Keys.Next
-                Dim ScrollerH As Integer = PreviewPanel.Height - PictureBox1.Height - PreviewHScroll.Height
-                ' U is the gap between the page bottom and the horizontal bar. A value from 1 to
+                Dim viewHeight As Integer = PreviewPanel.Height - PictureBox1.Height - PreviewHScroll.Height
+                ' bottomGap is the gap between the page bottom and the horizontal bar. A value from 1 to
                 ' 20 means the page is scrolled fully down.
-                Dim U As Integer = PreviewPanel.Height - PreviewHScroll.Height - (PreviewBox.Top + PreviewBox.Height)
-                If (_currentPage < _pageCount - 1 AndAlso U > 0 AndAlso U <= 20) OrElse Not (PreviewVScroll.Enabled) Then
+                Dim bottomGap As Integer = PreviewPanel.Height - PreviewHScroll.Height - (PreviewBox.Top + PreviewBox.Height)
+                If (_currentPage < _pageCount - 1 AndAlso bottomGap > 0 AndAlso bottomGap <= 20) OrElse Not (PreviewVScroll.Enabled) Then
                     If _currentPage < _pageCount - 1 Then
                         _currentPage = _currentPage + 1
                         UpdatePageInfo()
                         PrintPreview(_zoom, True)
-                        If ScrollerH - 40 >= PreviewBox.Height Then
-                            PreviewBox.Top = (ScrollerH - PreviewBox.Height) / 2 + PictureBox1.Height
+                        If viewHeight - 40 >= PreviewBox.Height Then
+                            PreviewBox.Top = (viewHeight - PreviewBox.Height) / 2 + PictureBox1.Height
                         Else
                             ' The next page opens at its top, continuing downward.
                             PreviewBox.Top = PictureBox1.Height + 20
                         End If
                         PreviewBox.Invalidate()
-                        Dim valuem As Integer = (PictureBox1.Height + 20 - PreviewBox.Top) / 5
-                        If PreviewVScroll.Enabled AndAlso valuem >= 0 Then PreviewVScroll.Value = valuem
+                        Dim scrollValue As Integer = (PictureBox1.Height + 20 - PreviewBox.Top) / 5
+                        If PreviewVScroll.Enabled AndAlso scrollValue >= 0 Then PreviewVScroll.Value = scrollValue
                     End If
                 Else
                     Dim p As Point = PreviewBox.Location
-                    If ScrollerH - 40 >= PreviewBox.Height Then
-                        p.Y = (ScrollerH - PreviewBox.Height) / 2 + PictureBox1.Height
+                    If viewHeight - 40 >= PreviewBox.Height Then
+                        p.Y = (viewHeight - PreviewBox.Height) / 2 + PictureBox1.Height
                     Else
 
                         ' Scroll down by one visible height, clamped to the bottom position
                         ' derived from the largest reachable scroll value.
-                        p.Y -= ScrollerH
+                        p.Y -= viewHeight
                         If p.Y < PictureBox1.Height + 20 - (PreviewVScroll.Maximum - PreviewVScroll.LargeChange + 1) * 5 Then p.Y = PictureBox1.Height + 20 - (PreviewVScroll.Maximum - PreviewVScroll.LargeChange + 1) * 5
                     End If
 
                     If Not PreviewBox.Location.Equals(p) Then
                         PreviewBox.Location = p
                         PreviewBox.Invalidate()
-                        Dim valuem As Integer = (PictureBox1.Height + 20 - PreviewBox.Top) / 5
-                        If PreviewVScroll.Enabled AndAlso valuem >= 0 Then PreviewVScroll.Value = valuem
+                        Dim scrollValue As Integer = (PictureBox1.Height + 20 - PreviewBox.Top) / 5
+                        If PreviewVScroll.Enabled AndAlso scrollValue >= 0 Then PreviewVScroll.Value = scrollValue
                     End If
                 End If
 
         End Select
     End Sub
 
-    Private Sub LayoutControls(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub LayoutControls(ByVal sender As Object, ByVal e As EventArgs)
 
         ' Any statement that throws is skipped and layout carries on with the remaining controls.
         On Error Resume Next
@@ -143,7 +143,7 @@ Partial Public Class frmPrintPreview
         'fit the image in if possible
         Dim width As Integer = PreviewPanel.Width - PictureBox2.Width - PreviewVScroll.Width
         Dim height As Integer = PreviewPanel.Height - PictureBox1.Height - PreviewHScroll.Height
-        Dim T As Integer
+        Dim largeChange As Integer
         ' A page that fits with 20 px on each side is centred and the bar is disabled. Otherwise
         ' the page is positioned from the current scroll value.
         If width - 40 >= PreviewBox.Width Then
@@ -153,14 +153,14 @@ Partial Public Class frmPrintPreview
             PreviewHScroll.Enabled = True
             ' One scroll unit is 5 pixels, and LargeChange spans the visible width plus both 20 px
             ' margins.
-            T = (width + 40) / 5
-            If T < 1 Then T = 1
-            ' Maximum includes T - 1 so that the reachable value Maximum - LargeChange + 1 equals
-            ' the overflow in 5-pixel units. For a 600 px view and an 800 px page, T = 128 and
+            largeChange = (width + 40) / 5
+            If largeChange < 1 Then largeChange = 1
+            ' Maximum includes largeChange - 1 so that the reachable value Maximum - LargeChange + 1 equals
+            ' the overflow in 5-pixel units. For a 600 px view and an 800 px page, largeChange = 128 and
             ' Maximum = 48 + 127 = 175; at the reachable 48 the page moves 240 px left, leaving a
             ' 20 px margin at its right edge.
-            PreviewHScroll.Maximum = ((PreviewBox.Width - width + 40) / 5) + T - 1
-            PreviewHScroll.LargeChange = T
+            PreviewHScroll.Maximum = ((PreviewBox.Width - width + 40) / 5) + largeChange - 1
+            PreviewHScroll.LargeChange = largeChange
             PreviewBox.Left = PictureBox2.Width + 20 - PreviewHScroll.Value * 5
             If PreviewBox.Left < PictureBox2.Width + 20 - PreviewHScroll.Maximum * 5 Then PreviewBox.Left = PictureBox2.Width + 20 - PreviewHScroll.Maximum * 5
         End If
@@ -169,10 +169,10 @@ Partial Public Class frmPrintPreview
             PreviewBox.Top = (height - PreviewBox.Height) / 2 + PictureBox1.Height
         Else
             PreviewVScroll.Enabled = True
-            T = (height + 40) / 5
-            If T < 1 Then T = 1
-            PreviewVScroll.Maximum = ((PreviewBox.Height - height + 40) / 5) + T - 1
-            PreviewVScroll.LargeChange = T
+            largeChange = (height + 40) / 5
+            If largeChange < 1 Then largeChange = 1
+            PreviewVScroll.Maximum = ((PreviewBox.Height - height + 40) / 5) + largeChange - 1
+            PreviewVScroll.LargeChange = largeChange
             PreviewBox.Top = PictureBox1.Height + 20 - PreviewVScroll.Value * 5
             If PreviewBox.Top < PictureBox1.Height + 20 - PreviewVScroll.Maximum * 5 Then PreviewBox.Top = PictureBox1.Height + 20 - PreviewVScroll.Maximum * 5
         End If
@@ -187,19 +187,19 @@ Partial Public Class frmPrintPreview
 
     End Sub
 
-    Private Sub OnVerticalScroll(ByVal e As Object, ByVal m As ScrollEventArgs)
+    Private Sub OnVerticalScroll(ByVal sender As Object, ByVal e As ScrollEventArgs)
         ' Inverse of the layout mapping: value 0 puts the page top 20 px below the ruler, and each
         ' unit moves it 5 px up.
-        PreviewBox.Top = PictureBox1.Height + 20 - m.NewValue * 5
+        PreviewBox.Top = PictureBox1.Height + 20 - e.NewValue * 5
         PreviewBox.Invalidate()
     End Sub
 
-    Private Sub OnHorizontalScroll(ByVal e As Object, ByVal m As ScrollEventArgs)
-        PreviewBox.Left = PictureBox2.Width + 20 - m.NewValue * 5
+    Private Sub OnHorizontalScroll(ByVal sender As Object, ByVal e As ScrollEventArgs)
+        PreviewBox.Left = PictureBox2.Width + 20 - e.NewValue * 5
         PreviewBox.Invalidate()
     End Sub
 
-    Private Sub HandleFormLoad(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub HandleFormLoad(ByVal sender As Object, ByVal e As EventArgs)
 
         ToolbarPanel.Height = 30 * Rendering.GridHelpers.PixelsPerInchY / 96
 
@@ -306,21 +306,21 @@ Partial Public Class frmPrintPreview
         Dim x As Integer
         ' x runs left to right through the toolbar. Hidden buttons take no space, and the controls
         ' after them move left.
-        If _leftPanelVisible Then
+        If _printButtonVisible Then
             x = PrintButton.Left + PrintButton.Width
         Else
             x = PrintButton.Left
             PrintButton.Visible = False
         End If
 
-        If _middlePanelVisible Then
+        If _pageSetupButtonVisible Then
             PageSetupButton.Left = x
             x = x + PageSetupButton.Width
         Else
             PageSetupButton.Visible = False
         End If
 
-        If _rightPanelVisible Then
+        If _exportButtonVisible Then
             ExportButton.Left = x
             x = x + ExportButton.Width
         Else
@@ -329,7 +329,7 @@ Partial Public Class frmPrintPreview
 
         ' The separator gets 4 px before it and 5 px after. With all three buttons hidden, only a
         ' 2 px gap is left.
-        If _leftPanelVisible OrElse _middlePanelVisible OrElse _rightPanelVisible Then
+        If _printButtonVisible OrElse _pageSetupButtonVisible OrElse _exportButtonVisible Then
             x = x + 4
             Label1.Left = x
             x = x + 5
@@ -403,26 +403,26 @@ Partial Public Class frmPrintPreview
 
     End Sub
 
-    Private Sub ApplyZoomFromText(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub ApplyZoomFromText(ByVal sender As Object, ByVal e As EventArgs)
         If _isReady Then
             ' A new zoom always starts at the top-left of the page.
             PreviewHScroll.Value = 0
             PreviewVScroll.Value = 0
             ' Val reads only the leading number after the suffix is removed, so "150" gives 1.5.
             ' Text with no leading number gives 0.
-            Dim x As Single = Val(Replace(ZoomComboBox.Text, StringTable.GetString(7970), "")) / 100
-            PrintPreview(x, False)
+            Dim zoom As Single = Val(Replace(ZoomComboBox.Text, StringTable.GetString(7970), "")) / 100
+            PrintPreview(zoom, False)
             PreviewBox.Focus()
         End If
     End Sub
 
-    Private Sub OnPrintClicked(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub OnPrintClicked(ByVal sender As Object, ByVal e As EventArgs)
         ' Printed pages are numbered from 1, while _currentPage counts from 0.
         Me.Print(1, _pageCount, _printReversed, _printCollated)
         PrintPreview(_zoom, True)
     End Sub
 
-    Private Sub ShowPageSetup(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub ShowPageSetup(ByVal sender As Object, ByVal e As EventArgs)
         If _grid.ShowPageSetupDialog() = DialogResult.OK Then
             ' Page setup can change paper size or margins, so pages are rebuilt before rendering
             ' the current one again.
@@ -433,7 +433,7 @@ Partial Public Class frmPrintPreview
         End If
     End Sub
 
-    Private Sub ExportDocument(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub ExportDocument(ByVal sender As Object, ByVal e As EventArgs)
         Dim saveFileDialog1 As SaveFileDialog = New SaveFileDialog()
         saveFileDialog1.Title = Rendering.GridHelpers.PrintStrings(27)
         saveFileDialog1.Filter = Rendering.GridHelpers.PrintStrings(33)
@@ -470,7 +470,7 @@ Partial Public Class frmPrintPreview
 
     End Sub
 
-    Private Sub ShowPreviousPage(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub ShowPreviousPage(ByVal sender As Object, ByVal e As EventArgs)
         ' _currentPage ranges from 0 to _pageCount - 1.
         If _currentPage = 0 Then Return
         _currentPage = _currentPage - 1
@@ -478,18 +478,18 @@ Partial Public Class frmPrintPreview
         PrintPreview(_zoom, True)
     End Sub
 
-    Private Sub ShowNextPage(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub ShowNextPage(ByVal sender As Object, ByVal e As EventArgs)
         If _currentPage = _pageCount - 1 Then Return
         _currentPage = _currentPage + 1
         UpdatePageInfo()
         PrintPreview(_zoom, True)
     End Sub
 
-    Private Sub CloseWindow(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub CloseWindow(ByVal sender As Object, ByVal e As EventArgs)
         Me.Close()
     End Sub
 
-    Private Sub RefreshPreview(ByVal e As Object, ByVal m As EventArgs)
+    Private Sub RefreshPreview(ByVal sender As Object, ByVal e As EventArgs)
         UpdatePageInfo()
     End Sub
 

@@ -5,14 +5,14 @@ Partial Class frmPrintPreview
 
     'Form overrides dispose to free the rendered page and its memory DC.
     <System.Diagnostics.DebuggerNonUserCode()> _
-    Protected Overrides Sub Dispose(ByVal e As Boolean)
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         DisposePages()
         If _printDeviceContext <> 0 Then
             NativeInterop.NativeMethods.SelectObject(_printDeviceContext, _printHandleOut)
             NativeInterop.NativeMethods.DeleteDC(_printDeviceContext)
             _printDeviceContext = 0
         End If
-        MyBase.Dispose(e)
+        MyBase.Dispose(disposing)
     End Sub
 
     'The toolbar runs Print, Page Setup, Export | zoom | previous, next, page number | Close; HandleFormLoad
@@ -127,9 +127,9 @@ Partial Class frmPrintPreview
     Friend Sub New(ByVal grid As Grid)
         Me.New()
         _grid = grid
-        _leftPanelVisible = True
-        _middlePanelVisible = True
-        _rightPanelVisible = True
+        _printButtonVisible = True
+        _pageSetupButtonVisible = True
+        _exportButtonVisible = True
         _zoom = 1
         Initialize()
         UpdatePageInfo()
@@ -163,9 +163,9 @@ Partial Class frmPrintPreview
         _outerMargin = setup.LeftMargin * perCmX
         _innerMargin = setup.RightMargin * perCmX
         _baseOffset = setup.TopMargin * perCmY
-        _topMargin = setup.BottomMargin * perCmY
+        _bottomMarginBase = setup.BottomMargin * perCmY
         _headerMargin = setup.HeaderMargin * perCmY
-        _bottomMargin2 = setup.FooterMargin * perCmY
+        _footerMargin = setup.FooterMargin * perCmY
 
         ' PrintRows and PrintColumns name the last row and column printed; 0 prints them all.
         _bodyRowLimit = _grid.Rows - 1
@@ -178,39 +178,39 @@ Partial Class frmPrintPreview
 
         ' Fixed rows and columns print only when asked; the title rows and columns below them repeat
         ' on every page, and so do the trailing rows at the bottom.
-        _headerSpacing = 0
-        _footerSpacing = 0
+        _fixedColumnsWidth = 0
+        _fixedRowsHeight = 0
         If setup.PrintFixedColumn Then
             For i = 0 To _grid.FixedCols - 1
-                _headerSpacing = _headerSpacing + _grid.GetColumnWidth(i)
+                _fixedColumnsWidth = _fixedColumnsWidth + _grid.GetColumnWidth(i)
             Next
         End If
         If setup.PrintFixedRow Then
             For i = 0 To _grid.FixedRows - 1
-                _footerSpacing = _footerSpacing + _grid.GetRowHeight(i)
+                _fixedRowsHeight = _fixedRowsHeight + _grid.GetRowHeight(i)
             Next
         End If
-        _fixedColumnBase = _headerSpacing
+        _fixedColumnBase = _fixedColumnsWidth
         For i = _grid.FixedCols To _grid.FixedCols + _fixedColumnsOnPage - 1
             _fixedColumnBase = _fixedColumnBase + _grid.GetColumnWidth(i)
         Next
-        _fixedRowBase = _footerSpacing
+        _fixedRowBase = _fixedRowsHeight
         For i = _grid.FixedRows To _grid.FixedRows + _fixedRowsOnPage - 1
             _fixedRowBase = _fixedRowBase + _grid.GetRowHeight(i)
         Next
-        _cellPaddingX = _fixedRowBase
+        _repeatedRowsHeight = _fixedRowBase
         For i = _bodyRowLimit - _trailingRows + 1 To _bodyRowLimit
-            _cellPaddingX = _cellPaddingX + _grid.GetRowHeight(i)
+            _repeatedRowsHeight = _repeatedRowsHeight + _grid.GetRowHeight(i)
         Next
 
         ' The first page holds every report title, later pages only those printed on all pages.
         LayoutReportTitles()
-        _evenPageOffset = _totalTitleHeight
-        _oddPageOffset = _fixedColumnPaddingX
-        _firstPagePadding = _evenPageOffset
+        _firstPageTitleHeight = _totalTitleHeight
+        _laterPageTitleHeight = _allPagesTitleHeight
+        _firstPagePadding = _firstPageTitleHeight
         _columnSpacingAfter = _fixedColumnBase
-        _fixedRowSpacing2 = _cellPaddingX
-        ComputePageBreaks(_pageBounds.Width * Rendering.GridHelpers.PixelsPerInchX / 100 - _outerMargin - _innerMargin, _pageBounds.Height * Rendering.GridHelpers.PixelsPerInchY / 100 - _baseOffset - _topMargin)
+        _fixedRowSpacing2 = _repeatedRowsHeight
+        ComputePageBreaks(_pageBounds.Width * Rendering.GridHelpers.PixelsPerInchX / 100 - _outerMargin - _innerMargin, _pageBounds.Height * Rendering.GridHelpers.PixelsPerInchY / 100 - _baseOffset - _bottomMarginBase)
         If _currentPage >= _pageCount Then _currentPage = _pageCount - 1
     End Sub
 
@@ -291,8 +291,8 @@ Partial Class frmPrintPreview
         Dim titleRect As NativeInterop.NativeMethods.Rect
         Dim parts() As String
         Dim picture As Bitmap
-        Dim x As Integer = Rendering.GridHelpers.ChooseInt(_firstPass, 0, _scrollOffsetX)
-        Dim y As Single = _pageTopOffset - Rendering.GridHelpers.ChooseInt(_pageIndex = 0, _evenPageOffset, _oddPageOffset) * _scaleY - Rendering.GridHelpers.ChooseInt(_firstPass, 0, _scrollOffsetY)
+        Dim x As Integer = Rendering.GridHelpers.ChooseInt(_firstPass, 0, _physicalOffsetX)
+        Dim y As Single = _pageTopOffset - Rendering.GridHelpers.ChooseInt(_pageIndex = 0, _firstPageTitleHeight, _laterPageTitleHeight) * _scaleY - Rendering.GridHelpers.ChooseInt(_firstPass, 0, _physicalOffsetY)
 
         For i = 1 To _grid.ReportTitles.Count
             With _grid.ReportTitles.Item(i)
@@ -339,17 +339,17 @@ Partial Class frmPrintPreview
     Private Sub PrintFooterText(ByVal hDC As Integer, ByVal sText As String, ByVal sFont As Font, ByVal sAlignIndex As Integer)
         If Len(Trim(sText)) = 0 Then Exit Sub
         Dim displRect As NativeInterop.NativeMethods.Rect
-        Dim x As Integer = Rendering.GridHelpers.ChooseInt(_firstPass, 0, _scrollOffsetX)
-        Dim y As Integer = Rendering.GridHelpers.ChooseInt(_firstPass, 0, _scrollOffsetY)
-        Dim htfont As Integer = Rendering.GridHelpers.DrawFormattedText(0 - Rendering.GridHelpers.ScaleValue(sFont.Size * _baseZoom, NativeInterop.NativeMethods.GetDeviceCaps(hDC, 90), 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt(sFont.Bold, 700, 400), -CInt(sFont.Italic), -CInt(sFont.Underline), -CInt(sFont.Strikeout), 1, 0, 0, Rendering.GridHelpers.ChooseInt(_firstPass, 0, 3), 48, sFont.Name)
-        Dim hOld As Integer = NativeInterop.NativeMethods.SelectObject(hDC, htfont)
+        Dim x As Integer = Rendering.GridHelpers.ChooseInt(_firstPass, 0, _physicalOffsetX)
+        Dim y As Integer = Rendering.GridHelpers.ChooseInt(_firstPass, 0, _physicalOffsetY)
+        Dim hFont As Integer = Rendering.GridHelpers.DrawFormattedText(0 - Rendering.GridHelpers.ScaleValue(sFont.Size * _baseZoom, NativeInterop.NativeMethods.GetDeviceCaps(hDC, 90), 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt(sFont.Bold, 700, 400), -CInt(sFont.Italic), -CInt(sFont.Underline), -CInt(sFont.Strikeout), 1, 0, 0, Rendering.GridHelpers.ChooseInt(_firstPass, 0, 3), 48, sFont.Name)
+        Dim hOld As Integer = NativeInterop.NativeMethods.SelectObject(hDC, hFont)
 
         ' The margin is scaled without the zoom, as margins keep their true size. 2088 is
         ' DT_SINGLELINE, DT_NOPREFIX and DT_BOTTOM.
-        NativeInterop.NativeMethods.SetRect(displRect, _leftMargin - x, 0, _pageWidth - _rightMargin - x, _pageHeight - CInt(_bottomMargin2 * _scaleY / _baseZoom) - y)
+        NativeInterop.NativeMethods.SetRect(displRect, _leftMargin - x, 0, _pageWidth - _rightMargin - x, _pageHeight - CInt(_footerMargin * _scaleY / _baseZoom) - y)
         Rendering.GridHelpers.DrawAlignedText(hDC, PrnPrvConvertAmpersands(sText), displRect, 2088 Or sAlignIndex)
         NativeInterop.NativeMethods.SelectObject(hDC, hOld)
-        NativeInterop.NativeMethods.DeleteObject(htfont)
+        NativeInterop.NativeMethods.DeleteObject(hFont)
     End Sub
 
     ' The header line runs along the top margin, the footer line along the bottom margin.
@@ -364,8 +364,8 @@ Partial Class frmPrintPreview
     ' Thin is one screen pixel wide and Thick two, at the page scale; Dot is a dotted pen (style 2).
     Private Sub DrawPageLine(ByVal hDC As Integer, ByVal style As LineStyleEnum, ByVal y As Integer)
         If style = LineStyleEnum.None Then Exit Sub
-        Dim x As Integer = Rendering.GridHelpers.ChooseInt(_firstPass, 0, _scrollOffsetX)
-        y = y - Rendering.GridHelpers.ChooseInt(_firstPass, 0, _scrollOffsetY)
+        Dim x As Integer = Rendering.GridHelpers.ChooseInt(_firstPass, 0, _physicalOffsetX)
+        y = y - Rendering.GridHelpers.ChooseInt(_firstPass, 0, _physicalOffsetY)
         Rendering.GridHelpers.ClipAndDraw(hDC, _leftMargin - x, y, _pageWidth - _rightMargin - x, y, _borderColor, Rendering.GridHelpers.ChooseInt(style = LineStyleEnum.Dot, 1, Math.Max(1, CInt(_scaleY / _baseZoom)) * style), Rendering.GridHelpers.ChooseInt(style = LineStyleEnum.Dot, 2, 0), True)
     End Sub
 End Class

@@ -49,7 +49,7 @@ Partial Public Class frmPrintPreview
         Dim lImageWidth As Integer
         Dim tImage As Bitmap
         Dim lTextFormat As Integer
-        Dim iMorphLineColor As Integer
+        Dim lBackColor As Integer
         Dim lHInner As Integer
         Dim lWInner As Integer
 
@@ -60,8 +60,8 @@ Partial Public Class frmPrintPreview
         ' backgrounds. The fill comes before the owner-draw event, so a handler draws on top of
         ' it.
         If _grid.PageSetup.BlackAndWhite = False Then
-            iMorphLineColor = ToPrintColor(_grid.ReadBackColor(tRow, tCol), ColorMode.BackColor)
-            GridHelpers.FillRectangleByRect(lDC, tCellRect.Left, tCellRect.Top, lWInner, lHInner, iMorphLineColor)
+            lBackColor = ToPrintColor(_grid.ReadBackColor(tRow, tCol), ColorMode.BackColor)
+            GridHelpers.FillRectangleByRect(lDC, tCellRect.Left, tCellRect.Top, lWInner, lHInner, lBackColor)
         End If
 
         Dim lOldTextColor As Integer

@@ -16,25 +16,25 @@ Partial Public Class frmPrintPreview
 
     Private _bodyRowLimit As Integer
     Private _bodyColumnLimit As Integer
-    Private _bottomMarginPx As Integer
+    Private _previewFooterMargin As Integer
     Private _fixedRowsOnPage As Integer
     Private _fixedColumnsOnPage As Integer
     Private _trailingRows As Integer
     Private _firstPagePadding As Integer
-    Private _fixedColumnPaddingX As Integer
+    Private _allPagesTitleHeight As Integer
     Private _outerMargin As Integer
     Private _innerMargin As Integer
     Private _baseOffset As Integer
-    Private _topMargin As Integer
-    Private _bottomMargin2 As Integer
+    Private _bottomMarginBase As Integer
+    Private _footerMargin As Integer
     Private _headerMargin As Integer
-    Private _headerSpacing As Integer
-    Private _footerSpacing As Integer
+    Private _fixedColumnsWidth As Integer
+    Private _fixedRowsHeight As Integer
     Private _fixedColumnBase As Integer
     Private _fixedRowBase As Integer
-    Private _cellPaddingX As Integer
-    Private _evenPageOffset As Integer
-    Private _oddPageOffset As Integer
+    Private _repeatedRowsHeight As Integer
+    Private _firstPageTitleHeight As Integer
+    Private _laterPageTitleHeight As Integer
     Private _pageIndex As Integer
     Private _dragStartX As Integer
     Private _dragStartY As Integer
@@ -372,10 +372,10 @@ Partial Public Class frmPrintPreview
 
             If (index - 1 < _pageRowStarts(rowPage)) Then
                 _pageRowEnds(rowPage) = index
-                extent = _fixedRowSpacing2 + _fixedColumnPaddingX
+                extent = _fixedRowSpacing2 + _allPagesTitleHeight
             Else
                 _pageRowEnds(rowPage) = index - 1
-                extent = _grid.GetRowHeight(index) + _fixedRowSpacing2 + _fixedColumnPaddingX
+                extent = _grid.GetRowHeight(index) + _fixedRowSpacing2 + _allPagesTitleHeight
             End If
 
             rowPage = rowPage + 1
@@ -404,8 +404,8 @@ Partial Public Class frmPrintPreview
 
         _firstPass = True
         _drawSimpleBorders = True
-        _scrollOffsetX = 0
-        _scrollOffsetY = 0
+        _physicalOffsetX = 0
+        _physicalOffsetY = 0
         _scaleX = 1
         _scaleY = 1
 
@@ -424,21 +424,21 @@ Partial Public Class frmPrintPreview
         End If
 
         If (_pageIndex = 0) Then
-            _pageTopOffset = _baseOffset + _evenPageOffset * _baseZoom
+            _pageTopOffset = _baseOffset + _firstPageTitleHeight * _baseZoom
         Else
-            _pageTopOffset = _baseOffset + _oddPageOffset * _baseZoom
+            _pageTopOffset = _baseOffset + _laterPageTitleHeight * _baseZoom
         End If
 
-        _bottomMargin = _topMargin
-        _bottomMarginPx = _bottomMargin2
+        _bottomMargin = _bottomMarginBase
+        _previewFooterMargin = _footerMargin
         _headerMarginPx = _headerMargin
-        _fixedColumnSpacing = _headerSpacing * _baseZoom
-        _fixedRowSpacing = _footerSpacing * _baseZoom
+        _fixedColumnSpacing = _fixedColumnsWidth * _baseZoom
+        _fixedRowSpacing = _fixedRowsHeight * _baseZoom
         _columnSpacingAfter = _fixedColumnBase * _baseZoom
         _rowSpacingAfter = _fixedRowBase * _baseZoom
-        _fixedRowSpacing2 = _cellPaddingX * _baseZoom
-        _firstPagePadding = _evenPageOffset * _baseZoom
-        _fixedColumnPaddingX = _oddPageOffset * _baseZoom
+        _fixedRowSpacing2 = _repeatedRowsHeight * _baseZoom
+        _firstPagePadding = _firstPageTitleHeight * _baseZoom
+        _allPagesTitleHeight = _laterPageTitleHeight * _baseZoom
         _pageWidth = _pageBounds.Width * Rendering.GridHelpers.PixelsPerInchX / 100
         _pageHeight = _pageBounds.Height * Rendering.GridHelpers.PixelsPerInchY / 100
 
@@ -475,8 +475,8 @@ Partial Public Class frmPrintPreview
     ''' </summary>
     Friend Function TryRenderPageData(ByVal pageIndex As Integer, ByRef data() As Byte) As Boolean
         _pageIndex = pageIndex
-        _scrollOffsetX = 0
-        _scrollOffsetY = 0
+        _physicalOffsetX = 0
+        _physicalOffsetY = 0
         _scaleX = 1
         _scaleY = 1
 
@@ -494,21 +494,21 @@ Partial Public Class frmPrintPreview
         End If
 
         If (_pageIndex = 0) Then
-            _pageTopOffset = _baseOffset + _evenPageOffset * _baseZoom
+            _pageTopOffset = _baseOffset + _firstPageTitleHeight * _baseZoom
         Else
-            _pageTopOffset = _baseOffset + _oddPageOffset * _baseZoom
+            _pageTopOffset = _baseOffset + _laterPageTitleHeight * _baseZoom
         End If
 
-        _bottomMargin = _topMargin
-        _bottomMarginPx = _bottomMargin2
+        _bottomMargin = _bottomMarginBase
+        _previewFooterMargin = _footerMargin
         _headerMarginPx = _headerMargin
-        _fixedColumnSpacing = _headerSpacing * _baseZoom
-        _fixedRowSpacing = _footerSpacing * _baseZoom
+        _fixedColumnSpacing = _fixedColumnsWidth * _baseZoom
+        _fixedRowSpacing = _fixedRowsHeight * _baseZoom
         _columnSpacingAfter = _fixedColumnBase * _baseZoom
         _rowSpacingAfter = _fixedRowBase * _baseZoom
-        _fixedRowSpacing2 = _cellPaddingX * _baseZoom
-        _firstPagePadding = _evenPageOffset * _baseZoom
-        _fixedColumnPaddingX = _oddPageOffset * _baseZoom
+        _fixedRowSpacing2 = _repeatedRowsHeight * _baseZoom
+        _firstPagePadding = _firstPageTitleHeight * _baseZoom
+        _allPagesTitleHeight = _laterPageTitleHeight * _baseZoom
         _pageWidth = _pageBounds.Width * Rendering.GridHelpers.PixelsPerInchX / 100
         _pageHeight = _pageBounds.Height * Rendering.GridHelpers.PixelsPerInchY / 100
 

@@ -394,14 +394,14 @@ Partial Public Class frmPrintPreview
 
         ' Mode 1 is TRANSPARENT, so text does not paint a background box over cell fills.
         NativeMethods.SetBkMode(hDC, 1)
-        ' The first pass ignores the scroll offset. Later passes shift both the content and the
+        ' The first pass ignores the physical offset. Later passes shift both the content and the
         ' page region's left and top edges by it.
         If _firstPass Then
             hPageRgn = NativeMethods.CreateRectRgn(_leftMargin - ThickBorderLineWidth, _pageTopOffset - ThickBorderLineWidth, _pageWidth - _rightMargin + ThickBorderLineWidth, _pageHeight - _bottomMargin + ThickBorderLineWidth)
         Else
-            centerX = centerX - _scrollOffsetX
-            centerY = centerY - _scrollOffsetY
-            hPageRgn = NativeMethods.CreateRectRgn(_leftMargin - ThickBorderLineWidth - _scrollOffsetX, _pageTopOffset - ThickBorderLineWidth - _scrollOffsetY, _pageWidth - _rightMargin + ThickBorderLineWidth, _pageHeight - _bottomMargin + ThickBorderLineWidth)
+            centerX = centerX - _physicalOffsetX
+            centerY = centerY - _physicalOffsetY
+            hPageRgn = NativeMethods.CreateRectRgn(_leftMargin - ThickBorderLineWidth - _physicalOffsetX, _pageTopOffset - ThickBorderLineWidth - _physicalOffsetY, _pageWidth - _rightMargin + ThickBorderLineWidth, _pageHeight - _bottomMargin + ThickBorderLineWidth)
         End If
 
         ' Three passes over every region: 0 paints contents, 1 and 2 paint borders. All contents
@@ -475,45 +475,45 @@ Partial Public Class frmPrintPreview
     Private Sub PaintHeader(ByVal hDC As Integer, ByVal sText As String, ByVal sFont As Font, ByVal sAlignIndex As Integer)
         ' Blank or whitespace-only header text draws nothing and creates no font.
         If Len(Trim(sText)) = 0 Then Exit Sub
-        Dim htfont As Integer, hOld As Integer
-        Dim accumulateStoreX As Integer, accumulateStoreY As Integer
+        Dim hFont As Integer, hOld As Integer
+        Dim offsetX As Integer, offsetY As Integer
 
         ' Header position follows the same scroll rule as the page body.
         If _firstPass Then
-            accumulateStoreX = 0
-            accumulateStoreY = 0
+            offsetX = 0
+            offsetY = 0
         Else
-            accumulateStoreX = _scrollOffsetX
-            accumulateStoreY = _scrollOffsetY
+            offsetX = _physicalOffsetX
+            offsetY = _physicalOffsetY
         End If
         Dim iFlags As Integer
         Dim displRect As NativeMethods.Rect
-        Dim l As String
-        l = PrnPrvConvertAmpersands(sText)
+        Dim headerText As String
+        headerText = PrnPrvConvertAmpersands(sText)
         ' convert font height to logical units
-        htfont = GridHelpers.DrawFormattedText(0 - GridHelpers.ScaleValue(sFont.Size * _baseZoom, NativeMethods.GetDeviceCaps(hDC, 90), 72.0F), 0, 0, 0, GridHelpers.ChooseInt(sFont.Bold, 700, 400), -CInt(sFont.Italic), -CInt(sFont.Underline), -CInt(sFont.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, sFont.Name)
+        hFont = GridHelpers.DrawFormattedText(0 - GridHelpers.ScaleValue(sFont.Size * _baseZoom, NativeMethods.GetDeviceCaps(hDC, 90), 72.0F), 0, 0, 0, GridHelpers.ChooseInt(sFont.Bold, 700, 400), -CInt(sFont.Italic), -CInt(sFont.Underline), -CInt(sFont.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, sFont.Name)
 
         ' The negative height asks GDI to match character height rather than cell height. Index 90
         ' is LOGPIXELSY, and 72 is points per inch. The old font is kept so it can be reselected
         ' before the new one is deleted.
-        hOld = NativeMethods.SelectObject(hDC, htfont)
+        hOld = NativeMethods.SelectObject(hDC, hFont)
         ' sAlignIndex fills the low DrawText bits: 0 left, 1 centre, 2 right. The other flags
         ' depend on whether the text contains this string.
-        If InStr(1, l, StringTable.GetString(8142)) > 0 Then
+        If InStr(1, headerText, StringTable.GetString(8142)) > 0 Then
             iFlags = 75792 Or sAlignIndex
         Else
             iFlags = 2080 Or sAlignIndex
         End If
 
         ' The text box runs from the header margin to the page bottom, between the side margins.
-        NativeMethods.SetRect(displRect, _leftMargin - accumulateStoreX, _headerMargin - accumulateStoreY, _pageWidth - _rightMargin - accumulateStoreX, _pageHeight - accumulateStoreY)
-        GridHelpers.DrawAlignedText(hDC, l, displRect, iFlags)
+        NativeMethods.SetRect(displRect, _leftMargin - offsetX, _headerMargin - offsetY, _pageWidth - _rightMargin - offsetX, _pageHeight - offsetY)
+        GridHelpers.DrawAlignedText(hDC, headerText, displRect, iFlags)
 
         ' The old font is restored first, so the created font is no longer selected when it is
         ' deleted.
         NativeMethods.SelectObject(hDC, hOld)
 
-        NativeMethods.DeleteObject(htfont)
+        NativeMethods.DeleteObject(hFont)
     End Sub
 
 #End Region

@@ -17,7 +17,7 @@ Partial Public Class frmPrintPreview
 
 		' Totals are reset so repeated layouts do not accumulate.
 		_totalTitleHeight = 0
-        _fixedColumnPaddingX = 0
+        _allPagesTitleHeight = 0
 
         '---------------------------------------------------------------------------------------------------------
         'calculate the height of every Title
@@ -87,7 +87,7 @@ Partial Public Class frmPrintPreview
                 'keep the total Title height for all pages
 				If _grid.ReportTitles.Item(i).PrintOnAllPages Then
 					' This sums the heights of titles repeated on every page.
-					_fixedColumnPaddingX = _fixedColumnPaddingX + _grid.ReportTitles.Item(i).GetPrintHeight()
+					_allPagesTitleHeight = _allPagesTitleHeight + _grid.ReportTitles.Item(i).GetPrintHeight()
 				End If
 				
 			End With

@@ -25,14 +25,14 @@ Partial Public Class frmPrintPreview
     Friend WithEvents Label3 As System.Windows.Forms.Label
     Friend WithEvents ExportButton As PictureButtons.PictureButton
 
-    Dim _scrollOffsetX As Single
-    Dim _scrollOffsetY As Single
+    Dim _physicalOffsetX As Single
+    Dim _physicalOffsetY As Single
     Dim _scaleX As Single
     Dim _scaleY As Single
     Dim _leftMargin As Integer
     Dim _rightMargin As Integer
     Dim _bottomMargin As Integer
-    Dim _bottomMargin2Px As Integer
+    Dim _footerMarginPx As Integer
     Dim _headerMarginPx As Integer
     Dim _fixedColumnSpacing As Integer
     Dim _fixedRowSpacing As Integer
@@ -66,23 +66,23 @@ Partial Public Class frmPrintPreview
         _toolTip.SetToolTip(CloseButton, Rendering.GridHelpers.PrintStrings(32))
     End Sub
 
-    Private Sub HandlePrintPage(ByVal e As Object, ByVal m As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
+    Private Sub HandlePrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
 
         ' GDI handles carry 32 significant bits (Mono's GetHdc gives a 64-bit pointer). The Graphics
-        ' handed to handlers is a page-sized bitmap's: on Mono FromHdc(o) would share m.Graphics.
-        Dim o As IntPtr = m.Graphics.GetHdc
-        Dim h As Integer = CInt(o.ToInt64 << 32 >> 32)
-        _printGraphics = Graphics.FromImage(New Bitmap(m.PageBounds.Width, m.PageBounds.Height))
+        ' handed to handlers is a page-sized bitmap's: on Mono FromHdc(hdcPtr) would share e.Graphics.
+        Dim hdcPtr As IntPtr = e.Graphics.GetHdc
+        Dim hdc As Integer = CInt(hdcPtr.ToInt64 << 32 >> 32)
+        _printGraphics = Graphics.FromImage(New Bitmap(e.PageBounds.Width, e.PageBounds.Height))
 
-        _scrollOffsetX = NativeInterop.NativeMethods.GetDeviceCaps(h, 112)        ' PHYSICALOFFSETX
-        _scrollOffsetY = NativeInterop.NativeMethods.GetDeviceCaps(h, 113)        ' PHYSICALOFFSETY
+        _physicalOffsetX = NativeInterop.NativeMethods.GetDeviceCaps(hdc, 112)        ' PHYSICALOFFSETX
+        _physicalOffsetY = NativeInterop.NativeMethods.GetDeviceCaps(hdc, 113)        ' PHYSICALOFFSETY
 
-        Dim u As Integer = NativeInterop.NativeMethods.GetDeviceCaps(h, 88)        ' resolution of printer
-        Dim v As Integer = NativeInterop.NativeMethods.GetDeviceCaps(h, 90)
+        Dim dpiX As Integer = NativeInterop.NativeMethods.GetDeviceCaps(hdc, 88)        ' resolution of printer
+        Dim dpiY As Integer = NativeInterop.NativeMethods.GetDeviceCaps(hdc, 90)
 
         ' Dots per inch over the base unit turns grid units into printer dots.
-        _scaleX = u / Rendering.GridHelpers.PixelsPerInchX    ' compute factor for conversion from screen to print resolution
-        _scaleY = v / Rendering.GridHelpers.PixelsPerInchY
+        _scaleX = dpiX / Rendering.GridHelpers.PixelsPerInchX    ' compute factor for conversion from screen to print resolution
+        _scaleY = dpiY / Rendering.GridHelpers.PixelsPerInchY
 
         ' With mirrored margins, odd indexes (the second, fourth... pages) swap inner and outer so
         ' facing pages mirror each other. Without mirroring every page keeps outer on the left.
@@ -95,27 +95,27 @@ Partial Public Class frmPrintPreview
         End If
 
 
-        ' Only the first page takes the even offset. Every later page takes the odd offset,
-        ' whatever its parity.
+        ' Only the first page takes the height of all titles. Every later page takes the height
+        ' of the titles printed on all pages, whatever its parity.
         If _pageIndex = 0 Then
-            _pageTopOffset = _baseOffset * _scaleY + _evenPageOffset * _scaleY * _baseZoom
+            _pageTopOffset = _baseOffset * _scaleY + _firstPageTitleHeight * _scaleY * _baseZoom
         Else
-            _pageTopOffset = _baseOffset * _scaleY + _oddPageOffset * _scaleY * _baseZoom
+            _pageTopOffset = _baseOffset * _scaleY + _laterPageTitleHeight * _scaleY * _baseZoom
         End If
 
-        _bottomMargin = _topMargin * _scaleY
-        _bottomMargin2Px = _bottomMargin2 * _scaleY
+        _bottomMargin = _bottomMarginBase * _scaleY
+        _footerMarginPx = _footerMargin * _scaleY
         _headerMarginPx = _headerMargin * _scaleY
-        _fixedColumnSpacing = _headerSpacing * _scaleX * _baseZoom
-        _fixedRowSpacing = _footerSpacing * _scaleY * _baseZoom
+        _fixedColumnSpacing = _fixedColumnsWidth * _scaleX * _baseZoom
+        _fixedRowSpacing = _fixedRowsHeight * _scaleY * _baseZoom
         _columnSpacingAfter = _fixedColumnBase * _scaleX * _baseZoom
         _rowSpacingAfter = _fixedRowBase * _scaleY * _baseZoom
-        _fixedRowSpacing2 = _cellPaddingX * _scaleY * _baseZoom
+        _fixedRowSpacing2 = _repeatedRowsHeight * _scaleY * _baseZoom
 
         ' _pageBounds is in hundredths of an inch, so dividing by 100 and multiplying by dots per
         ' inch gives device pixels. For example, 850 at 600 dpi gives 5100.
-        _pageWidth = _pageBounds.Width / 100 * u
-        _pageHeight = _pageBounds.Height / 100 * v
+        _pageWidth = _pageBounds.Width / 100 * dpiX
+        _pageHeight = _pageBounds.Height / 100 * dpiY
 
         ' The zoom is applied only after margins are computed, so margins stay at true size.
         ' Spacings above already multiply in _baseZoom explicitly, and PaintPage sees the zoomed
@@ -123,16 +123,16 @@ Partial Public Class frmPrintPreview
         _scaleX *= _baseZoom
         _scaleY *= _baseZoom
 
-        PaintPage(h)
+        PaintPage(hdc)
 
         ' Handlers receive a 1-based page number.
-        Dim w As New Grid.PrintPageEventArgs(_pageIndex + 1, _printGraphics, o, m.PageBounds, _firstPass)
+        Dim args As New Grid.PrintPageEventArgs(_pageIndex + 1, _printGraphics, hdcPtr, e.PageBounds, _firstPass)
 
-        _grid.RaisePrintPage(w)
+        _grid.RaisePrintPage(args)
 
         ' The device context must be released only after PaintPage and the PrintPage handlers are
-        ' done with it. m.Graphics cannot be used while it is held.
-        m.Graphics.ReleaseHdc(o)
+        ' done with it. e.Graphics cannot be used while it is held.
+        e.Graphics.ReleaseHdc(hdcPtr)
 
         If _printGraphics IsNot Nothing Then
             _printGraphics.Dispose()
@@ -141,14 +141,14 @@ Partial Public Class frmPrintPreview
         ' The index advances only while pages remain, so after the last page it stays at
         ' _lastPageIndex.
         If _pageIndex < _lastPageIndex Then
-            m.HasMorePages = True
+            e.HasMorePages = True
             _pageIndex += 1
         Else
-            m.HasMorePages = False
+            e.HasMorePages = False
         End If
     End Sub
 
-    Private Sub HandleEndPrint(ByVal e As Object, ByVal m As System.Drawing.Printing.PrintEventArgs) Handles PrintDocument1.EndPrint
+    Private Sub HandleEndPrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) Handles PrintDocument1.EndPrint
         ' After the first job ends, later runs of this document pass False to PrintPage handlers.
         _firstPass = False
     End Sub
