@@ -59,8 +59,8 @@ Friend Class DatePicker
     Private mintDay As Integer
 
     ' The scroll action repeated by the up/down timer.
-    Private mstrValue As String
-    Private mstrValue2 As String
+    Private mstrScrollOrigin As String
+    Private mstrScrollType As String
 
     ' The position of the cursor the last time the mouse was pressed in the drop-down.
     Private mintLastX As Integer
@@ -217,7 +217,7 @@ Friend Class DatePicker
         ' The first repeat comes after the designer interval or DROP_DELAY. Later repeats come
         ' every REPEAT_DELAY. picDropDown_MouseUp stops the timer and restores DROP_DELAY for the
         ' next press.
-        ScrollCalendar(mstrValue, mstrValue2)
+        ScrollCalendar(mstrScrollOrigin, mstrScrollType)
         tmrUpDown.Interval = REPEAT_DELAY
     End Sub
 
@@ -602,13 +602,13 @@ Friend Class DatePicker
         mintLastX = e.X
         mintLastY = e.Y
 
-        ' The first step is taken at once. mstrValue and mstrValue2 then let tmrUpDown repeat the
+        ' The first step is taken at once. mstrScrollOrigin and mstrScrollType then let tmrUpDown repeat the
         ' same step until the button is released.
         If PointInRect(rectMonthUp, e.X, e.Y) Then
             ScrollCalendar(StringTable.GetString(18962), StringTable.GetString(18970))
             Delay(200)
-            mstrValue = StringTable.GetString(18976)
-            mstrValue2 = StringTable.GetString(18984)
+            mstrScrollOrigin = StringTable.GetString(18976)
+            mstrScrollType = StringTable.GetString(18984)
             tmrUpDown.Enabled = True
             Exit Sub
         End If
@@ -616,8 +616,8 @@ Friend Class DatePicker
         If PointInRect(rectMonthDown, e.X, e.Y) Then
             ScrollCalendar(StringTable.GetString(18990), StringTable.GetString(19002))
             Delay(200)
-            mstrValue = StringTable.GetString(19008)
-            mstrValue2 = StringTable.GetString(19020)
+            mstrScrollOrigin = StringTable.GetString(19008)
+            mstrScrollType = StringTable.GetString(19020)
             tmrUpDown.Enabled = True
             Exit Sub
         End If
@@ -625,8 +625,8 @@ Friend Class DatePicker
         If PointInRect(rectYearUp, e.X, e.Y) Then
             ScrollCalendar(StringTable.GetString(19026), StringTable.GetString(19034))
             Delay(200)
-            mstrValue = StringTable.GetString(19040)
-            mstrValue2 = StringTable.GetString(19048)
+            mstrScrollOrigin = StringTable.GetString(19040)
+            mstrScrollType = StringTable.GetString(19048)
             tmrUpDown.Enabled = True
             Exit Sub
         End If
@@ -634,8 +634,8 @@ Friend Class DatePicker
         If PointInRect(rectYearDown, e.X, e.Y) Then
             ScrollCalendar(StringTable.GetString(19054), StringTable.GetString(19066))
             Delay(200)
-            mstrValue = StringTable.GetString(19072)
-            mstrValue2 = StringTable.GetString(19084)
+            mstrScrollOrigin = StringTable.GetString(19072)
+            mstrScrollType = StringTable.GetString(19084)
             tmrUpDown.Enabled = True
             Exit Sub
         End If

@@ -5,7 +5,7 @@ Namespace Interop
         ''' <summary>
         ''' PreserveSig False makes a failing HRESULT throw instead of returning a code.
         ''' </summary>
-        <DllImport("ole32.dll", EntryPoint:="StgCreateDocfile", PreserveSig:=False)> Friend Shared Function CreateDocfile(<MarshalAs(UnmanagedType.LPWStr)> ByVal p0 As String, ByVal p1 As UInt32, ByVal p2 As UInt32) As SelraVex.IStorage
+        <DllImport("ole32.dll", EntryPoint:="StgCreateDocfile", PreserveSig:=False)> Friend Shared Function CreateDocfile(<MarshalAs(UnmanagedType.LPWStr)> ByVal name As String, ByVal mode As UInt32, ByVal reserved As UInt32) As SelraVex.IStorage
         End Function
     End Class
 End Namespace

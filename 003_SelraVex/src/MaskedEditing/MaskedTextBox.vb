@@ -40,10 +40,10 @@ Partial Class MaskedTextBox
 
     Private myMask As Byte
     Private myDecimalLength As Integer
-    Private bMouseFlag As Boolean
-    Private bMouseDownFlag As Boolean
-    Private myTabFlag As Boolean
-    Private myStyleFlag As Boolean
+    Private bMouseOver As Boolean
+    Private bMouseDown As Boolean
+    Private myEnableTabKey As Boolean
+    Private myEnableVisualStyles As Boolean
 
     ''' <summary>
     ''' When tab capture is on, Tab and Shift+Tab arriving as a key-down message (256 or 260, the
@@ -52,7 +52,7 @@ Partial Class MaskedTextBox
     ''' the base handling.
     ''' </summary>
     Protected Overrides Function ProcessCmdKey(ByRef m As Message, ByVal keyData As Keys) As Boolean
-        If Not myTabFlag Then Return MyBase.ProcessCmdKey(m, keyData)
+        If Not myEnableTabKey Then Return MyBase.ProcessCmdKey(m, keyData)
         If m.Msg = 256 OrElse m.Msg = 260 Then
             Select Case keyData
                 Case Keys.Tab, CType(Keys.Tab Or Keys.Shift, Keys)
@@ -85,7 +85,7 @@ Partial Class MaskedTextBox
 
     Private Sub OnButtonMouseDown(ByVal Sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picButton.MouseDown
         If e.Button = MouseButtons.Left Then
-            bMouseDownFlag = True
+            bMouseDown = True
             picButton.Invalidate()
         End If
         ' Mouse events from the button and the text box pass that child as Sender, while Click,
@@ -96,10 +96,10 @@ Partial Class MaskedTextBox
 
     Private Sub OnButtonMouseUp(ByVal Sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picButton.MouseUp
         If e.Button = MouseButtons.Left Then
-            bMouseDownFlag = False
+            bMouseDown = False
             ' Release returns the button to the hover look until MouseLeave resets it. ButtonClick
             ' fires only for the left button.
-            bMouseFlag = True
+            bMouseOver = True
             picButton.Invalidate()
             RaiseEvent ButtonClick(Me, e)
         End If
@@ -107,12 +107,12 @@ Partial Class MaskedTextBox
     End Sub
 
     Private Sub OnButtonMouseEnter(ByVal Sender As Object, ByVal e As System.EventArgs) Handles picButton.MouseEnter
-        bMouseFlag = True
+        bMouseOver = True
         picButton.Invalidate()
     End Sub
 
     Private Sub OnButtonMouseLeave(ByVal Sender As Object, ByVal e As System.EventArgs) Handles picButton.MouseLeave
-        bMouseFlag = False
+        bMouseOver = False
         picButton.Invalidate()
     End Sub
 
@@ -120,12 +120,12 @@ Partial Class MaskedTextBox
         e.Graphics.Clear(Color.White)
 
         Dim hdc As System.IntPtr
-        Dim iStyle As Int32, iState As Int32, iStep As Int32
+        Dim iResult As Int32, iDot As Int32, iStartX As Int32
         Dim rc As NativeInterop.NativeMethods.Rect
 
         ' Themed drawing is tried only when EnableVisualStyles is on and visual styles are active.
         ' Otherwise the plain drawing below is used.
-        If myStyleFlag AndAlso Rendering.GridHelpers.IsWindowsXPOrLater Then
+        If myEnableVisualStyles AndAlso Rendering.GridHelpers.IsWindowsXPOrLater Then
 
             Try
                 If NativeInterop.NativeMethods.IsAppThemed() AndAlso Not Rendering.GridHelpers.CachedBitmapHandle.Equals(System.IntPtr.Zero) Then
@@ -136,26 +136,26 @@ Partial Class MaskedTextBox
 
                     ' The pressed state 3 is used only while the pointer is also over the button.
                     ' Hovering uses 2 and the resting look uses 1.
-                    If bMouseFlag Then
-                        If bMouseDownFlag Then
-                            iStyle = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, hdc, 1, 3, rc, 0)
+                    If bMouseOver Then
+                        If bMouseDown Then
+                            iResult = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, hdc, 1, 3, rc, 0)
                         Else
-                            iStyle = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, hdc, 1, 2, rc, 0)
+                            iResult = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, hdc, 1, 2, rc, 0)
                         End If
                     Else
-                        iStyle = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, hdc, 1, 1, rc, 0)
+                        iResult = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, hdc, 1, 1, rc, 0)
                     End If
 
                     ' Zero means the themed draw succeeded. Any other result, or any exception
                     ' above, falls through to the plain drawing below. Three dots are set two
-                    ' pixels apart: for a button 17 wide and 15 high, iStep is 6, so the dots land
+                    ' pixels apart: for a button 17 wide and 15 high, iStartX is 6, so the dots land
                     ' at x 6, 8 and 10 on row 9 (13 * 0.7 = 9.1).
-                    If iStyle = 0 Then
-                        iStep = CType(Int((picButton.ClientSize.Width - 5) / 2), Integer)
-                        For iState = 0 To 2
+                    If iResult = 0 Then
+                        iStartX = CType(Int((picButton.ClientSize.Width - 5) / 2), Integer)
+                        For iDot = 0 To 2
                             ' (3 iterations)
-                            NativeInterop.NativeMethods.SetPixelV(hdc.ToInt32, iState * 2 + iStep, (picButton.ClientSize.Height - 2) * 0.7, 0)
-                        Next iState
+                            NativeInterop.NativeMethods.SetPixelV(hdc.ToInt32, iDot * 2 + iStartX, (picButton.ClientSize.Height - 2) * 0.7, 0)
+                        Next iDot
 
                         e.Graphics.ReleaseHdc(hdc)
                         Exit Sub
@@ -171,8 +171,8 @@ Partial Class MaskedTextBox
 
         Dim defbrush As SolidBrush
 
-        If bMouseFlag Then
-            If bMouseDownFlag Then
+        If bMouseOver Then
+            If bMouseDown Then
                 defbrush = New SolidBrush(Color.FromArgb(150, SystemColors.Highlight))
             Else
                 defbrush = New SolidBrush(Color.FromArgb(75, SystemColors.Highlight))
@@ -184,7 +184,7 @@ Partial Class MaskedTextBox
         End If
 
         Dim defpen As Pen
-        If bMouseFlag Then
+        If bMouseOver Then
             defpen = New Pen(SystemColors.Highlight)
             e.Graphics.DrawRectangle(defpen, New Rectangle(0, 0, picButton.ClientSize.Width - 1, picButton.ClientSize.Height - 1))
             defpen.Dispose()
@@ -409,19 +409,19 @@ Partial Class MaskedTextBox
 
     Public Property EnableTabKey() As Boolean
         Get
-            Return myTabFlag
+            Return myEnableTabKey
         End Get
         Set(ByVal Value As Boolean)
-            myTabFlag = Value
+            myEnableTabKey = Value
         End Set
     End Property
 
     Public Property EnableVisualStyles() As Boolean
         Get
-            Return myStyleFlag
+            Return myEnableVisualStyles
         End Get
         Set(ByVal Value As Boolean)
-            myStyleFlag = Value
+            myEnableVisualStyles = Value
             ' The button is repainted at once so the new style shows.
             picButton.Refresh()
         End Set
@@ -466,8 +466,8 @@ Partial Class MaskedTextBox
         'Add any initialization after the InitializeComponent() call.
         Me.BackColor = SystemColors.Window
         ' Tab capture and themed drawing are on by default.
-        myTabFlag = True
-        myStyleFlag = True
+        myEnableTabKey = True
+        myEnableVisualStyles = True
 
     End Sub
 

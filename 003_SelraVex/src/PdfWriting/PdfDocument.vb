@@ -156,7 +156,7 @@ Namespace PdfWriting
 
         ''' <summary>
         ''' Each page takes three objects: the page, its content stream, and an indirect length
-        ''' object holding l2. The length is only known after the stream is written.
+        ''' object holding streamLength. The length is only known after the stream is written.
         ''' </summary>
         Private Sub NewPage(ByVal index As Integer)
             AddObject()
@@ -171,16 +171,16 @@ Namespace PdfWriting
             FileAdd(PdfStrings.GetString(856) & objectCount + 1 & PdfStrings.GetString(876))
             FileAdd(PdfStrings.GetString(896))
 
-            Dim l1 As Long
-            Dim l2 As Long
+            Dim streamStart As Long
+            Dim streamLength As Long
 
-            l1 = buffer.Length
+            streamStart = buffer.Length
             FileAdd(PdfStrings.GetString(914))
             FileAdd(Replace(Format(pageWidth, PdfStrings.GetString(922)), PdfStrings.GetString(938), PdfStrings.GetString(944)) & PdfStrings.GetString(950) & Replace(Format(pageHeight, PdfStrings.GetString(964)), PdfStrings.GetString(980), PdfStrings.GetString(986)) & PdfStrings.GetString(992))
             FileAdd(PdfStrings.GetString(1032) & index & PdfStrings.GetString(1048))
             FileAdd(PdfStrings.GetString(1060))
-            ' l2 counts only the bytes written since l1, so it excludes the stream end marker.
-            l2 = buffer.Length - l1
+            ' streamLength counts only the bytes written since streamStart, so it excludes the stream end marker.
+            streamLength = buffer.Length - streamStart
             FileAdd(PdfStrings.GetString(1068))
 
             ' This registers the length object the same way AddObject does, but it is written
@@ -188,7 +188,7 @@ Namespace PdfWriting
             offsets.Add(buffer.Length)
             objectCount += 1
 
-            FileAdd(objectCount & PdfStrings.GetString(1108) & l2 & PdfStrings.GetString(1126))
+            FileAdd(objectCount & PdfStrings.GetString(1108) & streamLength & PdfStrings.GetString(1126))
 
         End Sub
 

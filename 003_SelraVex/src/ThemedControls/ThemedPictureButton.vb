@@ -59,8 +59,8 @@ Namespace ThemedControls
 
 
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-            Dim ActiveX As Boolean
-            Dim TextPainted As Boolean
+            Dim themed As Boolean
+            Dim iconDrawn As Boolean
             Dim iconX As Integer
             Dim iconY As Integer
 
@@ -75,12 +75,12 @@ Namespace ThemedControls
             iconY = CInt((ClientSize.Height - 16) / 2)
 
             Dim hdc As IntPtr = e.Graphics.GetHdc()
-            Dim iCanvas As Integer
-            Dim OldDc As Integer
+            Dim memDc As Integer
+            Dim oldBitmap As Integer
 
-            iCanvas = Rendering.GridHelpers.CaptureRegion(hdc.ToInt32(), ClientSize.Width, ClientSize.Height, OldDc)
+            memDc = Rendering.GridHelpers.CaptureRegion(hdc.ToInt32(), ClientSize.Width, ClientSize.Height, oldBitmap)
 
-            Rendering.GridHelpers.FillRegion(iCanvas, 0, 0, ClientSize.Width, ClientSize.Height, ColorTranslator.ToWin32(SystemColors.Control), ColorTranslator.ToWin32(SystemColors.Control), False, 1)
+            Rendering.GridHelpers.FillRegion(memDc, 0, 0, ClientSize.Width, ClientSize.Height, ColorTranslator.ToWin32(SystemColors.Control), ColorTranslator.ToWin32(SystemColors.Control), False, 1)
 
             Dim r As NativeInterop.NativeMethods.Rect
 
@@ -94,12 +94,12 @@ Namespace ThemedControls
                     Case 1
                         NativeInterop.NativeMethods.SetRect(r, 0, 0, ClientSize.Width, ClientSize.Height)
                         If Rendering.GridHelpers.IsWindowsXPOrLater Then
-                            ' Any exception on the themed path is swallowed, leaving ActiveX False
+                            ' Any exception on the themed path is swallowed, leaving themed False
                             ' so the fallback border is drawn.
                             Try
                                 If NativeInterop.NativeMethods.IsAppThemed() AndAlso Not Rendering.GridHelpers.CachedDeviceHandle.Equals(IntPtr.Zero) Then
-                                    Dim ret As Integer = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedDeviceHandle, New IntPtr(iCanvas), 1, 2, r, 0) 'Draw a raised button rect
-                                    If ret = 0 Then ActiveX = True
+                                    Dim result As Integer = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedDeviceHandle, New IntPtr(memDc), 1, 2, r, 0) 'Draw a raised button rect
+                                    If result = 0 Then themed = True
                                 End If
 
                             Catch ex As Exception
@@ -107,8 +107,8 @@ Namespace ThemedControls
                         End If
 
                         ' Runs when themed drawing is off, unavailable, returned nonzero or threw.
-                        If Not ActiveX Then
-                            NativeInterop.NativeMethods.DrawEdge(iCanvas, r, 4, 15)
+                        If Not themed Then
+                            NativeInterop.NativeMethods.DrawEdge(memDc, r, 4, 15)
                         End If
 
                     Case 2
@@ -116,30 +116,30 @@ Namespace ThemedControls
                         If Rendering.GridHelpers.IsWindowsXPOrLater Then
                             Try
                                 If NativeInterop.NativeMethods.IsAppThemed() AndAlso Not Rendering.GridHelpers.CachedDeviceHandle.Equals(IntPtr.Zero) Then
-                                    Dim ret As Integer = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedDeviceHandle, New IntPtr(iCanvas), 1, 3, r, 0) 'Draw a sunken button rect
-                                    If ret = 0 Then ActiveX = True
+                                    Dim result As Integer = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedDeviceHandle, New IntPtr(memDc), 1, 3, r, 0) 'Draw a sunken button rect
+                                    If result = 0 Then themed = True
                                 End If
 
                             Catch ex As Exception
                             End Try
                         End If
 
-                        If Not ActiveX Then
-                            NativeInterop.NativeMethods.DrawEdge(iCanvas, r, 2, 15)
+                        If Not themed Then
+                            NativeInterop.NativeMethods.DrawEdge(memDc, r, 2, 15)
                         End If
                 End Select
 
                 If mNormalIcon IsNot Nothing Then
-                    NativeInterop.NativeMethods.DrawIconEx(iCanvas, iconX, iconY, mNormalIcon.Handle.ToInt32, 16, 16, 0, 0, 3)
-                    TextPainted = True
+                    NativeInterop.NativeMethods.DrawIconEx(memDc, iconX, iconY, mNormalIcon.Handle.ToInt32, 16, 16, 0, 0, 3)
+                    iconDrawn = True
                 End If
             ElseIf mHoverIcon IsNot Nothing Then
-                NativeInterop.NativeMethods.DrawIconEx(iCanvas, iconX, iconY + 1, mHoverIcon.Handle.ToInt32, 32, 32, 0, 0, 3)
-                TextPainted = True
+                NativeInterop.NativeMethods.DrawIconEx(memDc, iconX, iconY + 1, mHoverIcon.Handle.ToInt32, 32, 32, 0, 0, 3)
+                iconDrawn = True
             End If
 
-            Dim Font As Integer
-            Font = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, NativeInterop.NativeMethods.GetDeviceCaps(iCanvas, 90), 72.0F),
+            Dim fontHandle As Integer
+            fontHandle = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, NativeInterop.NativeMethods.GetDeviceCaps(memDc, 90), 72.0F),
               0, 0, 0, 400, 0, 0, 0,
               1,
               0,
@@ -148,29 +148,29 @@ Namespace ThemedControls
               48,
               Rendering.GridHelpers.DefaultFontName)
 
-            Dim OldFont As Integer
-            OldFont = NativeInterop.NativeMethods.SelectObject(iCanvas, Font)
+            Dim oldFont As Integer
+            oldFont = NativeInterop.NativeMethods.SelectObject(memDc, fontHandle)
 
-            If TextPainted Then
+            If iconDrawn Then
                 ' Text starts at x=20 to clear the 16 px icon drawn at x=4.
                 NativeInterop.NativeMethods.SetRect(r, 20, 0, ClientSize.Width, ClientSize.Height)
-                Rendering.GridHelpers.DrawAlignedText(iCanvas, mText, r, 37)
+                Rendering.GridHelpers.DrawAlignedText(memDc, mText, r, 37)
             Else
                 NativeInterop.NativeMethods.SetRect(r, 0, 0, ClientSize.Width, ClientSize.Height)
-                Rendering.GridHelpers.DrawAlignedText(iCanvas, mText, r, 37)
+                Rendering.GridHelpers.DrawAlignedText(memDc, mText, r, 37)
             End If
 
-            NativeInterop.NativeMethods.SelectObject(iCanvas, OldFont)
-            NativeInterop.NativeMethods.DeleteObject(Font)
+            NativeInterop.NativeMethods.SelectObject(memDc, oldFont)
+            NativeInterop.NativeMethods.DeleteObject(fontHandle)
 
             ' Every paint resets the state to 0, so a hover or pressed border lasts only until the
             ' next repaint.
             mState = 0
 
-            NativeInterop.NativeMethods.BitBlt(hdc.ToInt32, 0, 0, ClientSize.Width, ClientSize.Height, iCanvas, 0, 0, 13369376)
-            ' OldDc from the CaptureRegion call is passed back before iCanvas is released.
-            NativeInterop.NativeMethods.SelectObject(iCanvas, OldDc)
-            NativeInterop.NativeMethods.DeleteDC(iCanvas)
+            NativeInterop.NativeMethods.BitBlt(hdc.ToInt32, 0, 0, ClientSize.Width, ClientSize.Height, memDc, 0, 0, 13369376)
+            ' oldBitmap from the CaptureRegion call is passed back before memDc is released.
+            NativeInterop.NativeMethods.SelectObject(memDc, oldBitmap)
+            NativeInterop.NativeMethods.DeleteDC(memDc)
 
             ' The Graphics object can't be used until this HDC is released.
             e.Graphics.ReleaseHdc(hdc)
