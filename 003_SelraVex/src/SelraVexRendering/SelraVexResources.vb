@@ -177,27 +177,27 @@ Friend Module SelraVexResources
         DefaultFontName = "宋体"
         DefaultFontSize = 9
 
-        Dim btIconStartOffset As Byte() = {&H22, &H7C, &HDF, &H82, &HBF, &H85, &H1D, &HA4, &HA, &H77, &HA4, &H95, &H87, &HA4, &HDB, &H8C, &HF7, &HB9, &H82, &H6F}
-        Dim btEndOffset As Byte() = {&H80, &H80, &H80, &HD9, &H90, &H85, &H9E, &H93, &HC5, &HC7, &HC7, &HC7, &HD9, &H94, &H98, &H9A}
-        Dim btValue0 As Byte() = {&H7C, &HAC, &HA4, &HB8}
-        Dim btValue1 As Byte() = {&HB1, &H9B, &H96, &H90, &H94, &HC5}
+        Dim labelOneBytes As Byte() = {&H22, &H7C, &HDF, &H82, &HBF, &H85, &H1D, &HA4, &HA, &H77, &HA4, &H95, &H87, &HA4, &HDB, &H8C, &HF7, &HB9, &H82, &H6F}
+        Dim labelTwoBytes As Byte() = {&H80, &H80, &H80, &HD9, &H90, &H85, &H9E, &H93, &HC5, &HC7, &HC7, &HC7, &HD9, &H94, &H98, &H9A}
+        Dim labelThreeBytes As Byte() = {&H7C, &HAC, &HA4, &HB8}
+        Dim labelNineBytes As Byte() = {&HB1, &H9B, &H96, &H90, &H94, &HC5}
 
-        EncodedLabelOne = DecodeBytes(btIconStartOffset, True) & "  "
-        EncodedLabelTwo = DecodeBytes(btEndOffset, False)
-        EncodedLabelThree = DecodeBytes(btValue0, True)
-        EncodedLabelNine = DecodeBytes(btValue1, False)
+        EncodedLabelOne = DecodeBytes(labelOneBytes, True) & "  "
+        EncodedLabelTwo = DecodeBytes(labelTwoBytes, False)
+        EncodedLabelThree = DecodeBytes(labelThreeBytes, True)
+        EncodedLabelNine = DecodeBytes(labelNineBytes, False)
 
-        Dim btLine1 As Byte() = {&HA4, &HB8, &HB1, &HA3, &HA0, &HB6, &HA5, &HB2, &HAB, &HB1, &H9B, &H92, &H8F, &HB4, &H92, &H9B, &H9B, &HD7, &HA3, &H92, &H94, &H9F, &H99, &H98, &H9B, &H98, &H90, &H9E, &H92, &H84, &HAB, &HB1, &H9B, &H92, &H8F, &HB4, &H92, &H9B, &H9B, &HD7, &H91, &H98, &H85, &HD7, &HD9, &HB9, &HB2, &HA3, &HD7, &HA1, &HC5}
-        Dim btLine2 As Byte() = {&HBE, &H99, &H84, &H83, &H96, &H9B, &H9B, &HB3, &H96, &H83, &H92}
-        Dim btTotalSalesOffset As Byte() = {&HA4, &H92, &H85, &H9E, &H96, &H9B, &HB9, &H82, &H9A, &H95, &H92, &H85}
-        Dim btEncFlexWriterName As Byte() = {&HA4, &HB8, &HB1, &HA3, &HA0, &HB6, &HA5, &HB2, &HAB, &HA0, &H98, &H80, &HC1, &HC3, &HC4, &HC5, &HB9, &H98, &H93, &H92, &HAB, &HB1, &H9B, &H92, &H8F, &HB4, &H92, &H9B, &H9B, &HD7, &HA3, &H92, &H94, &H9F, &H99, &H98, &H9B, &H98, &H90, &H9E, &H92, &H84, &HAB, &HB1, &H9B, &H92, &H8F, &HB4, &H92, &H9B, &H9B, &HD7, &H91, &H98, &H85, &HD7, &HD9, &HB9, &HB2, &HA3, &HD7, &HA1, &HC5}
-        Dim btChartTemplatesString As Byte() = {&HA4, &HB8, &HB1, &HA3, &HA0, &HB6, &HA5, &HB2, &HAB, &HBA, &H9E, &H94, &H85, &H98, &H84, &H98, &H91, &H83, &HAB, &HD9, &HB9, &HB2, &HA3, &HB1, &H85, &H96, &H9A, &H92, &H80, &H98, &H85, &H9C}
+        Dim labelFourBytes As Byte() = {&HA4, &HB8, &HB1, &HA3, &HA0, &HB6, &HA5, &HB2, &HAB, &HB1, &H9B, &H92, &H8F, &HB4, &H92, &H9B, &H9B, &HD7, &HA3, &H92, &H94, &H9F, &H99, &H98, &H9B, &H98, &H90, &H9E, &H92, &H84, &HAB, &HB1, &H9B, &H92, &H8F, &HB4, &H92, &H9B, &H9B, &HD7, &H91, &H98, &H85, &HD7, &HD9, &HB9, &HB2, &HA3, &HD7, &HA1, &HC5}
+        Dim labelFiveBytes As Byte() = {&HBE, &H99, &H84, &H83, &H96, &H9B, &H9B, &HB3, &H96, &H83, &H92}
+        Dim labelSixBytes As Byte() = {&HA4, &H92, &H85, &H9E, &H96, &H9B, &HB9, &H82, &H9A, &H95, &H92, &H85}
+        Dim labelSevenBytes As Byte() = {&HA4, &HB8, &HB1, &HA3, &HA0, &HB6, &HA5, &HB2, &HAB, &HA0, &H98, &H80, &HC1, &HC3, &HC4, &HC5, &HB9, &H98, &H93, &H92, &HAB, &HB1, &H9B, &H92, &H8F, &HB4, &H92, &H9B, &H9B, &HD7, &HA3, &H92, &H94, &H9F, &H99, &H98, &H9B, &H98, &H90, &H9E, &H92, &H84, &HAB, &HB1, &H9B, &H92, &H8F, &HB4, &H92, &H9B, &H9B, &HD7, &H91, &H98, &H85, &HD7, &HD9, &HB9, &HB2, &HA3, &HD7, &HA1, &HC5}
+        Dim labelEightBytes As Byte() = {&HA4, &HB8, &HB1, &HA3, &HA0, &HB6, &HA5, &HB2, &HAB, &HBA, &H9E, &H94, &H85, &H98, &H84, &H98, &H91, &H83, &HAB, &HD9, &HB9, &HB2, &HA3, &HB1, &H85, &H96, &H9A, &H92, &H80, &H98, &H85, &H9C}
 
-        EncodedLabelFour = DecodeBytes(btLine1, False)
-        EncodedLabelFive = DecodeBytes(btLine2, False)
-        EncodedLabelSix = DecodeBytes(btTotalSalesOffset, False)
-        EncodedLabelSeven = DecodeBytes(btEncFlexWriterName, False)
-        EncodedLabelEight = DecodeBytes(btChartTemplatesString, False)
+        EncodedLabelFour = DecodeBytes(labelFourBytes, False)
+        EncodedLabelFive = DecodeBytes(labelFiveBytes, False)
+        EncodedLabelSix = DecodeBytes(labelSixBytes, False)
+        EncodedLabelSeven = DecodeBytes(labelSevenBytes, False)
+        EncodedLabelEight = DecodeBytes(labelEightBytes, False)
 
         ' The machine-wide key is read first and the per-user key second, so per-user values
         ' override both the machine values and the built-in texts. A missing key or value keeps
@@ -240,14 +240,14 @@ Friend Module SelraVexResources
 
         ' Format(1, "0.0") yields "1", the separator, then "0", so the second character is the
         ' current culture's decimal separator. For example, "1,0" gives ",".
-        Dim W As String = Format(1, "0.0")
-        DecimalSeparator = Mid(W, 2, 1)
+        Dim sample As String = Format(1, "0.0")
+        DecimalSeparator = Mid(sample, 2, 1)
 
         ' Format(10000, "##,###") gives, for example, "10,000". Padding with "00" and keeping the
         ' right 6 characters makes the third character the group separator. With no grouping,
         ' "10000" becomes "010000", and the third character is "0".
-        W = Right("00" & Format(10000, "##,###"), 6)
-        ThousandsSeparator = Mid(W, 3, 1)
+        sample = Right("00" & Format(10000, "##,###"), 6)
+        ThousandsSeparator = Mid(sample, 3, 1)
 
         ' "0" means no group separator was found. The fallback is always the opposite of the
         ' decimal separator, so the two never match.
@@ -281,35 +281,35 @@ Friend Module SelraVexResources
     End Sub
 
     Public Sub LoadDpiSettings()
-        Dim hdc_Point As Integer
+        Dim screenDc As Integer
         ' The screen DC from GetDC(0) must be released. 88 and 90 are LOGPIXELSX and LOGPIXELSY.
-        hdc_Point = GdiInterop.GetDC(0)
-        DpiX = GdiInterop.GetDeviceCaps(hdc_Point, 88)
-        DpiY = GdiInterop.GetDeviceCaps(hdc_Point, 90)
-        GdiInterop.ReleaseDC(0, hdc_Point)
+        screenDc = GdiInterop.GetDC(0)
+        DpiX = GdiInterop.GetDeviceCaps(screenDc, 88)
+        DpiY = GdiInterop.GetDeviceCaps(screenDc, 90)
+        GdiInterop.ReleaseDC(0, screenDc)
     End Sub
 
     ''' <summary>
     ''' Returns a memory DC holding a Width x Height bitmap filled with the Control color, with a
     ''' transparent background mode (1). It returns 0 on failure, deleting the DC if only the bitmap
-    ''' failed. CodeForError_1 receives the bitmap that was selected before, which the caller needs
+    ''' failed. oldBitmap receives the bitmap that was selected before, which the caller needs
     ''' in order to reselect it before deleting the DC.
     ''' </summary>
-    Public Function CreateCompatibleMemoryDc(workbook_0 As Integer, Width As Integer, Height As Integer, ByRef CodeForError_1 As Integer) As Integer
-        Dim OLECollection_2 As Integer
-        Dim SheetId_3 As Integer
-        OLECollection_2 = GdiInterop.CreateCompatibleDC(workbook_0)
-        If OLECollection_2 = 0 Then Return 0
-        SheetId_3 = GdiInterop.CreateCompatibleBitmap(workbook_0, Width, Height)
-        If SheetId_3 = 0 Then
-            GdiInterop.DeleteObject(OLECollection_2)
+    Public Function CreateCompatibleMemoryDc(hdc As Integer, Width As Integer, Height As Integer, ByRef oldBitmap As Integer) As Integer
+        Dim memDc As Integer
+        Dim bitmap As Integer
+        memDc = GdiInterop.CreateCompatibleDC(hdc)
+        If memDc = 0 Then Return 0
+        bitmap = GdiInterop.CreateCompatibleBitmap(hdc, Width, Height)
+        If bitmap = 0 Then
+            GdiInterop.DeleteObject(memDc)
             Return 0
         End If
-        CodeForError_1 = GdiInterop.SelectObject(OLECollection_2, SheetId_3)
-        GdiInterop.DeleteObject(SheetId_3)
-        DrawRectangleFrame(OLECollection_2, 0, 0, Width, Height, System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), False, 1)
-        GdiInterop.SetBkMode(OLECollection_2, 1)
-        Return OLECollection_2
+        oldBitmap = GdiInterop.SelectObject(memDc, bitmap)
+        GdiInterop.DeleteObject(bitmap)
+        DrawRectangleFrame(memDc, 0, 0, Width, Height, System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), False, 1)
+        GdiInterop.SetBkMode(memDc, 1)
+        Return memDc
     End Function
 
     ''' <summary>
@@ -318,67 +318,67 @@ Friend Module SelraVexResources
     ''' inside unpainted when AsFrame is True. The old pen and brush are reselected before the new
     ''' ones are deleted.
     ''' </summary>
-    Public Sub DrawRectangleFrame(dc_0 As Integer, X As Integer, Y As Integer, dwidth As Integer, dheight As Integer, Optional Color As Integer = &H0, Optional FillColor As Integer = &HFFFFFF, Optional AsFrame As Boolean = False, Optional LineSize As Integer = 1)
+    Public Sub DrawRectangleFrame(hdc As Integer, X As Integer, Y As Integer, dwidth As Integer, dheight As Integer, Optional Color As Integer = &H0, Optional FillColor As Integer = &HFFFFFF, Optional AsFrame As Boolean = False, Optional LineSize As Integer = 1)
 
         Dim brNewBrush As Integer
         Dim brOldBrush As Integer
         If dwidth < 0 Or dheight < 0 Then Exit Sub
         Dim penNewPen As Integer = GdiInterop.CreatePen(0, LineSize, Color)
 
-        Dim penOldPen As Integer = GdiInterop.SelectObject(dc_0, penNewPen)
+        Dim penOldPen As Integer = GdiInterop.SelectObject(hdc, penNewPen)
         If AsFrame = False Then
             brNewBrush = GdiInterop.CreateSolidBrush(FillColor)
         Else
             brNewBrush = GdiInterop.GetStockObject(5)
         End If
-        brOldBrush = GdiInterop.SelectObject(dc_0, brNewBrush)
+        brOldBrush = GdiInterop.SelectObject(hdc, brNewBrush)
 
-        GdiInterop.Rectangle(dc_0, X, Y, X + dwidth, Y + dheight)
-        GdiInterop.SelectObject(dc_0, penOldPen)
+        GdiInterop.Rectangle(hdc, X, Y, X + dwidth, Y + dheight)
+        GdiInterop.SelectObject(hdc, penOldPen)
         GdiInterop.DeleteObject(penNewPen)
-        GdiInterop.SelectObject(dc_0, brOldBrush)
+        GdiInterop.SelectObject(hdc, brOldBrush)
         GdiInterop.DeleteObject(brNewBrush)
     End Sub
 
     ''' <summary>
     ''' The fill color is also used for the pen, so the border blends into the fill.
     ''' </summary>
-    Public Sub DrawFrame(dc_0 As Integer, rect As GdiInterop.NativeRect, FillColor As Integer)
-        DrawRectangleFrame(dc_0, rect.Left, rect.Top, rect.Right - rect.Left, rect.Bottom - rect.Top, FillColor, FillColor, False, 1)
+    Public Sub DrawFrame(hdc As Integer, rect As GdiInterop.NativeRect, FillColor As Integer)
+        DrawRectangleFrame(hdc, rect.Left, rect.Top, rect.Right - rect.Left, rect.Bottom - rect.Top, FillColor, FillColor, False, 1)
     End Sub
 
     ''' <summary>
     ''' FillRect ignores the selected pen, so unlike DrawRectangleFrame no border is drawn.
     ''' </summary>
-    Public Sub FillRectRegion(dc_0 As Integer, X As Integer, Y As Integer, dwidth As Integer, dheight As Integer, FillColor As Integer)
+    Public Sub FillRectRegion(hdc As Integer, X As Integer, Y As Integer, dwidth As Integer, dheight As Integer, FillColor As Integer)
         If dwidth < 0 Or dheight < 0 Then Exit Sub
 
         Dim brush As Integer
         Dim rect As GdiInterop.NativeRect
         GdiInterop.SetRect(rect, X, Y, X + dwidth, Y + dheight)
         brush = GdiInterop.CreateSolidBrush(FillColor)
-        GdiInterop.FillRect(dc_0, rect, brush)
+        GdiInterop.FillRect(hdc, rect, brush)
         GdiInterop.DeleteObject(brush)
     End Sub
 
     ''' <summary>
-    ''' When bMeasureHDC is False, the pen already selected into dc_0 is used, and Color, LineSize
+    ''' When usePen is False, the pen already selected into hdc is used, and Color, LineSize
     ''' and nStyle are ignored.
     ''' </summary>
-    Public Sub DrawStyledLine(dc_0 As Integer, X1 As Integer, Y1 As Integer, X2 As Integer, Y2 As Integer, Optional Color As Integer = 0, Optional LineSize As Integer = 1, Optional nStyle As Integer = 0, Optional bMeasureHDC As Boolean = True)
+    Public Sub DrawStyledLine(hdc As Integer, X1 As Integer, Y1 As Integer, X2 As Integer, Y2 As Integer, Optional Color As Integer = 0, Optional LineSize As Integer = 1, Optional nStyle As Integer = 0, Optional usePen As Boolean = True)
         Dim hOldPen, hNewPen As Integer
 
-        If bMeasureHDC Then
+        If usePen Then
             hNewPen = GdiInterop.CreatePen(nStyle, LineSize, Color)
-            hOldPen = GdiInterop.SelectObject(dc_0, hNewPen)
+            hOldPen = GdiInterop.SelectObject(hdc, hNewPen)
         End If
 
         Dim ptOld As GdiInterop.PenState
-        GdiInterop.MoveToEx(dc_0, X1, Y1, ptOld)
-        GdiInterop.LineTo(dc_0, X2, Y2)
+        GdiInterop.MoveToEx(hdc, X1, Y1, ptOld)
+        GdiInterop.LineTo(hdc, X2, Y2)
 
-        If bMeasureHDC Then
-            GdiInterop.SelectObject(dc_0, hOldPen)
+        If usePen Then
+            GdiInterop.SelectObject(hdc, hOldPen)
             GdiInterop.DeleteObject(hNewPen)
         End If
     End Sub
@@ -387,12 +387,12 @@ Friend Module SelraVexResources
     ''' GetHbitmap creates a new GDI bitmap on every call. It is deselected and deleted here after
     ''' the copy.
     ''' </summary>
-    Public Sub DrawBitmapToDc(dc_0 As Integer, left As Long, top As Long, Width As Long, Height As Long, Bmp1 As System.Drawing.Bitmap, RasterOp As Long)
+    Public Sub DrawBitmapToDc(hdc As Integer, left As Long, top As Long, Width As Long, Height As Long, Bmp1 As System.Drawing.Bitmap, RasterOp As Long)
         Dim hbmp As IntPtr
-        Dim copyDc As Integer = GdiInterop.CreateCompatibleDC(dc_0)
+        Dim copyDc As Integer = GdiInterop.CreateCompatibleDC(hdc)
         hbmp = Bmp1.GetHbitmap()
         Dim hbitmapold As Integer = GdiInterop.SelectObject(copyDc, hbmp.ToInt32)
-        GdiInterop.BitBlt(dc_0, left, top, Width, Height, copyDc, 0, 0, RasterOp)
+        GdiInterop.BitBlt(hdc, left, top, Width, Height, copyDc, 0, 0, RasterOp)
         GdiInterop.SelectObject(copyDc, hbitmapold)
         GdiInterop.DeleteDC(copyDc)
         GdiInterop.DeleteObject(hbmp.ToInt32)
@@ -403,48 +403,48 @@ Friend Module SelraVexResources
     ''' bitmap puts the bitmap at rect.Left + 30. Any clip region the DC already had is restored
     ''' afterwards.
     ''' </summary>
-    Public Sub DrawBitmapInRect(dc_0 As Integer, bmp1 As System.Drawing.Bitmap, rect As GdiInterop.NativeRect)
-        Dim hold As Integer = GdiInterop.CreateRectRgn(rect.Left, rect.Top, rect.Right, rect.Bottom)
+    Public Sub DrawBitmapInRect(hdc As Integer, bmp1 As System.Drawing.Bitmap, rect As GdiInterop.NativeRect)
+        Dim savedRegion As Integer = GdiInterop.CreateRectRgn(rect.Left, rect.Top, rect.Right, rect.Bottom)
         Dim hrgnClip As Integer
-        Dim spacecalc As Integer = GdiInterop.GetClipRgn(dc_0, hold)
-        Select Case spacecalc
+        Dim clipResult As Integer = GdiInterop.GetClipRgn(hdc, savedRegion)
+        Select Case clipResult
             Case -1 To 0
                 hrgnClip = GdiInterop.CreateRectRgn(rect.Left, rect.Top, rect.Right, rect.Bottom)
                 ' SelectClipRgn keeps its own copy of the region, so hrgnClip can be deleted at
                 ' once.
-                GdiInterop.SelectClipRgn(dc_0, hrgnClip)
+                GdiInterop.SelectClipRgn(hdc, hrgnClip)
                 GdiInterop.DeleteObject(hrgnClip)
-                GdiInterop.DeleteObject(hold)
+                GdiInterop.DeleteObject(savedRegion)
             Case 1
                 hrgnClip = GdiInterop.CreateRectRgn(rect.Left, rect.Top, rect.Right, rect.Bottom)
-                GdiInterop.CombineRgn(hrgnClip, hrgnClip, hold, 1)
-                GdiInterop.SelectClipRgn(dc_0, hrgnClip)
+                GdiInterop.CombineRgn(hrgnClip, hrgnClip, savedRegion, 1)
+                GdiInterop.SelectClipRgn(hdc, hrgnClip)
                 GdiInterop.DeleteObject(hrgnClip)
         End Select
 
         ' &H8800C6 is SRCAND, so the bitmap is ANDed with what is already on the DC rather than
         ' copied over it.
-        DrawBitmapToDc(dc_0, Int(rect.Left + (rect.Right - rect.Left - bmp1.Width) / 2), Int(rect.Top + (rect.Bottom - rect.Top - bmp1.Height) / 2), bmp1.Width, bmp1.Height, bmp1, &H8800C6)
+        DrawBitmapToDc(hdc, Int(rect.Left + (rect.Right - rect.Left - bmp1.Width) / 2), Int(rect.Top + (rect.Bottom - rect.Top - bmp1.Height) / 2), bmp1.Width, bmp1.Height, bmp1, &H8800C6)
 
-        Select Case spacecalc
+        Select Case clipResult
             Case -1 To 0
-                GdiInterop.SelectClipRgn(dc_0, 0)
+                GdiInterop.SelectClipRgn(hdc, 0)
             Case 1
-                GdiInterop.SelectClipRgn(dc_0, hold)
-                GdiInterop.DeleteObject(hold)
+                GdiInterop.SelectClipRgn(hdc, savedRegion)
+                GdiInterop.DeleteObject(savedRegion)
         End Select
     End Sub
 
-    Public Sub AlphaDrawBitmap(dc_0 As Integer, left As Long, top As Long, Width As Long, Height As Long, Bmp1 As System.Drawing.Bitmap, src As Long, src_top As Long, SrcWidth As Long, SrcHeight As Long, RasterOp As Long)
+    Public Sub AlphaDrawBitmap(hdc As Integer, left As Long, top As Long, Width As Long, Height As Long, Bmp1 As System.Drawing.Bitmap, src As Long, src_top As Long, SrcWidth As Long, SrcHeight As Long, RasterOp As Long)
         Dim hbmp As IntPtr
-        Dim copyDc As Integer = GdiInterop.CreateCompatibleDC(dc_0)
+        Dim copyDc As Integer = GdiInterop.CreateCompatibleDC(hdc)
         hbmp = Bmp1.GetHbitmap()
         Dim hbitmapold As Integer = GdiInterop.SelectObject(copyDc, hbmp.ToInt32)
         ' Mode 4 is HALFTONE for smoother scaling. The previous mode is restored right after the
         ' blit.
-        Dim h As Integer = GdiInterop.SetStretchBltMode(dc_0, 4)
-        GdiInterop.StretchBlt(dc_0, left, top, Width, Height, copyDc, src, src_top, SrcWidth, SrcHeight, RasterOp)
-        GdiInterop.SetStretchBltMode(dc_0, h)
+        Dim oldMode As Integer = GdiInterop.SetStretchBltMode(hdc, 4)
+        GdiInterop.StretchBlt(hdc, left, top, Width, Height, copyDc, src, src_top, SrcWidth, SrcHeight, RasterOp)
+        GdiInterop.SetStretchBltMode(hdc, oldMode)
         GdiInterop.SelectObject(copyDc, hbitmapold)
         GdiInterop.DeleteDC(copyDc)
         GdiInterop.DeleteObject(hbmp.ToInt32)
@@ -452,23 +452,23 @@ Friend Module SelraVexResources
 
     ''' <summary>
     ''' Converts the bitmap's pixels to gray using the weights 0.299, 0.587 and 0.114, then
-    ''' stretches the result onto dc_0. The pixels are read through GetDIBits into a pinned managed
+    ''' stretches the result onto hdc. The pixels are read through GetDIBits into a pinned managed
     ''' array. The handle is freed on both paths before any further drawing. If GetDIBits returns 0,
     ''' the bitmap is drawn unchanged.
     ''' </summary>
-    Public Sub DrawGrayscaleBitmap(dc_0 As Integer, left As Long, top As Long, Width As Long, Height As Long, Bmp1 As System.Drawing.Bitmap, src As Long, src_top As Long, SrcWidth As Long, SrcHeight As Long, RasterOp As Long)
-        Dim a(,,) As Byte
+    Public Sub DrawGrayscaleBitmap(hdc As Integer, left As Long, top As Long, Width As Long, Height As Long, Bmp1 As System.Drawing.Bitmap, src As Long, src_top As Long, SrcWidth As Long, SrcHeight As Long, RasterOp As Long)
+        Dim pixels(,,) As Byte
         Dim bi As GdiInterop.BitmapInfoHolder
-        Dim adress As System.Runtime.InteropServices.GCHandle
+        Dim pinned As System.Runtime.InteropServices.GCHandle
         Dim cy As Integer
         Dim hbmp As IntPtr
-        Dim hdcDIB As Integer = GdiInterop.CreateCompatibleDC(dc_0)
+        Dim hdcDIB As Integer = GdiInterop.CreateCompatibleDC(hdc)
         hbmp = Bmp1.GetHbitmap()
         Dim hbitmapold As Integer = GdiInterop.SelectObject(hdcDIB, CInt(hbmp))
-        Dim j, vman, i, vmin, bsize As Integer
+        Dim j, lineCount, i, gray, oldMode As Integer
         Dim cx As Integer = Bmp1.Width
         cy = Bmp1.Height
-        ReDim a(cy, cx, 3)
+        ReDim pixels(cy, cx, 3)
 
         bi.bmiHeader.biBitCount = 32
         bi.bmiHeader.biCompression = 0
@@ -476,24 +476,24 @@ Friend Module SelraVexResources
         bi.bmiHeader.biSize = Len(bi.bmiHeader)
         bi.bmiHeader.biWidth = cx
         bi.bmiHeader.biHeight = cy
-        adress = System.Runtime.InteropServices.GCHandle.Alloc(a, System.Runtime.InteropServices.GCHandleType.Pinned)
-        vman = GdiInterop.GetDIBits(hdcDIB, hbmp, 0, cy, adress.AddrOfPinnedObject, bi, 0)
-        If vman > 0 Then
+        pinned = System.Runtime.InteropServices.GCHandle.Alloc(pixels, System.Runtime.InteropServices.GCHandleType.Pinned)
+        lineCount = GdiInterop.GetDIBits(hdcDIB, hbmp, 0, cy, pinned.AddrOfPinnedObject, bi, 0)
+        If lineCount > 0 Then
             For j = 0 To cx
                 For i = 0 To cy
-                    vmin = a(i, j, 0) * 0.299 + a(i, j, 1) * 0.587 + a(i, j, 2) * 0.114
-                    a(i, j, 2) = vmin
-                    a(i, j, 1) = vmin
-                    a(i, j, 0) = vmin
+                    gray = pixels(i, j, 0) * 0.299 + pixels(i, j, 1) * 0.587 + pixels(i, j, 2) * 0.114
+                    pixels(i, j, 2) = gray
+                    pixels(i, j, 1) = gray
+                    pixels(i, j, 0) = gray
                 Next i
             Next j
 
-            GdiInterop.SetDIBitsToDevice(hdcDIB, 0, 0, cx, cy, 0, 0, 0, cy, adress.AddrOfPinnedObject, bi, 0)
+            GdiInterop.SetDIBitsToDevice(hdcDIB, 0, 0, cx, cy, 0, 0, 0, cy, pinned.AddrOfPinnedObject, bi, 0)
         End If
-        adress.Free()
-        bsize = GdiInterop.SetStretchBltMode(dc_0, 4)
-        GdiInterop.StretchBlt(dc_0, left, top, Width, Height, hdcDIB, src, src_top, SrcWidth, SrcHeight, RasterOp)
-        GdiInterop.SetStretchBltMode(dc_0, bsize)
+        pinned.Free()
+        oldMode = GdiInterop.SetStretchBltMode(hdc, 4)
+        GdiInterop.StretchBlt(hdc, left, top, Width, Height, hdcDIB, src, src_top, SrcWidth, SrcHeight, RasterOp)
+        GdiInterop.SetStretchBltMode(hdc, oldMode)
         GdiInterop.SelectObject(hdcDIB, hbitmapold)
         GdiInterop.DeleteDC(hdcDIB)
         GdiInterop.DeleteObject(hbmp.ToInt32)
@@ -502,9 +502,9 @@ Friend Module SelraVexResources
     ''' <summary>
     ''' On Win32NT the wide-character entry point is used, otherwise the ANSI one.
     ''' </summary>
-    Public Function DrawTextAuto(hdc As Integer, X As Integer, Y As Integer, Width As Integer, Height As Integer, win As Integer, lWinOffsetX As Integer, lWinOffsetY As Integer, vpw As Integer, vph As Integer, wsW As Integer, wsH As Integer, fnOpt As Integer, Filename As String) As Integer
-        If IsWindowsPlatform Then Return GdiInterop.DrawTextAutoW(hdc, X, Y, Width, Height, win, lWinOffsetX, lWinOffsetY, vpw, vph, wsW, wsH, fnOpt, Filename)
-        Return GdiInterop.DrawTextAutoA(hdc, X, Y, Width, Height, win, lWinOffsetX, lWinOffsetY, vpw, vph, wsW, wsH, fnOpt, Filename)
+    Public Function DrawTextAuto(height As Integer, width As Integer, escapement As Integer, orientation As Integer, weight As Integer, italic As Integer, underline As Integer, strikeOut As Integer, charSet As Integer, outPrecision As Integer, clipPrecision As Integer, quality As Integer, pitchAndFamily As Integer, faceName As String) As Integer
+        If IsWindowsPlatform Then Return GdiInterop.DrawTextAutoW(height, width, escapement, orientation, weight, italic, underline, strikeOut, charSet, outPrecision, clipPrecision, quality, pitchAndFamily, faceName)
+        Return GdiInterop.DrawTextAutoA(height, width, escapement, orientation, weight, italic, underline, strikeOut, charSet, outPrecision, clipPrecision, quality, pitchAndFamily, faceName)
     End Function
 
     ''' <summary>
@@ -512,13 +512,13 @@ Friend Module SelraVexResources
     ''' height, or 0 for Nothing. Text alignment is reset to 0 because DrawText expects left/top
     ''' alignment on the DC.
     ''' </summary>
-    Public Function CalculateTextRect(dc_0 As Integer, Text As String, Count As Integer, ByRef rect As GdiInterop.NativeRect, format As Integer) As Integer
+    Public Function CalculateTextRect(hdc As Integer, Text As String, Count As Integer, ByRef rect As GdiInterop.NativeRect, format As Integer) As Integer
         If Text Is Nothing Then Return 0
 
-        If GdiInterop.GetTextAlign(dc_0) <> 0 Then GdiInterop.SetTextAlign(dc_0, 0)
+        If GdiInterop.GetTextAlign(hdc) <> 0 Then GdiInterop.SetTextAlign(hdc, 0)
 
-        If IsWindowsPlatform Then Return GdiInterop.DrawTextW(dc_0, Text, -1, rect, format)
-        Return GdiInterop.DrawTextA(dc_0, Text, -1, rect, format)
+        If IsWindowsPlatform Then Return GdiInterop.DrawTextW(hdc, Text, -1, rect, format)
+        Return GdiInterop.DrawTextA(hdc, Text, -1, rect, format)
     End Function
 
     ''' <summary>
@@ -527,57 +527,57 @@ Friend Module SelraVexResources
     ''' measured height. Example: rect height 100 and text height 40 give top + 30. Wrapped text is
     ''' clipped to rect while it is drawn.
     ''' </summary>
-    Public Sub DrawAlignedText(dc_0 As Integer, Text As String, ByRef rect As GdiInterop.NativeRect, format As Integer)
-        Dim hold, spacecalc As Integer
-        Dim centerrect, rectcalc As GdiInterop.NativeRect
+    Public Sub DrawAlignedText(hdc As Integer, Text As String, ByRef rect As GdiInterop.NativeRect, format As Integer)
+        Dim savedRegion, clipResult As Integer
+        Dim measureRect, textRect As GdiInterop.NativeRect
 
         If Len(Text) = 0 Then Exit Sub
 
-        GdiInterop.SetRect(rectcalc, rect.Left, rect.Top, rect.Right, rect.Bottom)
+        GdiInterop.SetRect(textRect, rect.Left, rect.Top, rect.Right, rect.Bottom)
 
         If (format And 16) Then
-            GdiInterop.SetRect(centerrect, rect.Left, rect.Top, rect.Right, rect.Bottom)
+            GdiInterop.SetRect(measureRect, rect.Left, rect.Top, rect.Right, rect.Bottom)
             Dim hrgnClip As Integer
-            Dim textcalc As Integer = CalculateTextRect(dc_0, Text, -1, centerrect, format Or 1024)
+            Dim textHeight As Integer = CalculateTextRect(hdc, Text, -1, measureRect, format Or 1024)
             If (format And 0) Then
-                rectcalc.Bottom = rectcalc.Top + textcalc
+                textRect.Bottom = textRect.Top + textHeight
             ElseIf (format And 4) Then
-                rectcalc.Top = rectcalc.Top + (rectcalc.Bottom - rectcalc.Top - textcalc) / 2
-                rectcalc.Bottom = rectcalc.Top + textcalc
+                textRect.Top = textRect.Top + (textRect.Bottom - textRect.Top - textHeight) / 2
+                textRect.Bottom = textRect.Top + textHeight
             ElseIf (format And 8) Then
-                rectcalc.Top = rectcalc.Bottom - textcalc
+                textRect.Top = textRect.Bottom - textHeight
             End If
 
-            rectcalc.Bottom = rectcalc.Bottom + textcalc
-            hold = GdiInterop.CreateRectRgn(rect.Left, rect.Top, rect.Right, rect.Bottom)
-            spacecalc = GdiInterop.GetClipRgn(dc_0, hold)
+            textRect.Bottom = textRect.Bottom + textHeight
+            savedRegion = GdiInterop.CreateRectRgn(rect.Left, rect.Top, rect.Right, rect.Bottom)
+            clipResult = GdiInterop.GetClipRgn(hdc, savedRegion)
             ' GetClipRgn returns 1 when the DC already had a clip region, which is then copied
-            ' into hold. It returns 0 when there was none and -1 on error. With an existing clip,
-            ' the new clip is the intersection (mode 1), and hold is reselected afterwards to
+            ' into savedRegion. It returns 0 when there was none and -1 on error. With an existing clip,
+            ' the new clip is the intersection (mode 1), and savedRegion is reselected afterwards to
             ' restore it. Without one, the clip is simply removed afterwards.
-            Select Case spacecalc
+            Select Case clipResult
                 Case -1 To 0
                     hrgnClip = GdiInterop.CreateRectRgn(rect.Left, rect.Top, rect.Right, rect.Bottom)
-                    GdiInterop.SelectClipRgn(dc_0, hrgnClip)
+                    GdiInterop.SelectClipRgn(hdc, hrgnClip)
                     GdiInterop.DeleteObject(hrgnClip)
-                    GdiInterop.DeleteObject(hold)
+                    GdiInterop.DeleteObject(savedRegion)
                 Case 1
                     hrgnClip = GdiInterop.CreateRectRgn(rect.Left, rect.Top, rect.Right, rect.Bottom)
-                    GdiInterop.CombineRgn(hrgnClip, hrgnClip, hold, 1)
-                    GdiInterop.SelectClipRgn(dc_0, hrgnClip)
+                    GdiInterop.CombineRgn(hrgnClip, hrgnClip, savedRegion, 1)
+                    GdiInterop.SelectClipRgn(hdc, hrgnClip)
                     GdiInterop.DeleteObject(hrgnClip)
             End Select
         End If
 
-        CalculateTextRect(dc_0, Text, -1, rectcalc, format)
+        CalculateTextRect(hdc, Text, -1, textRect, format)
 
         If (format And 16) Then
-            Select Case spacecalc
+            Select Case clipResult
                 Case -1 To 0
-                    GdiInterop.SelectClipRgn(dc_0, 0)
+                    GdiInterop.SelectClipRgn(hdc, 0)
                 Case 1
-                    GdiInterop.SelectClipRgn(dc_0, hold)
-                    GdiInterop.DeleteObject(hold)
+                    GdiInterop.SelectClipRgn(hdc, savedRegion)
+                    GdiInterop.DeleteObject(savedRegion)
             End Select
         End If
 
@@ -652,23 +652,23 @@ Friend Module SelraVexResources
     ''' <summary>
     ''' Conversion to Integer rounds half to even. 10 pixels at 120/96 gives 12.5, which becomes 12.
     ''' </summary>
-    Public Function ScaleToDpi(Pixel As Single, hdc_Pixel As Single, hdc_point As Single) As Integer
-        Return Pixel * hdc_Pixel / hdc_point
+    Public Function ScaleToDpi(Pixel As Single, multiplier As Single, divisor As Single) As Integer
+        Return Pixel * multiplier / divisor
     End Function
 
     ''' <summary>
-    ''' MulDiv computes Sheet_0 * 12 / dwOption with a 64-bit intermediate and rounding. It returns
-    ''' -1 when dwOption is 0 or the result overflows.
+    ''' MulDiv computes value * 12 / pixelsPerInch with a 64-bit intermediate and rounding. It returns
+    ''' -1 when pixelsPerInch is 0 or the result overflows.
     ''' </summary>
-    Public Function MulDivValue(Sheet_0 As Integer, dwOption As Integer) As Integer
-        Return GdiInterop.MulDiv(Sheet_0, 12, dwOption)
+    Public Function MulDivValue(value As Integer, pixelsPerInch As Integer) As Integer
+        Return GdiInterop.MulDiv(value, 12, pixelsPerInch)
     End Function
 
     ''' <summary>
     ''' Always returns 0, whatever GDI reports.
     ''' </summary>
-    Public Function ApplyDcSetting(Sheet_0 As Integer, dwOption As Integer) As Integer
-        GdiInterop.SetTextJustification(Sheet_0, 0, dwOption)
+    Public Function ApplyDcSetting(handle As Integer, value As Integer) As Integer
+        GdiInterop.SetTextJustification(handle, 0, value)
         Return 0
     End Function
 
@@ -696,19 +696,19 @@ Friend Module SelraVexResources
     End Function
 
     ''' <summary>
-    ''' Returns 0 to accept Char_0, 2 when a digit-count limit would be exceeded, and 1 for any
+    ''' Returns 0 to accept keyChar, 2 when a digit-count limit would be exceeded, and 1 for any
     ''' other rejection. strtemp is the text with the current selection removed. Example: "1234"
     ''' with SelectionStart 1 and SelectionLength 2 gives "14". DecimalSeparator must already be set
     ''' by InitializeResources.
     ''' </summary>
-    Public Function ValidateNumericKeyPress(ntextBox As System.Windows.Forms.TextBox, Char_0 As Char, IntLen As Integer, DecLen As Integer) As Integer
+    Public Function ValidateNumericKeyPress(ntextBox As System.Windows.Forms.TextBox, keyChar As Char, IntLen As Integer, DecLen As Integer) As Integer
         ' Control characters such as Backspace are always accepted.
-        If Char.IsControl(Char_0) Then Return 0
+        If Char.IsControl(keyChar) Then Return 0
 
         Dim nReturn As Integer
         Dim ndec As Integer
         Dim strtemp As String
-        If Char.IsDigit(Char_0) Then
+        If Char.IsDigit(keyChar) Then
             ' The total length must stay below the set number of digits.
             strtemp = Left(ntextBox.Text, ntextBox.SelectionStart) + Mid(ntextBox.Text, ntextBox.SelectionStart + ntextBox.SelectionLength + 1)
             If strtemp.Length >= IntLen Then Return 2
@@ -722,7 +722,7 @@ Friend Module SelraVexResources
                     If Mid(strtemp, ndec + 2).Length >= DecLen Then Return 2
                 End If
             End If
-        ElseIf ((Char_0 = "+") Or (Char_0 = "-")) Then
+        ElseIf ((keyChar = "+") Or (keyChar = "-")) Then
             ' A plus or minus sign is allowed only once and only at the beginning.
             strtemp = Left(ntextBox.Text, ntextBox.SelectionStart) + Mid(ntextBox.Text, ntextBox.SelectionStart + ntextBox.SelectionLength + 1)
             If strtemp.IndexOf("-") <> -1 Then Return 1
@@ -730,7 +730,7 @@ Friend Module SelraVexResources
 
             If ntextBox.SelectionStart <> 0 Then Return 1
             If strtemp.Length >= IntLen Then Return 1
-        ElseIf Char_0 = DecimalSeparator Then
+        ElseIf keyChar = DecimalSeparator Then
             If DecLen = 0 Then Return 1 ' No decimal part is allowed.
 
             ' The decimal point may appear only once, and the digits after it
@@ -755,21 +755,21 @@ Friend Module SelraVexResources
     End Function
 
     ''' <summary>
-    ''' Writes the bitmap currently selected into Sheet_0 as raw 24-bit rows, top row first, and
+    ''' Writes the bitmap currently selected into hdc as raw 24-bit rows, top row first, and
     ''' compresses them with Deflate. For 100 x 50 pixels the buffer is 100*50*3 = 15000 bytes
     ''' before compression. It returns False, leaving Data unchanged, when no bitmap is selected or
     ''' GetDIBits fails.
     ''' </summary>
-    Public Function CompressBitmapToDeflate(Sheet_0 As Integer, Width As Integer, Height As Integer, ByRef Data() As Byte) As Boolean
+    Public Function CompressBitmapToDeflate(hdc As Integer, Width As Integer, Height As Integer, ByRef Data() As Byte) As Boolean
 
         Dim bminfo As GdiInterop.BitmapInfoHeader
         Dim imagedib() As Byte
         Dim pixelData() As Byte
-        Dim ms As System.IO.Compression.DeflateStream
-        Dim pointHandle As System.Runtime.InteropServices.GCHandle
+        Dim compressor As System.IO.Compression.DeflateStream
+        Dim pinned As System.Runtime.InteropServices.GCHandle
         ' 7 is OBJ_BITMAP, so this asks for the bitmap currently selected into the DC rather than
         ' creating one.
-        Dim hBitmap As Integer = GdiInterop.GetCurrentObject(Sheet_0, 7)
+        Dim hBitmap As Integer = GdiInterop.GetCurrentObject(hdc, 7)
         If hBitmap = 0 Then Return False
 
         bminfo.biSize = Len(bminfo)
@@ -779,17 +779,17 @@ Friend Module SelraVexResources
         bminfo.biPlanes = 1
         bminfo.biSizeImage = bminfo.biWidth * bminfo.biHeight * 4
         ReDim imagedib(bminfo.biSizeImage - 1)
-        pointHandle = System.Runtime.InteropServices.GCHandle.Alloc(imagedib, System.Runtime.InteropServices.GCHandleType.Pinned)
-        If GdiInterop.GetDIBitsHeader(Sheet_0, hBitmap, 0, bminfo.biHeight, pointHandle.AddrOfPinnedObject(), bminfo, 0) = 0 Then
-            pointHandle.Free()
+        pinned = System.Runtime.InteropServices.GCHandle.Alloc(imagedib, System.Runtime.InteropServices.GCHandleType.Pinned)
+        If GdiInterop.GetDIBitsHeader(hdc, hBitmap, 0, bminfo.biHeight, pinned.AddrOfPinnedObject(), bminfo, 0) = 0 Then
+            pinned.Free()
             imagedib = Nothing
             Return False
         End If
-        pointHandle.Free()
+        pinned.Free()
 
         ReDim pixelData(bminfo.biWidth * bminfo.biHeight * 3 - 1)
         Dim dibfrom, dibfind As Integer
-        Dim m As System.IO.MemoryStream
+        Dim buffer As System.IO.MemoryStream
         Dim counter As Integer
         Dim ny As Integer
         Dim nx As Integer
@@ -809,18 +809,18 @@ Friend Module SelraVexResources
             Next
         Next
         imagedib = Nothing
-        m = New System.IO.MemoryStream
-        ' leaveOpen is True so m can still be read after ms is closed. ms must be closed before
+        buffer = New System.IO.MemoryStream
+        ' leaveOpen is True so buffer can still be read after compressor is closed. compressor must be closed before
         ' ToArray, or the final compressed block is missing.
-        ms = New System.IO.Compression.DeflateStream(m, System.IO.Compression.CompressionMode.Compress, True)
-        ms.Write(pixelData, 0, pixelData.Length)
-        ms.Close()
-        ms.Dispose()
+        compressor = New System.IO.Compression.DeflateStream(buffer, System.IO.Compression.CompressionMode.Compress, True)
+        compressor.Write(pixelData, 0, pixelData.Length)
+        compressor.Close()
+        compressor.Dispose()
 
         pixelData = Nothing
-        Data = m.ToArray()
-        m.Close()
-        m.Dispose()
+        Data = buffer.ToArray()
+        buffer.Close()
+        buffer.Dispose()
 
         Return True
     End Function
@@ -860,11 +860,11 @@ Friend Module SelraVexResources
             bytDecoded(i) = data(i) Xor &HF7
         Next
         If UseUnicode Then
-            Dim String_UnicodeEncode As New System.Text.UnicodeEncoding
-            Return String_UnicodeEncode.GetString(bytDecoded)
+            Dim unicodeEncoding As New System.Text.UnicodeEncoding
+            Return unicodeEncoding.GetString(bytDecoded)
         Else
-            Dim String_AsciiEncode As New System.Text.ASCIIEncoding
-            Return String_AsciiEncode.GetString(bytDecoded)
+            Dim asciiEncoding As New System.Text.ASCIIEncoding
+            Return asciiEncoding.GetString(bytDecoded)
         End If
     End Function
 
