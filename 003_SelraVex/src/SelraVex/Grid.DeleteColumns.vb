@@ -3,7 +3,7 @@ Partial Public Class Grid
 	Inherits System.Windows.Forms.UserControl
 	Private _layout As GridLayout
 	Private _selection As CellRange
-	Private _cellHandle As IntPtr
+	Private _cellHeap As IntPtr
 	Private _isEditingRow As Boolean
 	Private HasVerticalScroll As Boolean
 	Private _borderWidth As Integer
@@ -94,7 +94,7 @@ Partial Public Class Grid
 		' block move up by deleteCount. Merges overlapping the block are cut at the block.
 		For index = 0 To UBound(_mergedRanges)
 			If _mergedRanges(index).MinRow >= lowCol And _mergedRanges(index).MinRow <= highCol Then
-				_cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol))
+				_cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol) = Messages.MessageTable.FreeBlock(_cellHeap, _cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol))
 				For rowIndex = _mergedRanges(index).MinCol To _mergedRanges(index).EndColumn
 					For colIndex = _mergedRanges(index).MinRow To _mergedRanges(index).EndRow
 						_cellHandles(colIndex, rowIndex) = IntPtr.Zero
@@ -163,7 +163,7 @@ Partial Public Class Grid
 		For index = lowCol To highCol
 			For counter = 0 To _layout.MaxColumn
 				If _cellHandles(index, counter).ToInt64 > 0 Then
-					_cellHandles(index, counter) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(index, counter))
+					_cellHandles(index, counter) = Messages.MessageTable.FreeBlock(_cellHeap, _cellHandles(index, counter))
 				End If
 			Next counter
 		Next index

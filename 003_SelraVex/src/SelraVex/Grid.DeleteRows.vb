@@ -151,7 +151,7 @@ Partial Public Class Grid
             ' every handle it covered is zeroed.
             If _mergedRanges(index).MinCol >= lowRow AndAlso _mergedRanges(index).MinCol <= highRow Then
                 'Free cell memory
-                _cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol))
+                _cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol) = Messages.MessageTable.FreeBlock(_cellHeap, _cellHandles(_mergedRanges(index).MinRow, _mergedRanges(index).MinCol))
 
                 For rowIndex = _mergedRanges(index).MinCol To _mergedRanges(index).EndColumn
                     For colIndex = _mergedRanges(index).MinRow To _mergedRanges(index).EndRow
@@ -217,7 +217,7 @@ Partial Public Class Grid
         For index = 0 To UBound(_cellHandles, 1)
             For counter = lowRow To highRow
                 If _cellHandles(index, counter).ToInt64() > 0 Then
-                    _cellHandles(index, counter) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(index, counter))
+                    _cellHandles(index, counter) = Messages.MessageTable.FreeBlock(_cellHeap, _cellHandles(index, counter))
                 End If
             Next
         Next

@@ -9,7 +9,7 @@ Partial Public Class Grid
         Dim r, c As Integer
         For c = 0 To _layout.MaxRow
             For r = 0 To _layout.MaxColumn
-                If _cellHandles(c, r).ToInt64() > 0 Then Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(c, r))
+                If _cellHandles(c, r).ToInt64() > 0 Then Messages.MessageTable.FreeBlock(_cellHeap, _cellHandles(c, r))
             Next
         Next
         ReDim _cellHandles(_layout.MaxRow, _layout.MaxColumn)

@@ -575,7 +575,7 @@ Partial Public Class Grid
                     Return False
                 End If
 
-                _cellHandles(Row, Col) = Messages.MessageTable.AllocBlock(_cellHandle, 12 + formulaLength + commentLength + tagLength)
+                _cellHandles(Row, Col) = Messages.MessageTable.AllocBlock(_cellHeap, 12 + formulaLength + commentLength + tagLength)
 
                 blockPtr = _cellHandles(Row, Col)
                 RtlMoveMemory(blockPtr, styleIndex, 2)

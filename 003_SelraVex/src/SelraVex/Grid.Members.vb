@@ -40,7 +40,7 @@ Partial Public Class Grid
         Rendering.GridHelpers.QueryDeviceResolution()
         BarcodeRendering.BarcodeRenderer.InitBarcodes()
         InitializeComponent()
-        _cellHandle = NativeInterop.NativeMethods.HeapCreate(0, 0, 0)
+        _cellHeap = NativeInterop.NativeMethods.HeapCreate(0, 0, 0)
         _layout.MinColumn = 1 : _layout.MinRow = 1 : _layout.MaxColumn = 49 : _layout.MaxRow = 9
         _layout.ScrollBarMode = 2 : _layout.ColumnResizeMode = 3 : _layout.ShowHScroll = True : _layout.ShowVScroll = True
         _defaultColumnTag = 80 : _fixedColumnWidth = 80 : _defaultRowHeight = 20
@@ -879,7 +879,7 @@ Partial Public Class Grid
             For r = range.MinCol To range.EndColumn
                 For c = range.MinRow To range.EndRow
                     If r > range.MinCol OrElse c > range.MinRow Then
-                        If _cellHandles(c, r).ToInt64() > 0 Then Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(c, r))
+                        If _cellHandles(c, r).ToInt64() > 0 Then Messages.MessageTable.FreeBlock(_cellHeap, _cellHandles(c, r))
                         _cellHandles(c, r) = New IntPtr(If(c = range.MinRow, -2, If(r = range.MinCol, -3, -1)))
                     End If
                 Next

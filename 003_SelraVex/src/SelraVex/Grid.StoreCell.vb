@@ -251,16 +251,16 @@ Partial Public Class Grid
     ' HasValue are set.
     If (header(0) = 0 AndAlso header(1) = 0 AndAlso header(2) = 0 AndAlso header(3) = 0 AndAlso header(4) = 0 AndAlso cell.BarcodeType = 0 AndAlso (cell.Flags And &HA0) = 0 AndAlso (cell.Flags And &HF) = 6) Then
       If _cellHandles(cell.Column, cell.Row).ToInt64() > 0 Then
-        _cellHandles(cell.Column, cell.Row) = MessageTable.FreeBlock(_cellHandle, _cellHandles(cell.Column, cell.Row))
+        _cellHandles(cell.Column, cell.Row) = MessageTable.FreeBlock(_cellHeap, _cellHandles(cell.Column, cell.Row))
         Exit Sub
       End If
     Else
 
-      If _cellHandles(cell.Column, cell.Row).ToInt64() > 0 Then MessageTable.FreeBlock(_cellHandle, _cellHandles(cell.Column, cell.Row))
+      If _cellHandles(cell.Column, cell.Row).ToInt64() > 0 Then MessageTable.FreeBlock(_cellHeap, _cellHandles(cell.Column, cell.Row))
 
       ' The block size is the 12-byte header plus the three byte counts. For example, formula "AB"
       ' with no comment or tag needs 12 + 4 = 16 bytes.
-      _cellHandles(cell.Column, cell.Row) = MessageTable.AllocBlock(_cellHandle, 12 + header(2) + header(3) + header(4))
+      _cellHandles(cell.Column, cell.Row) = MessageTable.AllocBlock(_cellHeap, 12 + header(2) + header(3) + header(4))
 
       ' If allocation fails nothing is copied, yet DisplayText and Stored are still updated below.
       If _cellHandles(cell.Column, cell.Row).ToInt64() > 0 Then
@@ -329,7 +329,7 @@ Partial Public Class Grid
 
       If (styleIndex > 0) OrElse (fontIndex > 0) Then
 
-        _cellHandles(col, row) = MessageTable.AllocBlock(_cellHandle, 12)
+        _cellHandles(col, row) = MessageTable.AllocBlock(_cellHeap, 12)
 
         target = _cellHandles(col, row)
         If target.ToInt64() > 0 Then

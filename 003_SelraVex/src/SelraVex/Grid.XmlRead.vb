@@ -1217,20 +1217,20 @@ Namespace SelraVex
                             StoreCell(cell, False)
                             For mergeColIndex = _mergedRanges(index).MinCol + 1 To _mergedRanges(index).EndColumn
                                 If _cellHandles(_mergedRanges(index).MinRow, mergeColIndex).ToInt64() > 0 Then
-                                    _cellHandles(_mergedRanges(index).MinRow, mergeColIndex) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(_mergedRanges(index).MinRow, mergeColIndex))
+                                    _cellHandles(_mergedRanges(index).MinRow, mergeColIndex) = Messages.MessageTable.FreeBlock(_cellHeap, _cellHandles(_mergedRanges(index).MinRow, mergeColIndex))
                                 End If
                                 _cellHandles(_mergedRanges(index).MinRow, mergeColIndex) = New IntPtr(-2)
                             Next
                             For mergeRowIndex = _mergedRanges(index).MinRow + 1 To _mergedRanges(index).EndRow
                                 If _cellHandles(mergeRowIndex, _mergedRanges(index).MinCol).ToInt64() > 0 Then
-                                    _cellHandles(mergeRowIndex, _mergedRanges(index).MinCol) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(mergeRowIndex, _mergedRanges(index).MinCol))
+                                    _cellHandles(mergeRowIndex, _mergedRanges(index).MinCol) = Messages.MessageTable.FreeBlock(_cellHeap, _cellHandles(mergeRowIndex, _mergedRanges(index).MinCol))
                                 End If
                                 _cellHandles(mergeRowIndex, _mergedRanges(index).MinCol) = New IntPtr(-3)
                             Next
                             For mergeColIndex = _mergedRanges(index).MinCol + 1 To _mergedRanges(index).EndColumn
                                 For mergeRowIndex = _mergedRanges(index).MinRow + 1 To _mergedRanges(index).EndRow
                                     If _cellHandles(mergeRowIndex, mergeColIndex).ToInt64() > 0 Then
-                                        _cellHandles(mergeRowIndex, mergeColIndex) = Messages.MessageTable.FreeBlock(_cellHandle, _cellHandles(mergeRowIndex, mergeColIndex))
+                                        _cellHandles(mergeRowIndex, mergeColIndex) = Messages.MessageTable.FreeBlock(_cellHeap, _cellHandles(mergeRowIndex, mergeColIndex))
                                     End If
                                     _cellHandles(mergeRowIndex, mergeColIndex) = New IntPtr(-1)
                                 Next
