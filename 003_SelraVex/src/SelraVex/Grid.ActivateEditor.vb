@@ -135,7 +135,7 @@ Namespace SelraVex
 
             ' A flag-128 cell in the frozen top rows may reach past that band. Its bottom then
             ' follows the row EndColumn into the trailing rows or the scrolling rows, clamped to
-            ' the client area. A cell without that flag stops at TrailingWidth plus the border.
+            ' the client area. A cell without that flag stops at ScrollAreaTop plus the border.
             If _currentCell.Row >= _layout.MinColumn AndAlso _currentCell.Row < _layout.MinColumn + FrozenRowCount Then
                 If (_currentCell.Flags And 128) <> 0 Then
                     If _mergedRanges(mergeIndex).EndColumn > _layout.MaxColumn - FrozenTailCount Then
@@ -148,12 +148,12 @@ Namespace SelraVex
                             bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(noTrailingRows, 1, 0)
                         End If
                     Else
-                        bottom = TrailingWidth + _borderWidth
+                        bottom = ScrollAreaTop + _borderWidth
                     End If
                 Else
                     bottom = Me.ClientSize.Height - _borderWidth - _bottomMargin + Rendering.GridHelpers.ChooseInt(noTrailingRows, 1, 0)
-                    If bottom > TrailingWidth + _borderWidth Then
-                        bottom = TrailingWidth + _borderWidth
+                    If bottom > ScrollAreaTop + _borderWidth Then
+                        bottom = ScrollAreaTop + _borderWidth
                     End If
                 End If
             ElseIf _currentCell.Row >= _scrollRowStart AndAlso _currentCell.Row < _scrollRowStart + _scrollRowCount Then

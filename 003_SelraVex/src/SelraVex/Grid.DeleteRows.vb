@@ -13,7 +13,7 @@ Partial Public Class Grid
     Private _isAddingRow As Boolean
     Private HasHorizontalScroll As Boolean
     Private _bottomMargin As Integer
-    Private TrailingWidth As Integer
+    Private ScrollAreaTop As Integer
     Private ScrollAreaStart As Integer
     Private _scrollRowStart As Integer
     Private _scrollRowCount As Integer
@@ -343,7 +343,7 @@ Partial Public Class Grid
             If ScrollableRowOffsets(targetRow - _scrollRowStart + 1) + GetRowHeight(targetRow) > Me.ClientSize.Height - _bottomMargin - _borderWidth Then
                 If targetRow < _layout.MaxColumn - FrozenTailCount Then
                     ' A row taller than the view is put at the top, since it cannot fit whole.
-                    If GetRowHeight(targetRow) > Me.ClientSize.Height - TrailingWidth - _bottomMargin - _borderWidth Then
+                    If GetRowHeight(targetRow) > Me.ClientSize.Height - ScrollAreaTop - _bottomMargin - _borderWidth Then
                         GetVerticalScrollBar().Value = targetRow - _layout.MinColumn - FrozenRowCount
                     Else
                         position = _borderWidth
@@ -353,7 +353,7 @@ Partial Public Class Grid
                         ' row 4, so rows 5 to 10 show.
                         For rowIndex = targetRow To _layout.MinColumn + FrozenRowCount Step -1
                             position = position + GetRowHeight(rowIndex)
-                            If position > Me.ClientSize.Height - TrailingWidth - _bottomMargin - _borderWidth Then
+                            If position > Me.ClientSize.Height - ScrollAreaTop - _bottomMargin - _borderWidth Then
                                 GetVerticalScrollBar().Value = rowIndex - _layout.MinColumn - FrozenRowCount + 1
                                 Exit For
                             End If
@@ -372,7 +372,7 @@ Partial Public Class Grid
                 position = _borderWidth
                 For rowIndex = targetRow To _layout.MinColumn + FrozenRowCount Step -1
                     position = position + GetRowHeight(rowIndex)
-                    If position > Me.ClientSize.Height - TrailingWidth - _bottomMargin - _borderWidth Then
+                    If position > Me.ClientSize.Height - ScrollAreaTop - _bottomMargin - _borderWidth Then
                         ' If the target alone overflows, it is put at the top instead.
                         If rowIndex = targetRow Then
                             GetVerticalScrollBar().Value = rowIndex - _layout.MinColumn - FrozenRowCount

@@ -25,18 +25,18 @@ Partial Public Class Grid
         Select Case area
             ' Odd areas span from FixedColumnsWidth to ScrollAreaStart, and even areas from
             ' ScrollAreaStart to TotalWidth. Areas 1 and 2 run from _scrollOffsetY to
-            ' TrailingWidth, 3 and 4 from TrailingWidth down to the bottom margin, and 5 and 6
+            ' ScrollAreaTop, 3 and 4 from ScrollAreaTop down to the bottom margin, and 5 and 6
             ' from there to TotalHeight.
             Case 1
                 ' The region reaches one pixel beyond the cell on each side, which matches the
                 ' enlarged selection fill below. It is then clamped to the pane edges.
-                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(_scrollOffsetY + _borderWidth, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt(FirstScrollableColumn <= _layout.MinRow + FrozenColumnCount, 0, 1), bounds.Right + 1), Math.Min(TrailingWidth + _borderWidth - Rendering.GridHelpers.ChooseInt(_scrollRowStart <= _layout.MinColumn + FrozenRowCount, 0, 1), bounds.Bottom + 1))
+                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(_scrollOffsetY + _borderWidth, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt(FirstScrollableColumn <= _layout.MinRow + FrozenColumnCount, 0, 1), bounds.Right + 1), Math.Min(ScrollAreaTop + _borderWidth - Rendering.GridHelpers.ChooseInt(_scrollRowStart <= _layout.MinColumn + FrozenRowCount, 0, 1), bounds.Bottom + 1))
             Case 2
-                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth, bounds.Left - 1), Math.Max(_scrollOffsetY + _borderWidth, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(TrailingWidth + _borderWidth - Rendering.GridHelpers.ChooseInt(_scrollRowStart <= _layout.MinColumn + FrozenRowCount, 0, 1), bounds.Bottom + 1))
+                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth, bounds.Left - 1), Math.Max(_scrollOffsetY + _borderWidth, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(ScrollAreaTop + _borderWidth - Rendering.GridHelpers.ChooseInt(_scrollRowStart <= _layout.MinColumn + FrozenRowCount, 0, 1), bounds.Bottom + 1))
             Case 3
-                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(TrailingWidth + _borderWidth, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt(FirstScrollableColumn <= _layout.MinRow + FrozenColumnCount, 0, 1), bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(bounds.Bottom + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.ChooseInt(FrozenTailCount = 0, 0, 1))))
+                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(ScrollAreaTop + _borderWidth, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt(FirstScrollableColumn <= _layout.MinRow + FrozenColumnCount, 0, 1), bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(bounds.Bottom + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.ChooseInt(FrozenTailCount = 0, 0, 1))))
             Case 4
-                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth, bounds.Left - 1), Math.Max(TrailingWidth + _borderWidth, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(bounds.Bottom + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.ChooseInt(FrozenTailCount = 0, 0, 1))))
+                hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth, bounds.Left - 1), Math.Max(ScrollAreaTop + _borderWidth, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(_lastVisibleRowPos, Math.Min(bounds.Bottom + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - Rendering.GridHelpers.ChooseInt(FrozenTailCount = 0, 0, 1))))
             Case 5
                 hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(FixedColumnsWidth + _borderWidth, bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin, bounds.Top - 1), Math.Min(ScrollAreaStart + _borderWidth - Rendering.GridHelpers.ChooseInt(FirstScrollableColumn <= _layout.MinRow + FrozenColumnCount, 0, 1), bounds.Right + 1), Math.Min(TotalHeight, bounds.Bottom + 1))
             Case 6

@@ -261,7 +261,7 @@ Partial Public Class Grid
 			ColumnScrollWidth = RowResizeLimit - ClipBounds.Bottom + 1
 		ElseIf RowSplitIndex > _layout.MaxColumn - FrozenTailCount Then
 			' For a trailing row, only the trailing rows before it are taken off.
-			SplitterPosition = ClipBounds.Bottom - TrailingWidth - _borderWidth
+			SplitterPosition = ClipBounds.Bottom - ScrollAreaTop - _borderWidth
 			For I = _layout.MaxColumn - FrozenTailCount + 1 To RowSplitIndex - 1
 				SplitterPosition = SplitterPosition - GetRowHeight(I)
 			Next I

@@ -276,7 +276,7 @@ Namespace SelraVex
 					Exit Sub
 				End If
 
-				rectTop = TrailingWidth + _borderWidth - 1
+				rectTop = ScrollAreaTop + _borderWidth - 1
 				_hasTopBorder = False
 			ElseIf topRow <= _scrollRowStart + _scrollRowCount - 1 Then
 				rectTop = ScrollableRowOffsets(topRow - _scrollRowStart + 1) - 1
@@ -294,7 +294,7 @@ Namespace SelraVex
 			If (bottomRow < _layout.MinColumn + FrozenRowCount) Then
 				rectBottom = FrozenRowPositions(bottomRow) + GetRowHeight(bottomRow) - 1
 			ElseIf bottomRow < _scrollRowStart Then
-				rectBottom = TrailingWidth + _borderWidth - 1
+				rectBottom = ScrollAreaTop + _borderWidth - 1
 				_hasBottomBorder = False
 			ElseIf bottomRow <= _scrollRowStart + _scrollRowCount - 1 Then
 				rectBottom = ScrollableRowOffsets(bottomRow - _scrollRowStart + 1) + GetRowHeight(bottomRow) - 1
@@ -347,8 +347,8 @@ Namespace SelraVex
 			Next
 			' When _hiddenRowCount is 0, Sign gives 0. This start and the upper bounds of both
 			' scroll loops below then become 0.
-			TrailingWidth = TmpSum * Sign(_hiddenRowCount) 'On-screen Top coordinate for the first non-prefix row
-			_totalHeight = TrailingWidth + _borderWidth
+			ScrollAreaTop = TmpSum * Sign(_hiddenRowCount) 'On-screen Top coordinate for the first non-prefix row
+			_totalHeight = ScrollAreaTop + _borderWidth
 
 			TmpSum = 0
 			'Calculate relative Left coordinates for frozen columns
@@ -379,7 +379,7 @@ Namespace SelraVex
 			_bottomMargin = TmpSum
 
 			'Calculate on-screen Top coordinates of the scrollable rows
-			TmpSum = TrailingWidth
+			TmpSum = ScrollAreaTop
 			_scrollRowCount = 0
 			If _scrollRowStart >= _layout.MinColumn + FrozenRowCount Then
 				For i = _scrollRowStart To (_layout.MaxColumn - FrozenTailCount) * Sign(_hiddenRowCount)

@@ -129,7 +129,7 @@ Partial Public Class Grid
 				NativeMethods.SetRect(_activeRange, -2, -2, -2, -2)
 				Exit Sub
 			End If
-			rectTop = TrailingWidth + _borderWidth
+			rectTop = ScrollAreaTop + _borderWidth
 			_hasTopBorder = False
 		ElseIf topRow <= _scrollRowStart + _scrollRowCount - 1 Then
 			rectTop = ScrollableRowOffsets(topRow - _scrollRowStart + 1) - 1
@@ -150,7 +150,7 @@ Partial Public Class Grid
 		If bottomRow < _layout.MinColumn + FrozenRowCount Then
 			rectBottom = FrozenRowPositions(bottomRow) + GetRowHeight(bottomRow) - 1
 		ElseIf bottomRow < _scrollRowStart Then
-			rectBottom = TrailingWidth + _borderWidth - 1
+			rectBottom = ScrollAreaTop + _borderWidth - 1
 			_hasBottomBorder = False
 		ElseIf bottomRow <= _scrollRowStart + _scrollRowCount - 1 Then
 			rectBottom = ScrollableRowOffsets(bottomRow - _scrollRowStart + 1) + GetRowHeight(bottomRow) - 1

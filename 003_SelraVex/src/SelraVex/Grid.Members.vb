@@ -290,7 +290,7 @@ Partial Public Class Grid
                 rc.Top = _borderWidth
                 For i = 0 To row - 1 : rc.Top += GetRowHeight(i) : Next
             Case 2
-                rc.Top = TrailingWidth + _borderWidth
+                rc.Top = ScrollAreaTop + _borderWidth
                 For i = _scrollRowStart To row - 1 : rc.Top += GetRowHeight(i) : Next
                 For i = row To _scrollRowStart - 1 : rc.Top -= GetRowHeight(i) : Next
             Case Else

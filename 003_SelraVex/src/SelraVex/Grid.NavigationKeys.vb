@@ -819,7 +819,7 @@ Partial Public Class Grid
                     ' back from _scrollRowStart until one page is filled. For example, an overhead
                     ' of 20, a ClientSize.Height of 200 and entries 20 high give j = 200 after 9
                     ' entries, so the loop stops at _scrollRowStart - 8.
-                    j = TrailingWidth + _borderWidth * 2 + _bottomMargin
+                    j = ScrollAreaTop + _borderWidth * 2 + _bottomMargin
                     For i = _scrollRowStart To _layout.MinColumn + FrozenRowCount Step -1
                         j += GetRowHeight(i)
                         If j >= Me.ClientSize.Height Then Exit For
@@ -839,7 +839,7 @@ Partial Public Class Grid
                 Else
                     ' The first pass finds the entry that overflows the page when heights are
                     ' summed from _scrollRowStart. The last FrozenTailCount entries are left out.
-                    j = TrailingWidth + _borderWidth * 2 + _bottomMargin
+                    j = ScrollAreaTop + _borderWidth * 2 + _bottomMargin
                     For i = _scrollRowStart To _layout.MaxColumn - FrozenTailCount
                         j += GetRowHeight(i)
                         If j > Me.ClientSize.Height Then Exit For
@@ -853,7 +853,7 @@ Partial Public Class Grid
                     GetVerticalScrollBar().Value = Math.Min(m - _layout.MinColumn - FrozenRowCount, GetVerticalScrollBar().Maximum - GetVerticalScrollBar().LargeChange + 1)
                     ' The second pass measures again from _scrollRowStart after the scroll bar
                     ' change. i - 1 is the last entry that fits entirely, and it becomes m.
-                    j = TrailingWidth + _borderWidth * 2 + _bottomMargin
+                    j = ScrollAreaTop + _borderWidth * 2 + _bottomMargin
                     For i = _scrollRowStart To _layout.MaxColumn - FrozenTailCount
                         j += GetRowHeight(i)
                         If j > Me.ClientSize.Height Then

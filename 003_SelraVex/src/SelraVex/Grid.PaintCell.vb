@@ -312,11 +312,11 @@ Namespace SelraVex
                 ' merge anchored in a frozen row but painted below it starts at that edge.
                 If _scrollRowStart > _layout.MinColumn + FrozenRowCount Then
                     If row < _layout.MinColumn + FrozenRowCount Then
-                        If crRect.Bottom > TrailingWidth + _borderWidth Then
-                            crRect.Bottom = TrailingWidth + _borderWidth
+                        If crRect.Bottom > ScrollAreaTop + _borderWidth Then
+                            crRect.Bottom = ScrollAreaTop + _borderWidth
                         End If
-                    ElseIf cell.Row < _layout.MinColumn + FrozenRowCount AndAlso crRect.Top < TrailingWidth + _borderWidth Then
-                        crRect.Top = TrailingWidth + _borderWidth
+                    ElseIf cell.Row < _layout.MinColumn + FrozenRowCount AndAlso crRect.Top < ScrollAreaTop + _borderWidth Then
+                        crRect.Top = ScrollAreaTop + _borderWidth
                     End If
                 End If
 

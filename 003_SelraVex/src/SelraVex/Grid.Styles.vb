@@ -105,9 +105,9 @@ Partial Public Class Grid
         Next
 
         'Total height of the frozen rows.
-        TrailingWidth = 0
+        ScrollAreaTop = 0
         For i = 0 To _layout.MinColumn + FrozenRowCount - 1
-            TrailingWidth = TrailingWidth + GetRowHeight(i)
+            ScrollAreaTop = ScrollAreaTop + GetRowHeight(i)
         Next
 
         HasHorizontalScroll = False
@@ -132,7 +132,7 @@ Partial Public Class Grid
         End If
 
         'If all rows fit on the screen, scroll back to the first scrollable row.
-        total = TrailingWidth + _borderWidth * 2 + hScrollHeight
+        total = ScrollAreaTop + _borderWidth * 2 + hScrollHeight
         For i = _layout.MinColumn + FrozenRowCount To _layout.MaxColumn
             total = total + GetRowHeight(i)
             Select Case total
@@ -171,7 +171,7 @@ Partial Public Class Grid
             End If
 
             If Not HasVerticalScroll Then
-                total = TrailingWidth + _borderWidth * 2 + Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, hScrollHeight, 0)
+                total = ScrollAreaTop + _borderWidth * 2 + Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, hScrollHeight, 0)
                 For i = _scrollRowStart To _layout.MaxColumn
                     total = total + GetRowHeight(i)
                     If total > ClientSize.Height Then
@@ -188,7 +188,7 @@ Partial Public Class Grid
 
         'Rows frozen at the bottom must fit on the screen.
         If FrozenTailCount > 0 Then
-            total = TrailingWidth
+            total = ScrollAreaTop
             If HasHorizontalScroll Then
                 total = total + GetHorizontalScrollBar().Height
             End If
@@ -308,7 +308,7 @@ Partial Public Class Grid
         End If
 
         'Compute the range of vertical scroll bar.
-        total = TrailingWidth + _borderWidth * 2 + Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, hScrollHeight, 0)
+        total = ScrollAreaTop + _borderWidth * 2 + Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, hScrollHeight, 0)
         ' The bottom frozen rows are always on screen, so their height is counted before the scan.
         For i = _layout.MaxColumn - FrozenTailCount + 1 To _layout.MaxColumn
             total = total + GetRowHeight(i)
@@ -337,7 +337,7 @@ Partial Public Class Grid
                 rowHeight = _layout.RowHeightFactor
             End If
 
-            availHeight = ClientSize.Height - TrailingWidth - Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, hScrollHeight, 0) - 2 * _borderWidth
+            availHeight = ClientSize.Height - ScrollAreaTop - Rendering.GridHelpers.ChooseInt(HasHorizontalScroll, hScrollHeight, 0) - 2 * _borderWidth
             ' The rows frozen at the bottom take height away from the page.
             For i = _layout.MaxColumn - FrozenTailCount + 1 To _layout.MaxColumn
                 availHeight = availHeight - GetRowHeight(i)
