@@ -81,7 +81,7 @@ Namespace SelraVex
                 If _rowInfos(_currentCell.Row).Locked Then
                     Exit Sub
                 End If
-                If (ColumnHeaders(_currentCell.StyleIndex).BoxLeft And 16) <> 0 Then
+                If (_styleTable(_currentCell.StyleIndex).BoxLeft And 16) <> 0 Then
                     Exit Sub
                 End If
                 If (_columnInfos(_currentCell.Column).Alignment And 16) <> 0 Then
@@ -223,7 +223,7 @@ Namespace SelraVex
 
             ' A BoxBottom value of 0 in the low three bits falls back to the column's
             ' FormatKind. The result is passed to the editors as Mask.
-            editorMask = CByte(ColumnHeaders(_currentCell.StyleIndex).BoxBottom And 7)
+            editorMask = CByte(_styleTable(_currentCell.StyleIndex).BoxBottom And 7)
             If editorMask = 0 Then
                 editorMask = _columnInfos(_currentCell.Column).FormatKind
             End If
@@ -248,7 +248,7 @@ Namespace SelraVex
 
                     ' A cell alignment of 0 defers to the column's StyleFlags. There, both 0 and 1
                     ' mean left.
-                    Select Case ColumnHeaders(_currentCell.StyleIndex).BoxLeft And 3
+                    Select Case _styleTable(_currentCell.StyleIndex).BoxLeft And 3
                         Case 0
                             Select Case _columnInfos(_currentCell.Column).Alignment And 3
                                 Case 0, 1
@@ -269,8 +269,8 @@ Namespace SelraVex
                     oEditBox.SetMaxLength(_columnInfos(_currentCell.Column).MaxLength)
                     oEditBox.DecimalLength = _columnInfos(_currentCell.Column).DecimalPlaces
 
-                    oEditBox.WrapText = (ColumnHeaders(_currentCell.StyleIndex).BoxLeft And 64) <> 0
-                    oEditBox.ForeColor = ColumnHeaders(_currentCell.StyleIndex).BoxBackColor
+                    oEditBox.WrapText = (_styleTable(_currentCell.StyleIndex).BoxLeft And 64) <> 0
+                    oEditBox.ForeColor = _styleTable(_currentCell.StyleIndex).BoxBackColor
 
                     oEditBox.SetEditorBackColor(GetCellBackColor(_currentCell))
 
@@ -326,7 +326,7 @@ Namespace SelraVex
                         RaiseEvent ComboDropDown(Me, New ComboDropDownEventArgs(_currentCell.Row))
                     End If
                     With combo
-                        .ForeColor = ColumnHeaders(_currentCell.StyleIndex).BoxBackColor
+                        .ForeColor = _styleTable(_currentCell.StyleIndex).BoxBackColor
                         .SetEditorBackColor(GetCellBackColor(_currentCell))
                         .SetEditorFont(GetCellFont(_currentCell.Row, _currentCell.Column))
                         .Mask = editorMask
@@ -373,7 +373,7 @@ Namespace SelraVex
                     dtPicker.DisplayDateTimeMask = _displayDateMask
                     dtPicker.RebuildMask()
 
-                    dtPicker.ForeColor = ColumnHeaders(_currentCell.StyleIndex).BoxBackColor
+                    dtPicker.ForeColor = _styleTable(_currentCell.StyleIndex).BoxBackColor
 
                     dtPicker.SetEditorBackColor(GetCellBackColor(_currentCell))
 
@@ -415,7 +415,7 @@ Namespace SelraVex
                     With GetRowModel()
                         .SetMaxLength(_columnInfos(_currentCell.Column).MaxLength)
 
-                        .ForeColor = ColumnHeaders(_currentCell.StyleIndex).BoxBackColor
+                        .ForeColor = _styleTable(_currentCell.StyleIndex).BoxBackColor
 
                         .SetBackColor(GetCellBackColor(_currentCell))
 

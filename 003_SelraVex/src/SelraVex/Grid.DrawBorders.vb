@@ -80,7 +80,7 @@ Namespace SelraVex
                     ' bottom. The codes are 0 none, 1 solid, 2 double and 3 dotted (pen style 2 is
                     ' PS_DOT). For example, BoxTop 150 (binary 10010110) gives left double, right
                     ' solid, top solid and bottom double.
-                    lineStyle = CByte(ColumnHeaders(cellData.StyleIndex).BoxTop And 3)
+                    lineStyle = CByte(_styleTable(cellData.StyleIndex).BoxTop And 3)
                     Select Case lineStyle
                         Case 1
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
@@ -116,7 +116,7 @@ Namespace SelraVex
                     End Select
                 End If
                 If (skipSides And 2) = 0 Then
-                    lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxTop And 12) \ 4)
+                    lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxTop And 12) \ 4)
                     Select Case lineStyle
                         Case 1
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
@@ -144,7 +144,7 @@ Namespace SelraVex
                     End Select
                 End If
                 If (skipSides And 4) = 0 Then
-                    lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxTop And 48) \ 16)
+                    lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxTop And 48) \ 16)
                     Select Case lineStyle
                         Case 1
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
@@ -172,7 +172,7 @@ Namespace SelraVex
                     End Select
                 End If
                 If (skipSides And 8) = 0 Then
-                    lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxTop And 192) \ 64)
+                    lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxTop And 192) \ 64)
                     Select Case lineStyle
                         Case 1
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
@@ -201,7 +201,7 @@ Namespace SelraVex
                 End If
                 ' BoxRight bits 0-1 hold the bottom-left to top-right diagonal, and bits 2-3 hold
                 ' the top-left to bottom-right one. They use the same style codes as the sides.
-                lineStyle = CByte(ColumnHeaders(cellData.StyleIndex).BoxRight And 3)
+                lineStyle = CByte(_styleTable(cellData.StyleIndex).BoxRight And 3)
                 Select Case lineStyle
                     Case 1
                         pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
@@ -227,7 +227,7 @@ Namespace SelraVex
                         NativeMethods.SelectObject(HostHandle, oldPen)
                         NativeMethods.DeleteObject(pen)
                 End Select
-                lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxRight And 12) \ 4)
+                lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxRight And 12) \ 4)
                 Select Case lineStyle
                     Case 1
                         pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
@@ -257,28 +257,28 @@ Namespace SelraVex
                 ' Without custom borders, a light line in BoxForeColor is drawn on a side only
                 ' when three things hold: that side has no custom style (code 0), it is not
                 ' skipped, and BoxLeft bit 32 is set.
-                lineStyle = CByte(ColumnHeaders(cellData.StyleIndex).BoxTop And 3)
+                lineStyle = CByte(_styleTable(cellData.StyleIndex).BoxTop And 3)
                 If lineStyle = 0 AndAlso (skipSides And 1) = 0 Then
-                    If (ColumnHeaders(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left, bounds.Top, bounds.Left, bounds.Bottom, ColorTranslator.ToWin32(ColumnHeaders(cellData.StyleIndex).BoxForeColor), 1, 0, True)
+                    If (_styleTable(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left, bounds.Top, bounds.Left, bounds.Bottom, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
-                lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxTop And 12) \ 4)
+                lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxTop And 12) \ 4)
                 If lineStyle = 0 AndAlso (skipSides And 2) = 0 Then
-                    If (ColumnHeaders(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Right, bounds.Top, bounds.Right, bounds.Bottom + 1, ColorTranslator.ToWin32(ColumnHeaders(cellData.StyleIndex).BoxForeColor), 1, 0, True)
+                    If (_styleTable(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Right, bounds.Top, bounds.Right, bounds.Bottom + 1, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
-                lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxTop And 48) \ 16)
+                lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxTop And 48) \ 16)
                 If lineStyle = 0 AndAlso (skipSides And 4) = 0 Then
-                    If (ColumnHeaders(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left + 1, bounds.Top, bounds.Right, bounds.Top, ColorTranslator.ToWin32(ColumnHeaders(cellData.StyleIndex).BoxForeColor), 1, 0, True)
+                    If (_styleTable(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left + 1, bounds.Top, bounds.Right, bounds.Top, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
-                lineStyle = CByte((ColumnHeaders(cellData.StyleIndex).BoxTop And 192) \ 64)
+                lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxTop And 192) \ 64)
                 If lineStyle = 0 AndAlso (skipSides And 8) = 0 Then
-                    If (ColumnHeaders(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left, bounds.Bottom, bounds.Right + 1, bounds.Bottom, ColorTranslator.ToWin32(ColumnHeaders(cellData.StyleIndex).BoxForeColor), 1, 0, True)
+                    If (_styleTable(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
+                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left, bounds.Bottom, bounds.Right + 1, bounds.Bottom, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
             End If

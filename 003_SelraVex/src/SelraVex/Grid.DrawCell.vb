@@ -56,8 +56,8 @@ Partial Public Class Grid
 
         ' Style bit 32 takes precedence over row colouring. Otherwise, selected cells and cells
         ' with flag 128 get the even or odd row colour by row parity.
-        If (ColumnHeaders(cell.StyleIndex).BoxLeft And 32) <> 0 Then
-            SetCellFormat(HostHandle, cellRect, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxForeColor))
+        If (_styleTable(cell.StyleIndex).BoxLeft And 32) <> 0 Then
+            SetCellFormat(HostHandle, cellRect, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxForeColor))
         ElseIf selected OrElse (cell.Flags And 128) <> 0 Then
             If cell.Row Mod 2 = 0 Then
                 SetCellFormat(HostHandle, cellRect, ColorTranslator.ToWin32(_appearance.EvenRowBackColor))
@@ -132,7 +132,7 @@ Partial Public Class Grid
                     ' Scale-to-fit applies only when both the horizontal and vertical alignment
                     ' fields are 2 and the picture is larger than the cell in at least one
                     ' dimension. In every other case each axis is placed separately below.
-                    If (ColumnHeaders(cell.StyleIndex).BoxLeft And 3) = 2 AndAlso (ColumnHeaders(cell.StyleIndex).BoxLeft And 12) / 4 = 2 Then
+                    If (_styleTable(cell.StyleIndex).BoxLeft And 3) = 2 AndAlso (_styleTable(cell.StyleIndex).BoxLeft And 12) / 4 = 2 Then
                         If picWidth > cellRect.Right - cellRect.Left OrElse picHeight > cellRect.Bottom - cellRect.Top Then
                             fitted = True
                             ' Fitting keeps the aspect ratio by scaling to whichever side
@@ -164,7 +164,7 @@ Partial Public Class Grid
                     End If
 
                     If Not fitted Then
-                        Select Case ColumnHeaders(cell.StyleIndex).BoxLeft And 3
+                        Select Case _styleTable(cell.StyleIndex).BoxLeft And 3
                             ' Value 0 stretches the whole picture across the cell, with no
                             ' cropping.
                             Case 0
@@ -208,7 +208,7 @@ Partial Public Class Grid
                                 srcWidth = destWidth
                         End Select
 
-                        Select Case (ColumnHeaders(cell.StyleIndex).BoxLeft And 12) / 4
+                        Select Case (_styleTable(cell.StyleIndex).BoxLeft And 12) / 4
                             Case 0
                                 destY = cellRect.Top
                                 destHeight = cellRect.Bottom - cellRect.Top
@@ -310,7 +310,7 @@ Partial Public Class Grid
                             ' 63 px each way.
                             barSize = barcode.GetModuleCount() * QRCodeModuleSize
 
-                            Select Case ColumnHeaders(cell.StyleIndex).BoxLeft And 3
+                            Select Case _styleTable(cell.StyleIndex).BoxLeft And 3
                                 ' Style alignment 0 falls back to the column alignment, where 0
                                 ' and 2 both centre. Left and right placements are inset by one
                                 ' module width.
@@ -334,7 +334,7 @@ Partial Public Class Grid
                                     barX = cellRect.Right - barSize - QRCodeModuleSize
                             End Select
 
-                            Select Case (ColumnHeaders(cell.StyleIndex).BoxLeft And 12) / 4
+                            Select Case (_styleTable(cell.StyleIndex).BoxLeft And 12) / 4
                                 Case 0
                                     Select Case (_columnInfos(cell.Column).Alignment And 12) / 4
                                         Case 1
@@ -352,7 +352,7 @@ Partial Public Class Grid
                                     barY = cellRect.Bottom - barSize - QRCodeModuleSize
                             End Select
 
-                            BarcodeEncoding.BarcodeEncoder.Draw(HostHandle, barX, barY, barcode, QRCodeModuleSize, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor))
+                            BarcodeEncoding.BarcodeEncoder.Draw(HostHandle, barX, barY, barcode, QRCodeModuleSize, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor))
                             barcode = Nothing
                         Catch ex As Exception
                         End Try
@@ -363,7 +363,7 @@ Partial Public Class Grid
 
                 ElseIf cellKind = 9 Then
 
-                    barAlign = ColumnHeaders(cell.StyleIndex).BoxLeft And 3
+                    barAlign = _styleTable(cell.StyleIndex).BoxLeft And 3
                     If barAlign = 0 Then
                         barAlign = _columnInfos(cell.Column).Alignment And 3
                     End If
@@ -387,19 +387,19 @@ Partial Public Class Grid
                             Case 0, 1
                                 ' Every symbology is drawn into the cell rectangle inset by 2 px
                                 ' on each side.
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode39(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode39(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 2
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 1, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 1, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 3
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 2, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 2, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 4
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 3, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 3, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 5
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 6
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawEan13(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawEan13(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 7
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawInterleaved2of5(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawInterleaved2of5(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                         End Select
                     Catch ex As Exception
                         barcodeDrawn = False
@@ -418,11 +418,11 @@ Partial Public Class Grid
 
                 If Not drawn AndAlso Len(cellText) <> 0 Then
 
-                    wordBreak = (ColumnHeaders(cell.StyleIndex).BoxLeft And 64) <> 0
+                    wordBreak = (_styleTable(cell.StyleIndex).BoxLeft And 64) <> 0
                     formatString = GetFormatString(_columnInfos(cell.Column).FormatIndex)
                     ' The low three format bits on the style win. A value of 0 falls back to the
                     ' column's format kind.
-                    formatKind = CByte(ColumnHeaders(cell.StyleIndex).BoxBottom And 7)
+                    formatKind = CByte(_styleTable(cell.StyleIndex).BoxBottom And 7)
                     If formatKind = 0 Then
                         formatKind = _columnInfos(cell.Column).FormatKind
                     End If
@@ -475,7 +475,7 @@ Partial Public Class Grid
 
                     ' Style alignment 0 defers to the column. A column horizontal value of 0 adds
                     ' no flag, while a vertical value of 0 centres like 2.
-                    Select Case ColumnHeaders(cell.StyleIndex).BoxLeft And 3
+                    Select Case _styleTable(cell.StyleIndex).BoxLeft And 3
                         Case 0
                             Select Case _columnInfos(cell.Column).Alignment And 3
                                 Case 1
@@ -493,7 +493,7 @@ Partial Public Class Grid
                             drawFlags = drawFlags Or 2
                     End Select
 
-                    Select Case (ColumnHeaders(cell.StyleIndex).BoxLeft And 12) / 4
+                    Select Case (_styleTable(cell.StyleIndex).BoxLeft And 12) / 4
                         Case 0
                             Select Case (_columnInfos(cell.Column).Alignment And 12) / 4
                                 Case 1
@@ -513,12 +513,12 @@ Partial Public Class Grid
 
                     ' Bit 16 of BoxRight selects the managed path, which draws on _bufferGraphics
                     ' with cellRect. The GDI path below draws on HostHandle with textRect instead.
-                    If (ColumnHeaders(cell.StyleIndex).BoxRight And 16) <> 0 Then
+                    If (_styleTable(cell.StyleIndex).BoxRight And 16) <> 0 Then
                         ' The FontStyle values 1, 2, 4 and 8 are Bold, Italic, Underline and
                         ' Strikeout. Kind 5 forces Underline.
                         textStyle = CType(Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 1, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0, 2, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0 Or cellKind = 5, 4, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0, 8, 0), FontStyle)
                         textFont = New Font(_fontTable(cell.FontIndex).ComboItemsText, _fontTable(cell.FontIndex).ComboRow, textStyle)
-                        Rendering.GridHelpers.DrawRotatedText(_bufferGraphics, textFont, ColumnHeaders(cell.StyleIndex).BoxBackColor, cellText, cellRect, drawFlags)
+                        Rendering.GridHelpers.DrawRotatedText(_bufferGraphics, textFont, _styleTable(cell.StyleIndex).BoxBackColor, cellText, cellRect, drawFlags)
                         textFont.Dispose()
                     Else
                         ' Kind 5 always gets an underlined font, even when the font index is 0.
@@ -532,7 +532,7 @@ Partial Public Class Grid
 
                         ' The previous text colour is saved here and restored after DrawText, so
                         ' the device context is left as it was found.
-                        oldTextColor = NativeInterop.NativeMethods.SetTextColor(HostHandle, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor))
+                        oldTextColor = NativeInterop.NativeMethods.SetTextColor(HostHandle, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor))
                         Rendering.GridHelpers.DrawAlignedText(HostHandle, cellText, textRect, drawFlags)
                         NativeInterop.NativeMethods.SetTextColor(HostHandle, oldTextColor)
 

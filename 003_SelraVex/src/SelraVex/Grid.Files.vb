@@ -25,7 +25,7 @@ Partial Public Class Grid
             _columnInfos(c).Visible = True
         Next
         InitializeStyles()
-        ReDim Preserve ColumnHeaders(0)
+        ReDim Preserve _styleTable(0)
         _charts = New Collection
         _layout.ChartCount = 0
         _imageList = New Images
@@ -78,7 +78,7 @@ Partial Public Class Grid
                 _layout.PaperHeight = .PaperSize.Height
             End If
         End With
-        _layout.TextBlockCount = CShort(UBound(ColumnHeaders))
+        _layout.TextBlockCount = CShort(UBound(_styleTable))
         _layout.ComboCount = CShort(UBound(_fontTable))
         _layout.ChartCount = _charts.Count
         _layout.PictureCount = _imageList.Count
@@ -189,12 +189,12 @@ Partial Public Class Grid
         Next
 
         For i = 0 To _layout.TextBlockCount
-            FilePut(fd, ColumnHeaders(i).BoxLeft)
-            FilePut(fd, ColumnHeaders(i).BoxTop)
-            FilePut(fd, ColumnHeaders(i).BoxRight)
-            FilePut(fd, ColumnHeaders(i).BoxBottom)
-            WriteColor(fd, ColumnHeaders(i).BoxForeColor)
-            WriteColor(fd, ColumnHeaders(i).BoxBackColor)
+            FilePut(fd, _styleTable(i).BoxLeft)
+            FilePut(fd, _styleTable(i).BoxTop)
+            FilePut(fd, _styleTable(i).BoxRight)
+            FilePut(fd, _styleTable(i).BoxBottom)
+            WriteColor(fd, _styleTable(i).BoxForeColor)
+            WriteColor(fd, _styleTable(i).BoxBackColor)
         Next
         For i = 0 To _layout.ComboCount
             FilePut(fd, _fontTable(i).ComboRow)
@@ -334,9 +334,9 @@ Partial Public Class Grid
                 If (cell.Flags And 64) <> 0 Then
                     m = If((cell.Flags And 128) <> 0, BinarySearchMerge(r, c), -1)
                     If m < 0 Then
-                        DrawCellImage(writer, r, c, r, c, -r0, -c0, ColumnHeaders(cell.StyleIndex).BoxLeft, cell.Formula)
+                        DrawCellImage(writer, r, c, r, c, -r0, -c0, _styleTable(cell.StyleIndex).BoxLeft, cell.Formula)
                     Else
-                        DrawCellImage(writer, r, c, _mergedRanges(m).EndColumn, _mergedRanges(m).EndRow, -r0, -c0, ColumnHeaders(cell.StyleIndex).BoxLeft, cell.Formula)
+                        DrawCellImage(writer, r, c, _mergedRanges(m).EndColumn, _mergedRanges(m).EndRow, -r0, -c0, _styleTable(cell.StyleIndex).BoxLeft, cell.Formula)
                     End If
                 ElseIf (cell.Flags And 32) = 0 AndAlso Len(cell.DisplayText) > 0 Then
                     If Double.TryParse(cell.Formula, v) Then writer.AddNumber(r - r0, c - c0, v) Else writer.AddText(r - r0, c - c0, cell.DisplayText)

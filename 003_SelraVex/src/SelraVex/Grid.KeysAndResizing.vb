@@ -27,7 +27,7 @@ Partial Public Class Grid
 		
 		' Bit 16 set in the cell style's BoxLeft or in the column's Options stops keyboard
 		' editing.
-		If (ColumnHeaders(_currentCell.StyleIndex).BoxLeft And 16) <> 0 Then Exit Sub
+		If (_styleTable(_currentCell.StyleIndex).BoxLeft And 16) <> 0 Then Exit Sub
 		If (_columnInfos(_currentCell.Column).Alignment And 16) <> 0 Then Exit Sub
 		
 		If _rowInfos(_currentCell.Row).Locked Then Exit Sub

@@ -92,8 +92,8 @@ Namespace SelraVex
 			' here.
 			ReDim fontUsed(UBound(_fontTable))
 			ReDim newFontIndex(UBound(_fontTable))
-			ReDim styleUsed(UBound(ColumnHeaders))
-			ReDim newStyleIndex(UBound(ColumnHeaders))
+			ReDim styleUsed(UBound(_styleTable))
+			ReDim newStyleIndex(UBound(_styleTable))
 
 			'mark all used style entries
 			For i = 0 To _layout.MaxColumn
@@ -121,7 +121,7 @@ Namespace SelraVex
 			Next
 			styleUsed(0) = True
 			_layout.TextBlockCount = 0
-			For i = 1 To UBound(ColumnHeaders)
+			For i = 1 To UBound(_styleTable)
 				If styleUsed(i) Then
 					_layout.TextBlockCount += 1
 					newStyleIndex(i) = _layout.TextBlockCount
@@ -163,15 +163,15 @@ Namespace SelraVex
 			fontUsed = Nothing
 			newFontIndex = Nothing
 
-			If _layout.TextBlockCount <> UBound(ColumnHeaders) Then
+			If _layout.TextBlockCount <> UBound(_styleTable) Then
 				keptIndex = 0
-				For i = 1 To UBound(ColumnHeaders)
+				For i = 1 To UBound(_styleTable)
 					If styleUsed(i) = True Then
 						keptIndex += 1
-						ColumnHeaders(keptIndex) = ColumnHeaders(i)
+						_styleTable(keptIndex) = _styleTable(i)
 					End If
 				Next
-				ReDim Preserve ColumnHeaders(keptIndex)
+				ReDim Preserve _styleTable(keptIndex)
 			End If
 			styleUsed = Nothing
 			newStyleIndex = Nothing

@@ -186,7 +186,7 @@ Partial Public Class Grid
 		' A cell that cannot be edited gets a frame one pixel inside on the left and top, with no
 		' overlay.
 		If Not _hasInnerBorder AndAlso _layout.SelectionMode = 1 Then
-			If (ColumnHeaders(xCellData.StyleIndex).BoxLeft And 16) <> 0 _
+			If (_styleTable(xCellData.StyleIndex).BoxLeft And 16) <> 0 _
 				OrElse (_columnInfos(xCellData.Column).Alignment And 16) <> 0 _
 				OrElse _rowInfos(xCellData.Row).Locked _
 				OrElse _layout.IsReadOnly _
@@ -201,7 +201,7 @@ Partial Public Class Grid
 
 		If (IsLocked AndAlso _layout.DirectEdit) _
 			OrElse _hasInnerBorder _
-			OrElse (_layout.DirectEdit AndAlso (ColumnHeaders(xCellData.StyleIndex).BoxLeft And 16) = 0 AndAlso (_columnInfos(xCellData.Column).Alignment And 16) = 0 AndAlso Not _rowInfos(xCellData.Row).Locked AndAlso Not _layout.IsReadOnly) _
+			OrElse (_layout.DirectEdit AndAlso (_styleTable(xCellData.StyleIndex).BoxLeft And 16) = 0 AndAlso (_columnInfos(xCellData.Column).Alignment And 16) = 0 AndAlso Not _rowInfos(xCellData.Row).Locked AndAlso Not _layout.IsReadOnly) _
 			OrElse (_layout.DirectEdit AndAlso _layout.SelectionMode = 0) Then
 			NativeMethods.SetRect(_activeRange, rectLeft, rectTop, rectRight, rectBottom)
 			_drawsOverlay = True

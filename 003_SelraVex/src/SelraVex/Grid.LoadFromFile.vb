@@ -430,14 +430,14 @@ Partial Public Class Grid
             Kill(tmp)
         Next i
 
-        ReDim ColumnHeaders(_layout.TextBlockCount)
+        ReDim _styleTable(_layout.TextBlockCount)
         For i = 0 To _layout.TextBlockCount
-            FileGet(FileDescriptor, ColumnHeaders(i).BoxLeft)
-            FileGet(FileDescriptor, ColumnHeaders(i).BoxTop)
-            FileGet(FileDescriptor, ColumnHeaders(i).BoxRight)
-            FileGet(FileDescriptor, ColumnHeaders(i).BoxBottom)
-            ColumnHeaders(i).BoxForeColor = ReadColorFromFile(FileDescriptor)
-            ColumnHeaders(i).BoxBackColor = ReadColorFromFile(FileDescriptor)
+            FileGet(FileDescriptor, _styleTable(i).BoxLeft)
+            FileGet(FileDescriptor, _styleTable(i).BoxTop)
+            FileGet(FileDescriptor, _styleTable(i).BoxRight)
+            FileGet(FileDescriptor, _styleTable(i).BoxBottom)
+            _styleTable(i).BoxForeColor = ReadColorFromFile(FileDescriptor)
+            _styleTable(i).BoxBackColor = ReadColorFromFile(FileDescriptor)
         Next
 
         ReDim _fontTable(_layout.ComboCount)

@@ -13,7 +13,7 @@ Namespace SelraVex
         Private _landscapeMode As Boolean
         Private _rowNumberOffset As Integer
         Private _fontTable() As CellStyle
-        Private ColumnHeaders() As CellStyle2
+        Private _styleTable() As CellStyle2
 
         <MethodImpl(MethodImplOptions.NoInlining)> Friend Function MeasureColumnWidth(ByVal col As Integer) As Integer
             Dim rect As NativeMethods.Rect
@@ -108,7 +108,7 @@ Namespace SelraVex
                             End If
 
                             ' An alignment of 0 in the style falls back to the column's alignment.
-                            alignment = CByte(ColumnHeaders(cell.StyleIndex).BoxBottom And 7)
+                            alignment = CByte(_styleTable(cell.StyleIndex).BoxBottom And 7)
                             If alignment = 0 Then
                                 alignment = _columnInfos(col).FormatKind
                             End If
@@ -162,8 +162,8 @@ Namespace SelraVex
                         ' With BoxRight bit 16 set, width and height swap roles. The row height
                         ' less 5 bounds the line, and the height DrawText returns, plus 5, becomes
                         ' the width. For example, a row height of 20 gives a bound of 15.
-                        If (ColumnHeaders(cell.StyleIndex).BoxRight And 16) <> 0 Then
-                            If (ColumnHeaders(cell.StyleIndex).BoxLeft And 64) <> 0 Then
+                        If (_styleTable(cell.StyleIndex).BoxRight And 16) <> 0 Then
+                            If (_styleTable(cell.StyleIndex).BoxLeft And 64) <> 0 Then
                                 drawFlags = 76816
                             Else
                                 drawFlags = 3104
@@ -175,7 +175,7 @@ Namespace SelraVex
                             End If
                             textWidth = GridHelpers.DrawTextNative(hdc, cellText, -1, rect, drawFlags) + 5
 
-                        ElseIf (ColumnHeaders(cell.StyleIndex).BoxLeft And 64) <> 0 AndAlso (InStr(1, cellText, StringTable.GetString(27544)) > 0 OrElse InStr(1, cellText, StringTable.GetString(27550)) > 0) Then
+                        ElseIf (_styleTable(cell.StyleIndex).BoxLeft And 64) <> 0 AndAlso (InStr(1, cellText, StringTable.GetString(27544)) > 0 OrElse InStr(1, cellText, StringTable.GetString(27550)) > 0) Then
                             drawFlags = 11264
                             NativeMethods.SetRect(rect, 0, 0, 0, 0)
                             ' The text is rewritten with string-table substitutions and measured
@@ -300,7 +300,7 @@ Namespace SelraVex
                                 dataType = _columnInfos(col).Kind2
                             End If
 
-                            alignment = CByte(ColumnHeaders(cell.StyleIndex).BoxBottom And 7)
+                            alignment = CByte(_styleTable(cell.StyleIndex).BoxBottom And 7)
                             If alignment = 0 Then
                                 alignment = _columnInfos(col).FormatKind
                             End If
@@ -348,8 +348,8 @@ Namespace SelraVex
 
                         ' With BoxRight bit 16 set, the roles swap here as well. The measured text
                         ' width, rect.Right plus 4, becomes the candidate row height.
-                        If (ColumnHeaders(cell.StyleIndex).BoxRight And 16) <> 0 Then
-                            If (ColumnHeaders(cell.StyleIndex).BoxLeft And 64) <> 0 AndAlso (InStr(1, cellText, StringTable.GetString(27628)) > 0 OrElse InStr(1, cellText, StringTable.GetString(27634)) > 0) Then
+                        If (_styleTable(cell.StyleIndex).BoxRight And 16) <> 0 Then
+                            If (_styleTable(cell.StyleIndex).BoxLeft And 64) <> 0 AndAlso (InStr(1, cellText, StringTable.GetString(27628)) > 0 OrElse InStr(1, cellText, StringTable.GetString(27634)) > 0) Then
                                 drawFlags = 11264
                                 NativeMethods.SetRect(rect, 0, 0, 0, 0)
                                 cellText = Replace(Replace(cellText & StringTable.GetString(27640), StringTable.GetString(27646), StringTable.GetString(27652)), StringTable.GetString(27660), "")
@@ -365,7 +365,7 @@ Namespace SelraVex
                         Else
                             ' Only BoxLeft bit 64 changes the flags; the bound below is the same
                             ' either way.
-                            If (ColumnHeaders(cell.StyleIndex).BoxLeft And 64) <> 0 Then
+                            If (_styleTable(cell.StyleIndex).BoxLeft And 64) <> 0 Then
                                 drawFlags = 76816
                             Else
                                 drawFlags = 3104

@@ -59,7 +59,7 @@ Partial Public Class Grid
         _cellHandles = New IntPtr(_layout.MaxRow, _layout.MaxColumn) {}
         NewFile()
         ' Style entry 0: black text (BoxBackColor) on a white fill (BoxForeColor).
-        ColumnHeaders(0).BoxBackColor = Color.Black : ColumnHeaders(0).BoxForeColor = Color.White
+        _styleTable(0).BoxBackColor = Color.Black : _styleTable(0).BoxForeColor = Color.White
         UpdateBindingFlags()
         screenDc = NativeInterop.NativeMethods.GetDC(0)
         HostHandle = NativeInterop.NativeMethods.CreateCompatibleDC(screenDc)
@@ -711,7 +711,7 @@ Partial Public Class Grid
     End Function
 
     Private Function GetCellBackColor(ByVal cell As CellInfo) As Color
-        If (ColumnHeaders(cell.StyleIndex).BoxLeft And 32) <> 0 Then Return ColumnHeaders(cell.StyleIndex).BoxForeColor
+        If (_styleTable(cell.StyleIndex).BoxLeft And 32) <> 0 Then Return _styleTable(cell.StyleIndex).BoxForeColor
         If cell.Row < _layout.MinColumn OrElse cell.Column < _layout.MinRow Then Return _appearance.FixedBackColor
         Return _appearance.BackColor
     End Function
@@ -733,11 +733,11 @@ Partial Public Class Grid
     ''' <summary>The index of an equal entry of the style table, which gets one added when there is none.</summary>
     Private Function GetStyleIndex(ByVal style As CellStyle2) As Short
         Dim i As Integer
-        For i = 0 To UBound(ColumnHeaders)
-            If ColumnHeaders(i).Equals(style) Then Return CShort(i)
+        For i = 0 To UBound(_styleTable)
+            If _styleTable(i).Equals(style) Then Return CShort(i)
         Next
-        ReDim Preserve ColumnHeaders(i)
-        ColumnHeaders(i) = style
+        ReDim Preserve _styleTable(i)
+        _styleTable(i) = style
         Return CShort(i)
     End Function
 

@@ -159,7 +159,7 @@ Namespace SelraVex
                         ' Bit 64 of BoxLeft picks the wrapping format instead of the single-line
                         ' one. The low two bits of uFormat carry horizontal alignment (0, 1, 2)
                         ' and bits 4 and 8 carry vertical alignment.
-                        If (ColumnHeaders(cell.StyleIndex).BoxLeft And 64) <> 0 Then
+                        If (_styleTable(cell.StyleIndex).BoxLeft And 64) <> 0 Then
                             uFormat = &H12810
                         Else
                             uFormat = &H820
@@ -167,7 +167,7 @@ Namespace SelraVex
                         ' A style value of 0 defers to the column's alignment. There, 0 acts like
                         ' 2 (centre) and 1 and 3 give left and right. Example: style 0 with column
                         ' Alignment 3 ORs in 2.
-                        Select Case ColumnHeaders(cell.StyleIndex).BoxLeft And 3
+                        Select Case _styleTable(cell.StyleIndex).BoxLeft And 3
                             Case 0
                                 Select Case _columnInfos(cell.Column).Alignment And 3
                                     Case 1
@@ -187,7 +187,7 @@ Namespace SelraVex
 
                         ' (x And 12) / 4 only yields 0, 1, 2 or 3, so comparing the Double with =
                         ' is exact.
-                        Dim dTmpValue As Double = (ColumnHeaders(cell.StyleIndex).BoxLeft And 12) / 4
+                        Dim dTmpValue As Double = (_styleTable(cell.StyleIndex).BoxLeft And 12) / 4
                         If dTmpValue = 0 Then
                             Dim dColValue As Double = (_columnInfos(cell.Column).Alignment And 12) / 4
                             If dColValue = 1 Then
@@ -429,8 +429,8 @@ Namespace SelraVex
                     Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.FixedSelectionBackColor))
                 ElseIf _isDragging AndAlso _cellHandles(col, row) <> CType(0, IntPtr) Then
                     ' When bit 32 of BoxLeft is set, BoxForeColor is used as the cell fill.
-                    If (ColumnHeaders(cell.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxForeColor))
+                    If (_styleTable(cell.StyleIndex).BoxLeft And 32) <> 0 Then
+                        Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxForeColor))
                     Else
                         Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.FixedBackColor))
                     End If
@@ -455,13 +455,13 @@ Namespace SelraVex
                 If Len(Trim(sDispText)) > 0 AndAlso crTextRect.Bottom > crTextRect.Top AndAlso crTextRect.Right > crTextRect.Left Then
                     ' Bit 16 of BoxRight draws through GDI+ with a managed Font. Otherwise text
                     ' goes through GDI on HostHandle.
-                    If (ColumnHeaders(cell.StyleIndex).BoxRight And 16) <> 0 Then
+                    If (_styleTable(cell.StyleIndex).BoxRight And 16) <> 0 Then
                         cellFontStyle = CType(Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_BOLD) <> 0, FontStyle.Bold, FontStyle.Regular) Or _
                                         Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0, FontStyle.Italic, FontStyle.Regular) Or _
                                         Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0, FontStyle.Underline, FontStyle.Regular) Or _
                                         Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0, FontStyle.Strikeout, FontStyle.Regular), FontStyle)
                         cellFont = New Font(_fontTable(cell.FontIndex).ComboItemsText, _fontTable(cell.FontIndex).ComboRow, cellFontStyle)
-                        Rendering.GridHelpers.DrawRotatedText(_bufferGraphics, cellFont, ColumnHeaders(cell.StyleIndex).BoxBackColor, sDispText, crRect, uFormat)
+                        Rendering.GridHelpers.DrawRotatedText(_bufferGraphics, cellFont, _styleTable(cell.StyleIndex).BoxBackColor, sDispText, crRect, uFormat)
                         cellFont.Dispose()
                     Else
                         If _landscapeMode AndAlso bCellBackground AndAlso (cell.Row = 0 OrElse cell.Column = 0) Then
@@ -479,7 +479,7 @@ Namespace SelraVex
                             hOldFont = NativeInterop.NativeMethods.SelectObject(HostHandle, hFont)
                         End If
 
-                        crOldColor = NativeInterop.NativeMethods.SetTextColor(HostHandle, ColorTranslator.ToWin32(ColumnHeaders(cell.StyleIndex).BoxBackColor))
+                        crOldColor = NativeInterop.NativeMethods.SetTextColor(HostHandle, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor))
                         Rendering.GridHelpers.DrawAlignedText(HostHandle, sDispText, crTextRect, uFormat)
                         NativeInterop.NativeMethods.SetTextColor(HostHandle, crOldColor)
                         If hFont <> 0 Then
@@ -552,14 +552,14 @@ Namespace SelraVex
                 End If
             ElseIf crRect.Bottom > crRect.Top AndAlso crRect.Right > crRect.Left Then
                 If _isDragging AndAlso _cellHandles(col, row).ToInt64() > 0 Then
-                    If (ColumnHeaders(cell.StyleIndex).BoxRight And 3) > 0 Then
+                    If (_styleTable(cell.StyleIndex).BoxRight And 3) > 0 Then
                         ' crTextRect is inset by 2, so Left - 2 and Bottom + 1 land on crRect.Left
                         ' and crRect.Bottom - 1. The diagonals run corner to corner of the cell.
                         ' BoxRight bits 1-2 draw bottom-left to top-right and bits 4-8 draw
                         ' top-left to bottom-right.
                         Rendering.GridHelpers.ClipAndDraw(HostHandle, crTextRect.Left - 2, crTextRect.Bottom + 1, crTextRect.Right + 1, crTextRect.Top - 2, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
                     End If
-                    If (ColumnHeaders(cell.StyleIndex).BoxRight And 12) \ 4 > 0 Then
+                    If (_styleTable(cell.StyleIndex).BoxRight And 12) \ 4 > 0 Then
                         Rendering.GridHelpers.ClipAndDraw(HostHandle, crTextRect.Left - 2, crTextRect.Top - 2, crTextRect.Right + 1, crTextRect.Bottom + 1, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
                     End If
                 End If

@@ -120,7 +120,7 @@ Partial Public Class Grid
                             For c = iCol To lastCol
                                 If _cellHandles(c, r).ToInt64() > 0 Then
                                     LoadCellData(r, c, cell, True, True)
-                                    If (ColumnHeaders(cell.StyleIndex).BoxLeft And 16) <> 0 Then
+                                    If (_styleTable(cell.StyleIndex).BoxLeft And 16) <> 0 Then
                                         blocked = True
                                         Exit For
                                     End If
@@ -464,7 +464,7 @@ Partial Public Class Grid
                 For c = pasteRange.MinRow To pasteRange.EndRow
                     If _cellHandles(c, r).ToInt64() > 0 Then
                         LoadCellData(r, c, cell, True, True)
-                        If (ColumnHeaders(cell.StyleIndex).BoxLeft And 16) <> 0 Then
+                        If (_styleTable(cell.StyleIndex).BoxLeft And 16) <> 0 Then
                             blocked = True
                             Exit For
                         End If

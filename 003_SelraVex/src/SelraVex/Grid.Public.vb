@@ -696,7 +696,7 @@ Partial Public Class Grid
     End Function
 
     Friend Function ReadStyle(ByVal row As Integer, ByVal col As Integer) As CellStyle2
-        Return ColumnHeaders(ReadCell(row, col).StyleIndex)
+        Return _styleTable(ReadCell(row, col).StyleIndex)
     End Function
 
     Friend Function ReadBackColor(ByVal row As Integer, ByVal col As Integer) As Color
@@ -738,7 +738,7 @@ Partial Public Class Grid
         For r As Integer = row1 To row2
             For c As Integer = col1 To col2
                 If LoadCellData(r, c, cell, True, True) AndAlso _cellHandles(c, r).ToInt64() >= 0 Then
-                    Dim style As CellStyle2 = ColumnHeaders(cell.StyleIndex)
+                    Dim style As CellStyle2 = _styleTable(cell.StyleIndex)
                     edit(style, r, c)
                     SetCellStyleAndFont(r, c, GetStyleIndex(style), cell.FontIndex)
                 End If

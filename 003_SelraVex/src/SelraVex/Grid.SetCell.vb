@@ -156,7 +156,7 @@ Namespace SelraVex
                 ' The header text in row 0 is the property name.
                 headerCell.Formula = descriptor.Name
 
-                headerStyle = ColumnHeaders(0)
+                headerStyle = _styleTable(0)
                 ' Only the low four bits are replaced, giving 2 Or 8 = 10. For example, 0x37
                 ' becomes 0x3A.
                 headerStyle.BoxLeft = CByte(headerStyle.BoxLeft And 240)

@@ -759,10 +759,10 @@ Namespace SelraVex
                     Case StringTable.GetString(46414)
                         If section.ChildNodes.Count > 0 Then
                             _layout.TextBlockCount = CShort(section.ChildNodes.Count - 1)
-                            ReDim ColumnHeaders(section.ChildNodes.Count - 1)
+                            ReDim _styleTable(section.ChildNodes.Count - 1)
                             index = 0
                             For Each item As XmlNode In section.ChildNodes
-                                ColumnHeaders(index).BoxBackColor = Color.Black
+                                _styleTable(index).BoxBackColor = Color.Black
                                 For Each child As XmlNode In item.ChildNodes
                                     Select Case LCase$(child.Name)
                                         Case StringTable.GetString(46430)
@@ -771,122 +771,122 @@ Namespace SelraVex
                                                     Case StringTable.GetString(46446)
                                                         Select Case LCase$(attr.InnerText)
                                                             Case StringTable.GetString(46458)
-                                                                ColumnHeaders(index).BoxTop = CByte(ColumnHeaders(index).BoxTop Or 1)
+                                                                _styleTable(index).BoxTop = CByte(_styleTable(index).BoxTop Or 1)
                                                             Case StringTable.GetString(46470)
-                                                                ColumnHeaders(index).BoxTop = CByte(ColumnHeaders(index).BoxTop Or 2)
+                                                                _styleTable(index).BoxTop = CByte(_styleTable(index).BoxTop Or 2)
                                                             Case StringTable.GetString(46484)
-                                                                ColumnHeaders(index).BoxTop = CByte(ColumnHeaders(index).BoxTop Or 3)
+                                                                _styleTable(index).BoxTop = CByte(_styleTable(index).BoxTop Or 3)
                                                         End Select
                                                     Case StringTable.GetString(46494)
                                                         Select Case LCase$(attr.InnerText)
                                                             Case StringTable.GetString(46508)
-                                                                ColumnHeaders(index).BoxTop = CByte(ColumnHeaders(index).BoxTop Or 4)
+                                                                _styleTable(index).BoxTop = CByte(_styleTable(index).BoxTop Or 4)
                                                             Case StringTable.GetString(46520)
-                                                                ColumnHeaders(index).BoxTop = CByte(ColumnHeaders(index).BoxTop Or 8)
+                                                                _styleTable(index).BoxTop = CByte(_styleTable(index).BoxTop Or 8)
                                                             Case StringTable.GetString(46534)
-                                                                ColumnHeaders(index).BoxTop = CByte(ColumnHeaders(index).BoxTop Or 12)
+                                                                _styleTable(index).BoxTop = CByte(_styleTable(index).BoxTop Or 12)
                                                         End Select
                                                     Case StringTable.GetString(46544)
                                                         Select Case LCase$(attr.InnerText)
                                                             Case StringTable.GetString(46554)
-                                                                ColumnHeaders(index).BoxTop = CByte(ColumnHeaders(index).BoxTop Or 16)
+                                                                _styleTable(index).BoxTop = CByte(_styleTable(index).BoxTop Or 16)
                                                             Case StringTable.GetString(46566)
-                                                                ColumnHeaders(index).BoxTop = CByte(ColumnHeaders(index).BoxTop Or 32)
+                                                                _styleTable(index).BoxTop = CByte(_styleTable(index).BoxTop Or 32)
                                                             Case StringTable.GetString(46580)
-                                                                ColumnHeaders(index).BoxTop = CByte(ColumnHeaders(index).BoxTop Or 48)
+                                                                _styleTable(index).BoxTop = CByte(_styleTable(index).BoxTop Or 48)
                                                         End Select
                                                     Case StringTable.GetString(46590)
                                                         Select Case LCase$(attr.InnerText)
                                                             Case StringTable.GetString(46606)
-                                                                ColumnHeaders(index).BoxTop = CByte(ColumnHeaders(index).BoxTop Or 64)
+                                                                _styleTable(index).BoxTop = CByte(_styleTable(index).BoxTop Or 64)
                                                             Case StringTable.GetString(46618)
-                                                                ColumnHeaders(index).BoxTop = CByte(ColumnHeaders(index).BoxTop Or 128)
+                                                                _styleTable(index).BoxTop = CByte(_styleTable(index).BoxTop Or 128)
                                                             Case StringTable.GetString(46632)
-                                                                ColumnHeaders(index).BoxTop = CByte(ColumnHeaders(index).BoxTop Or 192)
+                                                                _styleTable(index).BoxTop = CByte(_styleTable(index).BoxTop Or 192)
                                                         End Select
                                                     Case StringTable.GetString(46642)
                                                         Select Case LCase$(attr.InnerText)
                                                             Case StringTable.GetString(46666)
-                                                                ColumnHeaders(index).BoxRight = CByte(ColumnHeaders(index).BoxRight Or 1)
+                                                                _styleTable(index).BoxRight = CByte(_styleTable(index).BoxRight Or 1)
                                                             Case StringTable.GetString(46678)
-                                                                ColumnHeaders(index).BoxRight = CByte(ColumnHeaders(index).BoxRight Or 2)
+                                                                _styleTable(index).BoxRight = CByte(_styleTable(index).BoxRight Or 2)
                                                             Case StringTable.GetString(46692)
-                                                                ColumnHeaders(index).BoxRight = CByte(ColumnHeaders(index).BoxRight Or 3)
+                                                                _styleTable(index).BoxRight = CByte(_styleTable(index).BoxRight Or 3)
                                                         End Select
                                                     Case StringTable.GetString(46702)
                                                         Select Case LCase$(attr.InnerText)
                                                             Case StringTable.GetString(46730)
-                                                                ColumnHeaders(index).BoxRight = CByte(ColumnHeaders(index).BoxRight Or 4)
+                                                                _styleTable(index).BoxRight = CByte(_styleTable(index).BoxRight Or 4)
                                                             Case StringTable.GetString(46742)
-                                                                ColumnHeaders(index).BoxRight = CByte(ColumnHeaders(index).BoxRight Or 8)
+                                                                _styleTable(index).BoxRight = CByte(_styleTable(index).BoxRight Or 8)
                                                             Case StringTable.GetString(46756)
-                                                                ColumnHeaders(index).BoxRight = CByte(ColumnHeaders(index).BoxRight Or 12)
+                                                                _styleTable(index).BoxRight = CByte(_styleTable(index).BoxRight Or 12)
                                                         End Select
                                                 End Select
                                             Next
                                         Case StringTable.GetString(46766)
                                             Select Case True
                                                 Case LCase$(Strings.Left(child.InnerText, 4)) = StringTable.GetString(46788)
-                                                    ColumnHeaders(index).BoxLeft = CByte(ColumnHeaders(index).BoxLeft Or 1)
+                                                    _styleTable(index).BoxLeft = CByte(_styleTable(index).BoxLeft Or 1)
                                                 Case LCase$(Strings.Left(child.InnerText, 6)) = StringTable.GetString(46800)
-                                                    ColumnHeaders(index).BoxLeft = CByte(ColumnHeaders(index).BoxLeft Or 2)
+                                                    _styleTable(index).BoxLeft = CByte(_styleTable(index).BoxLeft Or 2)
                                                 Case LCase$(Strings.Left(child.InnerText, 5)) = StringTable.GetString(46816)
-                                                    ColumnHeaders(index).BoxLeft = CByte(ColumnHeaders(index).BoxLeft Or 3)
+                                                    _styleTable(index).BoxLeft = CByte(_styleTable(index).BoxLeft Or 3)
                                             End Select
                                             Select Case True
                                                 Case LCase$(Strings.Right(child.InnerText, 3)) = StringTable.GetString(46830)
-                                                    ColumnHeaders(index).BoxLeft = CByte(ColumnHeaders(index).BoxLeft Or 4)
+                                                    _styleTable(index).BoxLeft = CByte(_styleTable(index).BoxLeft Or 4)
                                                 Case LCase$(Strings.Right(child.InnerText, 6)) = StringTable.GetString(46840)
-                                                    ColumnHeaders(index).BoxLeft = CByte(ColumnHeaders(index).BoxLeft Or 8)
+                                                    _styleTable(index).BoxLeft = CByte(_styleTable(index).BoxLeft Or 8)
                                                 Case LCase$(Strings.Right(child.InnerText, 6)) = StringTable.GetString(46856)
-                                                    ColumnHeaders(index).BoxLeft = CByte(ColumnHeaders(index).BoxLeft Or 12)
+                                                    _styleTable(index).BoxLeft = CByte(_styleTable(index).BoxLeft Or 12)
                                             End Select
                                         Case StringTable.GetString(46872)
                                             If LCase$(child.InnerText) = StringTable.GetString(46888) Then
-                                                ColumnHeaders(index).BoxLeft = CByte(ColumnHeaders(index).BoxLeft Or 16)
+                                                _styleTable(index).BoxLeft = CByte(_styleTable(index).BoxLeft Or 16)
                                             End If
                                         Case StringTable.GetString(46900)
                                             If LCase$(child.InnerText) = StringTable.GetString(46912) Then
-                                                ColumnHeaders(index).BoxLeft = CByte(ColumnHeaders(index).BoxLeft Or 32)
+                                                _styleTable(index).BoxLeft = CByte(_styleTable(index).BoxLeft Or 32)
                                             End If
                                         Case StringTable.GetString(46924)
                                             If LCase$(child.InnerText) = StringTable.GetString(46944) Then
-                                                ColumnHeaders(index).BoxLeft = CByte(ColumnHeaders(index).BoxLeft Or 64)
+                                                _styleTable(index).BoxLeft = CByte(_styleTable(index).BoxLeft Or 64)
                                             End If
                                         Case StringTable.GetString(46956)
                                             If LCase$(child.InnerText) = StringTable.GetString(46978) Then
-                                                ColumnHeaders(index).BoxLeft = CByte(ColumnHeaders(index).BoxLeft Or 128)
+                                                _styleTable(index).BoxLeft = CByte(_styleTable(index).BoxLeft Or 128)
                                             End If
                                         Case StringTable.GetString(46992)
                                             Select Case LCase$(child.InnerText)
                                                 Case StringTable.GetString(47004)
                                                 Case StringTable.GetString(47022), StringTable.GetString(47038)
-                                                    ColumnHeaders(index).BoxBottom = CByte(ColumnHeaders(index).BoxBottom Or 1)
+                                                    _styleTable(index).BoxBottom = CByte(_styleTable(index).BoxBottom Or 1)
                                                 Case StringTable.GetString(47050)
-                                                    ColumnHeaders(index).BoxBottom = CByte(ColumnHeaders(index).BoxBottom Or 2)
+                                                    _styleTable(index).BoxBottom = CByte(_styleTable(index).BoxBottom Or 2)
                                                 Case StringTable.GetString(47068)
-                                                    ColumnHeaders(index).BoxBottom = CByte(ColumnHeaders(index).BoxBottom Or 3)
+                                                    _styleTable(index).BoxBottom = CByte(_styleTable(index).BoxBottom Or 3)
                                                 Case StringTable.GetString(47084)
-                                                    ColumnHeaders(index).BoxBottom = CByte(ColumnHeaders(index).BoxBottom Or 4)
+                                                    _styleTable(index).BoxBottom = CByte(_styleTable(index).BoxBottom Or 4)
                                                 Case StringTable.GetString(47098)
-                                                    ColumnHeaders(index).BoxBottom = CByte(ColumnHeaders(index).BoxBottom Or 5)
+                                                    _styleTable(index).BoxBottom = CByte(_styleTable(index).BoxBottom Or 5)
                                                 Case StringTable.GetString(47112)
                                                     If isPackage Then
-                                                        ColumnHeaders(index).BoxBottom = CByte(ColumnHeaders(index).BoxBottom Or 2)
+                                                        _styleTable(index).BoxBottom = CByte(_styleTable(index).BoxBottom Or 2)
                                                     Else
-                                                        ColumnHeaders(index).BoxBottom = CByte(ColumnHeaders(index).BoxBottom Or 6)
+                                                        _styleTable(index).BoxBottom = CByte(_styleTable(index).BoxBottom Or 6)
                                                     End If
                                                 Case StringTable.GetString(47130)
-                                                    ColumnHeaders(index).BoxBottom = CByte(ColumnHeaders(index).BoxBottom Or 6)
+                                                    _styleTable(index).BoxBottom = CByte(_styleTable(index).BoxBottom Or 6)
                                             End Select
                                         Case StringTable.GetString(47144)
                                             If LCase$(child.InnerText) = StringTable.GetString(47170) Then
-                                                ColumnHeaders(index).BoxRight = CByte(ColumnHeaders(index).BoxRight Or 16)
+                                                _styleTable(index).BoxRight = CByte(_styleTable(index).BoxRight Or 16)
                                             End If
                                         Case StringTable.GetString(47190)
-                                            ColumnHeaders(index).BoxBackColor = ReadColorFromXml(CType(child, XmlElement))
+                                            _styleTable(index).BoxBackColor = ReadColorFromXml(CType(child, XmlElement))
                                         Case StringTable.GetString(47212)
-                                            ColumnHeaders(index).BoxForeColor = ReadColorFromXml(CType(child, XmlElement))
+                                            _styleTable(index).BoxForeColor = ReadColorFromXml(CType(child, XmlElement))
                                     End Select
                                     progressCount = progressCount + 1
                                     RaisePercentComplete(StringTable.GetString(47234), CInt(100 * progressCount / totalNodes))

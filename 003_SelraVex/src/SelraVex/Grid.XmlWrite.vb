@@ -53,7 +53,7 @@ Partial Public Class Grid
 		lTotalNum = lTotalNum + (_layout.MaxRow + 1) * 5 'columns
 		lTotalNum = lTotalNum + (_layout.MaxColumn + 1)
 		lTotalNum = lTotalNum + (UBound(_fontTable) + 1) * 1 'fonts
-		lTotalNum = lTotalNum + (UBound(ColumnHeaders) + 1) * 10
+		lTotalNum = lTotalNum + (UBound(_styleTable) + 1) * 10
 		lTotalNum = lTotalNum + _charts.Count * 16 'charts
 		lTotalNum = lTotalNum + _imageList.Count() * 10 'images
 		lTotalNum = lTotalNum + (UBound(_mergedRanges) + 1) * 4 'merged ranges
@@ -871,7 +871,7 @@ SKIP_SERIALIZATION:
 		' BoxTop packs four 2-bit fields (bits 0-1, 2-3, 4-5, 6-7), each written as an attribute
 		' only when non-zero. BoxRight uses bits 0-1 and 2-3 the same way, plus bit 16 further
 		' down. BoxLeft bits 0-3 form one combined value, and bits 16, 32, 64 and 128 are flags.
-		For lIndex = 0 To UBound(ColumnHeaders)
+		For lIndex = 0 To UBound(_styleTable)
 			AddXmlNode(XmlDoc, oSheets, StringTable.GetString(35644), "")
 			oSheet = CType(oSheets.ChildNodes(oSheets.ChildNodes.Count - 1), XmlElement)
 			' The id is a fixed prefix followed by the header's 0-based index.
@@ -879,7 +879,7 @@ SKIP_SERIALIZATION:
 			AddXmlNode(XmlDoc, oSheet, StringTable.GetString(35672), "")
 			oobj = CType(oSheet.ChildNodes(oSheet.ChildNodes.Count - 1), XmlElement)
 
-			Select Case (ColumnHeaders(lIndex).BoxTop And 3)
+			Select Case (_styleTable(lIndex).BoxTop And 3)
 				Case 0
 				Case 1
 					oobj.SetAttribute(StringTable.GetString(35688), StringTable.GetString(35700))
@@ -889,7 +889,7 @@ SKIP_SERIALIZATION:
 					oobj.SetAttribute(StringTable.GetString(35738), StringTable.GetString(35750))
 			End Select
 
-			Select Case (ColumnHeaders(lIndex).BoxTop And 12) \ 4
+			Select Case (_styleTable(lIndex).BoxTop And 12) \ 4
 				Case 0
 				Case 1
 					oobj.SetAttribute(StringTable.GetString(35760), StringTable.GetString(35774))
@@ -899,7 +899,7 @@ SKIP_SERIALIZATION:
 					oobj.SetAttribute(StringTable.GetString(35814), StringTable.GetString(35828))
 			End Select
 
-			Select Case (ColumnHeaders(lIndex).BoxTop And 48) \ 16
+			Select Case (_styleTable(lIndex).BoxTop And 48) \ 16
 				Case 0
 				Case 1
 					oobj.SetAttribute(StringTable.GetString(35838), StringTable.GetString(35848))
@@ -909,7 +909,7 @@ SKIP_SERIALIZATION:
 					oobj.SetAttribute(StringTable.GetString(35884), StringTable.GetString(35894))
 			End Select
 
-			Select Case (ColumnHeaders(lIndex).BoxTop And 192) \ 64
+			Select Case (_styleTable(lIndex).BoxTop And 192) \ 64
 				Case 0
 				Case 1
 					oobj.SetAttribute(StringTable.GetString(35904), StringTable.GetString(35920))
@@ -919,7 +919,7 @@ SKIP_SERIALIZATION:
 					oobj.SetAttribute(StringTable.GetString(35962), StringTable.GetString(35978))
 			End Select
 
-			Select Case (ColumnHeaders(lIndex).BoxRight And 3)
+			Select Case (_styleTable(lIndex).BoxRight And 3)
 				Case 0
 				Case 1
 					oobj.SetAttribute(StringTable.GetString(35988), StringTable.GetString(36012))
@@ -929,7 +929,7 @@ SKIP_SERIALIZATION:
 					oobj.SetAttribute(StringTable.GetString(36062), StringTable.GetString(36086))
 			End Select
 
-			Select Case (ColumnHeaders(lIndex).BoxRight And 12) \ 4
+			Select Case (_styleTable(lIndex).BoxRight And 12) \ 4
 				Case 0
 				Case 1
 					oobj.SetAttribute(StringTable.GetString(36096), StringTable.GetString(36124))
@@ -939,7 +939,7 @@ SKIP_SERIALIZATION:
 					oobj.SetAttribute(StringTable.GetString(36178), StringTable.GetString(36206))
 			End Select
 
-			Select Case (ColumnHeaders(lIndex).BoxLeft And 3)
+			Select Case (_styleTable(lIndex).BoxLeft And 3)
 				Case 0
 					rangeName = StringTable.GetString(36216)
 				Case 1
@@ -950,7 +950,7 @@ SKIP_SERIALIZATION:
 					rangeName = StringTable.GetString(36262)
 			End Select
 
-			Select Case (ColumnHeaders(lIndex).BoxLeft And 12) \ 4
+			Select Case (_styleTable(lIndex).BoxLeft And 12) \ 4
 				Case 0
 					rangeName = rangeName & StringTable.GetString(36276)
 				Case 1
@@ -963,24 +963,24 @@ SKIP_SERIALIZATION:
 
 			AddXmlNode(XmlDoc, oSheet, StringTable.GetString(36336), rangeName)
 
-			If (ColumnHeaders(lIndex).BoxLeft And 16) <> 0 Then
+			If (_styleTable(lIndex).BoxLeft And 16) <> 0 Then
 				AddXmlNode(XmlDoc, oSheet, StringTable.GetString(36358), StringTable.GetString(36374))
 			End If
 
-			If (ColumnHeaders(lIndex).BoxLeft And 32) <> 0 Then
+			If (_styleTable(lIndex).BoxLeft And 32) <> 0 Then
 				AddXmlNode(XmlDoc, oSheet, StringTable.GetString(36386), StringTable.GetString(36398))
 			End If
 
-			If (ColumnHeaders(lIndex).BoxLeft And 64) <> 0 Then
+			If (_styleTable(lIndex).BoxLeft And 64) <> 0 Then
 				AddXmlNode(XmlDoc, oSheet, StringTable.GetString(36410), StringTable.GetString(36430))
 			End If
 
-			If (ColumnHeaders(lIndex).BoxLeft And 128) <> 0 Then
+			If (_styleTable(lIndex).BoxLeft And 128) <> 0 Then
 				AddXmlNode(XmlDoc, oSheet, StringTable.GetString(36442), StringTable.GetString(36464))
 			End If
 
 			' Only the low three bits of ScaleKind are read. Value 0 and value 7 write nothing.
-			Select Case (ColumnHeaders(lIndex).BoxBottom And 7)
+			Select Case (_styleTable(lIndex).BoxBottom And 7)
 				Case 0
 				Case 1
 					AddXmlNode(XmlDoc, oSheet, StringTable.GetString(36478), StringTable.GetString(36490))
@@ -996,20 +996,20 @@ SKIP_SERIALIZATION:
 					AddXmlNode(XmlDoc, oSheet, StringTable.GetString(36616), StringTable.GetString(36628))
 			End Select
 
-			If (ColumnHeaders(lIndex).BoxRight And 16) <> 0 Then
+			If (_styleTable(lIndex).BoxRight And 16) <> 0 Then
 				AddXmlNode(XmlDoc, oSheet, StringTable.GetString(36646), StringTable.GetString(36672))
 			End If
 
 			' The box back colour is omitted when it is Black, so Black is the default a reader
 			' must assume.
-			If ColumnHeaders(lIndex).BoxBackColor.Equals(System.Drawing.Color.Black) = False Then
-				AddXmlColorNode(XmlDoc, oSheet, StringTable.GetString(36692), ColumnHeaders(lIndex).BoxBackColor)
+			If _styleTable(lIndex).BoxBackColor.Equals(System.Drawing.Color.Black) = False Then
+				AddXmlColorNode(XmlDoc, oSheet, StringTable.GetString(36692), _styleTable(lIndex).BoxBackColor)
 			End If
 
 			' The box fore colour is written only when BoxLeft bit 32 is set, the same bit that
 			' writes the flag element above.
-			If (ColumnHeaders(lIndex).BoxLeft And 32) <> 0 Then
-				AddXmlColorNode(XmlDoc, oSheet, StringTable.GetString(36714), ColumnHeaders(lIndex).BoxForeColor)
+			If (_styleTable(lIndex).BoxLeft And 32) <> 0 Then
+				AddXmlColorNode(XmlDoc, oSheet, StringTable.GetString(36714), _styleTable(lIndex).BoxForeColor)
 			End If
 
 			lNumObjects = lNumObjects + 10
