@@ -73,7 +73,7 @@ Namespace SelraVex
                             If (_currentCell.Flags And 15) = 1 Then
                                 combo = GetColumnModel()
                             Else
-                                combo = FindColumnHeader(_currentCell.Column)
+                                combo = FindComboEditor(_currentCell.Column)
                                 If combo Is Nothing Then
                                     ' This early return leaves _isEditingRow True and skips
                                     ' clearing _needsRedraw.

@@ -228,7 +228,7 @@ Partial Public Class Grid
 
         For c = 1 To _layout.MaxRow
             If _columnInfos(c).Kind2 = 1 Then
-                Dim editor As Controls.ComboEditor = FindColumnHeader(c)
+                Dim editor As Controls.ComboEditor = FindComboEditor(c)
                 Dim spec As ComboSpec
                 Dim items As String = ""
                 spec.ListRows = editor.ListRows

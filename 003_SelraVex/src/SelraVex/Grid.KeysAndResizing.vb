@@ -69,9 +69,9 @@ Partial Public Class Grid
 						' A cell flagged as type 1 uses the shared editor 0; a type-6 cell whose
 						' column Kind2 is 1 uses its own column's editor.
 						If CByte(_currentCell.Flags And &HF) = 1 Then 'Combo
-							cbo = FindColumnHeader(0)
+							cbo = FindComboEditor(0)
 						Else
-							cbo = FindColumnHeader(_currentCell.Column)
+							cbo = FindComboEditor(_currentCell.Column)
 						End If
 						' Get out if combobox is AutoComplete = False
 						If Not cbo Is Nothing AndAlso cbo.AutoComplete = False Then Exit Sub

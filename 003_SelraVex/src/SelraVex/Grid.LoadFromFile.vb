@@ -509,7 +509,7 @@ Partial Public Class Grid
         For i = 1 To _layout.MaxRow
             If _columnInfos(i).Kind2 = 1 Then
                 EnsureComboEditor(i)
-                combo = FindColumnHeader(i)
+                combo = FindComboEditor(i)
 
                 FileGet(FileDescriptor, comboRecord)
 

@@ -238,7 +238,7 @@ Partial Public Class Grid
     End Sub
 
     Private Sub EnsureComboEditor(ByVal col As Integer)
-        If FindColumnHeader(col) IsNot Nothing Then Return
+        If FindComboEditor(col) IsNot Nothing Then Return
         Dim editor As New Global.SelraVex.Controls.ComboEditor With {.Col = col, .Visible = False}
         AddHandler editor.TextChanged, AddressOf Editor_TextChanged
         AddHandler editor.KeyDown, AddressOf Editor_KeyDown
@@ -706,7 +706,7 @@ Partial Public Class Grid
     ''' the item chosen, so this is the stored text itself.
     ''' </summary>
     Private Function FormatCellText(ByVal row As Integer, ByVal col As Integer, ByVal flags As Byte, ByVal text As String) As String
-        Dim combo As Global.SelraVex.Controls.ComboEditor = If(col > 0, FindColumnHeader(col), Nothing)
+        Dim combo As Global.SelraVex.Controls.ComboEditor = If(col > 0, FindComboEditor(col), Nothing)
         Return If(combo Is Nothing, text, combo.MapItem(text, True))
     End Function
 

@@ -495,7 +495,7 @@ Partial Public Class Grid
     Public Function ComboBox(ByVal col As Integer) As ComboBox
         If col = 0 Then Return New ComboBox(GetColumnModel())
         EnsureComboEditor(col)
-        Return New ComboBox(FindColumnHeader(col))
+        Return New ComboBox(FindComboEditor(col))
     End Function
 
     Public ReadOnly Property Images As Images

@@ -428,7 +428,7 @@ Partial Public Class Grid
 
         Case 1
           If (_currentCell.Flags And &HF) = 6 Then
-            Dim combo As ComboEditor = FindColumnHeader(col)
+            Dim combo As ComboEditor = FindComboEditor(col)
             If combo IsNot Nothing Then combo.Text = text : combo.SetSelectionStart(Len(text))
           Else
             GetColumnModel().Text = text : GetColumnModel().SetSelectionStart(Len(text))

@@ -96,7 +96,7 @@ Partial Public Class Grid
 		IsColumnSelectable = (_columnInfos(col).Visible AndAlso (_columnInfos(col).CellWidth > 0) AndAlso (Not checkLocked OrElse (_columnInfos(col).Alignment And 32) = 0))
 	End Function
 
-	Private Function FindColumnHeader(ByVal col As Integer) As ComboEditor
+	Private Function FindComboEditor(ByVal col As Integer) As ComboEditor
 		Dim index As Integer
 		For index = 0 To [Controls].Count - 1
 			' Matches children of the same runtime type as GetColumnModel() returns. Returns

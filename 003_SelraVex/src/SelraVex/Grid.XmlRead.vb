@@ -1140,26 +1140,26 @@ Namespace SelraVex
                                         End If
                                     Case StringTable.GetString(48696), StringTable.GetString(48734)
                                         If colIndex > 0 AndAlso colIndex <= _layout.MaxRow Then
-                                            editor = FindColumnHeader(colIndex)
+                                            editor = FindComboEditor(colIndex)
                                             editor.DropdownListWidth = CInt(Val(attr.InnerText))
                                         End If
                                     Case StringTable.GetString(48756)
                                         If colIndex > 0 AndAlso colIndex <= _layout.MaxRow Then
-                                            editor = FindColumnHeader(colIndex)
+                                            editor = FindComboEditor(colIndex)
                                             editor.ListRows = CInt(Val(attr.InnerText))
                                         End If
                                     Case StringTable.GetString(48776)
-                                        editor = FindColumnHeader(colIndex)
+                                        editor = FindComboEditor(colIndex)
                                         editor.AutoComplete = (LCase$(attr.InnerText) = StringTable.GetString(48804))
                                     Case StringTable.GetString(48816)
-                                        editor = FindColumnHeader(colIndex)
+                                        editor = FindComboEditor(colIndex)
                                         editor.Locked = (LCase$(attr.InnerText) = StringTable.GetString(48832))
                                     Case StringTable.GetString(48844)
-                                        editor = FindColumnHeader(colIndex)
+                                        editor = FindComboEditor(colIndex)
                                         editor.Sorted = (LCase$(attr.InnerText) = StringTable.GetString(48860))
                                     Case StringTable.GetString(48872)
                                         If colIndex > 0 AndAlso colIndex <= _layout.MaxRow Then
-                                            editor = FindColumnHeader(colIndex)
+                                            editor = FindComboEditor(colIndex)
                                             If LCase$(attr.InnerText) = StringTable.GetString(48896) Then
                                                 editor.SearchMode = SearchModeEnum.BinarySearch
                                             Else
@@ -1170,7 +1170,7 @@ Namespace SelraVex
                             Next
                             If colIndex > 0 AndAlso colIndex <= _layout.MaxRow Then
                                 For Each child As XmlNode In item.ChildNodes
-                                    editor = FindColumnHeader(colIndex)
+                                    editor = FindComboEditor(colIndex)
                                     editor.GetItems().Add(child.InnerText)
                                     progressCount = progressCount + 1
                                     RaisePercentComplete(StringTable.GetString(48912), CInt(100 * progressCount / totalNodes))

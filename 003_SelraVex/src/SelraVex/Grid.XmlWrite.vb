@@ -82,7 +82,7 @@ Partial Public Class Grid
 		' list plus 1 per item, the same amount added when the list is written.
 		For i = 1 To _layout.MaxRow
 			If _columnInfos(i).Kind2 = 1 Then
-				Dim combo As Global.SelraVex.Controls.ComboEditor = FindColumnHeader(i)
+				Dim combo As Global.SelraVex.Controls.ComboEditor = FindComboEditor(i)
 				If Not combo Is Nothing Then
 					lTotalNum = lTotalNum + 1 + combo.GetItems().Count
 				End If
@@ -1227,7 +1227,7 @@ SKIP_SERIALIZATION:
 			If _columnInfos(lIndex).Kind2 = 1 Then
 				Dim combo As Global.SelraVex.Controls.ComboEditor
 
-				combo = FindColumnHeader(lIndex)
+				combo = FindComboEditor(lIndex)
 				If Not combo Is Nothing Then
 					AddXmlNode(XmlDoc, oSheets, StringTable.GetString(38250), "")
 					oSheet = CType(oSheets.ChildNodes(oSheets.ChildNodes.Count - 1), XmlElement)
