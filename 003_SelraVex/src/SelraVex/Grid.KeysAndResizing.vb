@@ -50,7 +50,7 @@ Partial Public Class Grid
 			ScrollToCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
 			' For type 2 only Space is acted on; any other key just scrolls the cell into view.
 			If e.KeyCode = System.Windows.Forms.Keys.Space Then
-				ShowComboList(False)
+				ToggleCheckBox(False)
 				Exit Sub
 			End If
 		Else

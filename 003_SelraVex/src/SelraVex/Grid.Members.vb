@@ -232,7 +232,7 @@ Partial Public Class Grid
     End Function
 
     ''' <summary>Space on a check box cell: the cell switches between ticked and empty.</summary>
-    Private Sub ShowComboList(ByVal refocus As Boolean)
+    Private Sub ToggleCheckBox(ByVal refocus As Boolean)
         ChangeCellText(_currentCell.Row, _currentCell.Column, If(IsTicked(_currentCell.Formula), "", StringTable.GetString(38800)))
         If refocus Then Focus()
     End Sub
