@@ -12,7 +12,7 @@ Partial Public Class Grid
 	Private _cellHandles As IntPtr(,)
 	Private _columnInfos As ColumnInfo()
 	Private _mergedRanges As CellRange()
-	Private _pageBreaks2 As VPageBreaks
+	Private _vPageBreaks As VPageBreaks
 	'holds all the chart objects
 	Private _charts As Collection
 	
@@ -71,11 +71,11 @@ Partial Public Class Grid
 		Next 
 		
 		'delete breaks
-		For index = _pageBreaks2.Count() To 1 Step -1
-			If _pageBreaks2.Item(index).Location > highCol Then
-				_pageBreaks2.Item(index).Location = _pageBreaks2.Item(index).Location - (highCol - lowCol + 1)
-			ElseIf (_pageBreaks2.Item(index).Location >= lowCol And _pageBreaks2.Item(index).Location <= highCol) Then 
-				_pageBreaks2.Remove(index)
+		For index = _vPageBreaks.Count() To 1 Step -1
+			If _vPageBreaks.Item(index).Location > highCol Then
+				_vPageBreaks.Item(index).Location = _vPageBreaks.Item(index).Location - (highCol - lowCol + 1)
+			ElseIf (_vPageBreaks.Item(index).Location >= lowCol And _vPageBreaks.Item(index).Location <= highCol) Then 
+				_vPageBreaks.Remove(index)
 			End If
 		Next 
 		

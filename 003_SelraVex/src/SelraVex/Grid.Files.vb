@@ -30,7 +30,7 @@ Partial Public Class Grid
         _layout.ChartCount = 0
         _imageList = New Images
         _pageBreaks = New HPageBreaks
-        _pageBreaks2 = New VPageBreaks
+        _vPageBreaks = New VPageBreaks
         RefreshLayout()
     End Sub
 
@@ -136,7 +136,7 @@ Partial Public Class Grid
             Next
         End With
 
-        For Each breaks As PageBreaks In New PageBreaks() {_pageBreaks, _pageBreaks2}
+        For Each breaks As PageBreaks In New PageBreaks() {_pageBreaks, _vPageBreaks}
             FilePut(fd, breaks.Count)
             For i = 1 To breaks.Count
                 FilePut(fd, breaks.Item(i).Location)

@@ -257,7 +257,7 @@ Partial Public Class Grid
         FileGet(FileDescriptor, tmpLong)
         For Col = 1 To tmpLong
             FileGet(FileDescriptor, tmpInt)
-            _pageBreaks2.Add(tmpInt)
+            _vPageBreaks.Add(tmpInt)
         Next Col
 
         tmpString = ReadString(FileDescriptor)

@@ -521,7 +521,7 @@ Partial Public Class Grid
 
     Public ReadOnly Property VPageBreaks As VPageBreaks
         Get
-            Return _pageBreaks2
+            Return _vPageBreaks
         End Get
     End Property
 

@@ -58,7 +58,7 @@ Partial Public Class Grid
 		lTotalNum = lTotalNum + _imageList.Count() * 10 'images
 		lTotalNum = lTotalNum + (UBound(_mergedRanges) + 1) * 4 'merged ranges
 		lTotalNum = lTotalNum + _pageBreaks.Count()
-		lTotalNum = lTotalNum + _pageBreaks2.Count()
+		lTotalNum = lTotalNum + _vPageBreaks.Count()
 
 		Dim i As Integer
 		Dim j As Integer
@@ -1317,8 +1317,8 @@ SKIP_SERIALIZATION:
 		AddXmlNode(XmlDoc, xmlRoot, StringTable.GetString(38742), "")
 		oSheets = CType(xmlRoot.ChildNodes(xmlRoot.ChildNodes.Count - 1), XmlElement)
 
-		For lIndex = 1 To _pageBreaks2.Count()
-			AddXmlNode(XmlDoc, oSheets, StringTable.GetString(38768), CType(_pageBreaks2.Item(lIndex).Location, String))
+		For lIndex = 1 To _vPageBreaks.Count()
+			AddXmlNode(XmlDoc, oSheets, StringTable.GetString(38768), CType(_vPageBreaks.Item(lIndex).Location, String))
 			lNumObjects = lNumObjects + 1
 			lXMLProgress = CInt(5 + 93 * lNumObjects / lTotalNum)
 			RaisePercentComplete(StringTable.GetString(38774), lXMLProgress)
