@@ -25,7 +25,7 @@ Partial Public Class Grid
     Private ScrollableColumnOffsets As Integer()
     Private _rowInfos As RowInfo()
     Private ScrollableRowOffsets As Integer()
-    Private _pageBreaks As HPageBreaks
+    Private _hPageBreaks As HPageBreaks
 
 #End Region
 
@@ -126,11 +126,11 @@ Partial Public Class Grid
         _layout.MaxColumn = _layout.MaxColumn - deleteCount
 
         'Delete references to page breaks
-        For index = _pageBreaks.Count() To 1 Step -1
-            If _pageBreaks.Item(index).Location > highRow Then
-                _pageBreaks.Item(index).Location = _pageBreaks.Item(index).Location - (highRow - lowRow + 1)
-            ElseIf _pageBreaks.Item(index).Location >= lowRow AndAlso _pageBreaks.Item(index).Location <= highRow Then
-                _pageBreaks.Remove(index)
+        For index = _hPageBreaks.Count() To 1 Step -1
+            If _hPageBreaks.Item(index).Location > highRow Then
+                _hPageBreaks.Item(index).Location = _hPageBreaks.Item(index).Location - (highRow - lowRow + 1)
+            ElseIf _hPageBreaks.Item(index).Location >= lowRow AndAlso _hPageBreaks.Item(index).Location <= highRow Then
+                _hPageBreaks.Remove(index)
             End If
         Next
 

@@ -29,7 +29,7 @@ Partial Public Class Grid
         _charts = New Collection
         _layout.ChartCount = 0
         _imageList = New Images
-        _pageBreaks = New HPageBreaks
+        _hPageBreaks = New HPageBreaks
         _vPageBreaks = New VPageBreaks
         RefreshLayout()
     End Sub
@@ -136,7 +136,7 @@ Partial Public Class Grid
             Next
         End With
 
-        For Each breaks As PageBreaks In New PageBreaks() {_pageBreaks, _vPageBreaks}
+        For Each breaks As PageBreaks In New PageBreaks() {_hPageBreaks, _vPageBreaks}
             FilePut(fd, breaks.Count)
             For i = 1 To breaks.Count
                 FilePut(fd, breaks.Item(i).Location)

@@ -251,7 +251,7 @@ Partial Public Class Grid
         FileGet(FileDescriptor, tmpLong)
         For Col = 1 To tmpLong
             FileGet(FileDescriptor, Count)
-            _pageBreaks.Add(Count)
+            _hPageBreaks.Add(Count)
         Next Col
 
         FileGet(FileDescriptor, tmpLong)

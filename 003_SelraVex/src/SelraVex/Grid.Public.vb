@@ -515,7 +515,7 @@ Partial Public Class Grid
 
     Public ReadOnly Property HPageBreaks As HPageBreaks
         Get
-            Return _pageBreaks
+            Return _hPageBreaks
         End Get
     End Property
 

@@ -57,7 +57,7 @@ Partial Public Class Grid
 		lTotalNum = lTotalNum + _charts.Count * 16 'charts
 		lTotalNum = lTotalNum + _imageList.Count() * 10 'images
 		lTotalNum = lTotalNum + (UBound(_mergedRanges) + 1) * 4 'merged ranges
-		lTotalNum = lTotalNum + _pageBreaks.Count()
+		lTotalNum = lTotalNum + _hPageBreaks.Count()
 		lTotalNum = lTotalNum + _vPageBreaks.Count()
 
 		Dim i As Integer
@@ -1307,8 +1307,8 @@ SKIP_SERIALIZATION:
 
 		' Both page-break collections are indexed from 1. Each break is written as its Location
 		' and weighs one progress unit.
-		For lIndex = 1 To _pageBreaks.Count()
-			AddXmlNode(XmlDoc, oSheets, StringTable.GetString(38710), CType(_pageBreaks.Item(lIndex).Location, String))
+		For lIndex = 1 To _hPageBreaks.Count()
+			AddXmlNode(XmlDoc, oSheets, StringTable.GetString(38710), CType(_hPageBreaks.Item(lIndex).Location, String))
 			lNumObjects = lNumObjects + 1
 			lXMLProgress = CInt(5 + 93 * lNumObjects / lTotalNum)
 			RaisePercentComplete(StringTable.GetString(38716), lXMLProgress)
