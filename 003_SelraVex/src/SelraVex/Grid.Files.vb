@@ -50,7 +50,7 @@ Partial Public Class Grid
 
         path = AskFileName(path, True, 83, "flx")
         If Len(path) = 0 Then Return False
-        RemoveHiddenCells()
+        RemoveUnusedFontsAndStyles()
 
         With printSettings
             _layout.LeftMarginValue = .LeftMargin

@@ -79,7 +79,7 @@ Namespace SelraVex
 		''' Drops font and style entries that no cell references and renumbers the rest, so
 		''' each cell's stored indices stay valid. Entry 0 is always kept.
 		''' </summary>
-		Private Sub RemoveHiddenCells()
+		Private Sub RemoveUnusedFontsAndStyles()
 			Dim i, keptIndex, col As Integer
 			Dim blockPtr As IntPtr
 			Dim fontUsed(), styleUsed() As Boolean

@@ -34,7 +34,7 @@ Partial Public Class Grid
 
 		' This runs before anything is counted or written, so the estimate and the output both see
 		' the cell set it leaves behind.
-		RemoveHiddenCells()
+		RemoveUnusedFontsAndStyles()
 
 		RaisePercentComplete(StringTable.GetString(28174), 2)
 
