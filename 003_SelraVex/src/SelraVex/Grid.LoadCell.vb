@@ -538,7 +538,7 @@ Partial Public Class Grid
 	''' Reads the two 16-bit values at offsets 0 and 2. Out-of-range coordinates leave the arguments
 	''' unchanged.
 	''' </summary>
-	Private Sub ReadCellMetrics(ByVal row As Integer, ByVal col As Integer, ByRef styleIndex As Short, ByRef fontIndex As Short)
+	Private Sub ReadCellStyleAndFont(ByVal row As Integer, ByVal col As Integer, ByRef styleIndex As Short, ByRef fontIndex As Short)
 
 		If row < 0 Then Exit Sub
 		If col < 0 Then Exit Sub

@@ -726,7 +726,7 @@ Partial Public Class Grid
 
     Private Sub SetCellFont(ByVal row As Integer, ByVal col As Integer, ByVal value As Font)
         Dim style, font As Short
-        ReadCellMetrics(row, col, style, font)
+        ReadCellStyleAndFont(row, col, style, font)
         SetCellStyleAndFont(row, col, style, GetFontIndex(value))
     End Sub
 
