@@ -21,7 +21,7 @@ Partial Public Class Grid
         Next
         ReDim _columnInfos(_layout.MaxRow)
         For c = 0 To _layout.MaxRow
-            _columnInfos(c).CellWidth = CInt(If(c = 0, _fixedColumnWidth, _defaultColumnTag))
+            _columnInfos(c).CellWidth = CInt(If(c = 0, _fixedColumnWidth, _defaultColumnWidth))
             _columnInfos(c).Visible = True
         Next
         InitializeStyles()

@@ -43,7 +43,7 @@ Partial Public Class Grid
         _cellHeap = NativeInterop.NativeMethods.HeapCreate(0, 0, 0)
         _layout.MinColumn = 1 : _layout.MinRow = 1 : _layout.MaxColumn = 49 : _layout.MaxRow = 9
         _layout.ScrollBarMode = 2 : _layout.ColumnResizeMode = 3 : _layout.ShowHScroll = True : _layout.ShowVScroll = True
-        _defaultColumnTag = 80 : _fixedColumnWidth = 80 : _defaultRowHeight = 20
+        _defaultColumnWidth = 80 : _fixedColumnWidth = 80 : _defaultRowHeight = 20
         _rowNumberOffset = 1 : _maxUndoSteps = 200 : _errorMode = 3 : _selectionMode = 3 : _maxTooltipWidth = 200 : _gridLineMode = 1
         _landscapeMode = True : _isMultiSelect = True : _allowUserResizing = True : _showFocusRect = True : _showScrollTips = True
         ' The layout is laid out only while the flags add up to more than 0 (Grid.Styles).

@@ -824,7 +824,7 @@ Partial Public Class Grid
         EndEditing()
         SetColumnCount(Cols + count)
         For c As Integer = _layout.MaxRow To col Step -1
-            _columnInfos(c) = If(c >= col + count, _columnInfos(c - count), New ColumnInfo With {.CellWidth = CInt(_defaultColumnTag), .Visible = True, .IsBindable = True})
+            _columnInfos(c) = If(c >= col + count, _columnInfos(c - count), New ColumnInfo With {.CellWidth = CInt(_defaultColumnWidth), .Visible = True, .IsBindable = True})
             For r As Integer = 0 To _layout.MaxColumn
                 _cellHandles(c, r) = If(c >= col + count, _cellHandles(c - count, r), IntPtr.Zero)
             Next

@@ -208,7 +208,7 @@ Namespace SelraVex
                         For columnIndex = (oldLastColumn + 1) To _layout.MaxRow
                             ' CInt raises an OverflowException if the Long value is outside the
                             ' Integer range.
-                            _columnInfos(columnIndex).CellWidth = CInt(_defaultColumnTag)
+                            _columnInfos(columnIndex).CellWidth = CInt(_defaultColumnWidth)
                             _columnInfos(columnIndex).Visible = True
                             _columnInfos(columnIndex).IsBindable = True
                         Next

@@ -5,7 +5,7 @@ Partial Public Class Grid
 #Region " Private variables "
 
     Private _isUpdating As Boolean
-    Private _defaultColumnTag As Long
+    Private _defaultColumnWidth As Long
     Private _defaultRowHeight As Long
     Private _hiddenRowFlags() As Byte
 
@@ -269,14 +269,14 @@ Partial Public Class Grid
             HasHorizontalScroll = False
         Else
             ' A zero width would divide by zero below. 80 is used as the unit for the page size.
-            If _defaultColumnTag = 0 Then
-                _defaultColumnTag = 80
+            If _defaultColumnWidth = 0 Then
+                _defaultColumnWidth = 80
             End If
 
             availWidth = ClientSize.Width - ScrollAreaStart - Rendering.GridHelpers.ChooseInt(HasVerticalScroll, vScrollWidth, 0) - 2 * _borderWidth
             If availWidth > 0 Then
-                If Int(availWidth / _defaultColumnTag) > 0 Then
-                    pageSize = CInt(Int(availWidth / _defaultColumnTag))
+                If Int(availWidth / _defaultColumnWidth) > 0 Then
+                    pageSize = CInt(Int(availWidth / _defaultColumnWidth))
                     GetHorizontalScrollBar().LargeChange = pageSize
                     ' A WinForms scroll bar reaches at most Maximum - LargeChange + 1. For
                     ' example, lastColumn 6 with 250 of width and a unit of 80 gives LargeChange

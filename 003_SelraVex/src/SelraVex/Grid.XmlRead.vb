@@ -351,7 +351,7 @@ Namespace SelraVex
                         _columnInfos(0).CellWidth = CInt(_fixedColumnWidth)
                         _columnInfos(0).Visible = True
                         For index = 1 To _layout.MaxRow
-                            _columnInfos(index).CellWidth = CInt(_defaultColumnTag)
+                            _columnInfos(index).CellWidth = CInt(_defaultColumnWidth)
                             _columnInfos(index).Visible = True
                         Next
                         sizeInitialized = True
