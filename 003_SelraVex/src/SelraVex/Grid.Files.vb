@@ -107,7 +107,7 @@ Partial Public Class Grid
         FilePut(fd, printSettings.PrintCellBorders)
         FilePut(fd, printSettings.MirrorMargins)
         FilePut(fd, _scrollOption)
-        FilePut(fd, _landscapeMode)
+        FilePut(fd, _boldFixedCell)
         FilePut(fd, _displayOption)
         FilePut(fd, _gridOption)
         FilePut(fd, _gridOption2)

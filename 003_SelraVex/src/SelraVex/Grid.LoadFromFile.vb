@@ -113,7 +113,7 @@ Partial Public Class Grid
             FileGet(FileDescriptor, _scrollOption)
         End If
         If VersionNum >= 154 Then
-            FileGet(FileDescriptor, _landscapeMode)
+            FileGet(FileDescriptor, _boldFixedCell)
         End If
         If VersionNum >= 155 Then
             FileGet(FileDescriptor, _displayOption)

@@ -10,7 +10,7 @@ Namespace SelraVex
     Partial Public Class Grid
         Inherits System.Windows.Forms.UserControl
 
-        Private _landscapeMode As Boolean
+        Private _boldFixedCell As Boolean
         Private _rowNumberOffset As Integer
         Private _fontTable() As CellStyle
         Private _styleTable() As CellStyle2
@@ -148,11 +148,11 @@ Namespace SelraVex
                             End If
                         End If
 
-                        ' Row 0 and column 0 take their bold weight from _landscapeMode, while
+                        ' Row 0 and column 0 take their bold weight from _boldFixedCell, while
                         ' other cells use ComboColumn bit 1. Weight 700 is bold and 400 is normal.
                         ' The negative height requests a character height.
                         If row = 0 OrElse col = 0 Then
-                            hFont = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt(_landscapeMode, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
+                            hFont = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt(_boldFixedCell, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                         Else
                             hFont = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                         End If
@@ -339,7 +339,7 @@ Namespace SelraVex
                         End If
 
                         If row = 0 OrElse col = 0 Then
-                            hFont = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt(_landscapeMode, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
+                            hFont = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt(_boldFixedCell, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                         Else
                             hFont = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                         End If

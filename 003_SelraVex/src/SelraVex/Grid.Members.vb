@@ -45,7 +45,7 @@ Partial Public Class Grid
         _layout.ScrollBarMode = 2 : _layout.ColumnResizeMode = 3 : _layout.ShowHScroll = True : _layout.ShowVScroll = True
         _defaultColumnWidth = 80 : _fixedColumnWidth = 80 : _defaultRowHeight = 20
         _rowNumberOffset = 1 : _maxUndoSteps = 200 : _errorMode = 3 : _selectionMode = 3 : _maxTooltipWidth = 200 : _gridLineMode = 1
-        _landscapeMode = True : _isMultiSelect = True : _allowUserResizing = True : _showFocusRect = True : _showScrollTips = True
+        _boldFixedCell = True : _isMultiSelect = True : _allowUserResizing = True : _showFocusRect = True : _showScrollTips = True
         ' The layout is laid out only while the flags add up to more than 0 (Grid.Styles).
         _hiddenRowFlags = New Byte() {1, 0} : _hiddenRowCount = 1
         ' No column or row is being resized.

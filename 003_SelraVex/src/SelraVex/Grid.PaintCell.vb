@@ -464,10 +464,10 @@ Namespace SelraVex
                         Rendering.GridHelpers.DrawRotatedText(_bufferGraphics, cellFont, _styleTable(cell.StyleIndex).BoxBackColor, sDispText, crRect, uFormat)
                         cellFont.Dispose()
                     Else
-                        If _landscapeMode AndAlso bCellBackground AndAlso (cell.Row = 0 OrElse cell.Column = 0) Then
+                        If _boldFixedCell AndAlso bCellBackground AndAlso (cell.Row = 0 OrElse cell.Column = 0) Then
                             ' A negative height asks for the character height rather than the cell
-                            ' height. Weight 700 forces bold for selected header cells in
-                            ' landscape mode.
+                            ' height. Weight 700 forces bold for selected header cells when
+                            ' BoldFixedCell is set.
                             hFont = Rendering.GridHelpers.DrawFormattedText(0 - Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
                                                                      0, 0, 0, 700, CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
                                                                      CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)

@@ -142,7 +142,7 @@ Partial Public Class Grid
     ''' <summary>Row 0 and column 0 are drawn in bold.</summary>
     Public WriteOnly Property BoldFixedCell As Boolean
         Set(ByVal value As Boolean)
-            _landscapeMode = value
+            _boldFixedCell = value
             RefreshLayout()
         End Set
     End Property

@@ -104,7 +104,7 @@ Namespace SelraVex
                                 Case StringTable.GetString(40160)
                                     _appearance.DisabledForeColor = ReadColorFromXml(CType(item, XmlElement))
                                 Case StringTable.GetString(40200)
-                                    _landscapeMode = (LCase$(item.InnerText) = StringTable.GetString(40230))
+                                    _boldFixedCell = (LCase$(item.InnerText) = StringTable.GetString(40230))
                                 Case StringTable.GetString(40242), StringTable.GetString(40266)
                                     _readOnly = (LCase$(item.InnerText) = StringTable.GetString(40294))
                                 Case StringTable.GetString(40306)

@@ -185,8 +185,8 @@ Partial Public Class Grid
 			AddXmlColorNode(XmlDoc, oSheets, StringTable.GetString(28954), _appearance.DisabledForeColor)
 		End If
 
-		' Landscape is stored inverted: an element appears only when landscape mode is off.
-		If _landscapeMode = False Then
+		' BoldFixedCell is stored inverted: an element appears only when it is off.
+		If _boldFixedCell = False Then
 			AddXmlNode(XmlDoc, oSheets, StringTable.GetString(28994), StringTable.GetString(29024))
 		End If
 
@@ -469,7 +469,7 @@ Partial Public Class Grid
 		Catch Ex
 		End Try
 
-		' Print orientation is always written, unlike the sheet landscape flag above which appears
+		' Print orientation is always written, unlike the BoldFixedCell flag above which appears
 		' only when off.
 		AddXmlNode(XmlDoc, oSheets, StringTable.GetString(32020), Rendering.GridHelpers.ChooseString(printSettings.Landscape, StringTable.GetString(32042), StringTable.GetString(32054)))
 
