@@ -291,7 +291,7 @@ Partial Public Class Grid
 				' Only data rows (at or after _layout.MinColumn) in columns other than 0 come from
 				' the bound source.
 				If HasNoDataSource OrElse xCellData.Row < _layout.MinColumn OrElse xCellData.Column = 0 Then
-					If (_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _isEditing2 Then
+					If (_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _hasPendingEdit Then
 						xCellData.Formula = _currentCell.Formula
 						xCellData.HasValue = True
 					Else
@@ -311,7 +311,7 @@ Partial Public Class Grid
 					If xCellData.Row > _currencyManager.Count + _layout.MinColumn - 1 Then
 						xCellData.Formula = ""
 						xCellData.HasValue = False
-					ElseIf (_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _isEditing2 Then
+					ElseIf (_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _hasPendingEdit Then
 						xCellData.Formula = _currentCell.Formula
 						xCellData.HasValue = True
 					Else
@@ -389,7 +389,7 @@ Partial Public Class Grid
 
 			If Not fDontUseProperty Then
 				If HasNoDataSource OrElse xCellData.Row < _layout.MinColumn OrElse xCellData.Column = 0 Then
-					If (_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _isEditing2 Then
+					If (_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _hasPendingEdit Then
 						xCellData.Formula = _currentCell.Formula
 					ElseIf cellLengths(0) > 0 Then
 						ReDim ByteArray(cellLengths(0) - 1)
@@ -402,7 +402,7 @@ Partial Public Class Grid
 					'retrive value from the collection
 					If xCellData.Row > _currencyManager.Count + _layout.MinColumn - 1 Then
 						xCellData.Formula = ""
-					ElseIf (_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _isEditing2 Then
+					ElseIf (_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _hasPendingEdit Then
 						xCellData.Formula = _currentCell.Formula
 					Else
 						Dim o As Object = Nothing
@@ -462,7 +462,7 @@ Partial Public Class Grid
 				End If
 
 				If HasNoDataSource Then
-					If Not ((_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _isEditing2) Then
+					If Not ((_currentCell.Row = row AndAlso _currentCell.Column = col) AndAlso _hasPendingEdit) Then
 						' The GetCellText event is raised unless bit 32 is set and bit 64 is
 						' clear.
 						If ((xCellData.Flags And 32) = 0) OrElse ((xCellData.Flags And 64) <> 0) Then
@@ -566,7 +566,7 @@ Partial Public Class Grid
 		' Unbound grids, and header rows that have a block, read the stored text. Everything else
 		' comes from the bound list.
 		If HasNoDataSource OrElse (row < _layout.MinColumn AndAlso _cellHandles(col, row).ToInt64() > 0) Then
-			If row = _currentCell.Row AndAlso col = _currentCell.Column AndAlso _isEditing2 Then
+			If row = _currentCell.Row AndAlso col = _currentCell.Column AndAlso _hasPendingEdit Then
 				sText = _currentCell.Formula
 				Exit Sub
 			End If
@@ -604,7 +604,7 @@ Partial Public Class Grid
 				Else
 					sText = _currencyManager.GetItemProperties()(_columnInfos(col).FieldIndex).Name
 				End If
-			ElseIf _currentCell.Row = row AndAlso _currentCell.Column = col AndAlso _isEditing2 Then
+			ElseIf _currentCell.Row = row AndAlso _currentCell.Column = col AndAlso _hasPendingEdit Then
 				sText = _currentCell.Formula
 			Else
 				'retrive value from the collection

@@ -180,7 +180,7 @@ Partial Public Class Grid
     ''' </summary>
     Private Sub HideEditors(ByVal refocus As Boolean)
         Dim focused As Control = Nothing
-        _isEditing2 = False
+        _hasPendingEdit = False
         For Each editor As Control In Me.Controls
             If IsCellEditor(editor) Then
                 If editor.ContainsFocus Then focused = editor
@@ -204,14 +204,14 @@ Partial Public Class Grid
         If Not _isEditing OrElse Not CType(sender, Control).Visible Then Return
         Dim combo As Global.SelraVex.Controls.ComboEditor = TryCast(sender, Global.SelraVex.Controls.ComboEditor)
         _currentCell.Formula = If(combo Is Nothing, CType(sender, Control).Text, combo.MapItem(combo.Text, False))
-        _isEditing2 = True
+        _hasPendingEdit = True
         BeginEdit()
     End Sub
 
     ''' <summary>Stores what was typed in the open editor in the current cell; the editor stays open.</summary>
     Private Sub CommitEditor()
-        If Not _isEditing2 Then Return
-        _isEditing2 = False
+        If Not _hasPendingEdit Then Return
+        _hasPendingEdit = False
         ChangeCellText(_currentCell.Row, _currentCell.Column, _currentCell.Formula)
     End Sub
 

@@ -11,7 +11,7 @@ Partial Public Class Grid
   Inherits UserControl
 
   Private CanEdit As Boolean
-  Private _isEditing2 As Boolean
+  Private _hasPendingEdit As Boolean
   Private _imageList As Images
 
 #Region "File Helpers"
@@ -445,7 +445,7 @@ Partial Public Class Grid
 
       End Select
 
-      _isEditing2 = False
+      _hasPendingEdit = False
 
     End If
 
