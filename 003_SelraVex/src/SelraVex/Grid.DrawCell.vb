@@ -57,12 +57,12 @@ Partial Public Class Grid
         ' Style bit 32 takes precedence over row colouring. Otherwise, selected cells and cells
         ' with flag 128 get the even or odd row colour by row parity.
         If (_styleTable(cell.StyleIndex).BoxLeft And 32) <> 0 Then
-            SetCellFormat(HostHandle, cellRect, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxForeColor))
+            FillCellRect(HostHandle, cellRect, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxForeColor))
         ElseIf selected OrElse (cell.Flags And 128) <> 0 Then
             If cell.Row Mod 2 = 0 Then
-                SetCellFormat(HostHandle, cellRect, ColorTranslator.ToWin32(_appearance.EvenRowBackColor))
+                FillCellRect(HostHandle, cellRect, ColorTranslator.ToWin32(_appearance.EvenRowBackColor))
             Else
-                SetCellFormat(HostHandle, cellRect, ColorTranslator.ToWin32(_appearance.OddRowBackColor))
+                FillCellRect(HostHandle, cellRect, ColorTranslator.ToWin32(_appearance.OddRowBackColor))
             End If
         End If
 

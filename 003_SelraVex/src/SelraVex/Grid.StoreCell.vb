@@ -457,7 +457,7 @@ Partial Public Class Grid
   ''' <summary>
   ''' The default fill 16777215 is &amp;HFFFFFF, which is white as a Win32 color value.
   ''' </summary>
-  Private Sub SetCellFormat(ByVal hdc As Integer, ByVal rc As NativeMethods.Rect, Optional ByVal fillColor As Integer = 16777215)
+  Private Sub FillCellRect(ByVal hdc As Integer, ByVal rc As NativeMethods.Rect, Optional ByVal fillColor As Integer = 16777215)
 
     Rendering.GridHelpers.FillRectangleArea(hdc, rc, fillColor)
 
