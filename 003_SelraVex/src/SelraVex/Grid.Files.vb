@@ -334,9 +334,9 @@ Partial Public Class Grid
                 If (cell.Flags And 64) <> 0 Then
                     m = If((cell.Flags And 128) <> 0, BinarySearchMerge(r, c), -1)
                     If m < 0 Then
-                        DrawCellImage(writer, r, c, r, c, -r0, -c0, _styleTable(cell.StyleIndex).BoxLeft, cell.Formula)
+                        AddCellPicture(writer, r, c, r, c, -r0, -c0, _styleTable(cell.StyleIndex).BoxLeft, cell.Formula)
                     Else
-                        DrawCellImage(writer, r, c, _mergedRanges(m).EndColumn, _mergedRanges(m).EndRow, -r0, -c0, _styleTable(cell.StyleIndex).BoxLeft, cell.Formula)
+                        AddCellPicture(writer, r, c, _mergedRanges(m).EndColumn, _mergedRanges(m).EndRow, -r0, -c0, _styleTable(cell.StyleIndex).BoxLeft, cell.Formula)
                     End If
                 ElseIf (cell.Flags And 32) = 0 AndAlso Len(cell.DisplayText) > 0 Then
                     If Double.TryParse(cell.Formula, v) Then writer.AddNumber(r - r0, c - c0, v) Else writer.AddText(r - r0, c - c0, cell.DisplayText)

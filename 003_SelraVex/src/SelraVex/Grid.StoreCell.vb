@@ -466,7 +466,7 @@ Partial Public Class Grid
   ' Places the picture of a cell range in the exported workbook,
   ' scaled to fit the range when requested.
   '
-  Private Sub DrawCellImage(ByVal writer As BiffWorkbookWriter, ByVal firstRow As Integer, ByVal firstCol As Integer, ByVal lastRow As Integer, ByVal lastCol As Integer, ByVal rowShift As Integer, ByVal colShift As Integer, ByVal placement As Byte, ByVal key As String)
+  Private Sub AddCellPicture(ByVal writer As BiffWorkbookWriter, ByVal firstRow As Integer, ByVal firstCol As Integer, ByVal lastRow As Integer, ByVal lastCol As Integer, ByVal rowShift As Integer, ByVal colShift As Integer, ByVal placement As Byte, ByVal key As String)
 
     Dim startCol, endCol, totalHeight, totalWidth As Integer
     Dim scaleFactor As Double
