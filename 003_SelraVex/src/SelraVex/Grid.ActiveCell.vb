@@ -442,7 +442,7 @@ Namespace SelraVex
             If _isReady Then
                 ' Layout work waits until the grid is ready and has a host handle. Offsets and
                 ' edges are rebuilt after the scroll layout, and the grid is redrawn last.
-                If HostHandle = 0 Then
+                If _bufferDc = 0 Then
                     Return
                 End If
                 UpdateScrollLayout()

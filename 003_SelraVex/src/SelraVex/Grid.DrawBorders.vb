@@ -71,7 +71,7 @@ Namespace SelraVex
                 ' limitRegion. Zero means no extra limit.
                 NativeMethods.CombineRgn(clipRegion, clipRegion, limitRegion, 1)
             End If
-            NativeMethods.SelectClipRgn(HostHandle, clipRegion)
+            NativeMethods.SelectClipRgn(_bufferDc, clipRegion)
             ' SelectClipRgn keeps its own copy of the region, so the handle can be freed at once.
             NativeMethods.DeleteObject(clipRegion)
             If drawBorders Then
@@ -87,31 +87,31 @@ Namespace SelraVex
                             ' Each pen is selected, used, then swapped back out before it is
                             ' deleted. A GDI object must not be deleted while it is still
                             ' selected.
-                            oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Left, bounds.Top, pos)
+                            oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Left, bounds.Top, pos)
                             ' LineTo leaves out its end point, so this line stops one pixel above
                             ' Bottom. The right and bottom lines run to Bottom+1 or Right+1 to
                             ' cover the corner.
-                            NativeMethods.LineTo(HostHandle, bounds.Left, bounds.Bottom)
-                            NativeMethods.SelectObject(HostHandle, oldPen)
+                            NativeMethods.LineTo(_bufferDc, bounds.Left, bounds.Bottom)
+                            NativeMethods.SelectObject(_bufferDc, oldPen)
                             NativeMethods.DeleteObject(pen)
                         Case 2
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                            oldPen = NativeMethods.SelectObject(HostHandle, pen)
+                            oldPen = NativeMethods.SelectObject(_bufferDc, pen)
                             ' A double line is two 1-pixel lines, one just outside the edge and
                             ' one on it. Both run one pixel past each end so the corners join.
-                            NativeMethods.MoveToEx(HostHandle, bounds.Left - 1, bounds.Top - 1, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Left - 1, bounds.Bottom + 1)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Left, bounds.Top - 1, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Left, bounds.Bottom + 1)
-                            NativeMethods.SelectObject(HostHandle, oldPen)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Left - 1, bounds.Top - 1, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Left - 1, bounds.Bottom + 1)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Left, bounds.Top - 1, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Left, bounds.Bottom + 1)
+                            NativeMethods.SelectObject(_bufferDc, oldPen)
                             NativeMethods.DeleteObject(pen)
                         Case 3
                             pen = NativeMethods.CreatePen(2, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                            oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Left, bounds.Top, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Left, bounds.Bottom)
-                            NativeMethods.SelectObject(HostHandle, oldPen)
+                            oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Left, bounds.Top, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Left, bounds.Bottom)
+                            NativeMethods.SelectObject(_bufferDc, oldPen)
                             NativeMethods.DeleteObject(pen)
                     End Select
                 End If
@@ -120,26 +120,26 @@ Namespace SelraVex
                     Select Case lineStyle
                         Case 1
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                            oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Right, bounds.Top, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Right, bounds.Bottom + 1)
-                            NativeMethods.SelectObject(HostHandle, oldPen)
+                            oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Right, bounds.Top, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Right, bounds.Bottom + 1)
+                            NativeMethods.SelectObject(_bufferDc, oldPen)
                             NativeMethods.DeleteObject(pen)
                         Case 2
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                            oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Right - 1, bounds.Top - 1, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Right - 1, bounds.Bottom + 1)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Right, bounds.Top - 1, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Right, bounds.Bottom + 1)
-                            NativeMethods.SelectObject(HostHandle, oldPen)
+                            oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Right - 1, bounds.Top - 1, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Right - 1, bounds.Bottom + 1)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Right, bounds.Top - 1, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Right, bounds.Bottom + 1)
+                            NativeMethods.SelectObject(_bufferDc, oldPen)
                             NativeMethods.DeleteObject(pen)
                         Case 3
                             pen = NativeMethods.CreatePen(2, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                            oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Right, bounds.Top, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Right, bounds.Bottom + 1)
-                            NativeMethods.SelectObject(HostHandle, oldPen)
+                            oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Right, bounds.Top, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Right, bounds.Bottom + 1)
+                            NativeMethods.SelectObject(_bufferDc, oldPen)
                             NativeMethods.DeleteObject(pen)
                     End Select
                 End If
@@ -148,26 +148,26 @@ Namespace SelraVex
                     Select Case lineStyle
                         Case 1
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                            oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Left, bounds.Top, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Right, bounds.Top)
-                            NativeMethods.SelectObject(HostHandle, oldPen)
+                            oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Left, bounds.Top, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Right, bounds.Top)
+                            NativeMethods.SelectObject(_bufferDc, oldPen)
                             NativeMethods.DeleteObject(pen)
                         Case 2
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                            oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Left - 1, bounds.Top - 1, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Top - 1)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Left - 1, bounds.Top, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Top)
-                            NativeMethods.SelectObject(HostHandle, oldPen)
+                            oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Left - 1, bounds.Top - 1, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Top - 1)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Left - 1, bounds.Top, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Top)
+                            NativeMethods.SelectObject(_bufferDc, oldPen)
                             NativeMethods.DeleteObject(pen)
                         Case 3
                             pen = NativeMethods.CreatePen(2, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                            oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Left, bounds.Top, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Right, bounds.Top)
-                            NativeMethods.SelectObject(HostHandle, oldPen)
+                            oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Left, bounds.Top, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Right, bounds.Top)
+                            NativeMethods.SelectObject(_bufferDc, oldPen)
                             NativeMethods.DeleteObject(pen)
                     End Select
                 End If
@@ -176,26 +176,26 @@ Namespace SelraVex
                     Select Case lineStyle
                         Case 1
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                            oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Left, bounds.Bottom, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Bottom)
-                            NativeMethods.SelectObject(HostHandle, oldPen)
+                            oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Left, bounds.Bottom, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Bottom)
+                            NativeMethods.SelectObject(_bufferDc, oldPen)
                             NativeMethods.DeleteObject(pen)
                         Case 2
                             pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                            oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Left - 1, bounds.Bottom - 1, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Bottom - 1)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Left - 1, bounds.Bottom, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Bottom)
-                            NativeMethods.SelectObject(HostHandle, oldPen)
+                            oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Left - 1, bounds.Bottom - 1, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Bottom - 1)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Left - 1, bounds.Bottom, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Bottom)
+                            NativeMethods.SelectObject(_bufferDc, oldPen)
                             NativeMethods.DeleteObject(pen)
                         Case 3
                             pen = NativeMethods.CreatePen(2, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                            oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                            NativeMethods.MoveToEx(HostHandle, bounds.Left, bounds.Bottom, pos)
-                            NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Bottom)
-                            NativeMethods.SelectObject(HostHandle, oldPen)
+                            oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                            NativeMethods.MoveToEx(_bufferDc, bounds.Left, bounds.Bottom, pos)
+                            NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Bottom)
+                            NativeMethods.SelectObject(_bufferDc, oldPen)
                             NativeMethods.DeleteObject(pen)
                     End Select
                 End If
@@ -205,52 +205,52 @@ Namespace SelraVex
                 Select Case lineStyle
                     Case 1
                         pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                        oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                        NativeMethods.MoveToEx(HostHandle, bounds.Left, bounds.Bottom, pos)
-                        NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Top)
-                        NativeMethods.SelectObject(HostHandle, oldPen)
+                        oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                        NativeMethods.MoveToEx(_bufferDc, bounds.Left, bounds.Bottom, pos)
+                        NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Top)
+                        NativeMethods.SelectObject(_bufferDc, oldPen)
                         NativeMethods.DeleteObject(pen)
                     Case 2
                         pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                        oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                        NativeMethods.MoveToEx(HostHandle, bounds.Left - 1, bounds.Bottom - 1, pos)
-                        NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Top - 1)
-                        NativeMethods.MoveToEx(HostHandle, bounds.Left - 1, bounds.Bottom, pos)
-                        NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Top)
-                        NativeMethods.SelectObject(HostHandle, oldPen)
+                        oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                        NativeMethods.MoveToEx(_bufferDc, bounds.Left - 1, bounds.Bottom - 1, pos)
+                        NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Top - 1)
+                        NativeMethods.MoveToEx(_bufferDc, bounds.Left - 1, bounds.Bottom, pos)
+                        NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Top)
+                        NativeMethods.SelectObject(_bufferDc, oldPen)
                         NativeMethods.DeleteObject(pen)
                     Case 3
                         pen = NativeMethods.CreatePen(2, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                        oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                        NativeMethods.MoveToEx(HostHandle, bounds.Left, bounds.Bottom, pos)
-                        NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Top)
-                        NativeMethods.SelectObject(HostHandle, oldPen)
+                        oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                        NativeMethods.MoveToEx(_bufferDc, bounds.Left, bounds.Bottom, pos)
+                        NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Top)
+                        NativeMethods.SelectObject(_bufferDc, oldPen)
                         NativeMethods.DeleteObject(pen)
                 End Select
                 lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxRight And 12) \ 4)
                 Select Case lineStyle
                     Case 1
                         pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                        oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                        NativeMethods.MoveToEx(HostHandle, bounds.Left, bounds.Top, pos)
-                        NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Bottom)
-                        NativeMethods.SelectObject(HostHandle, oldPen)
+                        oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                        NativeMethods.MoveToEx(_bufferDc, bounds.Left, bounds.Top, pos)
+                        NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Bottom)
+                        NativeMethods.SelectObject(_bufferDc, oldPen)
                         NativeMethods.DeleteObject(pen)
                     Case 2
                         pen = NativeMethods.CreatePen(0, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                        oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                        NativeMethods.MoveToEx(HostHandle, bounds.Left - 1, bounds.Top - 1, pos)
-                        NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Bottom - 1)
-                        NativeMethods.MoveToEx(HostHandle, bounds.Left - 1, bounds.Top, pos)
-                        NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Bottom)
-                        NativeMethods.SelectObject(HostHandle, oldPen)
+                        oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                        NativeMethods.MoveToEx(_bufferDc, bounds.Left - 1, bounds.Top - 1, pos)
+                        NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Bottom - 1)
+                        NativeMethods.MoveToEx(_bufferDc, bounds.Left - 1, bounds.Top, pos)
+                        NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Bottom)
+                        NativeMethods.SelectObject(_bufferDc, oldPen)
                         NativeMethods.DeleteObject(pen)
                     Case 3
                         pen = NativeMethods.CreatePen(2, 1, ColorTranslator.ToWin32(_appearance.BorderColor))
-                        oldPen = NativeMethods.SelectObject(HostHandle, pen)
-                        NativeMethods.MoveToEx(HostHandle, bounds.Left, bounds.Top, pos)
-                        NativeMethods.LineTo(HostHandle, bounds.Right + 1, bounds.Bottom)
-                        NativeMethods.SelectObject(HostHandle, oldPen)
+                        oldPen = NativeMethods.SelectObject(_bufferDc, pen)
+                        NativeMethods.MoveToEx(_bufferDc, bounds.Left, bounds.Top, pos)
+                        NativeMethods.LineTo(_bufferDc, bounds.Right + 1, bounds.Bottom)
+                        NativeMethods.SelectObject(_bufferDc, oldPen)
                         NativeMethods.DeleteObject(pen)
                 End Select
             Else
@@ -260,32 +260,32 @@ Namespace SelraVex
                 lineStyle = CByte(_styleTable(cellData.StyleIndex).BoxTop And 3)
                 If lineStyle = 0 AndAlso (skipSides And 1) = 0 Then
                     If (_styleTable(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left, bounds.Top, bounds.Left, bounds.Bottom, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, bounds.Left, bounds.Top, bounds.Left, bounds.Bottom, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
                 lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxTop And 12) \ 4)
                 If lineStyle = 0 AndAlso (skipSides And 2) = 0 Then
                     If (_styleTable(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Right, bounds.Top, bounds.Right, bounds.Bottom + 1, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, bounds.Right, bounds.Top, bounds.Right, bounds.Bottom + 1, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
                 lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxTop And 48) \ 16)
                 If lineStyle = 0 AndAlso (skipSides And 4) = 0 Then
                     If (_styleTable(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left + 1, bounds.Top, bounds.Right, bounds.Top, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, bounds.Left + 1, bounds.Top, bounds.Right, bounds.Top, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
                 lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxTop And 192) \ 64)
                 If lineStyle = 0 AndAlso (skipSides And 8) = 0 Then
                     If (_styleTable(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Left, bounds.Bottom, bounds.Right + 1, bounds.Bottom, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, bounds.Left, bounds.Bottom, bounds.Right + 1, bounds.Bottom, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
             End If
-            ' Removes the clip so later painting on HostHandle is not confined to this cell.
+            ' Removes the clip so later painting on _bufferDc is not confined to this cell.
             ' Because errors resume at the next statement, this line is reached even after a
             ' drawing failure.
-            NativeMethods.SelectClipRgn(HostHandle, 0)
+            NativeMethods.SelectClipRgn(_bufferDc, 0)
             Exit Sub
 ErrorHandler:
             ' The error is dropped and the statement after the failing one runs next. The

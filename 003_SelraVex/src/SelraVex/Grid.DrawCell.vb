@@ -43,7 +43,7 @@ Partial Public Class Grid
                 hRgn = NativeInterop.NativeMethods.CreateRectRgn(Math.Max(ScrollAreaStart + _borderWidth, bounds.Left - 1), Math.Max(Me.ClientSize.Height - _borderWidth - _bottomMargin, bounds.Top - 1), Math.Min(TotalWidth, bounds.Right + 1), Math.Min(TotalHeight, bounds.Bottom + 1))
         End Select
 
-        NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hRgn)
+        NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hRgn)
         ' SelectClipRgn copies the region into the device context, so the handle can be deleted at
         ' once. If area is not 1 to 6, hRgn stays zero and the cell is drawn with no clipping.
         NativeInterop.NativeMethods.DeleteObject(hRgn)
@@ -51,18 +51,18 @@ Partial Public Class Grid
 
         If selected Then
             ' The fill is one pixel larger than the cell on every side.
-            Rendering.GridHelpers.FillRegion(HostHandle, cellRect.Left - 1, cellRect.Top - 1, cellRect.Right - cellRect.Left + 2, cellRect.Bottom - cellRect.Top + 2, ColorTranslator.ToWin32(_appearance.SelectionBackColor), 0, True, 1)
+            Rendering.GridHelpers.FillRegion(_bufferDc, cellRect.Left - 1, cellRect.Top - 1, cellRect.Right - cellRect.Left + 2, cellRect.Bottom - cellRect.Top + 2, ColorTranslator.ToWin32(_appearance.SelectionBackColor), 0, True, 1)
         End If
 
         ' Style bit 32 takes precedence over row colouring. Otherwise, selected cells and cells
         ' with flag 128 get the even or odd row colour by row parity.
         If (_styleTable(cell.StyleIndex).BoxLeft And 32) <> 0 Then
-            FillCellRect(HostHandle, cellRect, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxForeColor))
+            FillCellRect(_bufferDc, cellRect, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxForeColor))
         ElseIf selected OrElse (cell.Flags And 128) <> 0 Then
             If cell.Row Mod 2 = 0 Then
-                FillCellRect(HostHandle, cellRect, ColorTranslator.ToWin32(_appearance.EvenRowBackColor))
+                FillCellRect(_bufferDc, cellRect, ColorTranslator.ToWin32(_appearance.EvenRowBackColor))
             Else
-                FillCellRect(HostHandle, cellRect, ColorTranslator.ToWin32(_appearance.OddRowBackColor))
+                FillCellRect(_bufferDc, cellRect, ColorTranslator.ToWin32(_appearance.OddRowBackColor))
             End If
         End If
 
@@ -112,7 +112,7 @@ Partial Public Class Grid
                 With cellChart
                     .Font = New Font(_fontTable(cell.FontIndex).ComboItemsText, _fontTable(cell.FontIndex).ComboRow, chartStyle)
                     .SetChartRect(cellRect.Left, cellRect.Top, cellRect.Right - cellRect.Left, cellRect.Bottom - cellRect.Top)
-                    .DrawChart(HostHandle)
+                    .DrawChart(_bufferDc)
                 End With
 
             ElseIf (cell.Flags And 64) <> 0 Then
@@ -247,7 +247,7 @@ Partial Public Class Grid
                         End Select
                     End If
 
-                    Rendering.GridHelpers.DrawBitmapStretched(HostHandle, destX, destY, destWidth, destHeight, picture, srcX, srcY, srcWidth, srcHeight, 13369376L)
+                    Rendering.GridHelpers.DrawBitmapStretched(_bufferDc, destX, destY, destWidth, destHeight, picture, srcX, srcY, srcWidth, srcHeight, 13369376L)
                 End If
 
             Else
@@ -255,7 +255,7 @@ Partial Public Class Grid
                 ' Text, glyphs and barcodes. In the tree column a node's outline and image come first,
                 ' and its text starts after them.
                 If _tree IsNot Nothing AndAlso cell.Column = _tree.Col Then
-                    nodeIndent = _tree.DrawNode(HostHandle, cell.Row, cellRect)
+                    nodeIndent = _tree.DrawNode(_bufferDc, cell.Row, cellRect)
                 End If
                 If (cell.Flags And 16) <> 0 Then
                     ' Flag 16 replaces the cell's formula with the shared override text.
@@ -288,14 +288,14 @@ Partial Public Class Grid
                     ' is set, the glyph is taken from a picture box image.
                     If cellText = StringTable.GetString(38800) OrElse LCase(cellText) = StringTable.GetString(38806) Then
                         If _calendarBitmap Is Nothing Then
-                            Rendering.GridHelpers.DrawBitmapInRect(HostHandle, CType(GetLeftPictureBox().Image, Bitmap), cellRect)
+                            Rendering.GridHelpers.DrawBitmapInRect(_bufferDc, CType(GetLeftPictureBox().Image, Bitmap), cellRect)
                         Else
-                            Rendering.GridHelpers.DrawBitmapInRect(HostHandle, _calendarBitmap, cellRect)
+                            Rendering.GridHelpers.DrawBitmapInRect(_bufferDc, _calendarBitmap, cellRect)
                         End If
                     ElseIf _arrowBitmap Is Nothing Then
-                        Rendering.GridHelpers.DrawBitmapInRect(HostHandle, CType(GetFooterPictureBox().Image, Bitmap), cellRect)
+                        Rendering.GridHelpers.DrawBitmapInRect(_bufferDc, CType(GetFooterPictureBox().Image, Bitmap), cellRect)
                     Else
-                        Rendering.GridHelpers.DrawBitmapInRect(HostHandle, _arrowBitmap, cellRect)
+                        Rendering.GridHelpers.DrawBitmapInRect(_bufferDc, _arrowBitmap, cellRect)
                     End If
                     drawn = True
 
@@ -352,7 +352,7 @@ Partial Public Class Grid
                                     barY = cellRect.Bottom - barSize - QRCodeModuleSize
                             End Select
 
-                            BarcodeEncoding.BarcodeEncoder.Draw(HostHandle, barX, barY, barcode, QRCodeModuleSize, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor))
+                            BarcodeEncoding.BarcodeEncoder.Draw(_bufferDc, barX, barY, barcode, QRCodeModuleSize, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor))
                             barcode = Nothing
                         Catch ex As Exception
                         End Try
@@ -379,7 +379,7 @@ Partial Public Class Grid
                     ' already selected into the device context.
                     If cell.FontIndex > 0 Then
                         hFont = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
-                        hOldFont = NativeInterop.NativeMethods.SelectObject(HostHandle, hFont)
+                        hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                     End If
 
                     Try
@@ -387,26 +387,26 @@ Partial Public Class Grid
                             Case 0, 1
                                 ' Every symbology is drawn into the cell rectangle inset by 2 px
                                 ' on each side.
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode39(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode39(_bufferDc, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 2
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 1, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(_bufferDc, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 1, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 3
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 2, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(_bufferDc, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 2, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 4
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 3, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(_bufferDc, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 3, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 5
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawCode128(_bufferDc, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 6
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawEan13(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawEan13(_bufferDc, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                             Case 7
-                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawInterleaved2of5(HostHandle, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
+                                barcodeDrawn = BarcodeRendering.BarcodeRenderer.DrawInterleaved2of5(_bufferDc, cellRect.Left + 2, cellRect.Top + 2, cellRect.Right - cellRect.Left - 4, cellRect.Bottom - cellRect.Top - 4, cellText, DisplayBarcodeText, StretchBarcode, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor), barAlign, 1.0F, 1.0F)
                         End Select
                     Catch ex As Exception
                         barcodeDrawn = False
                     End Try
 
                     If hFont <> 0 Then
-                        NativeInterop.NativeMethods.SelectObject(HostHandle, hOldFont)
+                        NativeInterop.NativeMethods.SelectObject(_bufferDc, hOldFont)
                         NativeInterop.NativeMethods.DeleteObject(hFont)
                     End If
 
@@ -512,7 +512,7 @@ Partial Public Class Grid
                     End Select
 
                     ' Bit 16 of BoxRight selects the managed path, which draws on _bufferGraphics
-                    ' with cellRect. The GDI path below draws on HostHandle with textRect instead.
+                    ' with cellRect. The GDI path below draws on _bufferDc with textRect instead.
                     If (_styleTable(cell.StyleIndex).BoxRight And 16) <> 0 Then
                         ' The FontStyle values 1, 2, 4 and 8 are Bold, Italic, Underline and
                         ' Strikeout. Kind 5 forces Underline.
@@ -524,20 +524,20 @@ Partial Public Class Grid
                         ' Kind 5 always gets an underlined font, even when the font index is 0.
                         If cellKind = 5 Then
                             hFont = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), -1, CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
-                            hOldFont = NativeInterop.NativeMethods.SelectObject(HostHandle, hFont)
+                            hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                         ElseIf cell.FontIndex > 0 Then
                             hFont = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
-                            hOldFont = NativeInterop.NativeMethods.SelectObject(HostHandle, hFont)
+                            hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                         End If
 
                         ' The previous text colour is saved here and restored after DrawText, so
                         ' the device context is left as it was found.
-                        oldTextColor = NativeInterop.NativeMethods.SetTextColor(HostHandle, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor))
-                        Rendering.GridHelpers.DrawAlignedText(HostHandle, cellText, textRect, drawFlags)
-                        NativeInterop.NativeMethods.SetTextColor(HostHandle, oldTextColor)
+                        oldTextColor = NativeInterop.NativeMethods.SetTextColor(_bufferDc, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor))
+                        Rendering.GridHelpers.DrawAlignedText(_bufferDc, cellText, textRect, drawFlags)
+                        NativeInterop.NativeMethods.SetTextColor(_bufferDc, oldTextColor)
 
                         If hFont <> 0 Then
-                            NativeInterop.NativeMethods.SelectObject(HostHandle, hOldFont)
+                            NativeInterop.NativeMethods.SelectObject(_bufferDc, hOldFont)
                             NativeInterop.NativeMethods.DeleteObject(hFont)
                         End If
                     End If
@@ -554,9 +554,9 @@ Partial Public Class Grid
             DrawCommentMark(bounds, 0)
         End If
 
-        ' Clearing the clip region stops later drawing on HostHandle from being confined to this
+        ' Clearing the clip region stops later drawing on _bufferDc from being confined to this
         ' cell's pane. This line runs even when an owner-draw handler took over.
-        NativeInterop.NativeMethods.SelectClipRgn(HostHandle, 0)
+        NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, 0)
 
     End Sub
 

@@ -195,11 +195,11 @@ Partial Public Class Grid
 			NativeInterop.NativeMethods.SetRect(ClipBounds, FrozenColumnPositions(ColumnSplitIndex) - 1, 0, FrozenColumnPositions(ColumnSplitIndex) + GetColumnWidth(ColumnSplitIndex), Me.ClientSize.Height + 1)
 			' DrawFocusRect draws by XOR, so ClipBounds must stay unchanged until the same
 			' rectangle is drawn again to erase it.
-			NativeInterop.NativeMethods.DrawFocusRect(HostHandle, ClipBounds)
+			NativeInterop.NativeMethods.DrawFocusRect(_bufferDc, ClipBounds)
 			SetTrackingMode(True)
 		Else
 			NativeInterop.NativeMethods.SetRect(ClipBounds, ScrollableColumnOffsets(ColumnSplitIndex - FirstScrollableColumn + 1) - 1, 0, ScrollableColumnOffsets(ColumnSplitIndex - FirstScrollableColumn + 1) + GetColumnWidth(ColumnSplitIndex), Me.ClientSize.Height + 1)
-			NativeInterop.NativeMethods.DrawFocusRect(HostHandle, ClipBounds)
+			NativeInterop.NativeMethods.DrawFocusRect(_bufferDc, ClipBounds)
 			SetTrackingMode(True)
 		End If
 		RowScrollHeight = RowAreaHeight - ClipBounds.Right + 1
@@ -228,16 +228,16 @@ Partial Public Class Grid
 			NativeInterop.NativeMethods.SetRect(ClipBounds, 0, FrozenRowPositions(RowSplitIndex) - 1, Me.ClientSize.Width + 1, FrozenRowPositions(RowSplitIndex) + GetRowHeight(RowSplitIndex))
 		ElseIf RowSplitIndex < _layout.MinColumn + FrozenRowCount Then
 			NativeInterop.NativeMethods.SetRect(ClipBounds, 0, FrozenRowPositions(RowSplitIndex) - 1, Me.ClientSize.Width + 1, FrozenRowPositions(RowSplitIndex) + GetRowHeight(RowSplitIndex))
-			NativeInterop.NativeMethods.DrawFocusRect(HostHandle, ClipBounds)
+			NativeInterop.NativeMethods.DrawFocusRect(_bufferDc, ClipBounds)
 			SetTrackingMode(True)
 		ElseIf RowSplitIndex <= _scrollRowStart + _scrollRowCount - 1 Then
 			NativeInterop.NativeMethods.SetRect(ClipBounds, 0, ScrollableRowOffsets(RowSplitIndex - _scrollRowStart + 1) - 1, Me.ClientSize.Width + 1, ScrollableRowOffsets(RowSplitIndex - _scrollRowStart + 1) + GetRowHeight(RowSplitIndex))
-			NativeInterop.NativeMethods.DrawFocusRect(HostHandle, ClipBounds)
+			NativeInterop.NativeMethods.DrawFocusRect(_bufferDc, ClipBounds)
 			SetTrackingMode(True)
 		ElseIf RowSplitIndex > _layout.MaxColumn - FrozenTailCount Then
 			' Trailing rows are indexed from _layout.MaxColumn - FrozenTailCount + 1.
 			NativeInterop.NativeMethods.SetRect(ClipBounds, 0, TrailingRowPositions(RowSplitIndex - (_layout.MaxColumn - FrozenTailCount + 1)) - 1, Me.ClientSize.Width + 1, TrailingRowPositions(RowSplitIndex - (_layout.MaxColumn - FrozenTailCount + 1)) + GetRowHeight(RowSplitIndex))
-			NativeInterop.NativeMethods.DrawFocusRect(HostHandle, ClipBounds)
+			NativeInterop.NativeMethods.DrawFocusRect(_bufferDc, ClipBounds)
 			SetTrackingMode(True)
 		End If
 		

@@ -62,14 +62,14 @@ Partial Public Class Grid
         _styleTable(0).BoxBackColor = Color.Black : _styleTable(0).BoxForeColor = Color.White
         UpdateBindingFlags()
         screenDc = NativeInterop.NativeMethods.GetDC(0)
-        HostHandle = NativeInterop.NativeMethods.CreateCompatibleDC(screenDc)
+        _bufferDc = NativeInterop.NativeMethods.CreateCompatibleDC(screenDc)
         _selectedObject = NativeInterop.NativeMethods.CreateCompatibleBitmap(screenDc, Screen.PrimaryScreen.Bounds.Width, Screen.PrimaryScreen.Bounds.Height)
-        _savedValueOne = NativeInterop.NativeMethods.SelectObject(HostHandle, _selectedObject)
+        _savedValueOne = NativeInterop.NativeMethods.SelectObject(_bufferDc, _selectedObject)
         ' The cells are drawn on this DC; OwnerDrawCell hands it to the handlers as hDC.
-        _nullHandle = New IntPtr(HostHandle)
+        _nullHandle = New IntPtr(_bufferDc)
         NativeInterop.NativeMethods.ReleaseDC(0, screenDc)
         ' GDI+ draws on the back buffer only where the DC is a real one; elsewhere on a 1-pixel bitmap.
-        _bufferGraphics = If(Rendering.GridHelpers.IsWindows, Graphics.FromHdc(New IntPtr(HostHandle)), Graphics.FromImage(New Bitmap(1, 1)))
+        _bufferGraphics = If(Rendering.GridHelpers.IsWindows, Graphics.FromHdc(New IntPtr(_bufferDc)), Graphics.FromImage(New Bitmap(1, 1)))
         _dropdownBitmap = My.Resources.Resources.Arrow : _checkBitmap = My.Resources.Resources.NewRow
         SetRange(_selection, -1, -1, -1, -1)
         SetRange(_layout.ActiveRange, 1, 1, 1, 1)
@@ -375,8 +375,8 @@ Partial Public Class Grid
         Dim lastScrollCol As Integer = FirstScrollableColumn + ScrollableColumnCount - 1
         Dim lastFrozenCol As Integer = _layout.MinRow + FrozenColumnCount - 1
         _selectionRedrawn = True
-        If Not _isReady OrElse HostHandle = 0 Then Return
-        Rendering.GridHelpers.FillRectangleByRect(HostHandle, 0, 0, ClientSize.Width, ClientSize.Height, ColorTranslator.ToWin32(_appearance.BackColorBkg))
+        If Not _isReady OrElse _bufferDc = 0 Then Return
+        Rendering.GridHelpers.FillRectangleByRect(_bufferDc, 0, 0, ClientSize.Width, ClientSize.Height, ColorTranslator.ToWin32(_appearance.BackColorBkg))
         clip = NativeInterop.NativeMethods.CreateRectRgn(0, 0, ClientSize.Width, ClientSize.Height)
         For Each r As Point In VisibleRows()
             For Each c As Point In VisibleColumns()
@@ -397,7 +397,7 @@ Partial Public Class Grid
     ''' <summary>Paints one cell again; a fixed cell repaints the grid.</summary>
     Private Sub RefreshCell(ByVal cell As CellInfo)
         Dim area As Integer = CellArea(cell.Row, cell.Column)
-        If Not _isReady OrElse HostHandle = 0 Then Return
+        If Not _isReady OrElse _bufferDc = 0 Then Return
         If area = 0 OrElse cell.Row < _layout.MinColumn OrElse cell.Column < _layout.MinRow Then
             Redraw()
         Else
@@ -410,7 +410,7 @@ Partial Public Class Grid
     Private Sub ShowBuffer()
         Dim hdc As Integer
         UpdateSelectionRectangle()
-        If HostHandle = 0 OrElse Not IsHandleCreated Then Return
+        If _bufferDc = 0 OrElse Not IsHandleCreated Then Return
         hdc = NativeInterop.NativeMethods.GetDC(Handle.ToInt32())
         PaintSelectionOverlay(New IntPtr(hdc), 0, 0, ClientSize.Width, ClientSize.Height)
         NativeInterop.NativeMethods.ReleaseDC(Handle.ToInt32(), hdc)
@@ -526,7 +526,7 @@ Partial Public Class Grid
         Else
             Return
         End If
-        If ColumnSplitIndex >= _layout.MinRow OrElse RowSplitIndex >= _layout.MinColumn Then NativeInterop.NativeMethods.DrawFocusRect(HostHandle, ClipBounds)
+        If ColumnSplitIndex >= _layout.MinRow OrElse RowSplitIndex >= _layout.MinColumn Then NativeInterop.NativeMethods.DrawFocusRect(_bufferDc, ClipBounds)
         SetTrackingMode(False)
         GetPaintSurface().Visible = False
         ColumnSplitIndex = -1 : RowSplitIndex = -1 : _clickedRange = ClickedRangeEnum.None
@@ -566,7 +566,7 @@ Partial Public Class Grid
     Private Function TrackResize(ByVal size As Integer) As Integer
         Dim drawn As Boolean = ColumnSplitIndex >= _layout.MinRow OrElse RowSplitIndex >= _layout.MinColumn
         size = Math.Max(0, Math.Min(size, SplitterPosition))
-        If drawn Then NativeInterop.NativeMethods.DrawFocusRect(HostHandle, ClipBounds)
+        If drawn Then NativeInterop.NativeMethods.DrawFocusRect(_bufferDc, ClipBounds)
         If _clickedRange = ClickedRangeEnum.ResizeColumn Then
             ClipBounds.Right = ClipBounds.Left + 1 + size
             ShowSizeTooltip(size, False, Cursor.Position.X, Cursor.Position.Y - 30)
@@ -574,7 +574,7 @@ Partial Public Class Grid
             ClipBounds.Bottom = ClipBounds.Top + 1 + size
             ShowSizeTooltip(size, True, Cursor.Position.X, Cursor.Position.Y - 30)
         End If
-        If drawn Then NativeInterop.NativeMethods.DrawFocusRect(HostHandle, ClipBounds) : ShowBuffer()
+        If drawn Then NativeInterop.NativeMethods.DrawFocusRect(_bufferDc, ClipBounds) : ShowBuffer()
         Return size
     End Function
 
@@ -692,9 +692,9 @@ Partial Public Class Grid
     Private Sub DrawCommentMark(ByVal bounds As NativeInterop.NativeMethods.Rect, ByVal style As Integer)
         Dim i As Integer
         For i = 0 To 4
-            Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Right - 6 + i, bounds.Top + i, bounds.Right - 1, bounds.Top + i, ColorTranslator.ToWin32(_appearance.CommentIndicatorColor), 1, 0, True)
+            Rendering.GridHelpers.ClipAndDraw(_bufferDc, bounds.Right - 6 + i, bounds.Top + i, bounds.Right - 1, bounds.Top + i, ColorTranslator.ToWin32(_appearance.CommentIndicatorColor), 1, 0, True)
         Next
-        If style = 1 Then Rendering.GridHelpers.ClipAndDraw(HostHandle, bounds.Right - 6, bounds.Top, bounds.Right - 1, bounds.Top + 5, ColorTranslator.ToWin32(SystemColors.ControlDark), 1, 0, True)
+        If style = 1 Then Rendering.GridHelpers.ClipAndDraw(_bufferDc, bounds.Right - 6, bounds.Top, bounds.Right - 1, bounds.Top + 5, ColorTranslator.ToWin32(SystemColors.ControlDark), 1, 0, True)
     End Sub
 
 #End Region

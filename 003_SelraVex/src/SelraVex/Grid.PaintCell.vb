@@ -8,7 +8,7 @@ Namespace SelraVex
 
         ''' <summary>
         ''' Paints one cell with its top-left corner at OffsetX, OffsetY. Output goes to the
-        ''' HostHandle device context and to _bufferGraphics. hClipRgn is the caller's clip region;
+        ''' _bufferDc device context and to _bufferGraphics. hClipRgn is the caller's clip region;
         ''' every temporary clip below is intersected with it and then reselected, so the caller's
         ''' clip is in place again on return.
         ''' </summary>
@@ -383,14 +383,14 @@ Namespace SelraVex
                         NativeInterop.NativeMethods.SetRect(rcTheme, crRect.Left, crRect.Top, crRect.Right, crRect.Bottom - 1)
                         If bCellBackground Then
                             If bCellForeground Then
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 3, rcTheme, 0)
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(_bufferDc, IntPtr), 1, 3, rcTheme, 0)
                             ElseIf Rendering.GridHelpers.IsWindowsXPOrLater Then
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 4, rcTheme, 0)
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(_bufferDc, IntPtr), 1, 4, rcTheme, 0)
                             Else
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 1, rcTheme, 0)
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(_bufferDc, IntPtr), 1, 1, rcTheme, 0)
                             End If
                         Else
-                            i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 1, rcTheme, 0)
+                            i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(_bufferDc, IntPtr), 1, 1, rcTheme, 0)
                         End If
                     Else
                         hRgn = NativeInterop.NativeMethods.CreateRectRgn(crRect.Left, crRect.Top, crRect.Right, crRect.Bottom)
@@ -398,22 +398,22 @@ Namespace SelraVex
                         ' the caller's clip region. SelectClipRgn keeps its own copy, so hRgn can
                         ' be deleted once the clip is restored.
                         NativeInterop.NativeMethods.CombineRgn(hRgn, hRgn, hClipRgn, 1)
-                        NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hRgn)
+                        NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hRgn)
                         ' The theme rectangle reaches past the cell on every side, and the clip
                         ' region cuts off the part's outer edges.
                         NativeInterop.NativeMethods.SetRect(crClipRect, crRect.Left - 15, crRect.Top - 15, crRect.Right + 10, crRect.Bottom + 10)
                         If bCellBackground Then
                             If bCellForeground Then
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 3, crClipRect, 0)
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(_bufferDc, IntPtr), 1, 3, crClipRect, 0)
                             ElseIf Rendering.GridHelpers.IsWindowsXPOrLater Then
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 4, crClipRect, 0)
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(_bufferDc, IntPtr), 1, 4, crClipRect, 0)
                             Else
-                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 1, crClipRect, 0)
+                                i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(_bufferDc, IntPtr), 1, 1, crClipRect, 0)
                             End If
                         Else
-                            i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(HostHandle, IntPtr), 1, 1, crClipRect, 0)
+                            i = NativeInterop.NativeMethods.DrawThemeBackground(Rendering.GridHelpers.CachedBitmapHandle, CType(_bufferDc, IntPtr), 1, 1, crClipRect, 0)
                         End If
-                        NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hClipRgn)
+                        NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hClipRgn)
                         NativeInterop.NativeMethods.DeleteObject(hRgn)
                     End If
                     If i = 0 Then
@@ -426,13 +426,13 @@ Namespace SelraVex
                 ' The fill is skipped when the fixed selection colour equals the fixed back colour.
                 ' Unselected empty cells (handle 0) get no fill at all.
                 If bCellBackground AndAlso Not _appearance.FixedBackColor.Equals(_appearance.FixedSelectionBackColor) Then
-                    Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.FixedSelectionBackColor))
+                    Rendering.GridHelpers.FillRectangleArea(_bufferDc, crRect, ColorTranslator.ToWin32(_appearance.FixedSelectionBackColor))
                 ElseIf _isDragging AndAlso _cellHandles(col, row) <> CType(0, IntPtr) Then
                     ' When bit 32 of BoxLeft is set, BoxForeColor is used as the cell fill.
                     If (_styleTable(cell.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxForeColor))
+                        Rendering.GridHelpers.FillRectangleArea(_bufferDc, crRect, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxForeColor))
                     Else
-                        Rendering.GridHelpers.FillRectangleArea(HostHandle, crRect, ColorTranslator.ToWin32(_appearance.FixedBackColor))
+                        Rendering.GridHelpers.FillRectangleArea(_bufferDc, crRect, ColorTranslator.ToWin32(_appearance.FixedBackColor))
                     End If
                 End If
             End If
@@ -454,7 +454,7 @@ Namespace SelraVex
             If Not bHandled Then
                 If Len(Trim(sDispText)) > 0 AndAlso crTextRect.Bottom > crTextRect.Top AndAlso crTextRect.Right > crTextRect.Left Then
                     ' Bit 16 of BoxRight draws through GDI+ with a managed Font. Otherwise text
-                    ' goes through GDI on HostHandle.
+                    ' goes through GDI on _bufferDc.
                     If (_styleTable(cell.StyleIndex).BoxRight And 16) <> 0 Then
                         cellFontStyle = CType(Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_BOLD) <> 0, FontStyle.Bold, FontStyle.Regular) Or _
                                         Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0, FontStyle.Italic, FontStyle.Regular) Or _
@@ -471,21 +471,21 @@ Namespace SelraVex
                             hFont = Rendering.GridHelpers.DrawFormattedText(0 - Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
                                                                      0, 0, 0, 700, CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
                                                                      CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
-                            hOldFont = NativeInterop.NativeMethods.SelectObject(HostHandle, hFont)
+                            hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                         ElseIf cell.FontIndex > 0 Then
                             hFont = Rendering.GridHelpers.DrawFormattedText(0 - Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
                                                                      0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_BOLD) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
                                                                      CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
-                            hOldFont = NativeInterop.NativeMethods.SelectObject(HostHandle, hFont)
+                            hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                         End If
 
-                        crOldColor = NativeInterop.NativeMethods.SetTextColor(HostHandle, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor))
-                        Rendering.GridHelpers.DrawAlignedText(HostHandle, sDispText, crTextRect, uFormat)
-                        NativeInterop.NativeMethods.SetTextColor(HostHandle, crOldColor)
+                        crOldColor = NativeInterop.NativeMethods.SetTextColor(_bufferDc, ColorTranslator.ToWin32(_styleTable(cell.StyleIndex).BoxBackColor))
+                        Rendering.GridHelpers.DrawAlignedText(_bufferDc, sDispText, crTextRect, uFormat)
+                        NativeInterop.NativeMethods.SetTextColor(_bufferDc, crOldColor)
                         If hFont <> 0 Then
                             ' The old font must be selected back before DeleteObject, because a
                             ' font still selected into a DC cannot be deleted.
-                            NativeInterop.NativeMethods.SelectObject(HostHandle, hOldFont)
+                            NativeInterop.NativeMethods.SelectObject(_bufferDc, hOldFont)
                             NativeInterop.NativeMethods.DeleteObject(hFont)
                         End If
                     End If
@@ -494,33 +494,33 @@ Namespace SelraVex
                 If bCurrentRow Then
                     hRgnIndicator = NativeInterop.NativeMethods.CreateRectRgn(crRect.Left, crRect.Top, crRect.Right, crRect.Bottom)
                     NativeInterop.NativeMethods.CombineRgn(hRgnIndicator, hRgnIndicator, hClipRgn, 1)
-                    NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hRgnIndicator)
+                    NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hRgnIndicator)
                     ' A 9-pixel-high bitmap is centred vertically: in a 20-pixel row it starts at
                     ' Top + Int(11 / 2) = Top + 5.
-                    Rendering.GridHelpers.DrawBitmapToDc(HostHandle, 6, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 5, 9, _dropdownBitmap, &H8800C6)
-                    NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hClipRgn)
+                    Rendering.GridHelpers.DrawBitmapToDc(_bufferDc, 6, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 5, 9, _dropdownBitmap, &H8800C6)
+                    NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hClipRgn)
                     NativeInterop.NativeMethods.DeleteObject(hRgnIndicator)
                 ElseIf bClipped Then
                     hRgnCheck = NativeInterop.NativeMethods.CreateRectRgn(crRect.Left, crRect.Top, crRect.Right, crRect.Bottom)
                     NativeInterop.NativeMethods.CombineRgn(hRgnCheck, hRgnCheck, hClipRgn, 1)
-                    NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hRgnCheck)
+                    NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hRgnCheck)
                     If _showRowIndicator AndAlso Not _layout.DisplayRowNumber Then
-                        Rendering.GridHelpers.DrawBitmapToDc(HostHandle, 5, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
+                        Rendering.GridHelpers.DrawBitmapToDc(_bufferDc, 5, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
                     Else
                         Select Case _columnInfos(0).Alignment And 3
                             Case 1
-                                Rendering.GridHelpers.DrawBitmapToDc(HostHandle, crTextRect.Left, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
+                                Rendering.GridHelpers.DrawBitmapToDc(_bufferDc, crTextRect.Left, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
                             Case 0, 2
                                 ' Centred horizontally with truncation: a 30-pixel cell gives Left
                                 ' + Int(21 / 2) = Left + 10.
-                                Rendering.GridHelpers.DrawBitmapToDc(HostHandle, CLng(crRect.Left + Int((crRect.Right - crRect.Left - 9) / 2)), CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
+                                Rendering.GridHelpers.DrawBitmapToDc(_bufferDc, CLng(crRect.Left + Int((crRect.Right - crRect.Left - 9) / 2)), CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
                             Case 3
                                 ' 12 pixels back from the right edge is the 9-pixel bitmap plus a
                                 ' 3-pixel margin.
-                                Rendering.GridHelpers.DrawBitmapToDc(HostHandle, crRect.Right - 12, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
+                                Rendering.GridHelpers.DrawBitmapToDc(_bufferDc, crRect.Right - 12, CLng(crRect.Top + Int((crRect.Bottom - crRect.Top - 9) / 2)), 9, 9, _checkBitmap, &H8800C6)
                         End Select
                     End If
-                    NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hClipRgn)
+                    NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hClipRgn)
                     NativeInterop.NativeMethods.DeleteObject(hRgnCheck)
                 End If
             End If
@@ -528,13 +528,13 @@ Namespace SelraVex
             If Len(cell.Comment) > 0 Then
                 hRgnComment = NativeInterop.NativeMethods.CreateRectRgn(crRect.Left, crRect.Top, crRect.Right, crRect.Bottom)
                 NativeInterop.NativeMethods.CombineRgn(hRgnComment, hRgnComment, hClipRgn, 1)
-                NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hRgnComment)
+                NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hRgnComment)
                 If _layout.AppearanceStyle = 0 Then
                     DrawCommentMark(crRect, 0)
                 Else
                     DrawCommentMark(crRect, 1)
                 End If
-                NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hClipRgn)
+                NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hClipRgn)
                 NativeInterop.NativeMethods.DeleteObject(hRgnComment)
             End If
 
@@ -543,12 +543,12 @@ Namespace SelraVex
                 ' Themed parts draw their own edges, so only the grid line toward the data area is
                 ' added. The corner gets both lines.
                 If row >= _layout.MinColumn Then
-                    Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
+                    Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
                 ElseIf col >= _layout.MinRow Then
-                    Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
+                    Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
                 Else
-                    Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
-                    Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
+                    Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
+                    Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
                 End If
             ElseIf crRect.Bottom > crRect.Top AndAlso crRect.Right > crRect.Left Then
                 If _isDragging AndAlso _cellHandles(col, row).ToInt64() > 0 Then
@@ -557,25 +557,25 @@ Namespace SelraVex
                         ' and crRect.Bottom - 1. The diagonals run corner to corner of the cell.
                         ' BoxRight bits 1-2 draw bottom-left to top-right and bits 4-8 draw
                         ' top-left to bottom-right.
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, crTextRect.Left - 2, crTextRect.Bottom + 1, crTextRect.Right + 1, crTextRect.Top - 2, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, crTextRect.Left - 2, crTextRect.Bottom + 1, crTextRect.Right + 1, crTextRect.Top - 2, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
                     End If
                     If (_styleTable(cell.StyleIndex).BoxRight And 12) \ 4 > 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, crTextRect.Left - 2, crTextRect.Top - 2, crTextRect.Right + 1, crTextRect.Bottom + 1, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, crTextRect.Left - 2, crTextRect.Top - 2, crTextRect.Right + 1, crTextRect.Bottom + 1, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
                     End If
                 End If
                 If _layout.AppearanceStyle = 0 OrElse _layout.AppearanceStyle = 2 Then
-                    Rendering.GridHelpers.FillRegion(HostHandle, crRect.Left - 1, crRect.Top - 1, crRect.Right - crRect.Left + 1, crRect.Bottom - crRect.Top + 1, ColorTranslator.ToWin32(_appearance.GridColor), 0, True, 1)
+                    Rendering.GridHelpers.FillRegion(_bufferDc, crRect.Left - 1, crRect.Top - 1, crRect.Right - crRect.Left + 1, crRect.Bottom - crRect.Top + 1, ColorTranslator.ToWin32(_appearance.GridColor), 0, True, 1)
                 ElseIf bCellForeground Then
-                    NativeInterop.NativeMethods.DrawEdge(HostHandle, crRect, 2, 15)
+                    NativeInterop.NativeMethods.DrawEdge(_bufferDc, crRect, 2, 15)
                 Else
                     ' The first row of the frozen tail also gets a line just above the bottom
                     ' margin to separate it from the scrolled rows.
                     If row = _layout.MaxColumn - FrozenTailCount + 1 Then
-                        Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Left + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, crRect.Right, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, 0, 1, 0, True)
+                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Left + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, crRect.Right, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, 0, 1, 0, True)
                     End If
-                    NativeInterop.NativeMethods.DrawEdge(HostHandle, crRect, 4, 3)
-                    Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Left + 1, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, 0, 1, 0, True)
-                    Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, 0, 1, 0, True)
+                    NativeInterop.NativeMethods.DrawEdge(_bufferDc, crRect, 4, 3)
+                    Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Left + 1, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, 0, 1, 0, True)
+                    Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, 0, 1, 0, True)
                 End If
             End If
 
@@ -635,13 +635,13 @@ Namespace SelraVex
                     Case 1
                         hRgnArrowUp = NativeInterop.NativeMethods.CreateRectRgn(crRect.Left, crRect.Top, crRect.Right, crRect.Bottom)
                         NativeInterop.NativeMethods.CombineRgn(hRgnArrowUp, hRgnArrowUp, hClipRgn, 1)
-                        NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hRgnArrowUp)
+                        NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hRgnArrowUp)
                         ' i is one pixel above the vertical centre: Top 0 and Bottom 21 give
                         ' Int(10.5) - 1 = 9.
                         i = CInt(Int((crRect.Top + crRect.Bottom) / 2) - 1)
                         If _arrowStyle = 0 Then
                             For j = 0 To 3
-                                Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 10 - j, i + j - 2, crRect.Right - 9 + j, i + j - 2, crArrow, 1, 0, True)
+                                Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 10 - j, i + j - 2, crRect.Right - 9 + j, i + j - 2, crArrow, 1, 0, True)
                             Next
                             ' A white arrow gets translucent dark shading so it stays visible on
                             ' light backgrounds. Other colours get a faint white highlight,
@@ -673,22 +673,22 @@ Namespace SelraVex
                         Else
                             ' A non-zero _arrowStyle draws an outlined triangle with one dark edge
                             ' and white edges instead of a filled one.
-                            Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 9, i - 3, crRect.Right - 13, i + 4, &H828282, 1, 0, True)
-                            Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 8, i - 3, crRect.Right - 4, i + 4, &HFFFFFF, 1, 0, True)
-                            Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 12, i + 3, crRect.Right - 5, i + 3, &HFFFFFF, 1, 0, True)
+                            Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 9, i - 3, crRect.Right - 13, i + 4, &H828282, 1, 0, True)
+                            Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 8, i - 3, crRect.Right - 4, i + 4, &HFFFFFF, 1, 0, True)
+                            Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 12, i + 3, crRect.Right - 5, i + 3, &HFFFFFF, 1, 0, True)
                         End If
-                        NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hClipRgn)
+                        NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hClipRgn)
                         NativeInterop.NativeMethods.DeleteObject(hRgnArrowUp)
                     Case 2
                         hRgnArrowDown = NativeInterop.NativeMethods.CreateRectRgn(crRect.Left, crRect.Top, crRect.Right, crRect.Bottom)
                         NativeInterop.NativeMethods.CombineRgn(hRgnArrowDown, hRgnArrowDown, hClipRgn, 1)
-                        NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hRgnArrowDown)
+                        NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hRgnArrowDown)
                         i = CInt(Int((crRect.Top + crRect.Bottom) / 2) - 1)
                         If _arrowStyle = 0 Then
                             For j = 0 To 3
                                 ' Each step is 2 pixels narrower and 1 pixel lower: 7, 5, 3, 1
                                 ' pixels wide, giving a downward-pointing triangle.
-                                Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 13 + j, i + j - 2, crRect.Right - 6 - j, i + j - 2, crArrow, 1, 0, True)
+                                Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 13 + j, i + j - 2, crRect.Right - 6 - j, i + j - 2, crArrow, 1, 0, True)
                             Next
                             If crArrow = &HFFFFFF Then
                                 penDownShade = New Pen(Color.FromArgb(60, Color.Black))
@@ -714,11 +714,11 @@ Namespace SelraVex
                                 penDownLight.Dispose()
                             End If
                         Else
-                            Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 12, i - 3, crRect.Right - 5, i - 3, &H828282, 1, 0, True)
-                            Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 12, i - 3, crRect.Right - 9, i + 4, &H828282, 1, 0, True)
-                            Rendering.GridHelpers.ClipAndDraw(HostHandle, crRect.Right - 5, i - 3, crRect.Right - 8, i + 4, &HFFFFFF, 1, 0, True)
+                            Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 12, i - 3, crRect.Right - 5, i - 3, &H828282, 1, 0, True)
+                            Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 12, i - 3, crRect.Right - 9, i + 4, &H828282, 1, 0, True)
+                            Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 5, i - 3, crRect.Right - 8, i + 4, &HFFFFFF, 1, 0, True)
                         End If
-                        NativeInterop.NativeMethods.SelectClipRgn(HostHandle, hClipRgn)
+                        NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hClipRgn)
                         NativeInterop.NativeMethods.DeleteObject(hRgnArrowDown)
                 End Select
             End If

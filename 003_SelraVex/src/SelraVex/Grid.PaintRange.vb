@@ -183,26 +183,26 @@ Partial Public Class Grid
 	''' </summary>
 	Private Sub PaintFrame()
 		Dim frame As NativeInterop.NativeMethods.Rect
-		If HostHandle = 0 Then
+		If _bufferDc = 0 Then
 			Return
 		End If
 		NativeInterop.NativeMethods.SetRect(frame, 0, 0, Me.ClientSize.Width, Me.ClientSize.Height)
 		Select Case _layout.BorderMode
 			Case BorderStyleEnum.FixedSingle
-				Call Rendering.GridHelpers.FillRegion(HostHandle, 0, 0, Me.ClientSize.Width, Me.ClientSize.Height, System.Drawing.ColorTranslator.ToWin32(_appearance.BorderColor), 0, True, 1)
+				Call Rendering.GridHelpers.FillRegion(_bufferDc, 0, 0, Me.ClientSize.Width, Me.ClientSize.Height, System.Drawing.ColorTranslator.ToWin32(_appearance.BorderColor), 0, True, 1)
 			Case BorderStyleEnum.Fixed3D
 				' EDGE_SUNKEN (10) on all four sides (BF_RECT, 15); Light3D takes its outer half only.
-				Call NativeInterop.NativeMethods.DrawEdge(HostHandle, frame, 10, 15)
+				Call NativeInterop.NativeMethods.DrawEdge(_bufferDc, frame, 10, 15)
 			Case BorderStyleEnum.Light3D
-				Call NativeInterop.NativeMethods.DrawEdge(HostHandle, frame, 2, 15)
+				Call NativeInterop.NativeMethods.DrawEdge(_bufferDc, frame, 2, 15)
 		End Select
 		If HasHorizontalScroll AndAlso HasVerticalScroll Then
-			Call Rendering.GridHelpers.FillRegion(HostHandle, GetVerticalScrollBar().Left, GetHorizontalScrollBar().Top, GetVerticalScrollBar().Width, GetHorizontalScrollBar().Height, System.Drawing.ColorTranslator.ToWin32(_appearance.ScrollBarColor), System.Drawing.ColorTranslator.ToWin32(_appearance.ScrollBarColor), False, 1)
+			Call Rendering.GridHelpers.FillRegion(_bufferDc, GetVerticalScrollBar().Left, GetHorizontalScrollBar().Top, GetVerticalScrollBar().Width, GetHorizontalScrollBar().Height, System.Drawing.ColorTranslator.ToWin32(_appearance.ScrollBarColor), System.Drawing.ColorTranslator.ToWin32(_appearance.ScrollBarColor), False, 1)
 		End If
 	End Sub
 
 	''' <summary>
-	''' Copies the back buffer (HostHandle) to hdc. During a drag it also blends a translucent
+	''' Copies the back buffer (_bufferDc) to hdc. During a drag it also blends a translucent
 	''' selection fill and a border or focus frame over the active range. Every early exit still
 	''' does the plain copy, so the window is never left unpainted.
 	''' </summary>
@@ -214,7 +214,7 @@ Partial Public Class Grid
 		' Left = -2 marks "no active range". A range starting past the client area, or one with
 		' zero width or height, also gets no overlay.
 		If Not _isDragging OrElse _activeRange.Left = -2 OrElse (_activeRange.Left >= Me.ClientSize.Width - _borderWidth OrElse (_activeRange.Top >= Me.ClientSize.Height - _borderWidth OrElse _activeRange.Left = _activeRange.Right OrElse _activeRange.Top = _activeRange.Bottom)) Then
-			Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+			Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, _bufferDc, 0, 0, &HCC0020)
 			Return
 		End If
 
@@ -227,29 +227,29 @@ Partial Public Class Grid
 		Dim bufferWidth As Integer = _activeRange.Right - _activeRange.Left + 1
 		Dim bufferHeight As Integer = _activeRange.Bottom - _activeRange.Top + 1
 
-		Dim overlayDc As Integer = NativeInterop.NativeMethods.CreateCompatibleDC(HostHandle)
+		Dim overlayDc As Integer = NativeInterop.NativeMethods.CreateCompatibleDC(_bufferDc)
 
 		If overlayDc = 0 Then
-			Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+			Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, _bufferDc, 0, 0, &HCC0020)
 			Return
 		End If
-		overlayBitmap = NativeInterop.NativeMethods.CreateCompatibleBitmap(HostHandle, bufferWidth, bufferHeight)
+		overlayBitmap = NativeInterop.NativeMethods.CreateCompatibleBitmap(_bufferDc, bufferWidth, bufferHeight)
 		If overlayBitmap = 0 Then
 			Call NativeInterop.NativeMethods.DeleteObject(overlayDc)
-			Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+			Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, _bufferDc, 0, 0, &HCC0020)
 			Return
 		End If
 		BitmapHandle = NativeInterop.NativeMethods.SelectObject(overlayDc, overlayBitmap)
 		Call NativeInterop.NativeMethods.DeleteObject(overlayBitmap)
 		' The current cell pixels are copied in first, so the overlay is blended over what is
 		' actually drawn. &HCC0020 is SRCCOPY.
-		Call NativeInterop.NativeMethods.BitBlt(overlayDc, 0, 0, bufferWidth, bufferHeight, HostHandle, _activeRange.Left, _activeRange.Top, &HCC0020)
+		Call NativeInterop.NativeMethods.BitBlt(overlayDc, 0, 0, bufferWidth, bufferHeight, _bufferDc, _activeRange.Left, _activeRange.Top, &HCC0020)
 
 		overlayDcPointer = New System.IntPtr(overlayDc)
 		Try
 			overlayGraphics = System.Drawing.Graphics.FromHdc(overlayDcPointer)
 		Catch exc As System.ArgumentNullException
-			Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+			Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, _bufferDc, 0, 0, &HCC0020)
 			Return
 		End Try
 
@@ -383,7 +383,7 @@ Partial Public Class Grid
 		Call NativeInterop.NativeMethods.CombineRgn(blitRgn, windowRgn, blitRgn, 4)
 		Call NativeInterop.NativeMethods.SelectClipRgn(hdc.ToInt32(), blitRgn)
 
-		Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, HostHandle, 0, 0, &HCC0020)
+		Call NativeInterop.NativeMethods.BitBlt(hdc.ToInt32(), ScreenOffsetX, ScreenOffsetY, wndWidth, wndHeight, _bufferDc, 0, 0, &HCC0020)
 
 		Call NativeInterop.NativeMethods.SelectClipRgn(hdc.ToInt32(), 0)
 

@@ -36,9 +36,9 @@ Partial Public Class Grid
         ' the later steps or the restore of _isUpdating near the end.
         On Error Resume Next
 
-        ' Layout runs only once the grid is ready and HostHandle is nonzero. Until then the bars
+        ' Layout runs only once the grid is ready and _bufferDc is nonzero. Until then the bars
         ' keep their previous state.
-        If Not _isReady OrElse HostHandle = 0 Then
+        If Not _isReady OrElse _bufferDc = 0 Then
             Exit Sub
         End If
 

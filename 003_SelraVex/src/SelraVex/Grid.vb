@@ -20,16 +20,16 @@ Partial Public Class Grid
         If _graphics IsNot Nothing Then _graphics.Dispose()
         If _bufferGraphics IsNot Nothing Then _bufferGraphics.Dispose()
         _nullHandle = IntPtr.Zero
-        If HostHandle <> 0 Then
+        If _bufferDc <> 0 Then
             ' The previously held objects are selected back in first, because GDI will not delete
             ' an object still selected into a device context. This must stay ahead of DeleteObject
             ' and DeleteDC.
-            NativeInterop.NativeMethods.SelectObject(HostHandle, BitmapHandle)
-            NativeInterop.NativeMethods.SelectObject(HostHandle, _savedValueOne)
+            NativeInterop.NativeMethods.SelectObject(_bufferDc, BitmapHandle)
+            NativeInterop.NativeMethods.SelectObject(_bufferDc, _savedValueOne)
             NativeInterop.NativeMethods.DeleteObject(_selectedObject)
-            NativeInterop.NativeMethods.DeleteDC(HostHandle)
+            NativeInterop.NativeMethods.DeleteDC(_bufferDc)
             ' Cleared so a second Dispose call skips this native release.
-            HostHandle = 0
+            _bufferDc = 0
         End If
         SetDisposed(True)
         _isDragging = False
@@ -294,7 +294,7 @@ Partial Public Class Grid
     Private Const GripHeight As Integer = 10
     Private Const MaskEditorTop As Integer = 36
 
-    Private HostHandle As Integer
+    Private _bufferDc As Integer
     Private _graphics As Graphics
     Private _bufferGraphics As Graphics
     Private _nullHandle As IntPtr
