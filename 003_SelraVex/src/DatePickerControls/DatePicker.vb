@@ -721,7 +721,7 @@ Friend Class DatePicker
         NativeMethods.SetBkMode(hdcMem, 1)
         GridHelpers.FillRegion(hdcMem, 0, 0, picDropDown.ClientRectangle.Width, picDropDown.ClientRectangle.Height, 16777215, 16777215, False, 1)
         GridHelpers.FillRegion(hdcMem, 0, 0, picDropDown.ClientRectangle.Width, 28, RGB(214, 211, 206), RGB(214, 211, 206), False, 1)
-        GridHelpers.ClipAndDraw(hdcMem, 1, 45, picDropDown.ClientRectangle.Width - 1, 45, RGB(128, 128, 128), 1, 0, True)
+        GridHelpers.DrawLine(hdcMem, 1, 45, picDropDown.ClientRectangle.Width - 1, 45, RGB(128, 128, 128), 1, 0, True)
 
         If mblnMonthUpHot Then
             If mblnDropDownPressed Then

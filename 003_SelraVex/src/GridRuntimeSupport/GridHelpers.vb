@@ -363,7 +363,7 @@ Friend Module GridHelpers
         NativeMethods.DeleteObject(brush)
     End Sub
 
-    Public Sub ClipAndDraw(ByVal hdc As Integer, ByVal startX As Integer, ByVal startY As Integer, ByVal endX As Integer, ByVal endY As Integer,
+    Public Sub DrawLine(ByVal hdc As Integer, ByVal startX As Integer, ByVal startY As Integer, ByVal endX As Integer, ByVal endY As Integer,
     Optional ByVal penColor As Integer = &H0, Optional ByVal penWidth As Integer = &H1, Optional ByVal penStyle As Integer = &H0, Optional ByVal usePen As Boolean = True)
         Dim oldPen As Integer
         Dim pen As Integer

@@ -260,25 +260,25 @@ Namespace SelraVex
                 lineStyle = CByte(_styleTable(cellData.StyleIndex).BoxTop And 3)
                 If lineStyle = 0 AndAlso (skipSides And 1) = 0 Then
                     If (_styleTable(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, bounds.Left, bounds.Top, bounds.Left, bounds.Bottom, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
+                        Rendering.GridHelpers.DrawLine(_bufferDc, bounds.Left, bounds.Top, bounds.Left, bounds.Bottom, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
                 lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxTop And 12) \ 4)
                 If lineStyle = 0 AndAlso (skipSides And 2) = 0 Then
                     If (_styleTable(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, bounds.Right, bounds.Top, bounds.Right, bounds.Bottom + 1, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
+                        Rendering.GridHelpers.DrawLine(_bufferDc, bounds.Right, bounds.Top, bounds.Right, bounds.Bottom + 1, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
                 lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxTop And 48) \ 16)
                 If lineStyle = 0 AndAlso (skipSides And 4) = 0 Then
                     If (_styleTable(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, bounds.Left + 1, bounds.Top, bounds.Right, bounds.Top, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
+                        Rendering.GridHelpers.DrawLine(_bufferDc, bounds.Left + 1, bounds.Top, bounds.Right, bounds.Top, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
                 lineStyle = CByte((_styleTable(cellData.StyleIndex).BoxTop And 192) \ 64)
                 If lineStyle = 0 AndAlso (skipSides And 8) = 0 Then
                     If (_styleTable(cellData.StyleIndex).BoxLeft And 32) <> 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, bounds.Left, bounds.Bottom, bounds.Right + 1, bounds.Bottom, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
+                        Rendering.GridHelpers.DrawLine(_bufferDc, bounds.Left, bounds.Bottom, bounds.Right + 1, bounds.Bottom, ColorTranslator.ToWin32(_styleTable(cellData.StyleIndex).BoxForeColor), 1, 0, True)
                     End If
                 End If
             End If

@@ -692,9 +692,9 @@ Partial Public Class Grid
     Private Sub DrawCommentMark(ByVal bounds As NativeInterop.NativeMethods.Rect, ByVal style As Integer)
         Dim i As Integer
         For i = 0 To 4
-            Rendering.GridHelpers.ClipAndDraw(_bufferDc, bounds.Right - 6 + i, bounds.Top + i, bounds.Right - 1, bounds.Top + i, ColorTranslator.ToWin32(_appearance.CommentIndicatorColor), 1, 0, True)
+            Rendering.GridHelpers.DrawLine(_bufferDc, bounds.Right - 6 + i, bounds.Top + i, bounds.Right - 1, bounds.Top + i, ColorTranslator.ToWin32(_appearance.CommentIndicatorColor), 1, 0, True)
         Next
-        If style = 1 Then Rendering.GridHelpers.ClipAndDraw(_bufferDc, bounds.Right - 6, bounds.Top, bounds.Right - 1, bounds.Top + 5, ColorTranslator.ToWin32(SystemColors.ControlDark), 1, 0, True)
+        If style = 1 Then Rendering.GridHelpers.DrawLine(_bufferDc, bounds.Right - 6, bounds.Top, bounds.Right - 1, bounds.Top + 5, ColorTranslator.ToWin32(SystemColors.ControlDark), 1, 0, True)
     End Sub
 
 #End Region

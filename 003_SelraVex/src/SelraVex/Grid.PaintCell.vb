@@ -543,12 +543,12 @@ Namespace SelraVex
                 ' Themed parts draw their own edges, so only the grid line toward the data area is
                 ' added. The corner gets both lines.
                 If row >= _layout.MinColumn Then
-                    Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
+                    Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
                 ElseIf col >= _layout.MinRow Then
-                    Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
+                    Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
                 Else
-                    Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
-                    Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
+                    Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, crGridLine, 1, 0, True)
+                    Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Left, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, crGridLine, 1, 0, True)
                 End If
             ElseIf crRect.Bottom > crRect.Top AndAlso crRect.Right > crRect.Left Then
                 If _isDragging AndAlso _cellHandles(col, row).ToInt64() > 0 Then
@@ -557,10 +557,10 @@ Namespace SelraVex
                         ' and crRect.Bottom - 1. The diagonals run corner to corner of the cell.
                         ' BoxRight bits 1-2 draw bottom-left to top-right and bits 4-8 draw
                         ' top-left to bottom-right.
-                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, crTextRect.Left - 2, crTextRect.Bottom + 1, crTextRect.Right + 1, crTextRect.Top - 2, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
+                        Rendering.GridHelpers.DrawLine(_bufferDc, crTextRect.Left - 2, crTextRect.Bottom + 1, crTextRect.Right + 1, crTextRect.Top - 2, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
                     End If
                     If (_styleTable(cell.StyleIndex).BoxRight And 12) \ 4 > 0 Then
-                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, crTextRect.Left - 2, crTextRect.Top - 2, crTextRect.Right + 1, crTextRect.Bottom + 1, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
+                        Rendering.GridHelpers.DrawLine(_bufferDc, crTextRect.Left - 2, crTextRect.Top - 2, crTextRect.Right + 1, crTextRect.Bottom + 1, ColorTranslator.ToWin32(_appearance.GridColor), 1, 0, True)
                     End If
                 End If
                 If _layout.AppearanceStyle = 0 OrElse _layout.AppearanceStyle = 2 Then
@@ -571,11 +571,11 @@ Namespace SelraVex
                     ' The first row of the frozen tail also gets a line just above the bottom
                     ' margin to separate it from the scrolled rows.
                     If row = _layout.MaxColumn - FrozenTailCount + 1 Then
-                        Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Left + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, crRect.Right, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, 0, 1, 0, True)
+                        Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Left + 1, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, crRect.Right, Me.ClientSize.Height - _borderWidth - _bottomMargin - 1, 0, 1, 0, True)
                     End If
                     NativeInterop.NativeMethods.DrawEdge(_bufferDc, crRect, 4, 3)
-                    Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Left + 1, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, 0, 1, 0, True)
-                    Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, 0, 1, 0, True)
+                    Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Left + 1, crRect.Bottom - 1, crRect.Right, crRect.Bottom - 1, 0, 1, 0, True)
+                    Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Right - 1, crRect.Top, crRect.Right - 1, crRect.Bottom, 0, 1, 0, True)
                 End If
             End If
 
@@ -641,7 +641,7 @@ Namespace SelraVex
                         i = CInt(Int((crRect.Top + crRect.Bottom) / 2) - 1)
                         If _arrowStyle = 0 Then
                             For j = 0 To 3
-                                Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 10 - j, i + j - 2, crRect.Right - 9 + j, i + j - 2, crArrow, 1, 0, True)
+                                Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Right - 10 - j, i + j - 2, crRect.Right - 9 + j, i + j - 2, crArrow, 1, 0, True)
                             Next
                             ' A white arrow gets translucent dark shading so it stays visible on
                             ' light backgrounds. Other colours get a faint white highlight,
@@ -673,9 +673,9 @@ Namespace SelraVex
                         Else
                             ' A non-zero _arrowStyle draws an outlined triangle with one dark edge
                             ' and white edges instead of a filled one.
-                            Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 9, i - 3, crRect.Right - 13, i + 4, &H828282, 1, 0, True)
-                            Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 8, i - 3, crRect.Right - 4, i + 4, &HFFFFFF, 1, 0, True)
-                            Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 12, i + 3, crRect.Right - 5, i + 3, &HFFFFFF, 1, 0, True)
+                            Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Right - 9, i - 3, crRect.Right - 13, i + 4, &H828282, 1, 0, True)
+                            Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Right - 8, i - 3, crRect.Right - 4, i + 4, &HFFFFFF, 1, 0, True)
+                            Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Right - 12, i + 3, crRect.Right - 5, i + 3, &HFFFFFF, 1, 0, True)
                         End If
                         NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hClipRgn)
                         NativeInterop.NativeMethods.DeleteObject(hRgnArrowUp)
@@ -688,7 +688,7 @@ Namespace SelraVex
                             For j = 0 To 3
                                 ' Each step is 2 pixels narrower and 1 pixel lower: 7, 5, 3, 1
                                 ' pixels wide, giving a downward-pointing triangle.
-                                Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 13 + j, i + j - 2, crRect.Right - 6 - j, i + j - 2, crArrow, 1, 0, True)
+                                Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Right - 13 + j, i + j - 2, crRect.Right - 6 - j, i + j - 2, crArrow, 1, 0, True)
                             Next
                             If crArrow = &HFFFFFF Then
                                 penDownShade = New Pen(Color.FromArgb(60, Color.Black))
@@ -714,9 +714,9 @@ Namespace SelraVex
                                 penDownLight.Dispose()
                             End If
                         Else
-                            Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 12, i - 3, crRect.Right - 5, i - 3, &H828282, 1, 0, True)
-                            Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 12, i - 3, crRect.Right - 9, i + 4, &H828282, 1, 0, True)
-                            Rendering.GridHelpers.ClipAndDraw(_bufferDc, crRect.Right - 5, i - 3, crRect.Right - 8, i + 4, &HFFFFFF, 1, 0, True)
+                            Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Right - 12, i - 3, crRect.Right - 5, i - 3, &H828282, 1, 0, True)
+                            Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Right - 12, i - 3, crRect.Right - 9, i + 4, &H828282, 1, 0, True)
+                            Rendering.GridHelpers.DrawLine(_bufferDc, crRect.Right - 5, i - 3, crRect.Right - 8, i + 4, &HFFFFFF, 1, 0, True)
                         End If
                         NativeInterop.NativeMethods.SelectClipRgn(_bufferDc, hClipRgn)
                         NativeInterop.NativeMethods.DeleteObject(hRgnArrowDown)

@@ -320,25 +320,25 @@ Partial Public Class Grid
 				Dim oldMixMode As Integer = NativeInterop.NativeMethods.SetROP2(overlayDc, 10)
 
 				If (_hasLeftBorder) Then
-					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, 0, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, -1), 0, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, -1), borderColor, 1, 0, True)
-					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, 1, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 1, -1), 1, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, -1, -1), borderColor, 1, 0, True)
+					Call Rendering.GridHelpers.DrawLine(overlayDc, 0, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, -1), 0, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, -1), borderColor, 1, 0, True)
+					Call Rendering.GridHelpers.DrawLine(overlayDc, 1, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 1, -1), 1, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, -1, -1), borderColor, 1, 0, True)
 				End If
 
 				If (_hasRightBorder) Then
-					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, bufferWidth - 2, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 1, -1), bufferWidth - 2, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, -1, -1), borderColor, 1, 0, True)
-					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, bufferWidth - 1, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, -1), bufferWidth - 1, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, -1), borderColor, 1, 0, True)
+					Call Rendering.GridHelpers.DrawLine(overlayDc, bufferWidth - 2, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 1, -1), bufferWidth - 2, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, -1, -1), borderColor, 1, 0, True)
+					Call Rendering.GridHelpers.DrawLine(overlayDc, bufferWidth - 1, Rendering.GridHelpers.ChooseInt(_hasTopBorder, 0, -1), bufferWidth - 1, bufferHeight + Rendering.GridHelpers.ChooseInt(_hasBottomBorder, 0, -1), borderColor, 1, 0, True)
 				End If
 
 				If _hasTopBorder Then
 					' Top and bottom lines start and end inside the left and right lines, so
 					' corner pixels are not drawn twice.
-					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 1, 0), 0, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -1, -1), 0, borderColor, 1, 0, True)
-					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 2, 0), 1, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -2, -1), 1, borderColor, 1, 0, True)
+					Call Rendering.GridHelpers.DrawLine(overlayDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 1, 0), 0, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -1, -1), 0, borderColor, 1, 0, True)
+					Call Rendering.GridHelpers.DrawLine(overlayDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 2, 0), 1, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -2, -1), 1, borderColor, 1, 0, True)
 				End If
 
 				If _hasBottomBorder Then
-					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 1, 0), bufferHeight - 1, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -1, -1), bufferHeight - 1, borderColor, 1, 0, True)
-					Call Rendering.GridHelpers.ClipAndDraw(overlayDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 2, 0), bufferHeight - 2, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -2, -1), bufferHeight - 2, borderColor, 1, 0, True)
+					Call Rendering.GridHelpers.DrawLine(overlayDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 1, 0), bufferHeight - 1, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -1, -1), bufferHeight - 1, borderColor, 1, 0, True)
+					Call Rendering.GridHelpers.DrawLine(overlayDc, Rendering.GridHelpers.ChooseInt(_hasLeftBorder, 2, 0), bufferHeight - 2, bufferWidth + Rendering.GridHelpers.ChooseInt(_hasRightBorder, -2, -1), bufferHeight - 2, borderColor, 1, 0, True)
 				End If
 
 				Call NativeInterop.NativeMethods.SetROP2(overlayDc, oldMixMode)

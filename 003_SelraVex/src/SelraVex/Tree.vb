@@ -64,16 +64,16 @@ Namespace SelraVex
                 Dim colour As Integer = ColorTranslator.ToWin32(_grid.GridColor)
                 Dim n As Node = node
                 If node.Expanded AndAlso node.Nodes.Count > 0 Then
-                    Rendering.GridHelpers.ClipAndDraw(hdc, x + Indent \ 2, middle, x + Indent \ 2, bounds.Bottom, colour, 1, 2, True)
+                    Rendering.GridHelpers.DrawLine(hdc, x + Indent \ 2, middle, x + Indent \ 2, bounds.Bottom, colour, 1, 2, True)
                 End If
                 Do While n.Level > 0
                     ' Level k's line runs down the middle of the indent of level k - 1; pen style 2 is PS_DOT.
                     Dim lineX As Integer = bounds.Left + (n.Level - 1) * Indent + Indent \ 2
                     If n Is node Then
-                        Rendering.GridHelpers.ClipAndDraw(hdc, lineX, bounds.Top, lineX, If(n.HasNextSibling, bounds.Bottom, middle), colour, 1, 2, True)
-                        Rendering.GridHelpers.ClipAndDraw(hdc, lineX, middle, x, middle, colour, 1, 2, True)
+                        Rendering.GridHelpers.DrawLine(hdc, lineX, bounds.Top, lineX, If(n.HasNextSibling, bounds.Bottom, middle), colour, 1, 2, True)
+                        Rendering.GridHelpers.DrawLine(hdc, lineX, middle, x, middle, colour, 1, 2, True)
                     ElseIf n.HasNextSibling Then
-                        Rendering.GridHelpers.ClipAndDraw(hdc, lineX, bounds.Top, lineX, bounds.Bottom, colour, 1, 2, True)
+                        Rendering.GridHelpers.DrawLine(hdc, lineX, bounds.Top, lineX, bounds.Bottom, colour, 1, 2, True)
                     End If
                     n = n.Parent
                 Loop

@@ -366,7 +366,7 @@ Partial Class frmPrintPreview
         If style = LineStyleEnum.None Then Exit Sub
         Dim x As Integer = Rendering.GridHelpers.ChooseInt(_firstPass, 0, _physicalOffsetX)
         y = y - Rendering.GridHelpers.ChooseInt(_firstPass, 0, _physicalOffsetY)
-        Rendering.GridHelpers.ClipAndDraw(hDC, _leftMargin - x, y, _pageWidth - _rightMargin - x, y, _borderColor, Rendering.GridHelpers.ChooseInt(style = LineStyleEnum.Dot, 1, Math.Max(1, CInt(_scaleY / _baseZoom)) * style), Rendering.GridHelpers.ChooseInt(style = LineStyleEnum.Dot, 2, 0), True)
+        Rendering.GridHelpers.DrawLine(hDC, _leftMargin - x, y, _pageWidth - _rightMargin - x, y, _borderColor, Rendering.GridHelpers.ChooseInt(style = LineStyleEnum.Dot, 1, Math.Max(1, CInt(_scaleY / _baseZoom)) * style), Rendering.GridHelpers.ChooseInt(style = LineStyleEnum.Dot, 2, 0), True)
     End Sub
 End Class
 End Namespace

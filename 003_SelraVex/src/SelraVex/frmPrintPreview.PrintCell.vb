@@ -224,14 +224,14 @@ Partial Public Class frmPrintPreview
             ' A style 1 edge and a grid line share one thin stroke. Styles 2 and 3 draw on top of
             ' that stroke when grid lines are on.
             If lineStyle = 1 OrElse _grid.PageSetup.PrintGridLines = True Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Top, _borderColor, thinWidth, 0, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Top, _borderColor, thinWidth, 0, True)
             End If
 
             If lineStyle = 2 Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Top, _borderColor, thickWidth, 0, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Top, _borderColor, thickWidth, 0, True)
             ElseIf lineStyle = 3 Then
                 ' Style 3 always uses width 1 with the extra argument 2, whatever the scale.
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Top, _borderColor, 1, 2, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Top, _borderColor, 1, 2, True)
             End If
 
             'bottom edge
@@ -242,13 +242,13 @@ Partial Public Class frmPrintPreview
             End If
 
             If lineStyle = 1 OrElse _grid.PageSetup.PrintGridLines = True Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Bottom, _borderColor, thinWidth, 0, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Bottom, _borderColor, thinWidth, 0, True)
             End If
 
             If lineStyle = 2 Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Bottom, _borderColor, thickWidth, 0, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Bottom, _borderColor, thickWidth, 0, True)
             ElseIf lineStyle = 3 Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Bottom, _borderColor, 1, 2, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Bottom, _borderColor, 1, 2, True)
             End If
 
             'Diagonal Up
@@ -260,13 +260,13 @@ Partial Public Class frmPrintPreview
 
             ' Diagonals ignore PrintGridLines and draw only from the cell's own edge style.
             If lineStyle = 1 Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Top, _borderColor, thinWidth, 0, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Top, _borderColor, thinWidth, 0, True)
             End If
 
             If lineStyle = 2 Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Top, _borderColor, thickWidth, 0, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Top, _borderColor, thickWidth, 0, True)
             ElseIf lineStyle = 3 Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Top, _borderColor, 1, 2, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Bottom, cellRect.Right, cellRect.Top, _borderColor, 1, 2, True)
             End If
 
             'Diagonal Down
@@ -277,13 +277,13 @@ Partial Public Class frmPrintPreview
             End If
 
             If lineStyle = 1 Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Bottom, _borderColor, thinWidth, 0, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Bottom, _borderColor, thinWidth, 0, True)
             End If
 
             If lineStyle = 2 Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Bottom, _borderColor, thickWidth, 0, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Bottom, _borderColor, thickWidth, 0, True)
             ElseIf lineStyle = 3 Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Bottom, _borderColor, 1, 2, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Top, cellRect.Right, cellRect.Bottom, _borderColor, 1, 2, True)
             End If
         Else
             If _grid.PageSetup.PrintCellBorders = True Then
@@ -293,13 +293,13 @@ Partial Public Class frmPrintPreview
             End If
 
             If lineStyle = 1 OrElse _grid.PageSetup.PrintGridLines = True Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Left, cellRect.Bottom, _borderColor, thinWidth, 0, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Top, cellRect.Left, cellRect.Bottom, _borderColor, thinWidth, 0, True)
             End If
 
             If lineStyle = 2 Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Left, cellRect.Bottom, _borderColor, thickWidth, 0, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Top, cellRect.Left, cellRect.Bottom, _borderColor, thickWidth, 0, True)
             ElseIf lineStyle = 3 Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Left, cellRect.Top, cellRect.Left, cellRect.Bottom, _borderColor, 1, 2, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Left, cellRect.Top, cellRect.Left, cellRect.Bottom, _borderColor, 1, 2, True)
             End If
 
             If _grid.PageSetup.PrintCellBorders = True Then
@@ -310,13 +310,13 @@ Partial Public Class frmPrintPreview
 
             If lineStyle = 1 OrElse _grid.PageSetup.PrintGridLines = True Then
                 ' The right edge runs one unit past Bottom, while the left edge stops at Bottom.
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Right, cellRect.Top, cellRect.Right, cellRect.Bottom + 1, _borderColor, thinWidth, 0, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Right, cellRect.Top, cellRect.Right, cellRect.Bottom + 1, _borderColor, thinWidth, 0, True)
             End If
 
             If lineStyle = 2 Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Right, cellRect.Top, cellRect.Right, cellRect.Bottom + 1, _borderColor, thickWidth, 0, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Right, cellRect.Top, cellRect.Right, cellRect.Bottom + 1, _borderColor, thickWidth, 0, True)
             ElseIf lineStyle = 3 Then
-                Rendering.GridHelpers.ClipAndDraw(hDC, cellRect.Right, cellRect.Top, cellRect.Right, cellRect.Bottom + 1, _borderColor, 1, 2, True)
+                Rendering.GridHelpers.DrawLine(hDC, cellRect.Right, cellRect.Top, cellRect.Right, cellRect.Bottom + 1, _borderColor, 1, 2, True)
             End If
         End If
     End Sub
