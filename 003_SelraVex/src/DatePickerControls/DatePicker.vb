@@ -764,7 +764,7 @@ Friend Class DatePicker
         End If
 
         ' Title.
-        hFont = GridHelpers.DrawFormattedText(CInt(-GridHelpers.DefaultFontSize * 96.0F / 72.0F), 0, 0, 0, 700, 0, 0, 0, 1, 0, 0, 0, 48, GridHelpers.DefaultFontName)
+        hFont = GridHelpers.CreateFont(CInt(-GridHelpers.DefaultFontSize * 96.0F / 72.0F), 0, 0, 0, 700, 0, 0, 0, 1, 0, 0, 0, 48, GridHelpers.DefaultFontName)
         hOldFont = NativeMethods.SelectObject(hdcMem, hFont)
         intOldColor = NativeMethods.SetTextColor(hdcMem, 0)
         NativeMethods.SetRect(rectText, 0, 2, picDropDown.ClientRectangle.Width, 26)
@@ -774,7 +774,7 @@ Friend Class DatePicker
         NativeMethods.DeleteObject(hFont)
 
         ' Days of the week.
-        hFont = GridHelpers.DrawFormattedText(CInt(-GridHelpers.DefaultFontSize * 96.0F / 72.0F), 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0, 48, GridHelpers.DefaultFontName)
+        hFont = GridHelpers.CreateFont(CInt(-GridHelpers.DefaultFontSize * 96.0F / 72.0F), 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0, 48, GridHelpers.DefaultFontName)
         hOldFont = NativeMethods.SelectObject(hdcMem, hFont)
         For intIndex = 0 To 6
             ' The index always falls in 9..15. It steps through the week from the culture's first
@@ -793,7 +793,7 @@ Friend Class DatePicker
         NativeMethods.DeleteObject(hFont)
 
         ' Days.
-        hFont = GridHelpers.DrawFormattedText(-11, 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0, 48, StringTable.GetString(19112))
+        hFont = GridHelpers.CreateFont(-11, 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0, 48, StringTable.GetString(19112))
         hOldFont = NativeMethods.SelectObject(hdcMem, hFont)
         intDays = GetDaysInMonth(mintYear, mintMonth)
         Dim dtFirst As Date = DateSerial(mintYear, mintMonth, 1)

@@ -494,7 +494,7 @@ Friend Module GridHelpers
         NativeMethods.DeleteObject(bitmapHandle.ToInt32)
     End Sub
 
-    Public Function DrawFormattedText(ByVal height As Integer, ByVal width As Integer, ByVal escapement As Integer, ByVal orientation As Integer, ByVal weight As Integer, ByVal italic As Integer, ByVal underline As Integer, ByVal strikeOut As Integer, ByVal charSet As Integer, ByVal outPrecision As Integer, ByVal clipPrecision As Integer, ByVal quality As Integer, ByVal pitchAndFamily As Integer, ByVal faceName As String) As Integer
+    Public Function CreateFont(ByVal height As Integer, ByVal width As Integer, ByVal escapement As Integer, ByVal orientation As Integer, ByVal weight As Integer, ByVal italic As Integer, ByVal underline As Integer, ByVal strikeOut As Integer, ByVal charSet As Integer, ByVal outPrecision As Integer, ByVal clipPrecision As Integer, ByVal quality As Integer, ByVal pitchAndFamily As Integer, ByVal faceName As String) As Integer
         ' IsWindows, set by InitializeResources, picks between two native entry points. Before
         ' initialization it is False and the second one is used.
         If IsWindows Then

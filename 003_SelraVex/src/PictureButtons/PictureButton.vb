@@ -189,7 +189,7 @@ Friend Class PictureButton
             ' The negative height asks GDI for character height rather than cell height. It is
             ' scaled by the vertical DPI (LOGPIXELSY) against 72 points per inch. Weight 400 is
             ' normal.
-            fontHandle = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, NativeInterop.NativeMethods.GetDeviceCaps(memDc, 90), 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
+            fontHandle = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, NativeInterop.NativeMethods.GetDeviceCaps(memDc, 90), 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
             oldFont = NativeInterop.NativeMethods.SelectObject(memDc, fontHandle)
         End If
 

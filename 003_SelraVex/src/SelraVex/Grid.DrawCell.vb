@@ -378,7 +378,7 @@ Partial Public Class Grid
                     ' A font is created only for a nonzero font index. Index 0 leaves the font
                     ' already selected into the device context.
                     If cell.FontIndex > 0 Then
-                        hFont = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
+                        hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                         hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                     End If
 
@@ -523,10 +523,10 @@ Partial Public Class Grid
                     Else
                         ' Kind 5 always gets an underlined font, even when the font index is 0.
                         If cellKind = 5 Then
-                            hFont = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), -1, CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
+                            hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), -1, CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                         ElseIf cell.FontIndex > 0 Then
-                            hFont = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
+                            hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).ComboItemsText)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                         End If
 

@@ -121,7 +121,7 @@ Partial Public Class Grid
 		End If
 		'check screen width
 		hdc = graph.GetHdc()
-		Dim hfont As Integer = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
+		Dim hfont As Integer = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
 		Dim oldfont As Integer = NativeMethods.SelectObject(hdc.ToInt32(), hfont)
 		Dim drawFlags As Integer
 
@@ -213,7 +213,7 @@ Partial Public Class Grid
 		End If
 		Dim graph As Graphics = GetPaintSurface().CreateGraphics()
 		Dim hdc As IntPtr = graph.GetHdc
-		Dim hfont As Integer = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
+		Dim hfont As Integer = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
 		Dim oldfont As Integer = NativeMethods.SelectObject(hdc.ToInt32(), hfont)
 		Dim drawFlags As Integer = 3104
 		Dim textRect As NativeMethods.Rect
@@ -246,7 +246,7 @@ Partial Public Class Grid
 	Private Sub PaintSurface_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles PaintSurface.Paint
 		Dim hdc As IntPtr = e.Graphics.GetHdc()
 		Dim textRect As NativeMethods.Rect
-		Dim hfont As Integer = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
+		Dim hfont As Integer = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, 400, 0, 0, 0, 1, 0, 0, 0, 48, Rendering.GridHelpers.DefaultFontName)
 		Dim oldfont As Integer = NativeMethods.SelectObject(hdc.ToInt32(), hfont)
 		NativeMethods.SetBkMode(hdc.ToInt32(), 1)                                                   'TRANSPARENT
 		NativeMethods.SetRect(textRect, 3, 3, GetPaintSurface().Width - 3, GetPaintSurface().Height - 3)

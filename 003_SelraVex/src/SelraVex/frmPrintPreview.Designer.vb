@@ -311,7 +311,7 @@ Partial Class frmPrintPreview
                     alignIndex = CInt(.Align) * 2 Mod 3
 
                     If Len(.ImageKey) = 0 Then
-                        hFont = Rendering.GridHelpers.DrawFormattedText(0 - Rendering.GridHelpers.ScaleValue(.Font.Size * _baseZoom, NativeInterop.NativeMethods.GetDeviceCaps(hDC, 90), 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt(.Font.Bold, 700, 400), -CInt(.Font.Italic), -CInt(.Font.Underline), -CInt(.Font.Strikeout), 1, 0, 0, Rendering.GridHelpers.ChooseInt(_firstPass, 0, 3), 48, .Font.Name)
+                        hFont = Rendering.GridHelpers.CreateFont(0 - Rendering.GridHelpers.ScaleValue(.Font.Size * _baseZoom, NativeInterop.NativeMethods.GetDeviceCaps(hDC, 90), 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt(.Font.Bold, 700, 400), -CInt(.Font.Italic), -CInt(.Font.Underline), -CInt(.Font.Strikeout), 1, 0, 0, Rendering.GridHelpers.ChooseInt(_firstPass, 0, 3), 48, .Font.Name)
                         hOld = NativeInterop.NativeMethods.SelectObject(hDC, hFont)
                         hColor = NativeInterop.NativeMethods.SetTextColor(hDC, ToPrintColor(.Color, ColorMode.ForeColor))
                         parts = Split(PrnPrvConvertAmpersands(.Text), "|")
@@ -341,7 +341,7 @@ Partial Class frmPrintPreview
         Dim displRect As NativeInterop.NativeMethods.Rect
         Dim x As Integer = Rendering.GridHelpers.ChooseInt(_firstPass, 0, _physicalOffsetX)
         Dim y As Integer = Rendering.GridHelpers.ChooseInt(_firstPass, 0, _physicalOffsetY)
-        Dim hFont As Integer = Rendering.GridHelpers.DrawFormattedText(0 - Rendering.GridHelpers.ScaleValue(sFont.Size * _baseZoom, NativeInterop.NativeMethods.GetDeviceCaps(hDC, 90), 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt(sFont.Bold, 700, 400), -CInt(sFont.Italic), -CInt(sFont.Underline), -CInt(sFont.Strikeout), 1, 0, 0, Rendering.GridHelpers.ChooseInt(_firstPass, 0, 3), 48, sFont.Name)
+        Dim hFont As Integer = Rendering.GridHelpers.CreateFont(0 - Rendering.GridHelpers.ScaleValue(sFont.Size * _baseZoom, NativeInterop.NativeMethods.GetDeviceCaps(hDC, 90), 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt(sFont.Bold, 700, 400), -CInt(sFont.Italic), -CInt(sFont.Underline), -CInt(sFont.Strikeout), 1, 0, 0, Rendering.GridHelpers.ChooseInt(_firstPass, 0, 3), 48, sFont.Name)
         Dim hOld As Integer = NativeInterop.NativeMethods.SelectObject(hDC, hFont)
 
         ' The margin is scaled without the zoom, as margins keep their true size. 2088 is

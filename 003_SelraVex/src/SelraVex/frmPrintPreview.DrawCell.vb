@@ -473,7 +473,7 @@ Partial Public Class frmPrintPreview
                         iCellBarcodeType = CByte(_grid.Column(tCol).BarcodeType)
                     End If
                     Dim tfontFB As Font = _grid.Cell(tRow, tCol).Font
-                    lFontHandle = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(tfontFB.Size * Me._baseZoom, NativeMethods.GetDeviceCaps(lDC, 90), 72.0!), 0, 0, 0, GridHelpers.ChooseInt(tfontFB.Bold, 700, 400), CInt(tfontFB.Italic), CInt(GridHelpers.ChooseBool(eCellType = CellTypeEnum.HyperLink, True, tfontFB.Underline)), CInt(tfontFB.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, tfontFB.Name)
+                    lFontHandle = GridHelpers.CreateFont(-GridHelpers.ScaleValue(tfontFB.Size * Me._baseZoom, NativeMethods.GetDeviceCaps(lDC, 90), 72.0!), 0, 0, 0, GridHelpers.ChooseInt(tfontFB.Bold, 700, 400), CInt(tfontFB.Italic), CInt(GridHelpers.ChooseBool(eCellType = CellTypeEnum.HyperLink, True, tfontFB.Underline)), CInt(tfontFB.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, tfontFB.Name)
                     tfontFB = Nothing
                     ' The cell font stays selected into lDC for the whole barcode draw and is
                     ' restored afterwards.
@@ -656,7 +656,7 @@ Partial Public Class frmPrintPreview
                         Dim tfontFB As Font = _grid.Cell(tRow, tCol).Font
                         ' The font size is scaled by _baseZoom before it is turned into a device
                         ' height at 72 points per inch. URL cells are always underlined.
-                        lFontHandle = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(tfontFB.Size * Me._baseZoom, NativeMethods.GetDeviceCaps(lDC, 90), 72.0!), 0, 0, 0, GridHelpers.ChooseInt(tfontFB.Bold, 700, 400), CInt(tfontFB.Italic), CInt(GridHelpers.ChooseBool(eCellType = CellTypeEnum.HyperLink, True, tfontFB.Underline)), CInt(tfontFB.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, tfontFB.Name)
+                        lFontHandle = GridHelpers.CreateFont(-GridHelpers.ScaleValue(tfontFB.Size * Me._baseZoom, NativeMethods.GetDeviceCaps(lDC, 90), 72.0!), 0, 0, 0, GridHelpers.ChooseInt(tfontFB.Bold, 700, 400), CInt(tfontFB.Italic), CInt(GridHelpers.ChooseBool(eCellType = CellTypeEnum.HyperLink, True, tfontFB.Underline)), CInt(tfontFB.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, tfontFB.Name)
                         tfontFB = Nothing
                         lOldFont = NativeMethods.SelectObject(lDC, lFontHandle)
 
@@ -749,7 +749,7 @@ Partial Public Class frmPrintPreview
                 Dim tfontF As Font = _grid.Cell(tRow, tCol).Font
                 ' Fixed cells use the same font construction as body text, but underline comes
                 ' only from the font.
-                lFontHandle = GridHelpers.DrawFormattedText(-GridHelpers.ScaleValue(tfontF.Size * Me._baseZoom, NativeMethods.GetDeviceCaps(lDC, 90), 72.0!), 0, 0, 0, GridHelpers.ChooseInt(tfontF.Bold, 700, 400), CInt(tfontF.Italic), CInt(tfontF.Underline), CInt(tfontF.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, tfontF.Name)
+                lFontHandle = GridHelpers.CreateFont(-GridHelpers.ScaleValue(tfontF.Size * Me._baseZoom, NativeMethods.GetDeviceCaps(lDC, 90), 72.0!), 0, 0, 0, GridHelpers.ChooseInt(tfontF.Bold, 700, 400), CInt(tfontF.Italic), CInt(tfontF.Underline), CInt(tfontF.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, tfontF.Name)
                 tfontF = Nothing
                 lOldFont = NativeMethods.SelectObject(lDC, lFontHandle)
 

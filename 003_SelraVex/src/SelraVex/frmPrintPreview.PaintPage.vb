@@ -491,7 +491,7 @@ Partial Public Class frmPrintPreview
         Dim headerText As String
         headerText = PrnPrvConvertAmpersands(sText)
         ' convert font height to logical units
-        hFont = GridHelpers.DrawFormattedText(0 - GridHelpers.ScaleValue(sFont.Size * _baseZoom, NativeMethods.GetDeviceCaps(hDC, 90), 72.0F), 0, 0, 0, GridHelpers.ChooseInt(sFont.Bold, 700, 400), -CInt(sFont.Italic), -CInt(sFont.Underline), -CInt(sFont.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, sFont.Name)
+        hFont = GridHelpers.CreateFont(0 - GridHelpers.ScaleValue(sFont.Size * _baseZoom, NativeMethods.GetDeviceCaps(hDC, 90), 72.0F), 0, 0, 0, GridHelpers.ChooseInt(sFont.Bold, 700, 400), -CInt(sFont.Italic), -CInt(sFont.Underline), -CInt(sFont.Strikeout), 1, 0, 0, GridHelpers.ChooseInt(_firstPass, 0, 3), 48, sFont.Name)
 
         ' The negative height asks GDI to match character height rather than cell height. Index 90
         ' is LOGPIXELSY, and 72 is points per inch. The old font is kept so it can be reselected

@@ -44,7 +44,7 @@ Partial Public Class frmPrintPreview
 						NativeInterop.NativeMethods.SetRect(titleRect, 0, 0, 0, 0)
 						
                         'create the font
-						hFont = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(_grid.ReportTitles.Item(i).Font.Size, Rendering.GridHelpers.PixelsPerInchY, 72), 0, 0, 0, Rendering.GridHelpers.ChooseInt(_grid.ReportTitles.Item(i).Font.Bold, 700, 400), CInt(_grid.ReportTitles.Item(i).Font.Italic), CInt(_grid.ReportTitles.Item(i).Font.Underline), CInt(_grid.ReportTitles.Item(i).Font.Strikeout), 1, 0, 0, Rendering.GridHelpers.ChooseInt(_firstPass, 0, 3), 48, _grid.ReportTitles.Item(i).Font.Name)
+						hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(_grid.ReportTitles.Item(i).Font.Size, Rendering.GridHelpers.PixelsPerInchY, 72), 0, 0, 0, Rendering.GridHelpers.ChooseInt(_grid.ReportTitles.Item(i).Font.Bold, 700, 400), CInt(_grid.ReportTitles.Item(i).Font.Italic), CInt(_grid.ReportTitles.Item(i).Font.Underline), CInt(_grid.ReportTitles.Item(i).Font.Strikeout), 1, 0, 0, Rendering.GridHelpers.ChooseInt(_firstPass, 0, 3), 48, _grid.ReportTitles.Item(i).Font.Name)
 
 						' The font must stay selected while measuring. It is reselected out before
 						' DeleteObject, because GDI objects should not be deleted while selected
@@ -113,7 +113,7 @@ Partial Public Class frmPrintPreview
         displayText = PrnPrvConvertAmpersands(text)
 
         'create the font
-        hFont = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(textFont.Size * _baseZoom, NativeInterop.NativeMethods.GetDeviceCaps(hDC, 90), 72), 0, 0, 0, Rendering.GridHelpers.ChooseInt(textFont.Bold, 700, 400), CInt(textFont.Italic), CInt(textFont.Underline), CInt(textFont.Strikeout), 1, 0, 0, Rendering.GridHelpers.ChooseInt(_firstPass, 0, 3), 48, textFont.Name)
+        hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(textFont.Size * _baseZoom, NativeInterop.NativeMethods.GetDeviceCaps(hDC, 90), 72), 0, 0, 0, Rendering.GridHelpers.ChooseInt(textFont.Bold, 700, 400), CInt(textFont.Italic), CInt(textFont.Underline), CInt(textFont.Strikeout), 1, 0, 0, Rendering.GridHelpers.ChooseInt(_firstPass, 0, 3), 48, textFont.Name)
 
         hOldFont = NativeInterop.NativeMethods.SelectObject(hDC, hFont)
 

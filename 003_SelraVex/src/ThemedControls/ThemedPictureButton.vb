@@ -139,7 +139,7 @@ Namespace ThemedControls
             End If
 
             Dim fontHandle As Integer
-            fontHandle = Rendering.GridHelpers.DrawFormattedText(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, NativeInterop.NativeMethods.GetDeviceCaps(memDc, 90), 72.0F),
+            fontHandle = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(Rendering.GridHelpers.DefaultFontSize, NativeInterop.NativeMethods.GetDeviceCaps(memDc, 90), 72.0F),
               0, 0, 0, 400, 0, 0, 0,
               1,
               0,
