@@ -717,7 +717,7 @@ Friend Class DatePicker
         ' e.Graphics stays locked by GetHdc until ReleaseHdc, so no GDI+ drawing may happen on it
         ' in between.
         hdc = e.Graphics.GetHdc()
-        hdcMem = GridHelpers.CaptureRegion(hdc.ToInt32(), picDropDown.ClientSize.Width, picDropDown.ClientSize.Height, hOldBitmap)
+        hdcMem = GridHelpers.CreateMemoryDc(hdc.ToInt32(), picDropDown.ClientSize.Width, picDropDown.ClientSize.Height, hOldBitmap)
         NativeMethods.SetBkMode(hdcMem, 1)
         GridHelpers.FillRegion(hdcMem, 0, 0, picDropDown.ClientRectangle.Width, picDropDown.ClientRectangle.Height, 16777215, 16777215, False, 1)
         GridHelpers.FillRegion(hdcMem, 0, 0, picDropDown.ClientRectangle.Width, 28, RGB(214, 211, 206), RGB(214, 211, 206), False, 1)

@@ -305,7 +305,7 @@ Friend Module GridHelpers
     ''' Returns 0 on failure and leaves oldBitmap untouched; if the second step fails, memDc is
     ''' released first. On success the context comes back filled with SystemColors.Control.
     ''' </summary>
-    Public Function CaptureRegion(ByVal hdc As Integer, ByVal width As Integer, ByVal height As Integer, ByRef oldBitmap As Integer) As Integer
+    Public Function CreateMemoryDc(ByVal hdc As Integer, ByVal width As Integer, ByVal height As Integer, ByRef oldBitmap As Integer) As Integer
         Dim memDc As Integer
         Dim bitmap As Integer
         memDc = NativeMethods.CreateCompatibleDC(hdc)

@@ -93,7 +93,7 @@ Friend Class PictureButton
         ' draw background to a memory hdc
         ' -------------------------------------------------------------
 
-        memDc = Rendering.GridHelpers.CaptureRegion(hdc.ToInt32, Me.ClientSize.Width, Me.ClientSize.Height, oldBitmap)
+        memDc = Rendering.GridHelpers.CreateMemoryDc(hdc.ToInt32, Me.ClientSize.Width, Me.ClientSize.Height, oldBitmap)
 
         Rendering.GridHelpers.FillRegion(
                                     memDc, 0, 0, Me.ClientSize.Width, Me.ClientSize.Height,

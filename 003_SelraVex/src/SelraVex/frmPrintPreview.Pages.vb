@@ -448,7 +448,7 @@ Partial Public Class frmPrintPreview
         Dim screenDc As Integer
 
         screenDc = NativeInterop.NativeMethods.GetDC(0)
-        _printDeviceContext = Rendering.GridHelpers.CaptureRegion(screenDc, _pageWidth, _pageHeight, _printHandleOut)
+        _printDeviceContext = Rendering.GridHelpers.CreateMemoryDc(screenDc, _pageWidth, _pageHeight, _printHandleOut)
         NativeInterop.NativeMethods.ReleaseDC(0, screenDc)
 
         ' 16777215 is white (&HFFFFFF) as a Win32 colour, so unpainted areas look like paper.
@@ -519,7 +519,7 @@ Partial Public Class frmPrintPreview
         Dim screenDc As Integer
         Dim oldObject As Integer
         screenDc = NativeInterop.NativeMethods.GetDC(0)
-        memoryDc = Rendering.GridHelpers.CaptureRegion(screenDc, _pageWidth, _pageHeight, oldObject)
+        memoryDc = Rendering.GridHelpers.CreateMemoryDc(screenDc, _pageWidth, _pageHeight, oldObject)
         NativeInterop.NativeMethods.ReleaseDC(0, screenDc)
         Rendering.GridHelpers.FillRectangleByRect(memoryDc, 0, 0, _pageWidth, _pageHeight, 16777215)
         _printGraphics = Graphics.FromImage(New Bitmap(_pageWidth, _pageHeight))

@@ -78,7 +78,7 @@ Namespace ThemedControls
             Dim memDc As Integer
             Dim oldBitmap As Integer
 
-            memDc = Rendering.GridHelpers.CaptureRegion(hdc.ToInt32(), ClientSize.Width, ClientSize.Height, oldBitmap)
+            memDc = Rendering.GridHelpers.CreateMemoryDc(hdc.ToInt32(), ClientSize.Width, ClientSize.Height, oldBitmap)
 
             Rendering.GridHelpers.FillRegion(memDc, 0, 0, ClientSize.Width, ClientSize.Height, ColorTranslator.ToWin32(SystemColors.Control), ColorTranslator.ToWin32(SystemColors.Control), False, 1)
 
@@ -168,7 +168,7 @@ Namespace ThemedControls
             mState = 0
 
             NativeInterop.NativeMethods.BitBlt(hdc.ToInt32, 0, 0, ClientSize.Width, ClientSize.Height, memDc, 0, 0, 13369376)
-            ' oldBitmap from the CaptureRegion call is passed back before memDc is released.
+            ' oldBitmap from the CreateMemoryDc call is passed back before memDc is released.
             NativeInterop.NativeMethods.SelectObject(memDc, oldBitmap)
             NativeInterop.NativeMethods.DeleteDC(memDc)
 
