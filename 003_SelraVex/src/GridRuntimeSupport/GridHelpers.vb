@@ -642,7 +642,7 @@ Friend Module GridHelpers
         Return NativeMethods.MulDiv(value, 12, pixelsPerInch)
     End Function
 
-    Public Function ClearFontCache(ByVal handle As Integer, ByVal value As Integer) As Integer
+    Public Function ResetTextJustification(ByVal handle As Integer, ByVal value As Integer) As Integer
         NativeMethods.SetTextJustification(handle, 0, value)
         Return 0
     End Function
