@@ -200,7 +200,7 @@ Partial Public Class Grid
             FilePut(fd, _fontTable(i).ComboRow)
             FilePut(fd, _fontTable(i).ComboColumn)
             FilePut(fd, _fontTable(i).ComboFlags)
-            WriteString(fd, _fontTable(i).ComboItemsText)
+            WriteString(fd, _fontTable(i).FontName)
         Next
 
         With printSettings

@@ -154,7 +154,7 @@ Namespace SelraVex
 						With _fontTable(keptIndex)
 							.ComboColumn = _fontTable(i).ComboColumn
 							.ComboRow = _fontTable(i).ComboRow
-							.ComboItemsText = _fontTable(i).ComboItemsText
+							.FontName = _fontTable(i).FontName
 						End With
 					End If
 				Next

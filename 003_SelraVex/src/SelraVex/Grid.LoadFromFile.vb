@@ -445,7 +445,7 @@ Partial Public Class Grid
             FileGet(FileDescriptor, _fontTable(i).ComboRow)
             FileGet(FileDescriptor, _fontTable(i).ComboColumn)
             FileGet(FileDescriptor, _fontTable(i).ComboFlags)
-            _fontTable(i).ComboItemsText = ReadString(FileDescriptor)
+            _fontTable(i).FontName = ReadString(FileDescriptor)
         Next
         printSettings.DocumentName = ReadString(FileDescriptor)
         HeaderFont = ReadString(FileDescriptor)

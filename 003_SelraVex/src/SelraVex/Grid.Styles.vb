@@ -17,7 +17,7 @@ Partial Public Class Grid
     Private Sub InitializeStyles()
         ' Entry 0 holds the default style. ReDim without Preserve discards any earlier entries.
         ReDim _fontTable(0)
-        _fontTable(0).ComboItemsText = Rendering.GridHelpers.DefaultFontName
+        _fontTable(0).FontName = Rendering.GridHelpers.DefaultFontName
         _fontTable(0).ComboRow = Rendering.GridHelpers.DefaultFontSize
     End Sub
 

@@ -731,7 +731,7 @@ Namespace SelraVex
                             For Each attr As XmlNode In item.Attributes
                                 Select Case LCase$(attr.Name)
                                     Case StringTable.GetString(46228)
-                                        _fontTable(index).ComboItemsText = attr.InnerText
+                                        _fontTable(index).FontName = attr.InnerText
                                     Case StringTable.GetString(46248)
                                         _fontTable(index).ComboRow = CSng(Val(attr.InnerText))
                                     Case StringTable.GetString(46260)
