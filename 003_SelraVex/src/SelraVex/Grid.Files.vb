@@ -197,7 +197,7 @@ Partial Public Class Grid
             WriteColor(fd, _styleTable(i).BoxBackColor)
         Next
         For i = 0 To _layout.ComboCount
-            FilePut(fd, _fontTable(i).ComboRow)
+            FilePut(fd, _fontTable(i).FontSize)
             FilePut(fd, _fontTable(i).ComboColumn)
             FilePut(fd, _fontTable(i).ComboFlags)
             WriteString(fd, _fontTable(i).FontName)

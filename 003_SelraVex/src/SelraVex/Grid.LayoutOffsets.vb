@@ -153,7 +153,7 @@ Namespace SelraVex
 						' _fontTable(keptIndex) are left as they were.
 						With _fontTable(keptIndex)
 							.ComboColumn = _fontTable(i).ComboColumn
-							.ComboRow = _fontTable(i).ComboRow
+							.FontSize = _fontTable(i).FontSize
 							.FontName = _fontTable(i).FontName
 						End With
 					End If

@@ -460,7 +460,7 @@ Namespace SelraVex
                                         Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0, FontStyle.Italic, FontStyle.Regular) Or _
                                         Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0, FontStyle.Underline, FontStyle.Regular) Or _
                                         Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0, FontStyle.Strikeout, FontStyle.Regular), FontStyle)
-                        cellFont = New Font(_fontTable(cell.FontIndex).FontName, _fontTable(cell.FontIndex).ComboRow, cellFontStyle)
+                        cellFont = New Font(_fontTable(cell.FontIndex).FontName, _fontTable(cell.FontIndex).FontSize, cellFontStyle)
                         Rendering.GridHelpers.DrawRotatedText(_bufferGraphics, cellFont, _styleTable(cell.StyleIndex).BoxBackColor, sDispText, crRect, uFormat)
                         cellFont.Dispose()
                     Else
@@ -468,12 +468,12 @@ Namespace SelraVex
                             ' A negative height asks for the character height rather than the cell
                             ' height. Weight 700 forces bold for selected header cells when
                             ' BoldFixedCell is set.
-                            hFont = Rendering.GridHelpers.CreateFont(0 - Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
+                            hFont = Rendering.GridHelpers.CreateFont(0 - Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
                                                                      0, 0, 0, 700, CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
                                                                      CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                         ElseIf cell.FontIndex > 0 Then
-                            hFont = Rendering.GridHelpers.CreateFont(0 - Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).ComboRow, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
+                            hFont = Rendering.GridHelpers.CreateFont(0 - Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
                                                                      0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_BOLD) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
                                                                      CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)

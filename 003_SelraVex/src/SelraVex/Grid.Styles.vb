@@ -18,7 +18,7 @@ Partial Public Class Grid
         ' Entry 0 holds the default style. ReDim without Preserve discards any earlier entries.
         ReDim _fontTable(0)
         _fontTable(0).FontName = Rendering.GridHelpers.DefaultFontName
-        _fontTable(0).ComboRow = Rendering.GridHelpers.DefaultFontSize
+        _fontTable(0).FontSize = Rendering.GridHelpers.DefaultFontSize
     End Sub
 
 #End Region ' Styles

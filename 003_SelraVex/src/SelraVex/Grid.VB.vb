@@ -329,7 +329,7 @@ Partial Public Class Grid
 		' Slot 0 is never searched or filled here. A match needs the same name and size, with
 		' style bits 1 bold, 2 italic, 4 underline and 8 strikeout.
 		For index = 1 To UBound(_fontTable)
-			If _fontTable(index).FontName.CompareTo(value.Name) = 0 AndAlso _fontTable(index).ComboRow = value.Size AndAlso (((_fontTable(index).ComboColumn And 1) <> 0) = value.Bold) AndAlso (((_fontTable(index).ComboColumn And 2) <> 0) = value.Italic) AndAlso (((_fontTable(index).ComboColumn And 4) <> 0) = value.Underline) AndAlso (((_fontTable(index).ComboColumn And 8) <> 0) = value.Strikeout) Then
+			If _fontTable(index).FontName.CompareTo(value.Name) = 0 AndAlso _fontTable(index).FontSize = value.Size AndAlso (((_fontTable(index).ComboColumn And 1) <> 0) = value.Bold) AndAlso (((_fontTable(index).ComboColumn And 2) <> 0) = value.Italic) AndAlso (((_fontTable(index).ComboColumn And 4) <> 0) = value.Underline) AndAlso (((_fontTable(index).ComboColumn And 8) <> 0) = value.Strikeout) Then
 				Return CShort(index)
 			End If
 		Next index
@@ -342,7 +342,7 @@ Partial Public Class Grid
 			ReDim Preserve _fontTable(index)
 			With _fontTable(index)
 				.FontName = String.Copy(value.Name)
-				.ComboRow = value.Size
+				.FontSize = value.Size
 
 				If value.Bold Then .ComboColumn = CByte(.ComboColumn Or 1)
 				If value.Italic Then .ComboColumn = CByte(.ComboColumn Or 2)

@@ -733,7 +733,7 @@ Namespace SelraVex
                                     Case StringTable.GetString(46228)
                                         _fontTable(index).FontName = attr.InnerText
                                     Case StringTable.GetString(46248)
-                                        _fontTable(index).ComboRow = CSng(Val(attr.InnerText))
+                                        _fontTable(index).FontSize = CSng(Val(attr.InnerText))
                                     Case StringTable.GetString(46260)
                                         If LCase$(attr.InnerText) = StringTable.GetString(46272) Then
                                             _fontTable(index).ComboColumn = CByte(_fontTable(index).ComboColumn Or 1)

@@ -840,7 +840,7 @@ SKIP_SERIALIZATION:
 			oSheet = CType(oSheets.ChildNodes(oSheets.ChildNodes.Count - 1), XmlElement)
 			oSheet.SetAttribute(StringTable.GetString(35428), StringTable.GetString(35436) & CType(lIndex, String))
 			oSheet.SetAttribute(StringTable.GetString(35442), _fontTable(lIndex).FontName)
-			oSheet.SetAttribute(StringTable.GetString(35462), CType(_fontTable(lIndex).ComboRow, String))
+			oSheet.SetAttribute(StringTable.GetString(35462), CType(_fontTable(lIndex).FontSize, String))
 
 			' ComboColumn is a bit set. Each of bits 1, 2, 4 and 8 becomes its own attribute when
 			' set, and higher bits are ignored.

@@ -58,11 +58,11 @@ Namespace SelraVex
         Public SecondValueC, SecondValueD, SecondValueE, SecondValueF, SecondValueG, SecondValueH As Byte
     End Structure
 
-    ' Font table entry: FontName is the font name, ComboRow the size, ComboColumn the style
+    ' Font table entry: FontName is the font name, FontSize the size, ComboColumn the style
     ' bits (1 bold, 2 italic, 4 underline, 8 strikeout).
     Friend Structure CellStyle
         Public FontName As String
-        Public ComboRow As Single
+        Public FontSize As Single
         Public ComboColumn, ComboFlags As Byte
     End Structure
 
