@@ -108,7 +108,7 @@ Partial Public Class Grid
                 LoadChartData(cellChart)
                 ' The font table's style bits map one-to-one onto FontStyle Bold, Italic,
                 ' Underline and Strikeout.
-                chartStyle = CType(Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 1, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0, 2, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0, 4, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0, 8, 0), FontStyle)
+                chartStyle = CType(Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And 1) <> 0, 1, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And 2) <> 0, 2, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And 4) <> 0, 4, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And 8) <> 0, 8, 0), FontStyle)
                 With cellChart
                     .Font = New Font(_fontTable(cell.FontIndex).FontName, _fontTable(cell.FontIndex).FontSize, chartStyle)
                     .SetChartRect(cellRect.Left, cellRect.Top, cellRect.Right - cellRect.Left, cellRect.Bottom - cellRect.Top)
@@ -378,7 +378,7 @@ Partial Public Class Grid
                     ' A font is created only for a nonzero font index. Index 0 leaves the font
                     ' already selected into the device context.
                     If cell.FontIndex > 0 Then
-                        hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
+                        hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).FontStyleBits And 2) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And 4) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
                         hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                     End If
 
@@ -516,17 +516,17 @@ Partial Public Class Grid
                     If (_styleTable(cell.StyleIndex).BoxRight And 16) <> 0 Then
                         ' The FontStyle values 1, 2, 4 and 8 are Bold, Italic, Underline and
                         ' Strikeout. Kind 5 forces Underline.
-                        textStyle = CType(Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 1, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0, 2, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0 Or cellKind = 5, 4, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0, 8, 0), FontStyle)
+                        textStyle = CType(Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And 1) <> 0, 1, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And 2) <> 0, 2, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And 4) <> 0 Or cellKind = 5, 4, 0) Or Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And 8) <> 0, 8, 0), FontStyle)
                         textFont = New Font(_fontTable(cell.FontIndex).FontName, _fontTable(cell.FontIndex).FontSize, textStyle)
                         Rendering.GridHelpers.DrawRotatedText(_bufferGraphics, textFont, _styleTable(cell.StyleIndex).BoxBackColor, cellText, cellRect, drawFlags)
                         textFont.Dispose()
                     Else
                         ' Kind 5 always gets an underlined font, even when the font index is 0.
                         If cellKind = 5 Then
-                            hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), -1, CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
+                            hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).FontStyleBits And 2) <> 0), -1, CInt((_fontTable(cell.FontIndex).FontStyleBits And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                         ElseIf cell.FontIndex > 0 Then
-                            hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
+                            hFont = Rendering.GridHelpers.CreateFont(-Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).FontStyleBits And 2) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And 4) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                         End If
 

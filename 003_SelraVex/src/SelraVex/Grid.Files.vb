@@ -198,7 +198,7 @@ Partial Public Class Grid
         Next
         For i = 0 To _layout.ComboCount
             FilePut(fd, _fontTable(i).FontSize)
-            FilePut(fd, _fontTable(i).ComboColumn)
+            FilePut(fd, _fontTable(i).FontStyleBits)
             FilePut(fd, _fontTable(i).ComboFlags)
             WriteString(fd, _fontTable(i).FontName)
         Next

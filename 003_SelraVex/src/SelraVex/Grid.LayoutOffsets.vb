@@ -152,7 +152,7 @@ Namespace SelraVex
 						' Only these three fields move into the lower slot; other fields of
 						' _fontTable(keptIndex) are left as they were.
 						With _fontTable(keptIndex)
-							.ComboColumn = _fontTable(i).ComboColumn
+							.FontStyleBits = _fontTable(i).FontStyleBits
 							.FontSize = _fontTable(i).FontSize
 							.FontName = _fontTable(i).FontName
 						End With

@@ -443,7 +443,7 @@ Partial Public Class Grid
         ReDim _fontTable(_layout.ComboCount)
         For i = 0 To _layout.ComboCount
             FileGet(FileDescriptor, _fontTable(i).FontSize)
-            FileGet(FileDescriptor, _fontTable(i).ComboColumn)
+            FileGet(FileDescriptor, _fontTable(i).FontStyleBits)
             FileGet(FileDescriptor, _fontTable(i).ComboFlags)
             _fontTable(i).FontName = ReadString(FileDescriptor)
         Next

@@ -149,12 +149,12 @@ Namespace SelraVex
                         End If
 
                         ' Row 0 and column 0 take their bold weight from _boldFixedCell, while
-                        ' other cells use ComboColumn bit 1. Weight 700 is bold and 400 is normal.
+                        ' other cells use FontStyleBits bit 1. Weight 700 is bold and 400 is normal.
                         ' The negative height requests a character height.
                         If row = 0 OrElse col = 0 Then
-                            hFont = GridHelpers.CreateFont(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt(_boldFixedCell, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
+                            hFont = GridHelpers.CreateFont(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt(_boldFixedCell, 700, 400), CInt((_fontTable(cell.FontIndex).FontStyleBits And 2) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And 4) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
                         Else
-                            hFont = GridHelpers.CreateFont(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
+                            hFont = GridHelpers.CreateFont(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).FontStyleBits And 2) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And 4) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
                         End If
 
                         oldFont = NativeMethods.SelectObject(hdc, hFont)
@@ -339,9 +339,9 @@ Namespace SelraVex
                         End If
 
                         If row = 0 OrElse col = 0 Then
-                            hFont = GridHelpers.CreateFont(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt(_boldFixedCell, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
+                            hFont = GridHelpers.CreateFont(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt(_boldFixedCell, 700, 400), CInt((_fontTable(cell.FontIndex).FontStyleBits And 2) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And 4) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
                         Else
-                            hFont = GridHelpers.CreateFont(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And 2) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 4) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
+                            hFont = GridHelpers.CreateFont(-GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), 0, 0, 0, GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And 1) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).FontStyleBits And 2) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And 4) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And 8) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
                         End If
 
                         oldFont = NativeMethods.SelectObject(hdc, hFont)

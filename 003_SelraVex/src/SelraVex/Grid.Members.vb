@@ -720,7 +720,7 @@ Partial Public Class Grid
         Dim cell As CellInfo
         LoadCellData(row, col, cell, True, False)
         With _fontTable(cell.FontIndex)
-            Return New Font(.FontName, .FontSize, CType(.ComboColumn And 15, FontStyle))
+            Return New Font(.FontName, .FontSize, CType(.FontStyleBits And 15, FontStyle))
         End With
     End Function
 

@@ -13,7 +13,7 @@ Namespace SelraVex
         ''' clip is in place again on return.
         ''' </summary>
         Private Sub DrawCell(ByVal row As Integer, ByVal col As Integer, ByVal OffsetX As Integer, ByVal OffsetY As Integer, ByVal hClipRgn As Integer)
-            ' Style bits tested against ComboColumn of a _fontTable entry.
+            ' Style bits tested against FontStyleBits of a _fontTable entry.
             Const FS_S_BOLD As Integer = 1
             Const FS_S_ITALIC As Integer = 2
             Const FS_S_UNDERLINE As Integer = 4
@@ -456,10 +456,10 @@ Namespace SelraVex
                     ' Bit 16 of BoxRight draws through GDI+ with a managed Font. Otherwise text
                     ' goes through GDI on _bufferDc.
                     If (_styleTable(cell.StyleIndex).BoxRight And 16) <> 0 Then
-                        cellFontStyle = CType(Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_BOLD) <> 0, FontStyle.Bold, FontStyle.Regular) Or _
-                                        Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0, FontStyle.Italic, FontStyle.Regular) Or _
-                                        Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0, FontStyle.Underline, FontStyle.Regular) Or _
-                                        Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0, FontStyle.Strikeout, FontStyle.Regular), FontStyle)
+                        cellFontStyle = CType(Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And FS_S_BOLD) <> 0, FontStyle.Bold, FontStyle.Regular) Or _
+                                        Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And FS_S_ITALIC) <> 0, FontStyle.Italic, FontStyle.Regular) Or _
+                                        Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And FS_S_UNDERLINE) <> 0, FontStyle.Underline, FontStyle.Regular) Or _
+                                        Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And FS_S_STRIKEOUT) <> 0, FontStyle.Strikeout, FontStyle.Regular), FontStyle)
                         cellFont = New Font(_fontTable(cell.FontIndex).FontName, _fontTable(cell.FontIndex).FontSize, cellFontStyle)
                         Rendering.GridHelpers.DrawRotatedText(_bufferGraphics, cellFont, _styleTable(cell.StyleIndex).BoxBackColor, sDispText, crRect, uFormat)
                         cellFont.Dispose()
@@ -469,13 +469,13 @@ Namespace SelraVex
                             ' height. Weight 700 forces bold for selected header cells when
                             ' BoldFixedCell is set.
                             hFont = Rendering.GridHelpers.CreateFont(0 - Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
-                                                                     0, 0, 0, 700, CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
-                                                                     CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
+                                                                     0, 0, 0, 700, CInt((_fontTable(cell.FontIndex).FontStyleBits And FS_S_ITALIC) <> 0), _
+                                                                     CInt((_fontTable(cell.FontIndex).FontStyleBits And FS_S_UNDERLINE) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                         ElseIf cell.FontIndex > 0 Then
                             hFont = Rendering.GridHelpers.CreateFont(0 - Rendering.GridHelpers.ScaleValue(_fontTable(cell.FontIndex).FontSize, Rendering.GridHelpers.PixelsPerInchY, 72.0F), _
-                                                                     0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_BOLD) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_ITALIC) <> 0), _
-                                                                     CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_UNDERLINE) <> 0), CInt((_fontTable(cell.FontIndex).ComboColumn And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
+                                                                     0, 0, 0, Rendering.GridHelpers.ChooseInt((_fontTable(cell.FontIndex).FontStyleBits And FS_S_BOLD) <> 0, 700, 400), CInt((_fontTable(cell.FontIndex).FontStyleBits And FS_S_ITALIC) <> 0), _
+                                                                     CInt((_fontTable(cell.FontIndex).FontStyleBits And FS_S_UNDERLINE) <> 0), CInt((_fontTable(cell.FontIndex).FontStyleBits And FS_S_STRIKEOUT) <> 0), 1, 0, 0, 0, 48, _fontTable(cell.FontIndex).FontName)
                             hOldFont = NativeInterop.NativeMethods.SelectObject(_bufferDc, hFont)
                         End If
 

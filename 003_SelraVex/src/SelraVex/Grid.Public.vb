@@ -86,12 +86,12 @@ Partial Public Class Grid
     ''' <summary>The font of font-table entry 0, which every cell without a font of its own uses.</summary>
     Public Shadows Property DefaultFont As Font
         Get
-            Return New Font(_fontTable(0).FontName, _fontTable(0).FontSize, CType(_fontTable(0).ComboColumn And 15, FontStyle))
+            Return New Font(_fontTable(0).FontName, _fontTable(0).FontSize, CType(_fontTable(0).FontStyleBits And 15, FontStyle))
         End Get
         Set(ByVal value As Font)
             _fontTable(0).FontName = value.Name
             _fontTable(0).FontSize = value.Size
-            _fontTable(0).ComboColumn = CByte(value.Style And 15)
+            _fontTable(0).FontStyleBits = CByte(value.Style And 15)
             RefreshLayout()
         End Set
     End Property

@@ -329,7 +329,7 @@ Partial Public Class Grid
 		' Slot 0 is never searched or filled here. A match needs the same name and size, with
 		' style bits 1 bold, 2 italic, 4 underline and 8 strikeout.
 		For index = 1 To UBound(_fontTable)
-			If _fontTable(index).FontName.CompareTo(value.Name) = 0 AndAlso _fontTable(index).FontSize = value.Size AndAlso (((_fontTable(index).ComboColumn And 1) <> 0) = value.Bold) AndAlso (((_fontTable(index).ComboColumn And 2) <> 0) = value.Italic) AndAlso (((_fontTable(index).ComboColumn And 4) <> 0) = value.Underline) AndAlso (((_fontTable(index).ComboColumn And 8) <> 0) = value.Strikeout) Then
+			If _fontTable(index).FontName.CompareTo(value.Name) = 0 AndAlso _fontTable(index).FontSize = value.Size AndAlso (((_fontTable(index).FontStyleBits And 1) <> 0) = value.Bold) AndAlso (((_fontTable(index).FontStyleBits And 2) <> 0) = value.Italic) AndAlso (((_fontTable(index).FontStyleBits And 4) <> 0) = value.Underline) AndAlso (((_fontTable(index).FontStyleBits And 8) <> 0) = value.Strikeout) Then
 				Return CShort(index)
 			End If
 		Next index
@@ -344,10 +344,10 @@ Partial Public Class Grid
 				.FontName = String.Copy(value.Name)
 				.FontSize = value.Size
 
-				If value.Bold Then .ComboColumn = CByte(.ComboColumn Or 1)
-				If value.Italic Then .ComboColumn = CByte(.ComboColumn Or 2)
-				If value.Underline Then .ComboColumn = CByte(.ComboColumn Or 4)
-				If value.Strikeout Then .ComboColumn = CByte(.ComboColumn Or 8)
+				If value.Bold Then .FontStyleBits = CByte(.FontStyleBits Or 1)
+				If value.Italic Then .FontStyleBits = CByte(.FontStyleBits Or 2)
+				If value.Underline Then .FontStyleBits = CByte(.FontStyleBits Or 4)
+				If value.Strikeout Then .FontStyleBits = CByte(.FontStyleBits Or 8)
 			End With
 
 			Return CShort(index)

@@ -736,19 +736,19 @@ Namespace SelraVex
                                         _fontTable(index).FontSize = CSng(Val(attr.InnerText))
                                     Case StringTable.GetString(46260)
                                         If LCase$(attr.InnerText) = StringTable.GetString(46272) Then
-                                            _fontTable(index).ComboColumn = CByte(_fontTable(index).ComboColumn Or 1)
+                                            _fontTable(index).FontStyleBits = CByte(_fontTable(index).FontStyleBits Or 1)
                                         End If
                                     Case StringTable.GetString(46284)
                                         If LCase$(attr.InnerText) = StringTable.GetString(46300) Then
-                                            _fontTable(index).ComboColumn = CByte(_fontTable(index).ComboColumn Or 2)
+                                            _fontTable(index).FontStyleBits = CByte(_fontTable(index).FontStyleBits Or 2)
                                         End If
                                     Case StringTable.GetString(46312)
                                         If LCase$(attr.InnerText) = StringTable.GetString(46334) Then
-                                            _fontTable(index).ComboColumn = CByte(_fontTable(index).ComboColumn Or 4)
+                                            _fontTable(index).FontStyleBits = CByte(_fontTable(index).FontStyleBits Or 4)
                                         End If
                                     Case StringTable.GetString(46346)
                                         If LCase$(attr.InnerText) = StringTable.GetString(46376) Then
-                                            _fontTable(index).ComboColumn = CByte(_fontTable(index).ComboColumn Or 8)
+                                            _fontTable(index).FontStyleBits = CByte(_fontTable(index).FontStyleBits Or 8)
                                         End If
                                 End Select
                             Next

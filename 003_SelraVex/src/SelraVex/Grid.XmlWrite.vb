@@ -842,21 +842,21 @@ SKIP_SERIALIZATION:
 			oSheet.SetAttribute(StringTable.GetString(35442), _fontTable(lIndex).FontName)
 			oSheet.SetAttribute(StringTable.GetString(35462), CType(_fontTable(lIndex).FontSize, String))
 
-			' ComboColumn is a bit set. Each of bits 1, 2, 4 and 8 becomes its own attribute when
+			' FontStyleBits is a bit set. Each of bits 1, 2, 4 and 8 becomes its own attribute when
 			' set, and higher bits are ignored.
-			If (_fontTable(lIndex).ComboColumn And 1) <> 0 Then
+			If (_fontTable(lIndex).FontStyleBits And 1) <> 0 Then
 				oSheet.SetAttribute(StringTable.GetString(35474), StringTable.GetString(35486))
 			End If
 
-			If (_fontTable(lIndex).ComboColumn And 2) <> 0 Then
+			If (_fontTable(lIndex).FontStyleBits And 2) <> 0 Then
 				oSheet.SetAttribute(StringTable.GetString(35498), StringTable.GetString(35514))
 			End If
 
-			If (_fontTable(lIndex).ComboColumn And 4) <> 0 Then
+			If (_fontTable(lIndex).FontStyleBits And 4) <> 0 Then
 				oSheet.SetAttribute(StringTable.GetString(35526), StringTable.GetString(35548))
 			End If
 
-			If (_fontTable(lIndex).ComboColumn And 8) <> 0 Then
+			If (_fontTable(lIndex).FontStyleBits And 8) <> 0 Then
 				oSheet.SetAttribute(StringTable.GetString(35560), StringTable.GetString(35590))
 			End If
 

@@ -58,12 +58,11 @@ Namespace SelraVex
         Public SecondValueC, SecondValueD, SecondValueE, SecondValueF, SecondValueG, SecondValueH As Byte
     End Structure
 
-    ' Font table entry: FontName is the font name, FontSize the size, ComboColumn the style
-    ' bits (1 bold, 2 italic, 4 underline, 8 strikeout).
+    ' Font table entry. FontStyleBits: 1 bold, 2 italic, 4 underline, 8 strikeout.
     Friend Structure CellStyle
         Public FontName As String
         Public FontSize As Single
-        Public ComboColumn, ComboFlags As Byte
+        Public FontStyleBits, ComboFlags As Byte
     End Structure
 
     ' Style table entry. BoxBottom's low three bits hold a MaskEnum value.
