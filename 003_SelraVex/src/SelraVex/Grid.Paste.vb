@@ -189,9 +189,9 @@ Partial Public Class Grid
 
                     fontNames = Split(fontsText, StringTable.GetString(27672), -1, CompareMethod.Binary)
 
-                    commentsText = Space(header.FormatsLength)
+                    commentsText = Space(header.CommentsLength)
 
-                    CopyText(commentsText, OffsetPointer(dataPtr, 36 + header.RowCount * header.ColCount * 32 + header.ChartCount * 104 + header.SeriesColorCount * 12 + header.MergeCount * 16 + header.FontNamesLength), header.FormatsLength)
+                    CopyText(commentsText, OffsetPointer(dataPtr, 36 + header.RowCount * header.ColCount * 32 + header.ChartCount * 104 + header.SeriesColorCount * 12 + header.MergeCount * 16 + header.FontNamesLength), header.CommentsLength)
 
                     comments = Split(commentsText, StringTable.GetString(27678), -1, CompareMethod.Binary)
 
@@ -550,10 +550,10 @@ ErrorHandler:
     End Function
 
     Private Function PasteDataLength(ByRef header As PasteHeader) As Long
-        If header.RowCount < 0 OrElse header.ColCount < 0 OrElse header.ChartCount < 0 OrElse header.SeriesColorCount < 0 OrElse header.MergeCount < 0 OrElse header.FontNamesLength < 0 OrElse header.FormatsLength < 0 Then
+        If header.RowCount < 0 OrElse header.ColCount < 0 OrElse header.ChartCount < 0 OrElse header.SeriesColorCount < 0 OrElse header.MergeCount < 0 OrElse header.FontNamesLength < 0 OrElse header.CommentsLength < 0 Then
             Return -1
         End If
-        Dim length As Long = CLng(36) + CLng(header.RowCount) * CLng(header.ColCount) * 32 + CLng(header.ChartCount) * 104 + CLng(header.SeriesColorCount) * 12 + CLng(header.MergeCount) * 16 + CLng(header.FontNamesLength) + CLng(header.FormatsLength)
+        Dim length As Long = CLng(36) + CLng(header.RowCount) * CLng(header.ColCount) * 32 + CLng(header.ChartCount) * 104 + CLng(header.SeriesColorCount) * 12 + CLng(header.MergeCount) * 16 + CLng(header.FontNamesLength) + CLng(header.CommentsLength)
         If header.HasRowHeights Then
             length = length + CLng(header.RowCount) * 4
         End If

@@ -79,7 +79,7 @@ Namespace SelraVex
     ' The clipboard records below are copied from native memory; their sizes are the strides
     ' the paste code steps by (36, 32, 104 and 8 bytes).
     Friend Structure PasteHeader
-        Public RowCount, ColCount, ChartCount, SeriesColorCount, MergeCount, FontNamesLength, FormatsLength As Integer
+        Public RowCount, ColCount, ChartCount, SeriesColorCount, MergeCount, FontNamesLength, CommentsLength As Integer
         Public HasRowHeights, HasColWidths As Boolean
     End Structure
 
