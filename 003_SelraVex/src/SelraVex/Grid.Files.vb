@@ -78,7 +78,7 @@ Partial Public Class Grid
                 _layout.PaperHeight = .PaperSize.Height
             End If
         End With
-        _layout.TextBlockCount = CShort(UBound(_styleTable))
+        _layout.LastStyleIndex = CShort(UBound(_styleTable))
         _layout.ComboCount = CShort(UBound(_fontTable))
         _layout.ChartCount = _charts.Count
         _layout.PictureCount = _imageList.Count
@@ -188,7 +188,7 @@ Partial Public Class Grid
             FilePut(fd, block)
         Next
 
-        For i = 0 To _layout.TextBlockCount
+        For i = 0 To _layout.LastStyleIndex
             FilePut(fd, _styleTable(i).BoxLeft)
             FilePut(fd, _styleTable(i).BoxTop)
             FilePut(fd, _styleTable(i).BoxRight)

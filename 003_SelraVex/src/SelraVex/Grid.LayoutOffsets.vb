@@ -120,11 +120,11 @@ Namespace SelraVex
 				End If
 			Next
 			styleUsed(0) = True
-			_layout.TextBlockCount = 0
+			_layout.LastStyleIndex = 0
 			For i = 1 To UBound(_styleTable)
 				If styleUsed(i) Then
-					_layout.TextBlockCount += 1
-					newStyleIndex(i) = _layout.TextBlockCount
+					_layout.LastStyleIndex += 1
+					newStyleIndex(i) = _layout.LastStyleIndex
 				End If
 			Next
 
@@ -163,7 +163,7 @@ Namespace SelraVex
 			fontUsed = Nothing
 			newFontIndex = Nothing
 
-			If _layout.TextBlockCount <> UBound(_styleTable) Then
+			If _layout.LastStyleIndex <> UBound(_styleTable) Then
 				keptIndex = 0
 				For i = 1 To UBound(_styleTable)
 					If styleUsed(i) = True Then

@@ -430,8 +430,8 @@ Partial Public Class Grid
             Kill(tmp)
         Next i
 
-        ReDim _styleTable(_layout.TextBlockCount)
-        For i = 0 To _layout.TextBlockCount
+        ReDim _styleTable(_layout.LastStyleIndex)
+        For i = 0 To _layout.LastStyleIndex
             FileGet(FileDescriptor, _styleTable(i).BoxLeft)
             FileGet(FileDescriptor, _styleTable(i).BoxTop)
             FileGet(FileDescriptor, _styleTable(i).BoxRight)

@@ -758,7 +758,7 @@ Namespace SelraVex
                         Next
                     Case StringTable.GetString(46414)
                         If section.ChildNodes.Count > 0 Then
-                            _layout.TextBlockCount = CShort(section.ChildNodes.Count - 1)
+                            _layout.LastStyleIndex = CShort(section.ChildNodes.Count - 1)
                             ReDim _styleTable(section.ChildNodes.Count - 1)
                             index = 0
                             For Each item As XmlNode In section.ChildNodes
