@@ -79,7 +79,7 @@ Partial Public Class Grid
             End If
         End With
         _layout.LastStyleIndex = CShort(UBound(_styleTable))
-        _layout.ComboCount = CShort(UBound(_fontTable))
+        _layout.LastFontIndex = CShort(UBound(_fontTable))
         _layout.ChartCount = _charts.Count
         _layout.PictureCount = _imageList.Count
         _layout.MergedRangeCount = UBound(_mergedRanges)
@@ -196,7 +196,7 @@ Partial Public Class Grid
             WriteColor(fd, _styleTable(i).BoxForeColor)
             WriteColor(fd, _styleTable(i).BoxBackColor)
         Next
-        For i = 0 To _layout.ComboCount
+        For i = 0 To _layout.LastFontIndex
             FilePut(fd, _fontTable(i).FontSize)
             FilePut(fd, _fontTable(i).FontStyleBits)
             FilePut(fd, _fontTable(i).ComboFlags)

@@ -110,13 +110,13 @@ Namespace SelraVex
 
 			' Entry 0 is always kept and stays 0, so cells pointing at it keep the same index.
 			fontUsed(0) = True
-			_layout.ComboCount = 0
+			_layout.LastFontIndex = 0
 			' Used entries are numbered densely from 1. Example: with entries 1 to 4 and only 1, 3
 			' and 4 used, they map 1→1, 3→2, 4→3. Unused entries map to 0.
 			For i = 1 To UBound(_fontTable)
 				If fontUsed(i) Then
-					_layout.ComboCount += 1
-					newFontIndex(i) = _layout.ComboCount
+					_layout.LastFontIndex += 1
+					newFontIndex(i) = _layout.LastFontIndex
 				End If
 			Next
 			styleUsed(0) = True
@@ -144,7 +144,7 @@ Namespace SelraVex
 
 			' Compaction in place works because keptIndex never exceeds i, so each source entry is read
 			' before it can be overwritten.
-			If _layout.ComboCount <> UBound(_fontTable) Then
+			If _layout.LastFontIndex <> UBound(_fontTable) Then
 				keptIndex = 0
 				For i = 1 To UBound(_fontTable)
 					If fontUsed(i) = True Then

@@ -440,8 +440,8 @@ Partial Public Class Grid
             _styleTable(i).BoxBackColor = ReadColorFromFile(FileDescriptor)
         Next
 
-        ReDim _fontTable(_layout.ComboCount)
-        For i = 0 To _layout.ComboCount
+        ReDim _fontTable(_layout.LastFontIndex)
+        For i = 0 To _layout.LastFontIndex
             FileGet(FileDescriptor, _fontTable(i).FontSize)
             FileGet(FileDescriptor, _fontTable(i).FontStyleBits)
             FileGet(FileDescriptor, _fontTable(i).ComboFlags)

@@ -16,7 +16,7 @@ Namespace SelraVex
         Public ScrollBarMode, BorderMode, MoveDirection, HeaderMode, SelectionStyle, ColumnResizeMode, FilterMode, AppearanceStyle As Byte
         Public AutoFilter, CellDragFill, ShowHScroll, ShowVScroll, WrapText, Locked, IsReadOnly, IsProtected, IsEmpty, IsSelecting, HasCellBorder, DirectEdit, DisplayRowNumber, AllowUserSort As Boolean
         Public DateFormatCode As Integer
-        Public RowHeightFactor, LastStyleIndex, ComboCount As Short
+        Public RowHeightFactor, LastStyleIndex, LastFontIndex As Short
         Public ChartCount, PictureCount, CellRecordCount, MergedRangeCount, PaperKind, PaperWidth, PaperHeight As Integer
         Public LeftMarginValue, RightMarginValue, TopMarginValue, BottomMarginValue, HeaderMarginValue, FooterMarginValue As Single
         Public LandscapeValue, PrintFixedRowValue, PrintFixedColumnValue, PrintGridLinesValue, CenterHorizontallyValue, CenterVerticallyValue As Boolean
