@@ -91,7 +91,7 @@ Partial Public Class Grid
         If _isDragging AndAlso _ownerDrawMode = 1 Then
             handler = OwnerDrawCellEvent
             If handler IsNot Nothing Then
-                args = New OwnerDrawCellEventArgs(cell.Row, cell.Column, _bufferGraphics, _nullHandle, New Rectangle(bounds.Left, bounds.Top, bounds.Right - bounds.Left, bounds.Bottom - bounds.Top), False)
+                args = New OwnerDrawCellEventArgs(cell.Row, cell.Column, _bufferGraphics, _bufferHdc, New Rectangle(bounds.Left, bounds.Top, bounds.Right - bounds.Left, bounds.Bottom - bounds.Top), False)
                 handler.Invoke(Me, args)
                 handled = args.Handled
             End If

@@ -66,7 +66,7 @@ Partial Public Class Grid
         _selectedObject = NativeInterop.NativeMethods.CreateCompatibleBitmap(screenDc, Screen.PrimaryScreen.Bounds.Width, Screen.PrimaryScreen.Bounds.Height)
         _savedValueOne = NativeInterop.NativeMethods.SelectObject(_bufferDc, _selectedObject)
         ' The cells are drawn on this DC; OwnerDrawCell hands it to the handlers as hDC.
-        _nullHandle = New IntPtr(_bufferDc)
+        _bufferHdc = New IntPtr(_bufferDc)
         NativeInterop.NativeMethods.ReleaseDC(0, screenDc)
         ' GDI+ draws on the back buffer only where the DC is a real one; elsewhere on a 1-pixel bitmap.
         _bufferGraphics = If(Rendering.GridHelpers.IsWindows, Graphics.FromHdc(New IntPtr(_bufferDc)), Graphics.FromImage(New Bitmap(1, 1)))

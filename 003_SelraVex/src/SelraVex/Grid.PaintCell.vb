@@ -445,7 +445,7 @@ Namespace SelraVex
                     ' The host gets the anchor row and column and the already-clipped rectangle.
                     ' Setting Handled skips text, the current-row marker and the check bitmap. The
                     ' comment mark, borders and sort arrow are still drawn.
-                    args = New OwnerDrawCellEventArgs(nFromRow, nFromCol, _bufferGraphics, _nullHandle, New Rectangle(crRect.Left, crRect.Top, crRect.Right - crRect.Left, crRect.Bottom - crRect.Top), False)
+                    args = New OwnerDrawCellEventArgs(nFromRow, nFromCol, _bufferGraphics, _bufferHdc, New Rectangle(crRect.Left, crRect.Top, crRect.Right - crRect.Left, crRect.Bottom - crRect.Top), False)
                     handler.Invoke(Me, args)
                     bHandled = args.Handled
                 End If

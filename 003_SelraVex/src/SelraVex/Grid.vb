@@ -19,7 +19,7 @@ Partial Public Class Grid
         If _components IsNot Nothing Then _components.Dispose()
         If _graphics IsNot Nothing Then _graphics.Dispose()
         If _bufferGraphics IsNot Nothing Then _bufferGraphics.Dispose()
-        _nullHandle = IntPtr.Zero
+        _bufferHdc = IntPtr.Zero
         If _bufferDc <> 0 Then
             ' The previously held objects are selected back in first, because GDI will not delete
             ' an object still selected into a device context. This must stay ahead of DeleteObject
@@ -297,7 +297,7 @@ Partial Public Class Grid
     Private _bufferDc As Integer
     Private _graphics As Graphics
     Private _bufferGraphics As Graphics
-    Private _nullHandle As IntPtr
+    Private _bufferHdc As IntPtr
     Private _selectedObject As Integer
     Private _savedValueOne As Integer
     Private BitmapHandle As Integer
