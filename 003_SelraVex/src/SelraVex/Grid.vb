@@ -26,7 +26,7 @@ Partial Public Class Grid
             ' and DeleteDC.
             NativeInterop.NativeMethods.SelectObject(_bufferDc, BitmapHandle)
             NativeInterop.NativeMethods.SelectObject(_bufferDc, _savedValueOne)
-            NativeInterop.NativeMethods.DeleteObject(_selectedObject)
+            NativeInterop.NativeMethods.DeleteObject(_bufferBitmap)
             NativeInterop.NativeMethods.DeleteDC(_bufferDc)
             ' Cleared so a second Dispose call skips this native release.
             _bufferDc = 0
@@ -298,7 +298,7 @@ Partial Public Class Grid
     Private _graphics As Graphics
     Private _bufferGraphics As Graphics
     Private _bufferHdc As IntPtr
-    Private _selectedObject As Integer
+    Private _bufferBitmap As Integer
     Private _savedValueOne As Integer
     Private BitmapHandle As Integer
     Private _calendarBitmap As Bitmap
