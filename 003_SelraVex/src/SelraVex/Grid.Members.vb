@@ -64,7 +64,7 @@ Partial Public Class Grid
         screenDc = NativeInterop.NativeMethods.GetDC(0)
         _bufferDc = NativeInterop.NativeMethods.CreateCompatibleDC(screenDc)
         _bufferBitmap = NativeInterop.NativeMethods.CreateCompatibleBitmap(screenDc, Screen.PrimaryScreen.Bounds.Width, Screen.PrimaryScreen.Bounds.Height)
-        _savedValueOne = NativeInterop.NativeMethods.SelectObject(_bufferDc, _bufferBitmap)
+        _oldBufferBitmap = NativeInterop.NativeMethods.SelectObject(_bufferDc, _bufferBitmap)
         ' The cells are drawn on this DC; OwnerDrawCell hands it to the handlers as hDC.
         _bufferHdc = New IntPtr(_bufferDc)
         NativeInterop.NativeMethods.ReleaseDC(0, screenDc)

@@ -25,7 +25,7 @@ Partial Public Class Grid
             ' an object still selected into a device context. This must stay ahead of DeleteObject
             ' and DeleteDC.
             NativeInterop.NativeMethods.SelectObject(_bufferDc, BitmapHandle)
-            NativeInterop.NativeMethods.SelectObject(_bufferDc, _savedValueOne)
+            NativeInterop.NativeMethods.SelectObject(_bufferDc, _oldBufferBitmap)
             NativeInterop.NativeMethods.DeleteObject(_bufferBitmap)
             NativeInterop.NativeMethods.DeleteDC(_bufferDc)
             ' Cleared so a second Dispose call skips this native release.
@@ -299,7 +299,7 @@ Partial Public Class Grid
     Private _bufferGraphics As Graphics
     Private _bufferHdc As IntPtr
     Private _bufferBitmap As Integer
-    Private _savedValueOne As Integer
+    Private _oldBufferBitmap As Integer
     Private BitmapHandle As Integer
     Private _calendarBitmap As Bitmap
     Private _arrowBitmap As Bitmap
