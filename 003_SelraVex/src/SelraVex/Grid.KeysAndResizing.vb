@@ -45,7 +45,7 @@ Partial Public Class Grid
 		If cellKind = 6 Then
 			cellKind = _columnInfos(_currentCell.Column).Kind2 'use the column cell's format, not of the row (which is always 0)
 		End If
-		' Ctrl+Space closes the combo box
+		' Space toggles a check box cell
 		If cellKind = 2 AndAlso _layout.ActiveRange.MinCol >= _layout.MinColumn Then
 			ScrollToCell(_layout.ActiveRange.MinCol, _layout.ActiveRange.MinRow)
 			' For type 2 only Space is acted on; any other key just scrolls the cell into view.
