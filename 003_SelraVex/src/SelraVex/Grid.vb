@@ -290,9 +290,7 @@ Partial Public Class Grid
     'General constants
     Private Const ButtonTop As Integer = 80
     Private Const DeepSkyBlue As Integer = 40
-    Private Const ListTabIndex As Integer = 19
     Private Const GripHeight As Integer = 10
-    Private Const MaskEditorTop As Integer = 36
 
     Private _bufferDc As Integer
     Private _graphics As Graphics
