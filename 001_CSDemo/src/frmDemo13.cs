@@ -133,6 +133,7 @@ public partial class frmDemo13 : Form
         // border as the rows made at load.
         grid1.AddItem(lItem.Text, true);
         grid1.Range(grid1.Rows - 1, 1, grid1.Rows - 1, grid1.Cols - 1).BackColor = System.Drawing.Color.White;
+        grid1.Range(grid1.Rows - 1, 1, grid1.Rows - 1, grid1.Cols - 1).set_Borders(EdgeEnum.Inside, LineStyleEnum.Thin);
         grid1.Range(grid1.Rows - 1, 1, grid1.Rows - 1, grid1.Cols - 1).set_Borders(EdgeEnum.Outside, LineStyleEnum.Thin);
         grid1.Cell(grid1.Rows - 1, 1).EnsureVisible();
 

@@ -98,6 +98,7 @@ Public Class frmDemo13
                 ' borders as the rows filled on load.
                 With Grid1.Range(Grid1.Rows - 1, 1, Grid1.Rows - 1, Grid1.Cols - 1)
                     .BackColor = Color.White
+                    .Borders(SelraVex.EdgeEnum.Inside) = SelraVex.LineStyleEnum.Thin
                     .Borders(SelraVex.EdgeEnum.Outside) = SelraVex.LineStyleEnum.Thin
                 End With
                 Grid1.Cell(Grid1.Rows - 1, 1).EnsureVisible()
