@@ -105,7 +105,7 @@ namespace CSDemo
             grid1.Cell(8, 4).Text = "Add";
 
             grid1.Cell(9, 2).Text = "Images";
-            grid1.Cell(9, 3).SetImage("Method");
+            grid1.Cell(9, 3).SetImage("Property");
             grid1.Cell(9, 4).Text = "Count";
 
             grid1.Cell(10, 2).Text = "Images";

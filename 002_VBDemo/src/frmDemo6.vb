@@ -114,7 +114,7 @@ Public Class frmDemo6
         Grid1.Cell(8, 4).Text = "Add"
 
         Grid1.Cell(9, 2).Text = "Images"
-        Grid1.Cell(9, 3).SetImage("Method")
+        Grid1.Cell(9, 3).SetImage("Property")
         Grid1.Cell(9, 4).Text = "Count"
 
         Grid1.Cell(10, 2).Text = "Images"
