@@ -862,7 +862,7 @@ Friend Class DatePicker
         ' Only the clipped area is copied, although the whole buffer was drawn. The old bitmap
         ' must be selected back before the memory DC is deleted, and the HDC is released last.
         NativeMethods.BitBlt(hdc.ToInt32(), e.ClipRectangle.Left, e.ClipRectangle.Top, e.ClipRectangle.Width, e.ClipRectangle.Height, hdcMem, e.ClipRectangle.Left, e.ClipRectangle.Top, 13369376)
-        NativeMethods.SelectObject(hdcMem, hOldBitmap)
+        NativeMethods.DeleteObject(NativeMethods.SelectObject(hdcMem, hOldBitmap))
         NativeMethods.DeleteDC(hdcMem)
         e.Graphics.ReleaseHdc(hdc)
     End Sub
@@ -966,7 +966,9 @@ Friend Class DatePicker
     Public Sub SetEditorFont(ByVal value As Font)
         If Not txtEditor.Font.Equals(value) Then
             txtEditor.Font = value
-            txtEditor.Height = CInt(Me.CreateGraphics().MeasureString(StringTable.GetString(19128), txtEditor.Font).Height)
+            Using objGraphics As Graphics = Me.CreateGraphics()
+                txtEditor.Height = CInt(objGraphics.MeasureString(StringTable.GetString(19128), txtEditor.Font).Height)
+            End Using
             ' Centres the editor vertically. Example: client height 20 and text height 14 give a
             ' top of 3.
             txtEditor.Top = CInt((Me.ClientSize.Height - txtEditor.Height) / 2)
@@ -1137,7 +1139,7 @@ Friend Class DatePicker
                         End If
                         If intDay <= 0 Then
                             blnError = True
-                        ElseIf intDay > GetDaysInMonth(intYear, intMonth) Then
+                        ElseIf intDay > GetDaysInMonth(If(intYear = 0, 2000, intYear), intMonth) Then
                             blnError = True
                         End If
                     End If
@@ -1539,7 +1541,7 @@ Friend Class DatePicker
                         End If
                         If intDay <= 0 Then
                             blnInvalid = True
-                        ElseIf intDay > GetDaysInMonth(intYear, intMonth) Then
+                        ElseIf intDay > GetDaysInMonth(If(intYear = 0, 2000, intYear), intMonth) Then
                             blnInvalid = True
                         End If
                     Else
@@ -1644,7 +1646,9 @@ Friend Class DatePicker
             txtEditor.Width = Math.Max(0, Me.ClientSize.Width - picButton.Width - 2)
             picButton.Visible = True
         End If
-        txtEditor.Height = CInt(Me.CreateGraphics().MeasureString(StringTable.GetString(20458), txtEditor.Font).Height)
+        Using objGraphics As Graphics = Me.CreateGraphics()
+            txtEditor.Height = CInt(objGraphics.MeasureString(StringTable.GetString(20458), txtEditor.Font).Height)
+        End Using
         txtEditor.Top = CInt((Me.ClientSize.Height - txtEditor.Height) / 2)
     End Sub
 
