@@ -74,6 +74,12 @@ Public Class EditingTests
             Type(g.TextEditor.txtEditor, "4x")
             Assert.Equal(New String() {"1,2"}, errors.ToArray())
             Assert.Equal("4", g.TextEditor.Text)
+            ' A button cell edits in its own box; digits pass a number mask as typed.
+            g.Column(1).CellType = CellTypeEnum.Button
+            g.Column(1).Mask = MaskEnum.Numeric
+            g.ClickCell(1, 1)
+            Type(g.RowModel.txtEditor, "12")
+            Assert.Equal("12", g.RowModel.Text)
         End Using
     End Sub
 

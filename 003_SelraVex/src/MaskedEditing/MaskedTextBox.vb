@@ -161,9 +161,12 @@ Partial Class MaskedTextBox
                         Exit Sub
 
                     End If
+                    e.Graphics.ReleaseHdc(hdc)
+                    hdc = System.IntPtr.Zero
                 End If
 
             Catch ex As Exception
+                If Not hdc.Equals(System.IntPtr.Zero) Then e.Graphics.ReleaseHdc(hdc)
 
             End Try
 
@@ -282,7 +285,7 @@ Partial Class MaskedTextBox
                     End If
                 End If
             Case 6
-                If e.KeyChar >= "0" AndAlso e.KeyChar <= "9" Then
+                If e.KeyChar >= Chr(0) AndAlso e.KeyChar <= Chr(9) Then
                     e.KeyChar = Chr(Asc(e.KeyChar) + 23680)
                 End If
                 ' A MaxLength of 0 is checked as 16 characters. Any positive result rejects the
@@ -292,7 +295,7 @@ Partial Class MaskedTextBox
                 Else
                     result = Rendering.GridHelpers.ValidateNumericKeyPress(CType(Sender, TextBox), e.KeyChar, txtEditor.MaxLength, myDecimalLength)
                 End If
-                e.Handled = (result > 0)
+                If result > 0 Then e.Handled = True
 
                 'If Max Decimals entered or decimal in wrong location, fire event
                 If result = 1 Then
@@ -451,7 +454,9 @@ Partial Class MaskedTextBox
         On Error Resume Next
         ' The height is one measured line of "X" in the current font, and the text box is then
         ' centred vertically. Errors are ignored.
-        txtEditor.Height = Me.CreateGraphics.MeasureString("X", txtEditor.Font).Height
+        Dim g As Graphics = Me.CreateGraphics
+        txtEditor.Height = g.MeasureString("X", txtEditor.Font).Height
+        g.Dispose()
         txtEditor.Top = (Me.ClientRectangle.Height - txtEditor.Height) / 2
     End Sub
 
