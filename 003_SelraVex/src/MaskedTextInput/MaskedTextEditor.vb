@@ -304,7 +304,9 @@ Friend Class MaskedTextEditor
         Else
             ' Height comes from measuring a fixed sample string in the current font, so it has to
             ' be recomputed after a font change.
-            txtEditor.Height = Me.CreateGraphics.MeasureString(" a" & Chr(13) & " Mi" & Chr(13) & " ", txtEditor.Font).Height
+            Dim g As Graphics = Me.CreateGraphics
+            txtEditor.Height = g.MeasureString(" a" & Chr(13) & " Mi" & Chr(13) & " ", txtEditor.Font).Height
+            g.Dispose()
             txtEditor.Top = (Me.ClientRectangle.Height - txtEditor.Height) / 2
         End If
     End Sub
