@@ -18,6 +18,10 @@ Friend Class PdfDocument
 		' Remove reference to each object
 		' and free all memory
 		
+		If disposing Then
+			If fileWriter IsNot Nothing Then fileWriter.Close()
+			If memoryStream IsNot Nothing Then memoryStream.Close()
+		End If
 		objectOffsets.Clear()
 		objectOffsets = Nothing
 		If disposing Then GC.SuppressFinalize(Me)
