@@ -34,6 +34,8 @@ Namespace PdfWriting
             offsets.Clear()
             offsets = Nothing
             If disposing Then
+                If buffer IsNot Nothing Then buffer.Close()
+                If fileWriter IsNot Nothing Then fileWriter.Close()
                 GC.SuppressFinalize(Me)
             End If
         End Sub
