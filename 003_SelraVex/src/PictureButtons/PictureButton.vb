@@ -175,7 +175,7 @@ Friend Class PictureButton
                                             memDc,
                                             iconLeft, iconTop + 1,
                                             disabledIcon.Handle.ToInt32,
-                                            32, 32,
+                                            16, 16,
                                             0, 0, 3)
                 iconDrawn = True
             End If
@@ -297,8 +297,11 @@ Friend Class PictureButton
 
             textFont = New Drawing.Font(Rendering.GridHelpers.DefaultFontName, Rendering.GridHelpers.DefaultFontSize)
 
-            newWidth = CInt(Me.CreateGraphics().MeasureString(
-                        buttonText, textFont).Width)
+            Using measureGraphics As System.Drawing.Graphics = Me.CreateGraphics()
+                newWidth = CInt(measureGraphics.MeasureString(
+                            buttonText, textFont).Width)
+            End Using
+            textFont.Dispose()
 
         Else
             ' With an icon and no text this gives -4 + 28 = 24, which is the 16-pixel icon plus 4
