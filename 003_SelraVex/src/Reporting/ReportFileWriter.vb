@@ -30,6 +30,8 @@ Namespace Reporting
 			m_Offsets.Clear()
 			m_Offsets = Nothing
 			If disposing Then
+				If m_Buffer IsNot Nothing Then m_Buffer.Close()
+				If m_Writer IsNot Nothing Then m_Writer.Close()
 				GC.SuppressFinalize(Me)
 			End If
 		End Sub
