@@ -37,6 +37,8 @@ Friend Class ReportWriter
         mOffsets.Clear()
         mOffsets = Nothing
         If disposing Then
+            If mFileWriter IsNot Nothing Then mFileWriter.Close()
+            If mBuffer IsNot Nothing Then mBuffer.Close()
             GC.SuppressFinalize(Me)
         End If
     End Sub
