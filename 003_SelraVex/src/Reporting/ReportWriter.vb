@@ -32,6 +32,7 @@ Friend Class ReportWriter
         _offsets.Clear()
         _offsets = Nothing
         If disposing Then
+            If _fileWriter IsNot Nothing Then _fileWriter.Close()
             GC.SuppressFinalize(Me)
         End If
     End Sub
@@ -112,7 +113,8 @@ Friend Class ReportWriter
         Dim i As Integer
         Dim xrefStart As Long
         xrefStart = _buffer.Length
-        WriteText("xref" + Chr(13) & Chr(10) & CStr(_offsets.Count + 1) + " 0" & Chr(13) & Chr(10))
+        WriteText("xref" + Chr(13) & Chr(10) & "0 " & CStr(_offsets.Count + 1) & Chr(13) & Chr(10))
+        WriteText("0000000000 65535 f" + Chr(13) & Chr(10))
         For i = 0 To _offsets.Count - 1
             WriteText(FormatOffset(CLng(_offsets(i))) + " 00000 n" + Chr(13) & Chr(10))
         Next
@@ -148,7 +150,7 @@ Friend Class ReportWriter
         WriteText("<</Type/Page")
         WriteText("/Parent " + CStr(_pagesObject) + " 0 R" + Chr(13) & Chr(10) & _
                   "/Resources 2 0 R" + Chr(13) & Chr(10))
-        WriteText("/Contents " + CStr(_objectCount + 1) + " 0 R" + Chr(13) & Chr(10))
+        WriteText("/Contents " + CStr(_objectCount + 1) + " 0 R>>" + Chr(13) & Chr(10))
         EndObject()
 
         BeginObject()
@@ -172,6 +174,7 @@ Friend Class ReportWriter
         _objectCount = _objectCount + 1
         WriteText(CStr(_objectCount) + " 0 obj" + Chr(13) & Chr(10) & _
                   CStr(streamLength) + Chr(13) & Chr(10))
+        EndObject()
     End Sub
 
     Private Sub WritePages()
