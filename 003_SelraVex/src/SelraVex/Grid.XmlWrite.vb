@@ -1296,7 +1296,7 @@ SKIP_SERIALIZATION:
 				oSheet.SetAttribute(StringTable.GetString(38634), CType(_mergedRanges(lIndex).EndColumn, String))
 				oSheet.SetAttribute(StringTable.GetString(38646), CType(_mergedRanges(lIndex).EndRow, String))
 
-				lNumObjects = lNumObjects + 1
+				lNumObjects = lNumObjects + 4
 				lXMLProgress = CInt(5 + 93 * lNumObjects / lTotalNum)
 				RaisePercentComplete(StringTable.GetString(38658), lXMLProgress)
 			Next
