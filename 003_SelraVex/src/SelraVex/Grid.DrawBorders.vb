@@ -38,9 +38,9 @@ Namespace SelraVex
             ' Grows the rect one pixel left and up so the shared grid line on those sides belongs
             ' to this cell. For example, (10,20)-(60,40) becomes (9,19)-(60,40).
             NativeMethods.SetRect(bounds, bounds.Left - 1, bounds.Top - 1, bounds.Right, bounds.Bottom)
-            ' A hidden row or column gives zero width or height. Leave before any region is made
-            ' or the clip is changed, so there is nothing to restore.
-            If bounds.Left = bounds.Right OrElse bounds.Top = bounds.Bottom Then
+            ' A hidden row or column gives zero width or height, so one after the grow. Leave
+            ' before any region is made or the clip is changed, so there is nothing to restore.
+            If bounds.Right - bounds.Left = 1 OrElse bounds.Bottom - bounds.Top = 1 Then
                 Exit Sub
             End If
             ' The clip is the rect grown one more pixel on every side, then cut to the pane's
