@@ -128,7 +128,6 @@ Partial Public Class Grid
             FirstScrollableColumn = _layout.MinRow + FrozenColumnCount
             _isUpdating = True
             GetHorizontalScrollBar().Value = 0
-            _isUpdating = False
         End If
 
         'If all rows fit on the screen, scroll back to the first scrollable row.
@@ -144,7 +143,6 @@ Partial Public Class Grid
             _scrollRowStart = _layout.MinColumn + FrozenRowCount
             _isUpdating = True
             GetVerticalScrollBar().Value = 0
-            _isUpdating = False
         End If
 
         If FirstScrollableColumn > _layout.MinRow + FrozenColumnCount Then
