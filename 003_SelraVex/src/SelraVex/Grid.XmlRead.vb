@@ -1081,6 +1081,8 @@ Namespace SelraVex
                             Next
                             If Len(key) > 0 Then
                                 If isBinary Then
+                                    tempFile = ""
+                                    fileNumber = 0
                                     Try
                                         tempFile = System.IO.Path.GetTempFileName()
                                         fileNumber = FreeFile()
@@ -1098,9 +1100,16 @@ Namespace SelraVex
                                             FilePut(fileNumber, buffer)
                                         Next
                                         FileClose(fileNumber)
+                                        fileNumber = 0
                                         _imageList.Add(tempFile, key)
                                         Kill(tempFile)
                                     Catch ex As Exception
+                                        If fileNumber > 0 Then
+                                            FileClose(fileNumber)
+                                        End If
+                                        If Len(tempFile) > 0 Then
+                                            System.IO.File.Delete(tempFile)
+                                        End If
                                     End Try
                                 Else
                                     Try
