@@ -79,34 +79,37 @@ Partial Public Class Grid
                 If endRow < startRow Then Exit Sub
 
                 _isAddingRow = True
-                ' When the current position maps to the last grid row while rows can be added, its
-                ' pending edit is cancelled, not committed.
-                If _currencyManager.Position + _layout.MinColumn = _layout.MaxColumn AndAlso CanAddRows Then
-                    _currencyManager.CancelCurrentEdit()
-                End If
-                ' A failed commit is cancelled and reported through DataError. It is rethrown only
-                ' if a handler sets ThrowException.
                 Try
-                    _currencyManager.EndCurrentEdit()
-                Catch ex As Exception
-                    _currencyManager.CancelCurrentEdit()
-                    Dim args As New DataErrorEventArgs(ex, False)
-                    RaiseEvent DataError(Me, args)
-                    If args.ThrowException Then
-                        Throw ex
+                    ' When the current position maps to the last grid row while rows can be added, its
+                    ' pending edit is cancelled, not committed.
+                    If _currencyManager.Position + _layout.MinColumn = _layout.MaxColumn AndAlso CanAddRows Then
+                        _currencyManager.CancelCurrentEdit()
                     End If
-                End Try
+                    ' A failed commit is cancelled and reported through DataError. It is rethrown only
+                    ' if a handler sets ThrowException.
+                    Try
+                        _currencyManager.EndCurrentEdit()
+                    Catch ex As Exception
+                        _currencyManager.CancelCurrentEdit()
+                        Dim args As New DataErrorEventArgs(ex, False)
+                        RaiseEvent DataError(Me, args)
+                        If args.ThrowException Then
+                            Throw ex
+                        End If
+                    End Try
 
-                ' Removes from the bottom up, so the list indexes of rows still to be removed do
-                ' not shift. Grid row index maps to list index index - _layout.MinColumn; with
-                ' MinColumn 1, grid row 5 is item 4.
-                For index = endRow To startRow Step -1
-                    If index - _layout.MinColumn >= 0 AndAlso index - _layout.MinColumn < _currencyManager.Count Then
-                        _currencyManager.RemoveAt(index - _layout.MinColumn)
-                    End If
-                Next
-                _currencyManager.Refresh()
-                _isAddingRow = False
+                    ' Removes from the bottom up, so the list indexes of rows still to be removed do
+                    ' not shift. Grid row index maps to list index index - _layout.MinColumn; with
+                    ' MinColumn 1, grid row 5 is item 4.
+                    For index = endRow To startRow Step -1
+                        If index - _layout.MinColumn >= 0 AndAlso index - _layout.MinColumn < _currencyManager.Count Then
+                            _currencyManager.RemoveAt(index - _layout.MinColumn)
+                        End If
+                    Next
+                    _currencyManager.Refresh()
+                Finally
+                    _isAddingRow = False
+                End Try
             End If
         End If
 
