@@ -375,6 +375,8 @@ Partial Public Class Grid
 
                     End If
 
+                Else
+                    Return False
                 End If
 
                 NativeInterop.NativeMethods.CloseClipboard()
