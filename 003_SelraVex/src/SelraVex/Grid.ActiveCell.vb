@@ -207,9 +207,10 @@ Namespace SelraVex
                             If errorArgs.ThrowException Then
                                 Throw ex
                             End If
+                        Finally
+                            _isAddingRow = False
+                            Redraw()
                         End Try
-                        _isAddingRow = False
-                        Redraw()
                     End If
                     ' Any change of cell on a bound grid marks the grid for redraw.
                     _needsRedraw = True
