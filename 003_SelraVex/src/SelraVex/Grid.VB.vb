@@ -161,7 +161,7 @@ Partial Public Class Grid
 		' span.
 		ConvertHtmlToText = ConvertHtmlToText & text.Substring(start, pos - start)
 
-		If ConvertHtmlToText.IndexOf("<" & "style=" & Chr(34)) <> -1 Then
+		If ConvertHtmlToText.IndexOf(" style=" & Chr(34)) <> -1 Then
 			ConvertHtmlToText = ConvertHtmlToText.Replace("<s1 style=" & Chr(34), "<span style=" & Chr(34))
 			ConvertHtmlToText = ConvertHtmlToText.Replace("</s1", "</span")
 			ConvertHtmlToText = ConvertHtmlToText.Replace("<e1 style=" & Chr(34), "<div style=" & Chr(34))
