@@ -100,7 +100,8 @@ Partial Public Class frmPrintPreview
                     .Font = _grid.ReadFont(tRow, tCol)
                     ' The chart font is rescaled by _baseZoom so that its text matches the printed
                     ' cell text.
-                    .Font = New System.Drawing.Font(.Font.FontFamily, .Font.Size * _baseZoom, .Font.Style)
+                    Dim tScaledFont As System.Drawing.Font = New System.Drawing.Font(.Font.FontFamily, .Font.Size * _baseZoom, .Font.Style)
+                    .Font = tScaledFont
 
 
                     .ChartType = _grid.Chart(tRow, tCol).ChartType
@@ -163,6 +164,7 @@ Partial Public Class frmPrintPreview
                     ' and only then is the chart drawn.
                     _grid.LoadChartData(tChart)
                     .DrawChart(lDC)
+                    tScaledFont.Dispose()
 
 
                 End With
