@@ -155,12 +155,14 @@ Partial Public Class frmPrintPreview
 
     Protected Overrides Sub OnPaintBackground(ByVal e As System.Windows.Forms.PaintEventArgs)
         ' The base background is not painted. Only these edge lines are drawn.
-        e.Graphics.DrawLine(New System.Drawing.Pen(Me.BackColor), 0, 0, 0, ClientSize.Height() - 1)
-        e.Graphics.DrawLine(New System.Drawing.Pen(Me.BackColor), 0, 0, Me.ClientSize.Width() - 1, 0)
-        e.Graphics.DrawLine(New System.Drawing.Pen(Me.BackColor), 0, Me.ToolbarPanel.Height + 1, ClientSize.Width() - 1, Me.ToolbarPanel.Height + 1)
-        e.Graphics.DrawLine(New System.Drawing.Pen(Me.BackColor), Me.ToolbarPanel.Width + 1, 0, Me.ToolbarPanel.Width + 1, Me.ToolbarPanel.Height + 1)
-        e.Graphics.DrawLine(New System.Drawing.Pen(Color.White), Me.ClientSize.Width() - 1, 0, Me.ClientSize.Width() - 1, ClientSize.Height() - 1)
-        e.Graphics.DrawLine(New System.Drawing.Pen(Color.White), 0, Me.ClientSize.Height() - 1, Me.ClientSize.Width() - 1, ClientSize.Height() - 1)
+        Using backPen As New System.Drawing.Pen(Me.BackColor), whitePen As New System.Drawing.Pen(Color.White)
+            e.Graphics.DrawLine(backPen, 0, 0, 0, ClientSize.Height() - 1)
+            e.Graphics.DrawLine(backPen, 0, 0, Me.ClientSize.Width() - 1, 0)
+            e.Graphics.DrawLine(backPen, 0, Me.ToolbarPanel.Height + 1, ClientSize.Width() - 1, Me.ToolbarPanel.Height + 1)
+            e.Graphics.DrawLine(backPen, Me.ToolbarPanel.Width + 1, 0, Me.ToolbarPanel.Width + 1, Me.ToolbarPanel.Height + 1)
+            e.Graphics.DrawLine(whitePen, Me.ClientSize.Width() - 1, 0, Me.ClientSize.Width() - 1, ClientSize.Height() - 1)
+            e.Graphics.DrawLine(whitePen, 0, Me.ClientSize.Height() - 1, Me.ClientSize.Width() - 1, ClientSize.Height() - 1)
+        End Using
     End Sub
 End Class
 End Namespace
