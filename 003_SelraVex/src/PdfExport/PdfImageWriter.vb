@@ -39,6 +39,8 @@ Friend Class PdfImageWriter
         m_Offsets.Clear()
         m_Offsets = Nothing
         If disposing Then
+            If m_Writer IsNot Nothing Then m_Writer.Close()
+            If m_Buffer IsNot Nothing Then m_Buffer.Close()
             ' After an explicit Dispose, this keeps the finalizer from clearing the released list
             ' again.
             GC.SuppressFinalize(Me)
@@ -66,6 +68,7 @@ Friend Class PdfImageWriter
         ' The position is taken before "xref" so startxref points at the table itself.
         prevLength = m_Buffer.Length
         WriteString("xref" & vbLf & "0 " & m_Offsets.Count + 1 & vbLf)
+        WriteString("0000000000 65535 f " & vbLf)
         For i = 0 To m_Offsets.Count - 1
             WriteString(PadOffset(CLng(m_Offsets(i))) & " 00000 n " & vbLf)
         Next
@@ -85,7 +88,7 @@ Friend Class PdfImageWriter
 
         BeginObject()
 
-        WriteString("<</Type /Catalog" & vbLf & "/Title " & m_Title & vbLf)
+        WriteString("<</Type /Catalog" & vbLf & "/Title (" & m_Title & ")" & vbLf)
         WriteString("/CreationDate (" & Format(Now, "yyyyMMddHHmmss") & vbLf & ")")
         EndObject()
 
@@ -113,21 +116,21 @@ Friend Class PdfImageWriter
         WriteString("/Length " & m_ObjectNumber + 1 & " 0 R" & vbLf)
         EndObject()
         BeginObject()
-        WriteString("/Length " & m_ObjectNumber + 1 & " 0 R" & vbLf)
+        WriteString("<</Length " & m_ObjectNumber + 1 & " 0 R" & vbLf)
         WriteString("/Type /XObject" & vbLf & "/Subtype /Image" & vbLf)
-
-        Dim imageStartPos As Long = m_Buffer.Length
 
         WriteString("/BitsPerComponent 8" & vbLf)
         ' Format follows the current culture, which may use a comma as the decimal sign. PDF
         ' numbers need a period.
-        WriteString(Replace(Format(m_Width), ",", ".") + " /Height " & Replace(Format(m_Height), ",", ".") & vbLf)
+        WriteString("/Width " & Replace(Format(m_Width), ",", ".") + " /Height " & Replace(Format(m_Height), ",", ".") & vbLf)
         WriteString("/DecodeParms<</Columns " & columns & ">>" & vbLf)
         WriteString(">>" & vbLf & "stream" & vbLf)
 
+        Dim imageStartPos As Long = m_Buffer.Length
+
         Dim streamLen As Long = m_Buffer.Length - imageStartPos
 
-        WriteString(vbLf & "endstream" & vbLf)
+        WriteString(vbLf & "endstream" & vbLf & "endobj" & vbLf)
         ' This mirrors BeginObject by hand, because the length object holds a bare number and no
         ' dictionary, so EndObject's closing ">>" does not fit.
         m_Offsets.Add(m_Buffer.Length)
@@ -144,7 +147,7 @@ Friend Class PdfImageWriter
         WriteString("/Group " & m_ObjectNumber + 1 & " 0 R" & vbLf)
         EndObject()
         BeginObject()
-        WriteString("/Subtype/Form" & vbLf)
+        WriteString("<</Subtype/Form" & vbLf)
 
         WriteString("/FormType " & m_ImageCount & vbLf)
         WriteString("/BBox[0 0 " & Replace(Format(m_Width), ",", ".") & " " & Replace(Format(m_Height), ",", ".") & "]" & vbLf)
@@ -155,7 +158,7 @@ Friend Class PdfImageWriter
         ' WriteImageObject call adds.
         WriteString("/Resources<</XObject<</I" & m_ObjectNumber + m_ImageCount + 2 & " 0 R" & vbLf)
         For i = 2 To m_ImageCount
-            WriteString((i - 1) * 3 + m_ObjectNumber + m_ImageCount + 2 & " 0 R" & vbLf)
+            WriteString("/I" & (i - 1) * 3 + m_ObjectNumber + m_ImageCount + 2 & " 0 R" & vbLf)
         Next
         WriteString(">> >>" & vbLf)
 
