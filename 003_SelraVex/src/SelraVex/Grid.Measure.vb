@@ -18,7 +18,7 @@ Namespace SelraVex
         <MethodImpl(MethodImplOptions.NoInlining)> Friend Function MeasureColumnWidth(ByVal col As Integer) As Integer
             Dim rect As NativeMethods.Rect
             Dim isVisible As Boolean
-            Dim alignment As Byte
+            Dim formatKind As Byte
             Dim dataType As Byte
             Dim hdc As Integer
             Dim hFont As Integer
@@ -107,13 +107,13 @@ Namespace SelraVex
                                 dataType = _columnInfos(col).Kind2
                             End If
 
-                            ' An alignment of 0 in the style falls back to the column's alignment.
-                            alignment = CByte(_styleTable(cell.StyleIndex).BoxBottom And 7)
-                            If alignment = 0 Then
-                                alignment = _columnInfos(col).FormatKind
+                            ' A format kind of 0 in the style falls back to the column's format kind.
+                            formatKind = CByte(_styleTable(cell.StyleIndex).BoxBottom And 7)
+                            If formatKind = 0 Then
+                                formatKind = _columnInfos(col).FormatKind
                             End If
 
-                            If alignment = 6 Then
+                            If formatKind = 6 Then
                                 ' The text is formatted the same way for display, so the width
                                 ' fits the drawn text. Thousands separators are removed first so
                                 ' that CDbl can parse the value. For example, DecimalPositions 2
@@ -230,7 +230,7 @@ Namespace SelraVex
             Dim available As Integer
             Dim rect As NativeMethods.Rect
             Dim isVisible As Boolean
-            Dim alignment As Byte
+            Dim formatKind As Byte
             Dim dataType As Byte
             Dim hdc As Integer
             Dim hFont As Integer
@@ -300,16 +300,16 @@ Namespace SelraVex
                                 dataType = _columnInfos(col).Kind2
                             End If
 
-                            alignment = CByte(_styleTable(cell.StyleIndex).BoxBottom And 7)
-                            If alignment = 0 Then
-                                alignment = _columnInfos(col).FormatKind
+                            formatKind = CByte(_styleTable(cell.StyleIndex).BoxBottom And 7)
+                            If formatKind = 0 Then
+                                formatKind = _columnInfos(col).FormatKind
                             End If
 
                             ' The format is looked up for each cell, because the column changes on
                             ' every pass.
                             numberFormat = GetFormatString(_columnInfos(col).FormatIndex)
 
-                            If alignment = 6 Then
+                            If formatKind = 6 Then
                                 If Len(numberFormat) = 0 Then
                                     If _columnInfos(col).DecimalPlaces > 0 Then
                                         If IsNumeric(cellText) Then
