@@ -170,17 +170,17 @@ Friend Module NativeMethods
     Public Const Thirteen As Integer = &HD
     Public Const TwoF As Integer = &H2
     Public Const Bit1073741824 As Integer = &H40000000
-    Public Const Value384 As Integer = CInt(384)
-    Public Const Value410 As Integer = CInt(410)
-    Public Const Value409 As Integer = CInt(409)
-    Public Const Value395 As Integer = CInt(395)
-    Public Const Value394 As Integer = CInt(394)
-    Public Const Value393 As Integer = CInt(393)
-    Public Const Value407 As Integer = CInt(407)
-    Public Const Value186 As Integer = CInt(186)
-    Public Const Value187 As Integer = CInt(187)
-    Public Const Value256 As Integer = CInt(256)
-    Public Const Twenty As Integer = CInt(20)
+    Public Const Value384 As Integer = 384
+    Public Const Value410 As Integer = 410
+    Public Const Value409 As Integer = 409
+    Public Const Value395 As Integer = 395
+    Public Const Value394 As Integer = 394
+    Public Const Value393 As Integer = 393
+    Public Const Value407 As Integer = 407
+    Public Const Value186 As Integer = 186
+    Public Const Value187 As Integer = 187
+    Public Const Value256 As Integer = 256
+    Public Const Twenty As Integer = 20
     ''' <summary>
     ''' ExactSpelling stops the runtime from appending an A or W suffix, so the entry point name
     ''' must match the export exactly. CharSet here must agree with that suffix, or the face name
