@@ -329,6 +329,9 @@ namespace CSDemo.Tests
             Type(Editor(g), "Typed");
             Press(g, g.Rows - 5, 2, MouseButtons.Left);
             Assert.Equal(new[] { "Added", "Typed" }, table.Rows.Cast<System.Data.DataRow>().Skip(count).Select(r => (string)r["Product Name"]));
+            // The bound Boolean field takes True from the text the grid itself shows for it.
+            g.Cell(1, 5).Text = "True";
+            Assert.True((bool)table.Rows[0]["Discontinued"]);
             Close(f);
         }
 

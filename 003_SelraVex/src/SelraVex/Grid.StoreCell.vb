@@ -165,9 +165,9 @@ Partial Public Class Grid
         ' write leaves the source unchanged without notice.
         Dim typ As Type = _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).PropertyType
         If typ Is GetType(Boolean) Then
-          ' Only exactly "TRUE" or "1" counts as True. Any other text, including "true", writes
-          ' False.
-          If cell.Formula = "TRUE" OrElse LCase(cell.Formula) = "1" Then
+          ' "TRUE" in any case, as in the "True" the grid shows for the field, or "1" counts as
+          ' True. Any other text writes False.
+          If UCase(cell.Formula) = "TRUE" OrElse cell.Formula = "1" Then
             _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), True)
           Else
             _currencyManager.GetItemProperties()(_columnInfos(cell.Column).FieldIndex).SetValue(_currencyManager.List(CInt(cell.Row - _layout.MinColumn)), False)
