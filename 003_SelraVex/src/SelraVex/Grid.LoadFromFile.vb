@@ -345,13 +345,13 @@ Partial Public Class Grid
                 FileGet(FileDescriptor, hideDecimalAxisLabel)
             End If
 
-            If (VersionNum >= 2720 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3280 AndAlso VersionNum < 4000) OrElse VersionNum >= 4003 Then
+            If (VersionNum >= 2720 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3280 AndAlso VersionNum < 4000) OrElse VersionNum >= 4190 Then
                 FileGet(FileDescriptor, displayAxesLabels)
             Else
                 displayAxesLabels = 3
             End If
 
-            If (VersionNum >= 2630 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3190 AndAlso VersionNum < 4000) OrElse VersionNum >= 4010 Then
+            If (VersionNum >= 2630 AndAlso VersionNum < 3000) OrElse (VersionNum >= 3190 AndAlso VersionNum < 4000) OrElse VersionNum >= 4100 Then
                 FileGet(FileDescriptor, hideSmallPercentage)
             Else
                 hideSmallPercentage = -1
