@@ -303,7 +303,8 @@ Friend Module GridHelpers
 
     ''' <summary>
     ''' Returns 0 on failure and leaves oldBitmap untouched; if the second step fails, memDc is
-    ''' released first. On success the context comes back filled with SystemColors.Control.
+    ''' released first. On success the context comes back filled with SystemColors.Control. The
+    ''' caller selects oldBitmap back in and deletes the bitmap that this selects out.
     ''' </summary>
     Public Function CreateMemoryDc(ByVal hdc As Integer, ByVal width As Integer, ByVal height As Integer, ByRef oldBitmap As Integer) As Integer
         Dim memDc As Integer
@@ -316,7 +317,6 @@ Friend Module GridHelpers
             Return 0
         End If
         oldBitmap = NativeMethods.SelectObject(memDc, bitmap)
-        NativeMethods.DeleteObject(bitmap)
         FillRegion(memDc, 0, 0, width, height, ColorTranslator.ToWin32(SystemColors.Control), ColorTranslator.ToWin32(SystemColors.Control), False, 1)
         NativeMethods.SetBkMode(memDc, 1)
         Return memDc

@@ -227,8 +227,8 @@ Friend Class PictureButton
         ' free everything on the hdc after copy
         ' -------------------------------------------------------------
 
-        ' Restore SelectObject mem hdc
-        NativeInterop.NativeMethods.SelectObject(memDc, oldBitmap)
+        ' Restore SelectObject mem hdc, and delete the bitmap it selects out
+        NativeInterop.NativeMethods.DeleteObject(NativeInterop.NativeMethods.SelectObject(memDc, oldBitmap))
 
         ' The original bitmap was restored first, so the DC can be deleted.
         NativeInterop.NativeMethods.DeleteDC(memDc)

@@ -240,7 +240,6 @@ Partial Public Class Grid
 			Return
 		End If
 		BitmapHandle = NativeInterop.NativeMethods.SelectObject(overlayDc, overlayBitmap)
-		Call NativeInterop.NativeMethods.DeleteObject(overlayBitmap)
 		' The current cell pixels are copied in first, so the overlay is blended over what is
 		' actually drawn. &HCC0020 is SRCCOPY.
 		Call NativeInterop.NativeMethods.BitBlt(overlayDc, 0, 0, bufferWidth, bufferHeight, _bufferDc, _activeRange.Left, _activeRange.Top, &HCC0020)
@@ -404,8 +403,11 @@ Partial Public Class Grid
 			Call NativeInterop.NativeMethods.DeleteObject(blitRgn)
 		End If
 
-		' The Graphics built on overlayDc is released before the DC is deleted.
+		' The Graphics built on overlayDc is released before the DC is deleted, and the bitmap once
+		' it is no longer selected into the DC.
 		overlayGraphics.Dispose()
+		Call NativeInterop.NativeMethods.SelectObject(overlayDc, BitmapHandle)
+		Call NativeInterop.NativeMethods.DeleteObject(overlayBitmap)
 		Call NativeInterop.NativeMethods.DeleteDC(overlayDc)
 
 	End Sub

@@ -8,7 +8,7 @@ Partial Class frmPrintPreview
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         DisposePages()
         If _printDeviceContext <> 0 Then
-            NativeInterop.NativeMethods.SelectObject(_printDeviceContext, _printHandleOut)
+            NativeInterop.NativeMethods.DeleteObject(NativeInterop.NativeMethods.SelectObject(_printDeviceContext, _printHandleOut))
             NativeInterop.NativeMethods.DeleteDC(_printDeviceContext)
             _printDeviceContext = 0
         End If

@@ -396,9 +396,9 @@ Partial Public Class frmPrintPreview
 
     Private Sub RenderPage()
         ' The previous page DC is freed first. The object saved in _printHandleOut is selected
-        ' back before DeleteDC.
+        ' back before DeleteDC, and the page bitmap that this selects out is deleted.
         If _printDeviceContext <> 0 Then
-            NativeInterop.NativeMethods.SelectObject(_printDeviceContext, _printHandleOut)
+            NativeInterop.NativeMethods.DeleteObject(NativeInterop.NativeMethods.SelectObject(_printDeviceContext, _printHandleOut))
             NativeInterop.NativeMethods.DeleteDC(_printDeviceContext)
         End If
 
@@ -529,7 +529,7 @@ Partial Public Class frmPrintPreview
         End If
         Dim result As Boolean
         result = Rendering.GridHelpers.CompressBitmapData(memoryDc, _pageWidth, _pageHeight, data)
-        NativeInterop.NativeMethods.SelectObject(memoryDc, oldObject)
+        NativeInterop.NativeMethods.DeleteObject(NativeInterop.NativeMethods.SelectObject(memoryDc, oldObject))
         NativeInterop.NativeMethods.DeleteDC(memoryDc)
         Return (result)
     End Function

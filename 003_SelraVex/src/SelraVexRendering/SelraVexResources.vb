@@ -293,7 +293,7 @@ Friend Module SelraVexResources
     ''' Returns a memory DC holding a Width x Height bitmap filled with the Control color, with a
     ''' transparent background mode (1). It returns 0 on failure, deleting the DC if only the bitmap
     ''' failed. oldBitmap receives the bitmap that was selected before, which the caller needs
-    ''' in order to reselect it before deleting the DC.
+    ''' in order to reselect it before deleting the DC, and then to delete the bitmap it selects out.
     ''' </summary>
     Public Function CreateCompatibleMemoryDc(hdc As Integer, Width As Integer, Height As Integer, ByRef oldBitmap As Integer) As Integer
         Dim memDc As Integer
@@ -306,7 +306,6 @@ Friend Module SelraVexResources
             Return 0
         End If
         oldBitmap = GdiInterop.SelectObject(memDc, bitmap)
-        GdiInterop.DeleteObject(bitmap)
         DrawRectangleFrame(memDc, 0, 0, Width, Height, System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), System.Drawing.ColorTranslator.ToWin32(System.Drawing.SystemColors.Control), False, 1)
         GdiInterop.SetBkMode(memDc, 1)
         Return memDc

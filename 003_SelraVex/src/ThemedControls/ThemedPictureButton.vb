@@ -168,8 +168,9 @@ Namespace ThemedControls
             mState = 0
 
             NativeInterop.NativeMethods.BitBlt(hdc.ToInt32, 0, 0, ClientSize.Width, ClientSize.Height, memDc, 0, 0, 13369376)
-            ' oldBitmap from the CreateMemoryDc call is passed back before memDc is released.
-            NativeInterop.NativeMethods.SelectObject(memDc, oldBitmap)
+            ' oldBitmap from the CreateMemoryDc call is passed back before memDc is released, and the
+            ' bitmap it selects out is deleted.
+            NativeInterop.NativeMethods.DeleteObject(NativeInterop.NativeMethods.SelectObject(memDc, oldBitmap))
             NativeInterop.NativeMethods.DeleteDC(memDc)
 
             ' The Graphics object can't be used until this HDC is released.
