@@ -475,9 +475,10 @@ Friend Module GridHelpers
             For column = 0 To bitmapWidth
                 For row = 0 To bitmapHeight
                     ' The weights 0.299, 0.587 and 0.114 sum to 1, so gray stays within 0 to 255.
-                    ' Example: bytes 200, 100 and 50 give 59.8 + 58.7 + 5.7 = 124.2, stored as
-                    ' 124. The fourth byte is left untouched.
-                    gray = (pixels(row, column, 0) * 0.299 + pixels(row, column, 1) * 0.587 + pixels(row, column, 2) * 0.114)
+                    ' The bytes are blue, green and red, so red takes 0.299 and blue 0.114.
+                    ' Example: bytes 200, 100 and 50 give 22.8 + 58.7 + 14.95 = 96.45, stored as
+                    ' 96. The fourth byte is left untouched.
+                    gray = (pixels(row, column, 2) * 0.299 + pixels(row, column, 1) * 0.587 + pixels(row, column, 0) * 0.114)
                     pixels(row, column, 2) = gray
                     pixels(row, column, 1) = gray
                     pixels(row, column, 0) = gray

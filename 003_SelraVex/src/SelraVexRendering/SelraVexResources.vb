@@ -480,7 +480,7 @@ Friend Module SelraVexResources
         If lineCount > 0 Then
             For j = 0 To cx
                 For i = 0 To cy
-                    gray = pixels(i, j, 0) * 0.299 + pixels(i, j, 1) * 0.587 + pixels(i, j, 2) * 0.114
+                    gray = pixels(i, j, 2) * 0.299 + pixels(i, j, 1) * 0.587 + pixels(i, j, 0) * 0.114
                     pixels(i, j, 2) = gray
                     pixels(i, j, 1) = gray
                     pixels(i, j, 0) = gray
