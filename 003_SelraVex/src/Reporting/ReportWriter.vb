@@ -119,7 +119,7 @@ Friend Class ReportWriter
             WriteText(FormatOffset(CLng(_offsets(i))) + " 00000 n" + Chr(13) & Chr(10))
         Next
         WriteText("trailer" + Chr(13) & Chr(10) & _
-                  "<</Size " + CStr(_offsets.Count + 1) + " /Root " + CStr(_objectCount) + " 0 R>>" + Chr(13) & Chr(10))
+                  "<</Size " + CStr(_offsets.Count + 1) + " /Root 1 0 R /Info " + CStr(_objectCount) + " 0 R>>" + Chr(13) & Chr(10))
         WriteText("startxref" + Chr(13) & Chr(10) & _
                   CStr(xrefStart) + Chr(13) & Chr(10))
     End Sub
