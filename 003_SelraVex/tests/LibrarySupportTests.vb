@@ -17,7 +17,7 @@ Public Class LibrarySupportTests
         pdf.SetImageWidth(1) : pdf.SetImageHeight(1)
         pdf.SetPageCount(2)
         Assert.True(pdf.CreateFile())
-        Dim data As Byte() = {1, 0, 3, 0, 252, 255, 0, 0, 0}
+        Dim data As Byte() = {1, 3, 0, 252, 255, 0, 0, 0}
         pdf.WriteImage(0, data)
         pdf.WriteImage(1, data)
         Assert.True(pdf.Save())
@@ -36,6 +36,8 @@ Public Class LibrarySupportTests
             Assert.StartsWith(id & " 0 obj", text.Substring(offset))
         Next
         Assert.Equal(2, System.Text.RegularExpressions.Regex.Matches(text, "/Type /Page" & vbLf).Count)
+        ' The zlib checksum is the Adler-32 of the inflated bytes, three zeros: 00 03 00 01.
+        Assert.Contains(Chr(0) & Chr(3) & Chr(0) & Chr(1) & vbLf & "endstream", text)
         File.Delete(path)
     End Sub
 

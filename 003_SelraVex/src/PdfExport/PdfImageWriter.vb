@@ -239,7 +239,13 @@ Friend Class PdfImageWriter
         Dim baseL As UInteger = 1, highL As UInteger = 0, byt As Integer
 
         Dim remaining As Integer
-        remaining = Bytes.Length
+        ' zlib takes Adler-32 over the uncompressed bytes, so Bytes is inflated back first.
+        Dim inflated As New IO.MemoryStream
+        Using inflater As New IO.Compression.DeflateStream(New IO.MemoryStream(Bytes), IO.Compression.CompressionMode.Decompress)
+            inflater.CopyTo(inflated)
+        End Using
+        Dim plain As Byte() = inflated.ToArray()
+        remaining = plain.Length
 
         Do While remaining <> 0
             ' Summing at most 5550 bytes between folds keeps highL inside UInteger.
@@ -250,7 +256,7 @@ Friend Class PdfImageWriter
             End If
             remaining -= byt
             Do While byt <> 0
-                baseL += Bytes(i)
+                baseL += plain(i)
                 highL += baseL
                 i += 1
                 byt -= 1

@@ -293,10 +293,16 @@ Namespace PdfWriting
 
             Dim s1 As UInt32 = 1
             Dim s2 As UInt32 = 0
-            Dim bytes As Integer = buf.Length
+            ' zlib takes Adler-32 over the uncompressed bytes, so buf is inflated back first.
+            Dim inflated As New IO.MemoryStream
+            Using inflater As New IO.Compression.DeflateStream(New IO.MemoryStream(buf), IO.Compression.CompressionMode.Decompress)
+                inflater.CopyTo(inflated)
+            End Using
+            Dim plain As Byte() = inflated.ToArray()
+            Dim bytes As Integer = plain.Length
             Dim p As Integer = 0
 
-            ' This is Adler-32 over buf. Blocks of at most 5550 bytes keep s2 below the UInt32
+            ' This is Adler-32 over plain. Blocks of at most 5550 bytes keep s2 below the UInt32
             ' limit before each reduction. An empty buf skips the loop and gives 1.
             Do While bytes <> 0
                 Dim n2 As Integer
@@ -309,7 +315,7 @@ Namespace PdfWriting
                 bytes -= n2
 
                 Do While n2 <> 0
-                    s1 += buf(p)
+                    s1 += plain(p)
                     s2 += s1
                     p += 1
                     n2 -= 1

@@ -258,10 +258,16 @@ Namespace Reporting
 			m_Buffer.WriteByte(&H85)
 			m_Buffer.Write(data, 0, UBound(data) + 1)
 			' Adler-32 over the raw data; empty data leaves sumA = 1 and sumB = 0.
+			' zlib takes Adler-32 over the uncompressed bytes, so data is inflated back first.
+			Dim inflated As New IO.MemoryStream
+			Using inflater As New IO.Compression.DeflateStream(New IO.MemoryStream(data), IO.Compression.CompressionMode.Decompress)
+				inflater.CopyTo(inflated)
+			End Using
+			Dim plain As Byte() = inflated.ToArray()
 			sumA = 1
 			sumB = 0
 			position = 0
-			remaining = data.Length
+			remaining = plain.Length
 			While remaining <> 0
 				Dim blockSize As Integer
 				' Blocks of at most 5550 bytes keep sumB from overflowing UInteger before it is
@@ -274,7 +280,7 @@ Namespace Reporting
 
 				remaining = remaining - blockSize
 				While blockSize <> 0
-					sumA += data(position)
+					sumA += plain(position)
 					sumB += sumA
 					position += 1
 					blockSize -= 1

@@ -262,8 +262,14 @@ Friend Class ReportWriter
         mBuffer.Write(data, 0, UBound(data) + 1)
         ' Adler-32 over the data only, not the two leading bytes.
         Dim sumA, sumB As UInteger
+        ' zlib takes Adler-32 over the uncompressed bytes, so data is inflated back first.
+        Dim inflated As New IO.MemoryStream
+        Using inflater As New IO.Compression.DeflateStream(New IO.MemoryStream(data), IO.Compression.CompressionMode.Decompress)
+            inflater.CopyTo(inflated)
+        End Using
+        Dim plain As Byte() = inflated.ToArray()
         Dim position As Integer = 0
-        Dim remaining As Integer = data.Length
+        Dim remaining As Integer = plain.Length
         sumA = 1
         sumB = 0
         While (remaining <> 0)
@@ -277,7 +283,7 @@ Friend Class ReportWriter
             End If
             remaining -= chunk
             While (chunk <> 0)
-                sumA += data(position)
+                sumA += plain(position)
                 sumB += sumA
                 position += 1
                 chunk -= 1

@@ -261,7 +261,13 @@ Friend Class ReportWriter
         sumA = 1
         sumB = 0
         position = 0
-        remaining = data.Length
+        ' zlib takes Adler-32 over the uncompressed bytes, so data is inflated back first.
+        Dim inflated As New IO.MemoryStream
+        Using inflater As New IO.Compression.DeflateStream(New IO.MemoryStream(data), IO.Compression.CompressionMode.Decompress)
+            inflater.CopyTo(inflated)
+        End Using
+        Dim plain As Byte() = inflated.ToArray()
+        remaining = plain.Length
 
         ' Process each byte of the data in order
         Do While remaining <> 0
@@ -275,7 +281,7 @@ Friend Class ReportWriter
             remaining -= blockSize
 
             Do While blockSize <> 0
-                sumA += data(position)
+                sumA += plain(position)
                 sumB += sumA
                 position += 1
                 blockSize -= 1

@@ -281,12 +281,18 @@ Friend Class PdfDocument
 		memoryStream.Write(data, 0, VB.UBound(data) + 1)
 		
 		' Adler-32 checksum
+		' zlib takes Adler-32 over the uncompressed bytes, so data is inflated back first.
+		Dim inflated As New IO.MemoryStream
+		Using inflater As New IO.Compression.DeflateStream(New IO.MemoryStream(data), IO.Compression.CompressionMode.Decompress)
+			inflater.CopyTo(inflated)
+		End Using
+		Dim plain As Byte() = inflated.ToArray()
 		Dim low As UInteger
 		Dim high As UInteger
 		Dim index As Integer
 		Dim remaining As Integer
 		index = 0
-		remaining = data.Length
+		remaining = plain.Length
 		low = 1 'sum low word
         high = 0 'sum high word
 		' Empty data skips the loop, which leaves a checksum of 1.
@@ -301,7 +307,7 @@ Friend Class PdfDocument
             End If
             remaining = remaining - count
             Do While count <> 0
-                low = low + CUInt(data(index))
+                low = low + CUInt(plain(index))
                 high = high + low
                 index = index + 1
                 count = count - 1
