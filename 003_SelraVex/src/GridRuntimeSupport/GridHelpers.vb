@@ -784,6 +784,18 @@ Friend Module GridHelpers
     End Function
 
     ''' <summary>
+    ''' Inflates raw deflate data, such as CompressBitmapData gives. The PDF and report writers take
+    ''' zlib's Adler-32 over the bytes this returns.
+    ''' </summary>
+    Public Function InflateData(ByVal data As Byte()) As Byte()
+        Dim inflated As New IO.MemoryStream
+        Using inflater As New IO.Compression.DeflateStream(New IO.MemoryStream(data), IO.Compression.CompressionMode.Decompress)
+            inflater.CopyTo(inflated)
+        End Using
+        Return inflated.ToArray()
+    End Function
+
+    ''' <summary>
     ''' Both values are evaluated before the call, unlike the If operator, so neither argument may
     ''' rely on the condition being True.
     ''' </summary>

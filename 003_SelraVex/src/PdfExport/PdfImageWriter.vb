@@ -240,11 +240,7 @@ Friend Class PdfImageWriter
 
         Dim remaining As Integer
         ' zlib takes Adler-32 over the uncompressed bytes, so Bytes is inflated back first.
-        Dim inflated As New IO.MemoryStream
-        Using inflater As New IO.Compression.DeflateStream(New IO.MemoryStream(Bytes), IO.Compression.CompressionMode.Decompress)
-            inflater.CopyTo(inflated)
-        End Using
-        Dim plain As Byte() = inflated.ToArray()
+        Dim plain As Byte() = Rendering.GridHelpers.InflateData(Bytes)
         remaining = plain.Length
 
         Do While remaining <> 0

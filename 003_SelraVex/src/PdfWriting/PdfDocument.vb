@@ -294,11 +294,7 @@ Namespace PdfWriting
             Dim s1 As UInt32 = 1
             Dim s2 As UInt32 = 0
             ' zlib takes Adler-32 over the uncompressed bytes, so buf is inflated back first.
-            Dim inflated As New IO.MemoryStream
-            Using inflater As New IO.Compression.DeflateStream(New IO.MemoryStream(buf), IO.Compression.CompressionMode.Decompress)
-                inflater.CopyTo(inflated)
-            End Using
-            Dim plain As Byte() = inflated.ToArray()
+            Dim plain As Byte() = Rendering.GridHelpers.InflateData(buf)
             Dim bytes As Integer = plain.Length
             Dim p As Integer = 0
 

@@ -259,11 +259,7 @@ Namespace Reporting
 			m_Buffer.Write(data, 0, UBound(data) + 1)
 			' Adler-32 over the raw data; empty data leaves sumA = 1 and sumB = 0.
 			' zlib takes Adler-32 over the uncompressed bytes, so data is inflated back first.
-			Dim inflated As New IO.MemoryStream
-			Using inflater As New IO.Compression.DeflateStream(New IO.MemoryStream(data), IO.Compression.CompressionMode.Decompress)
-				inflater.CopyTo(inflated)
-			End Using
-			Dim plain As Byte() = inflated.ToArray()
+			Dim plain As Byte() = Rendering.GridHelpers.InflateData(data)
 			sumA = 1
 			sumB = 0
 			position = 0

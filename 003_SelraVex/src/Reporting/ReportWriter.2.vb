@@ -263,11 +263,7 @@ Friend Class ReportWriter
         ' Adler-32 over the data only, not the two leading bytes.
         Dim sumA, sumB As UInteger
         ' zlib takes Adler-32 over the uncompressed bytes, so data is inflated back first.
-        Dim inflated As New IO.MemoryStream
-        Using inflater As New IO.Compression.DeflateStream(New IO.MemoryStream(data), IO.Compression.CompressionMode.Decompress)
-            inflater.CopyTo(inflated)
-        End Using
-        Dim plain As Byte() = inflated.ToArray()
+        Dim plain As Byte() = Rendering.GridHelpers.InflateData(data)
         Dim position As Integer = 0
         Dim remaining As Integer = plain.Length
         sumA = 1

@@ -262,11 +262,7 @@ Friend Class ReportWriter
         sumB = 0
         position = 0
         ' zlib takes Adler-32 over the uncompressed bytes, so data is inflated back first.
-        Dim inflated As New IO.MemoryStream
-        Using inflater As New IO.Compression.DeflateStream(New IO.MemoryStream(data), IO.Compression.CompressionMode.Decompress)
-            inflater.CopyTo(inflated)
-        End Using
-        Dim plain As Byte() = inflated.ToArray()
+        Dim plain As Byte() = Rendering.GridHelpers.InflateData(data)
         remaining = plain.Length
 
         ' Process each byte of the data in order

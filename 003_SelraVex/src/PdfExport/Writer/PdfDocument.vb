@@ -282,11 +282,7 @@ Friend Class PdfDocument
 		
 		' Adler-32 checksum
 		' zlib takes Adler-32 over the uncompressed bytes, so data is inflated back first.
-		Dim inflated As New IO.MemoryStream
-		Using inflater As New IO.Compression.DeflateStream(New IO.MemoryStream(data), IO.Compression.CompressionMode.Decompress)
-			inflater.CopyTo(inflated)
-		End Using
-		Dim plain As Byte() = inflated.ToArray()
+		Dim plain As Byte() = Rendering.GridHelpers.InflateData(data)
 		Dim low As UInteger
 		Dim high As UInteger
 		Dim index As Integer
